@@ -1,0 +1,21 @@
+''' <summary>
+''' Each member's value follows its position, so add new names only at the end.
+''' </summary>
+Public Enum InterfaceName
+    'Names of the server interfaces. These interfaces are hard-
+    'coded into the application and dll's.
+
+    SignOnClient
+    MenuClient
+    ScreenClient
+    GridClient
+    DeliveryClient
+    AgentClient
+    SignOnServer
+    MenuServer
+    ScreenServer
+    GridServer
+    DeliveryServer
+    AgentServer
+
+End Enum

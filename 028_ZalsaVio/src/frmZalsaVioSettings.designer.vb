@@ -1,0 +1,49 @@
+Partial Class frmZalsaVioSettings
+    Inherits System.Windows.Forms.Form
+
+    Public WithEvents chkMaxCharTab As System.Windows.Forms.CheckBox
+    Public WithEvents chkInsertKey As System.Windows.Forms.CheckBox
+    Public WithEvents GroupBox3 As System.Windows.Forms.GroupBox
+    Public WithEvents chkBeeping As System.Windows.Forms.CheckBox
+    Public WithEvents Label7 As System.Windows.Forms.Label
+    Public WithEvents fraForm As System.Windows.Forms.GroupBox
+    Public WithEvents lblLinesDesc As System.Windows.Forms.Label
+    Public WithEvents lblLines As System.Windows.Forms.Label
+    Public WithEvents lblUnderlineDesc As System.Windows.Forms.Label
+    Public WithEvents lblUnderline As System.Windows.Forms.Label
+    Public WithEvents lblFieldHdgDesc As System.Windows.Forms.Label
+    Public WithEvents lblFieldHeadings As System.Windows.Forms.Label
+    Public WithEvents lblFormInfo As System.Windows.Forms.Label
+    Public WithEvents lblFormColor As System.Windows.Forms.Label
+    Public WithEvents lblPanelColor As System.Windows.Forms.Label
+    Public WithEvents lblPanelInfo As System.Windows.Forms.Label
+    Friend WithEvents fraError As System.Windows.Forms.GroupBox
+    Public WithEvents lblErrorText As System.Windows.Forms.Label
+    Public WithEvents lblErrorTextDesc As System.Windows.Forms.Label
+    Public WithEvents lblErrorBG As System.Windows.Forms.Label
+    Public WithEvents lblErrorBGDesc As System.Windows.Forms.Label
+    Public WithEvents fraFields As System.Windows.Forms.GroupBox
+    Public WithEvents lblKeyableText As System.Windows.Forms.Label
+    Public WithEvents lblKeyableBG As System.Windows.Forms.Label
+    Public WithEvents lblKeyableTextDesc As System.Windows.Forms.Label
+    Public WithEvents lblKeyableBGDesc As System.Windows.Forms.Label
+    Public WithEvents fraLabels As System.Windows.Forms.GroupBox
+    Public WithEvents lblNonKeyableDesc As System.Windows.Forms.Label
+    Public WithEvents lblNonKeyableText As System.Windows.Forms.Label
+    Public WithEvents fraMessage As System.Windows.Forms.GroupBox
+    Public WithEvents lblMessageText As System.Windows.Forms.Label
+    Public WithEvents lblMessageBG As System.Windows.Forms.Label
+    Public WithEvents lblMessageTextDesc As System.Windows.Forms.Label
+    Public WithEvents lblMessageBackgroundDesc As System.Windows.Forms.Label
+    Public WithEvents fraFKeys As System.Windows.Forms.GroupBox
+    Public WithEvents lblBgFKeyColor As System.Windows.Forms.Label
+    Public WithEvents lblColorDesc As System.Windows.Forms.Label
+    Public WithEvents Label2 As System.Windows.Forms.Label
+    Public WithEvents Label3 As System.Windows.Forms.Label
+    Public WithEvents lblFgFkeyColor As System.Windows.Forms.Label
+    Public WithEvents cmdAddNewScheme As System.Windows.Forms.Button
+    Public WithEvents lblBGGridColor As System.Windows.Forms.Label
+    Public WithEvents Label8 As System.Windows.Forms.Label
+    Public WithEvents Label9 As System.Windows.Forms.Label
+    Public WithEvents lblFGGridLineColor As System.Windows.Forms.Label
+End Class

@@ -1,0 +1,13 @@
+Public Class SplashForm
+
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
+    Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
+
+        ' Overwrites the version text set in the designer when the form loads.
+        mlblVersion.Text = "Version: " & Main.GetVersion()
+
+    End Sub
+End Class
