@@ -58,7 +58,7 @@ Public Class Form1
                 TopMost = True
                 Timer1.Enabled = True
             End If
-            strFileName = Application.StartupPath & "\Signature.gif"
+            strFileName = Path.Combine(Application.StartupPath, "Signature.gif")
             ' Removes a file left from an earlier run, so the file exists only after OK in this
             ' run.
             If File.Exists(strFileName) Then
