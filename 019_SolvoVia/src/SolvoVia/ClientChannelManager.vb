@@ -126,6 +126,10 @@ Public Class ClientChannelManager
     Public Enum MessageType
         NotSpecified
         TwoByteLengthIncudesItsOwnLenth
+        ' Names the client's other parts use; they all read whole messages with GetMessageFromQueue.
+        UnencryptedObject = TwoByteLengthIncudesItsOwnLenth
+        PlainText = TwoByteLengthIncudesItsOwnLenth
+        Bytes_MultiMessage = TwoByteLengthIncudesItsOwnLenth
     End Enum
 
     Private Property ChannelDataRecivedByteQue As Queue
@@ -153,6 +157,8 @@ Public Class ClientChannelManager
         Connected
         Disconnecting
         Disconnected
+        ' Name the client's other parts use for this state.
+        con_established = Connected
     End Enum
 
     Private m_dataavailableNotificationOption As DataavailableNotificationOptions
@@ -160,6 +166,13 @@ Public Class ClientChannelManager
         DontNotify
         NotifyAnyDataavailable
         NotifyMessageavailable
+        ' Names the client's other parts use; they arm a notification for the next whole message,
+        ' or turn notifications off.
+        ChannelDataRecievedEvent = NotifyMessageavailable
+        DataIsAppended = NotifyMessageavailable
+        Trappable_Event = NotifyMessageavailable
+        NotifyWhenBufferIsEmpty = NotifyMessageavailable
+        NoNotification = DontNotify
     End Enum
 
     Public Property DataavailableNotificationOption As DataavailableNotificationOptions

@@ -57,6 +57,9 @@ Namespace SolvoVia
             ''' The connection has been completely disconnected.
             ''' </summary>
             Disconnected
+            ' Names the client's other parts use for these states.
+            Listening = Connected
+            TunnelNotActive = Disconnected
         End Enum
 
 #Region "Properties"

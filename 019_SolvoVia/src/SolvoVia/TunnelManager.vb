@@ -221,6 +221,19 @@ Public Class TunnelManager
         Connected
         Disconnecting
         Reconnecting
+        ' Names the client's other parts use for these states.
+        NotStarted = Disconnected
+        Closed = Disconnected
+        Up = Connected
+        ConnectedState = Connected
+        ConnectionSuccessful = Connected
+        SignedOn = Connected
+        Authenticated = Connected
+        TunnelAndWatchDogActive = Connected
+        Listening = Connected
+        SigningOn_HaveConnectedToATunnelPort_Connected_First_Part_of_message_confirms_login_of_tunnel_not_of_user = Connected
+        Reconnected = Connected
+        DisconnectRequested = Disconnecting
     End Enum
 
     Private m_TunnelConnectionState As ConnectionState
@@ -241,6 +254,9 @@ Public Class TunnelManager
         Enum ReasonsForNotification
             PingReply
             TunnelStateChanged
+            ' Names the client's other parts use for these reasons.
+            latestConnectionMetrics = PingReply
+            ReconnectingAfterDisconnect = TunnelStateChanged
         End Enum
         Public ReasonForNotification As ReasonsForNotification
         ' Actual Metrics

@@ -1,0 +1,48 @@
+' Stand-in for the DRADEREX server (the host the client reaches through its tunnel on TCP 50100).
+' DraderexServer.exe <data folder>: reads <data folder>/settings.txt, listens for tunnels and serves
+' channels through the services registered below, relaying other ports as the settings say.
+' Console commands (one a line on standard input): hold, drop, quit. See TunnelServer.
+Module Program
+
+    Public Function Main(ByVal args As String()) As Integer
+        If args.Length < 1 OrElse Not Directory.Exists(args(0)) Then
+            Console.Error.WriteLine("Usage: DraderexServer.exe <data folder>")
+            Return 2
+        End If
+
+        Dim settings = ServerSettings.Load(args(0))
+        Dim server As New TunnelServer(settings)
+
+        ' Services on channel ports. A later service is added here, e.g.
+        ' server.Services.Register(50001, Function() New MenuProcessor()).
+
+        Try
+            server.Start()
+        Catch ex As SocketException
+            Console.Error.WriteLine("Cannot listen on {0}:{1}: {2}", settings.ListenAddress, settings.ListenPort, ex.Message)
+            Return 1
+        End Try
+
+        ' Standard input may be closed (a background run); the server then runs until it is ended.
+        Dim line = Console.ReadLine()
+        While line IsNot Nothing
+            Select Case line.Trim().ToLowerInvariant()
+                Case "hold"
+                    server.HoldIncoming()
+                Case "drop"
+                    server.DropConnections()
+                Case "quit"
+                    Exit While
+                Case ""
+                Case Else
+                    TunnelServer.Log("Unknown command {0}. Commands: hold, drop, quit.", line)
+            End Select
+            line = Console.ReadLine()
+        End While
+        If line Is Nothing Then Thread.Sleep(Timeout.Infinite)
+
+        server.Stop()
+        Return 0
+    End Function
+
+End Module
