@@ -52,7 +52,6 @@ Namespace DevExpress.XtraBars
         Public Property Name As String
         Public Property ItemShortcut As BarShortcut
         Public Property PaintStyle As BarItemPaintStyle = BarItemPaintStyle.Standard
-        Public Property Hint As String
 
         Public Property Caption As String
             Get
@@ -112,7 +111,7 @@ Namespace DevExpress.XtraBars
             t.Text = mCaption
             t.Image = mGlyph
             t.DisplayStyle = If(inMenu, ToolStripItemDisplayStyle.ImageAndText, ShowStyle())
-            t.ToolTipText = If(String.IsNullOrEmpty(Hint), mCaption, Hint)
+            t.ToolTipText = mCaption
             t.Enabled = mEnabled
             AddHandler t.Click, Sub() PerformClick()
             Shown.Add(t)

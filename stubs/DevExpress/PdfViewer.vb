@@ -29,8 +29,6 @@ Namespace DevExpress.XtraPdfViewer
         Private mDragFrom As Point?
         Private mMessage As String = ""
 
-        Public Event DocumentChanged As EventHandler
-        Public Event CurrentPageChanged As EventHandler
         Public Event ZoomChanged As EventHandler
 
         Public Sub New()
@@ -46,18 +44,6 @@ Namespace DevExpress.XtraPdfViewer
 
         ''' <summary>The bar manager whose menus the viewer would use; kept for the callers.</summary>
         Public Property MenuManager As Object
-
-        Public ReadOnly Property DocumentFilePath As String
-            Get
-                Return mFileName
-            End Get
-        End Property
-
-        Public ReadOnly Property IsDocumentOpened As Boolean
-            Get
-                Return mFileName IsNot Nothing
-            End Get
-        End Property
 
         Public ReadOnly Property PageCount As Integer
             Get
@@ -76,7 +62,6 @@ Namespace DevExpress.XtraPdfViewer
                 If i = mCurrentPage AndAlso mPage.Image IsNot Nothing Then Return
                 mCurrentPage = i
                 ShowPage()
-                RaiseEvent CurrentPageChanged(Me, EventArgs.Empty)
             End Set
         End Property
 
@@ -204,8 +189,6 @@ Namespace DevExpress.XtraPdfViewer
             mCurrentPage = 0
             mMessage = If(pages.Count = 0, "The document has no pages.", "")
             ShowPage()
-            RaiseEvent DocumentChanged(Me, EventArgs.Empty)
-            RaiseEvent CurrentPageChanged(Me, EventArgs.Empty)
         End Sub
 
         Public Sub CloseDocument()
@@ -248,9 +231,13 @@ Namespace DevExpress.XtraPdfViewer
             End Select
             Dim w As Integer = Math.Max(1, CInt(img.Width * mZoomFactor / 100))
             Dim h As Integer = Math.Max(1, CInt(img.Height * mZoomFactor / 100))
+            mPanel.AutoScrollMinSize = New Size(w + 20, h + 20)
+            ' Centred in the room left once the scroll bars that size needs are shown.
+            room = mPanel.ClientSize
+            ' (Mono counts a shown scroll bar in the client size.)
+            If mPanel.VerticalScroll.Visible AndAlso room.Width = mPanel.Width Then room.Width -= SystemInformation.VerticalScrollBarWidth
             Dim scroll As Point = mPanel.AutoScrollPosition
             mPage.Bounds = New Rectangle(Math.Max(10, (room.Width - w) \ 2) + scroll.X, 10 + scroll.Y, w, h)
-            mPanel.AutoScrollMinSize = New Size(w + 20, h + 20)
         End Sub
 
         Private Sub PanelPaint(sender As Object, e As PaintEventArgs)

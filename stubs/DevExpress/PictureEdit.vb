@@ -93,8 +93,6 @@ Namespace DevExpress.XtraEditors
         Private WithEvents mHScroll As New HScrollBar With {.Dock = DockStyle.Bottom, .Visible = False}
         Private WithEvents mVScroll As New VScrollBar With {.Dock = DockStyle.Right, .Visible = False}
 
-        Public Event ImageChanged As EventHandler
-
         Public Sub New()
             SetStyle(ControlStyles.UserPaint Or ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer Or ControlStyles.ResizeRedraw Or ControlStyles.Selectable, True)
             BackColor = SystemColors.Window
@@ -117,16 +115,6 @@ Namespace DevExpress.XtraEditors
             Set(value As Image)
                 mImage = value
                 ResetView()
-                RaiseEvent ImageChanged(Me, EventArgs.Empty)
-            End Set
-        End Property
-
-        Public Property EditValue As Object
-            Get
-                Return mImage
-            End Get
-            Set(value As Object)
-                Image = TryCast(value, Image)
             End Set
         End Property
 

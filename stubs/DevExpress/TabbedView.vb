@@ -87,6 +87,7 @@ Namespace DevExpress.XtraBars.Docking2010.Views.Tabbed
         Private WithEvents mStrip As TabStrip
         Private mLastActive As BaseDocument
         Private mLastActiveFloat As BaseDocument
+        Private mFitting As Boolean
 
         Public ReadOnly Property DocumentGroups As New List(Of DocumentGroup)
         Public ReadOnly Property AppearancePage As New TabbedViewPageAppearance
@@ -133,8 +134,14 @@ Namespace DevExpress.XtraBars.Docking2010.Views.Tabbed
             Next
             mStrip = New TabStrip(Me) With {.Dock = DockStyle.Top}
             mForm.Controls.Add(mStrip)
-            ' Just behind the MDI client in the docking order, so the strip lies right on top of it.
-            mForm.Controls.SetChildIndex(mStrip, mForm.Controls.GetChildIndex(mClient) + 1)
+            ' The strip is docked right before the MDI client, so it lies just above it. Mono lays
+            ' the MDI client out after all other controls, so there the strip goes to the front;
+            ' .NET lays out from the back, so there it goes just behind the client.
+            If Type.GetType("Mono.Runtime") IsNot Nothing Then
+                mForm.Controls.SetChildIndex(mStrip, 0)
+            Else
+                mForm.Controls.SetChildIndex(mStrip, mForm.Controls.GetChildIndex(mClient) + 1)
+            End If
             If Appearance.BackColor.IsEmpty Then Appearance.BackColor = mClient.BackColor Else AppearanceChanged(Me, EventArgs.Empty)
             AddHandler mClient.ControlAdded, AddressOf ClientControlAdded
             AddHandler mClient.Resize, Sub() FitDockedForms()
@@ -176,6 +183,10 @@ Namespace DevExpress.XtraBars.Docking2010.Views.Tabbed
             AddHandler f.Disposed, Sub() RemoveDocument(doc)
             AddHandler f.TextChanged, Sub() Repaint()
             AddHandler f.Activated, Sub() FormActivated(doc)
+            ' A docked form that is moved or sized (the MDI parent places new children itself) is
+            ' put back over the whole client.
+            AddHandler f.LocationChanged, Sub() Refit(doc)
+            AddHandler f.SizeChanged, Sub() Refit(doc)
             Fit(f)
             RaiseDocumentAdded(doc)
             Repaint()
@@ -214,9 +225,21 @@ Namespace DevExpress.XtraBars.Docking2010.Views.Tabbed
         ''' <summary>A docked form fills the MDI client, without a border.</summary>
         Private Sub Fit(f As Form)
             If mClient Is Nothing Then Return
-            If f.FormBorderStyle <> FormBorderStyle.None Then f.FormBorderStyle = FormBorderStyle.None
-            If f.WindowState <> FormWindowState.Normal Then f.WindowState = FormWindowState.Normal
-            f.Bounds = mClient.ClientRectangle
+            mFitting = True
+            Try
+                f.StartPosition = FormStartPosition.Manual
+                If f.FormBorderStyle <> FormBorderStyle.None Then f.FormBorderStyle = FormBorderStyle.None
+                If f.WindowState <> FormWindowState.Normal Then f.WindowState = FormWindowState.Normal
+                f.Bounds = mClient.ClientRectangle
+            Finally
+                mFitting = False
+            End Try
+        End Sub
+
+        Private Sub Refit(doc As Document)
+            If mFitting OrElse doc.IsFloating OrElse doc.Form Is Nothing OrElse doc.Form.IsDisposed OrElse mClient Is Nothing Then Return
+            If doc.Form.MdiParent Is Nothing OrElse doc.Form.Bounds = mClient.ClientRectangle Then Return
+            Fit(doc.Form)
         End Sub
 
         Private Sub FitDockedForms()
@@ -267,6 +290,7 @@ Namespace DevExpress.XtraBars.Docking2010.Views.Tabbed
             LeaveGroup(doc)
             doc.IsFloating = True
             FloatDocuments.Add(doc)
+            DropMdiManagerHandlers(f)
             f.MdiParent = Nothing
             f.FormBorderStyle = doc.SavedBorderStyle
             f.StartPosition = FormStartPosition.Manual
@@ -276,6 +300,28 @@ Namespace DevExpress.XtraBars.Docking2010.Views.Tabbed
             mLastActiveFloat = doc
             RaiseFloating(doc)
             Repaint()
+        End Sub
+
+        ''' <summary>
+        ''' Mono's WinForms leaves the handlers of its MDI window manager on a form taken out of its
+        ''' MDI parent, and they fail when the form is moved or its window made again (which leaving
+        ''' the parent does); they are taken off first. (On .NET there are none to take off.)
+        ''' </summary>
+        Private Shared Sub DropMdiManagerHandlers(f As Form)
+            Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public
+            Dim eventsProperty As Reflection.PropertyInfo = GetType(ComponentModel.Component).GetProperty("Events", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+            Dim list As ComponentModel.EventHandlerList = DirectCast(eventsProperty.GetValue(f, Nothing), ComponentModel.EventHandlerList)
+            For Each t As Type In {GetType(Control), GetType(Form)}
+                For Each field As Reflection.FieldInfo In t.GetFields(flags)
+                    If field.FieldType IsNot GetType(Object) Then Continue For
+                    Dim key As Object = field.GetValue(Nothing)
+                    Dim handlers As [Delegate] = If(key Is Nothing, Nothing, list(key))
+                    If handlers Is Nothing Then Continue For
+                    For Each h As [Delegate] In handlers.GetInvocationList()
+                        If h.Target IsNot Nothing AndAlso h.Target.GetType().Name = "MdiWindowManager" Then list.RemoveHandler(key, h)
+                    Next
+                Next
+            Next
         End Sub
 
         Friend Sub DockDocument(doc As Document)
@@ -290,6 +336,8 @@ Namespace DevExpress.XtraBars.Docking2010.Views.Tabbed
             doc.Parent = DocumentGroups(0)
             Documents.Add(doc)
             If mLastActiveFloat Is doc Then mLastActiveFloat = Nothing
+            ' Sized to the client before it joins, so the MDI client sees no child reaching past it.
+            Fit(f)
             f.MdiParent = mForm
             Fit(f)
             f.Show()
@@ -349,8 +397,6 @@ Namespace DevExpress.XtraBars.Docking2010.Views.Tabbed
                     h = Math.Max(h, a.GetFont(Font).Height)
                 Next
                 Height = h + 10
-                ' No strip while there is nothing to show.
-                Visible = mView.Documents.Count > 0
             End Sub
 
             ''' <summary>The tabs in order, group after group, each with its bounds and close box.</summary>

@@ -108,10 +108,6 @@ Namespace DevExpress.Utils.Menu
         Public Sub New()
         End Sub
 
-        Public Sub New(caption As String)
-            Me.Caption = caption
-        End Sub
-
         Public Sub New(caption As String, click As EventHandler)
             Me.Caption = caption
             If click IsNot Nothing Then AddHandler Me.Click, click
@@ -119,10 +115,8 @@ Namespace DevExpress.Utils.Menu
 
         Public Property Caption As String
         Public Property Tag As Object
-        Public Property Enabled As Boolean = True
-        Public Property Visible As Boolean = True
+        ''' <summary>True: a separator comes before the item.</summary>
         Public Property BeginGroup As Boolean
-        Public Property Image As Image
 
         Public Sub GenerateClickEvent()
             RaiseEvent Click(Me, EventArgs.Empty)
@@ -130,7 +124,7 @@ Namespace DevExpress.Utils.Menu
 
         ''' <summary>The WinForms menu item that shows this item.</summary>
         Friend Overridable Function ToToolStripItem() As ToolStripMenuItem
-            Dim mi As New ToolStripMenuItem(Caption, Image) With {.Enabled = Enabled, .Tag = Me}
+            Dim mi As New ToolStripMenuItem(Caption) With {.Tag = Me}
             AddHandler mi.Click, Sub() GenerateClickEvent()
             Return mi
         End Function
@@ -143,13 +137,6 @@ Namespace DevExpress.Utils.Menu
     Public Class DXSubMenuItem
         Inherits DXMenuItem
 
-        Public Sub New()
-        End Sub
-
-        Public Sub New(caption As String)
-            MyBase.New(caption)
-        End Sub
-
         Public ReadOnly Property Items As New DXMenuItemCollection
 
         Friend Overrides Function ToToolStripItem() As ToolStripMenuItem
@@ -160,7 +147,6 @@ Namespace DevExpress.Utils.Menu
 
         Friend Shared Sub AddItems(target As ToolStripItemCollection, items As IEnumerable(Of DXMenuItem))
             For Each it As DXMenuItem In items
-                If Not it.Visible Then Continue For
                 If it.BeginGroup AndAlso target.Count > 0 Then target.Add(New ToolStripSeparator)
                 target.Add(it.ToToolStripItem())
             Next
