@@ -9,12 +9,12 @@ Public Class DRADEREXApplicationDirectory
         Try
 
             mstrDirectory = System.Windows.Forms.Application.ExecutablePath
-            Dim intStrpos = mstrDirectory.LastIndexOf("\")
+            Dim intStrpos = mstrDirectory.LastIndexOf(IO.Path.DirectorySeparatorChar)
             'Cut out exe name
             mstrDirectory = mstrDirectory.Substring(0, intStrpos)
             ' For "C:\app.exe" the cut leaves "C:", so a backslash is added to give "C:\". Deeper
             ' folders keep no trailing backslash.
-            If mstrDirectory.LastIndexOf("\") < 0 Then mstrDirectory = mstrDirectory & "\"
+            If mstrDirectory.LastIndexOf(IO.Path.DirectorySeparatorChar) < 0 Then mstrDirectory = mstrDirectory & IO.Path.DirectorySeparatorChar
         Catch ex As Exception
             ' Directory returns an empty string when the path cannot be read.
             mstrDirectory = String.Empty

@@ -120,6 +120,7 @@ Public Class DraderexMessage
     Enum ButtonPosition
         Horizontal
         Vertical
+        bpLower = Horizontal
     End Enum
 
     ''' <summary>

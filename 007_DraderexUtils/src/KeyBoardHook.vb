@@ -98,6 +98,18 @@ Public Class KeyBoardHook
     End Property
 
     ''' <summary>
+    ''' The old name of FormIsDraderexFormBase.
+    ''' </summary>
+    Public Property FormIsAmsFormBase As Boolean
+        Get
+            Return mFormIsDraderexFormBase
+        End Get
+        Set(ByVal value As Boolean)
+            mFormIsDraderexFormBase = value
+        End Set
+    End Property
+
+    ''' <summary>
     ''' From here every key-down reaching the hook is swallowed and marked for replay. The queue is
     ''' not cleared, so older entries stay and count in DeQueue's index.
     ''' </summary>

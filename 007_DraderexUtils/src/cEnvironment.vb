@@ -842,7 +842,7 @@ Imports Draderex.Utils.GarreFenDlg
 
   End Sub
   ''' <summary>
-  ''' Writes a scheme file only for the first UserSchemes row whose Scheme is AMSDEFAULT, compared
+  ''' Writes a scheme file only for the first UserSchemes row whose Scheme is DraderexDefault, compared
   ''' without regard to case. The file is named after that row's Scheme value and placed in the
   ''' startup folder. When no row matches, nothing is written and no error is raised.
   ''' </summary>
@@ -850,7 +850,7 @@ Imports Draderex.Utils.GarreFenDlg
     Try
       For Each userSchemesRow As DataRow In mDS.Tables("UserSchemes").Rows
         If userSchemesRow IsNot Nothing _
-        AndAlso userSchemesRow("Scheme").ToString.ToUpper = "AMSDEFAULT" Then
+        AndAlso userSchemesRow("Scheme").ToString.ToUpper = "DRADEREXDEFAULT" Then
           ' This uses the relation added in CreateDataSet. A scheme with no detail row makes
           ' tempChildRows(0) throw, which is reported through ShowError.
           Dim tempChildRows As DataRow() = userSchemesRow.GetChildRows(mDS.Relations(0))

@@ -121,6 +121,25 @@ Public Class cUtils
             mCrntDraderexForm = value
         End Set
     End Property
+    ''' <summary>
+    ''' The old name of CrntDraderexForm.
+    ''' </summary>
+    Public Shared Property CrntAmsForm() As Form
+        Get
+            Return CrntDraderexForm
+        End Get
+        Set(ByVal value As Form)
+            CrntDraderexForm = value
+        End Set
+    End Property
+    ''' <summary>
+    ''' The screen's DPI against the 96 DPI the forms are laid out for: 1 at 96 DPI, 1.5 at 144.
+    ''' </summary>
+    Public Shared Function GetDpiDiff() As Double
+        Using g As Graphics = Graphics.FromHwnd(IntPtr.Zero)
+            Return g.DpiX / 96.0
+        End Using
+    End Function
     Public Shared Property DpiScaleUpFactor() As Single
         Get
             Return _DpiScaleUpFactor
@@ -1657,7 +1676,7 @@ Public Class cUtils
             myBytes = My.Resources.ResourceManager.GetObject(Name, My.Resources.Culture)
             If myBytes Is Nothing Then Return Nothing
             myStream = New MemoryStream(myBytes)
-            mysvgdoc = SvgDocument.Open(myStream)
+            mysvgdoc = SvgDocument.Open(Of SvgDocument)(myStream)
             ' Width and height both take theHeight, so every icon is drawn square.
             mysvgdoc.Width = CType(theHeight, Single)
             mysvgdoc.Height = CType(theHeight, Single)

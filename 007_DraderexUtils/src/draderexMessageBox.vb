@@ -62,6 +62,7 @@ Public Class draderexMessageBox
         OK = 1
         RETRY = 4
         YES = 6
+        IDYES = YES
     End Enum
     Const LANG_ENGLISH As Integer = 9
 

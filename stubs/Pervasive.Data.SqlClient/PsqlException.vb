@@ -1,0 +1,22 @@
+' Stand-in for the Pervasive PSQL ADO.NET provider (Pervasive.Data.SqlClient, outside code): the provider's
+' exception, carrying the PostgreSQL/Npgsql error it wraps.
+Namespace Pervasive.Data.SqlClient
+
+    Public Class PsqlException
+        Inherits DbException
+
+        Public Sub New(message As String, inner As Exception)
+            MyBase.New(message, inner)
+        End Sub
+
+        ''' <summary>Wraps an Npgsql or socket error; a PsqlException passes through unchanged.</summary>
+        Friend Shared Function From(ex As Exception) As Exception
+            If TypeOf ex Is PsqlException Then Return ex
+            If TypeOf ex Is DbException OrElse TypeOf ex Is Net.Sockets.SocketException OrElse TypeOf ex Is IO.IOException OrElse TypeOf ex Is TimeoutException Then
+                Return New PsqlException(ex.Message, ex)
+            End If
+            Return ex
+        End Function
+    End Class
+
+End Namespace
