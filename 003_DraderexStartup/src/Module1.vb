@@ -2,7 +2,6 @@ Imports System.Runtime.InteropServices
 Imports Microsoft.Win32
 Imports System.Management
 Imports System.IO
-Imports System.IO.FileInfo
 Imports System.Security.AccessControl
 Module Module1
 
@@ -90,7 +89,6 @@ Module Module1
 
         Dim byts(30) As Byte
         Dim s As String
-        Dim i As Integer
         Dim sw As New Stopwatch
         Dim fs As FileStream = Nothing
         Try
@@ -134,105 +132,7 @@ Module Module1
                 MsgBox("This program was incorrectly built as a 64 bit process and will now terminate.")
                 Return
             End If
-            If SixtyFourBit.IsWow64 Then
-                mWow64 = True
-            End If
-            fsplash.Show()
-            fsplash.Refresh()
-            Dim args As String()
-            args = Environment.GetCommandLineArgs
-            Dim sArgs As String
-            sArgs = ""
-            For i = 1 To args.Length - 1
-                If args(i).ToUpper.EndsWith("AMSCNF") Or _
-                    args(i).ToUpper.EndsWith("AMSCF") Then
-                    sArgs = args(i)
-                    loadingFromConnectionFile = True
-                    Exit For
-                Else
-                    sArgs &= """" & args(i) & """" & " "
-                End If
-            Next
-            sArgs.TrimEnd()
-            If Not loadingFromConnectionFile Then
-                Dim parts() As String
-                For i = 0 To args.Length - 1
-                    parts = args(i).Split("="c)
-                    If parts(0) = "StartedFromClient" Then
-                        mStartingFromClient = parts(1) = "Y"
-                        For j As Integer = 1 To 20
-                            'wait up to 2 seconds for the client to close.
-                            If OtherInstancesRunning("ZalsaVio.exe") > 0 Then
-                                System.Threading.Thread.Sleep(100)
-                            Else
-                                Exit For
-                            End If
-                        Next
-                    End If
-                Next
-            End If
-            If Not Application.ExecutablePath.Contains("@@@") Then
-                CheckForDirectories()
-                If mUpdatesFolder Is Nothing Then
-                    'error message already given in Check...
-                Else
-                    fi = New System.IO.FileInfo(mUpdatesFolder & "BlockUpdate")
-                    If Not fi.Exists Then
-                        SetFileAttribs()
-                        Try
-                            For Each filepath As String In IO.Directory.GetFiles(mAppPath)
-                                filepath = filepath.ToUpper
-                                If JunkFiles.Contains(Path.GetFileName(filepath)) Then
-                                    File.Delete(filepath)
-                                End If
-
-                            Next
-                        Catch ex As Exception
-                        Finally
-
-                        End Try
-
-                        UpdateIfNeeded()
-                    End If
-                End If
-            End If
-            If fStartup.Visible And fStartup.DialogResult = Windows.Forms.DialogResult.None Then fStartup.Close()
-
-            fsplash.Hide()
-            If mInstallFujitsuCobol Then
-                Dim v As String
-
-                v = GetCobolRuntimeVersion.Substring(0, 4)
-                If v < strCobolVerWeExpect Then
-                    MessageBox.Show("The Fujitsu Runtime upgrade did not install as expected.  Perhaps you will need an Administrator to install this for you.  You can attempt to use DRADEREX without the upgrade but the old version is known to cause reliability issues with Windows 7 and 8.  This problem needs to be corrected soon.", "Fujitsu runtime did not install properly.", MessageBoxButtons.OK, MessageBoxIcon.Information)
-                End If
-            End If
-            Try
-                If mStartingFromClient Then
-                    sw.Stop()
-                    If sw.ElapsedMilliseconds < 2000 Then System.Threading.Thread.Sleep(2000 - sw.ElapsedMilliseconds)
-                End If
-            Catch ex As Exception
-
-            End Try
-            If mbStartClient Then
-                Try
-                    If sArgs.Length > 0 Then
-                        If loadingFromConnectionFile Then
-                            Microsoft.VisualBasic.Shell(mAppPath & "ZalsaVio.exe " & sArgs & "", AppWinStyle.NormalFocus, True, 1)
-                        Else
-                            Microsoft.VisualBasic.Shell(mAppPath & "ZalsaVio.exe """ & sArgs & """", AppWinStyle.NormalFocus, True, 1)
-                        End If
-                    Else
-                        Microsoft.VisualBasic.Shell(mAppPath & "ZalsaVio.exe StartingFromDraderexExe", AppWinStyle.NormalFocus, True, 1)
-                    End If
-                Catch ex As FileNotFoundException
-                    MessageBox.Show("The file '" & mAppPath & "ZalsaVio.exe' could not be found and is a required file. You may need to re-install DRADEREX." & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "File Not Found!", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                Catch ex As ArgumentException
-                    MessageBox.Show("An expected argument was missing when attempting to Shell to ZalsaVio.exe." & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Argument Exception", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                End Try
-
-            End If
+            UpdateAndStartClient(sw)
         Catch ex As Exception
             MessageBox.Show(ex.Message & vbCrLf & ex.StackTrace, "Draderex Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
@@ -253,6 +153,116 @@ Module Module1
 
         End Try
 
+    End Sub
+
+    ''' <summary>
+    ''' What Main does once the program has passed its checks (install folder, single instance,
+    ''' 32-bit process): shows the splash, reads the arguments, applies the files waiting in Updates\
+    ''' unless Updates\BlockUpdate is there, then starts ZalsaVio.exe with the arguments.
+    ''' </summary>
+    Private Sub UpdateAndStartClient(ByVal sw As Stopwatch)
+        Dim i As Integer
+        Dim fi As System.IO.FileInfo
+        If SixtyFourBit.IsWow64 Then
+            mWow64 = True
+        End If
+        fsplash.Show()
+        fsplash.Refresh()
+        Dim args As String()
+        args = Environment.GetCommandLineArgs
+        Dim sArgs As String
+        sArgs = ""
+        For i = 1 To args.Length - 1
+            If args(i).ToUpper.EndsWith(DRADEREX_FILE_EXT.ToUpper) Or _
+                args(i).ToUpper.EndsWith("AMSCNF") Or _
+                args(i).ToUpper.EndsWith("AMSCF") Then
+                sArgs = args(i)
+                loadingFromConnectionFile = True
+                Exit For
+            Else
+                sArgs &= """" & args(i) & """" & " "
+            End If
+        Next
+        sArgs.TrimEnd()
+        If Not loadingFromConnectionFile Then
+            Dim parts() As String
+            For i = 0 To args.Length - 1
+                parts = args(i).Split("="c)
+                If parts(0) = "StartedFromClient" Then
+                    mStartingFromClient = parts(1) = "Y"
+                    For j As Integer = 1 To 20
+                        'wait up to 2 seconds for the client to close.
+                        If OtherInstancesRunning("ZalsaVio.exe") > 0 Then
+                            System.Threading.Thread.Sleep(100)
+                        Else
+                            Exit For
+                        End If
+                    Next
+                End If
+            Next
+        End If
+        If Not Application.ExecutablePath.Contains("@@@") Then
+            CheckForDirectories()
+            If mUpdatesFolder Is Nothing Then
+                'error message already given in Check...
+            Else
+                fi = New System.IO.FileInfo(mUpdatesFolder & "BlockUpdate")
+                If Not fi.Exists Then
+                    SetFileAttribs()
+                    Try
+                        For Each filepath As String In IO.Directory.GetFiles(mAppPath)
+                            filepath = filepath.ToUpper
+                            If JunkFiles.Contains(Path.GetFileName(filepath)) Then
+                                File.Delete(filepath)
+                            End If
+
+                        Next
+                    Catch ex As Exception
+                    Finally
+
+                    End Try
+
+                    UpdateIfNeeded()
+                End If
+            End If
+        End If
+        If fStartup.Visible And fStartup.DialogResult = Windows.Forms.DialogResult.None Then fStartup.Close()
+
+        fsplash.Hide()
+        If mInstallFujitsuCobol Then
+            Dim v As String
+
+            v = GetCobolRuntimeVersion.Substring(0, 4)
+            If v < strCobolVerWeExpect Then
+                MessageBox.Show("The Fujitsu Runtime upgrade did not install as expected.  Perhaps you will need an Administrator to install this for you.  You can attempt to use DRADEREX without the upgrade but the old version is known to cause reliability issues with Windows 7 and 8.  This problem needs to be corrected soon.", "Fujitsu runtime did not install properly.", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            End If
+        End If
+        Try
+            If mStartingFromClient Then
+                sw.Stop()
+                If sw.ElapsedMilliseconds < 2000 Then System.Threading.Thread.Sleep(2000 - sw.ElapsedMilliseconds)
+            End If
+        Catch ex As Exception
+
+        End Try
+        If mbStartClient Then
+            Try
+                If sArgs.Length > 0 Then
+                    If loadingFromConnectionFile Then
+                        Microsoft.VisualBasic.Shell(mAppPath & "ZalsaVio.exe " & sArgs & "", AppWinStyle.NormalFocus, True, 1)
+                    Else
+                        Microsoft.VisualBasic.Shell(mAppPath & "ZalsaVio.exe """ & sArgs & """", AppWinStyle.NormalFocus, True, 1)
+                    End If
+                Else
+                    Microsoft.VisualBasic.Shell(mAppPath & "ZalsaVio.exe StartingFromDraderexExe", AppWinStyle.NormalFocus, True, 1)
+                End If
+            Catch ex As FileNotFoundException
+                MessageBox.Show("The file '" & mAppPath & "ZalsaVio.exe' could not be found and is a required file. You may need to re-install DRADEREX." & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "File Not Found!", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Catch ex As ArgumentException
+                MessageBox.Show("An expected argument was missing when attempting to Shell to ZalsaVio.exe." & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Argument Exception", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            End Try
+
+        End If
     End Sub
 
     Private Sub ShowWarningIfSupportIsEnding()
@@ -358,12 +368,14 @@ Module Module1
             Dim di As System.IO.DirectoryInfo
             di = New System.IO.DirectoryInfo(mUpdatesFolder)
             If Not di.Exists Then di.Create()
+            di.Refresh()
             If Not di.Exists Then
                 MessageBox.Show("The Directory '" & mUpdatesFolder & "' does not exist and can't be created. Draderex auto update system is broken.  Contact DRADEREX for help.", "Updates directory Missing!", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 mUpdatesFolder = Nothing
             End If
             di = New System.IO.DirectoryInfo(mAppPath & "Users\")
             If Not di.Exists Then di.Create()
+            di.Refresh()
             If Not di.Exists Then
                 MessageBox.Show("The Directory '" & di.FullName & "' does not exist and can't be created. Draderex install is broken.  Contact DRADEREX for help.", "Users directory Missing!", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
@@ -822,12 +834,12 @@ Module Module1
                             Dim rk As Microsoft.Win32.RegistryKey
                             rk = Registry.ClassesRoot.OpenSubKey("CLSID\{1839CF4D-5FD2-45AB-95C6-464B72C1D0B9}")
                             If rk Is Nothing Then
-                                Shell("regsvr32 /s """"""" & FI.FullName & """""", AppWinStyle.Hide, True)
+                                Shell("regsvr32 /s """ & FI.FullName & """", AppWinStyle.Hide, True)
                                 msg &= FI.Name & " - Registered" & vbCrLf
                             End If
                         Else
                             If Not (FI.Name.ToUpper.StartsWith("REDEMPTION") OrElse FI.Name.ToUpper.StartsWith("PROFMAN")) Then
-                                Shell("regsvr32 /s """"""" & FI.FullName & """""", AppWinStyle.Hide, True)
+                                Shell("regsvr32 /s """ & FI.FullName & """", AppWinStyle.Hide, True)
                                 msg &= FI.Name & " - Registered" & vbCrLf
                             End If
 
@@ -835,7 +847,7 @@ Module Module1
 
                     Case ".REG"
                         Try
-                            Shell("regedit /s """"""" & FI.FullName & """""", AppWinStyle.Hide, True)
+                            Shell("regedit /s """ & FI.FullName & """", AppWinStyle.Hide, True)
                             msg &= FI.Name & " - Merged with Registry" & vbCrLf
                         Catch ex As FileNotFoundException
                             MessageBox.Show("Attempting to merge the file '" & FI.FullName & "' the file could not be found. ", "File Not Found!", MessageBoxButtons.OK, MessageBoxIcon.Error)

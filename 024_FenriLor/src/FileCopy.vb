@@ -29,6 +29,17 @@ Public Class FileCopy
 #End Region
 
 #Region " DLL Import "
+    ''' <summary>
+    ''' The routine CopyFileEx calls back while it copies: the file's size and the bytes copied so
+    ''' far, the same for the current stream, the stream number, why it calls, both file handles
+    ''' and lpData. It answers with one of the PROGRESS_ codes.
+    ''' </summary>
+    Public Delegate Function CopyProgressRoutineDelegate(ByVal TotalFileSize As Long, ByVal TotalBytesTransferred As Long, _
+                                                         ByVal StreamSize As Long, ByVal StreamBytesTransferred As Long, _
+                                                         ByVal dwStreamNumber As Integer, ByVal dwCallbackReason As Integer, _
+                                                         ByVal hSourceFile As IntPtr, ByVal hDestinationFile As IntPtr, _
+                                                         ByVal lpData As Integer) As Integer
+
     Private Declare Function GetLastError Lib "kernel32" () As Integer
 
     Private Declare Ansi Function CopyFileEx Lib "kernel32.dll" Alias "CopyFileExA" ( _

@@ -56,6 +56,14 @@ Partial Public Class MainForm
         'This call is required by the Windows Form Designer.
         InitializeComponent()
 
+        ' The system drive (e.g. "C:"), the Windows folder and the All Users profile, as Windows
+        ' sets them in the environment; without them the XP defaults on drive C are used.
+        mstrSystemDrive = Environment.GetEnvironmentVariable("SystemDrive")
+        If String.IsNullOrWhiteSpace(mstrSystemDrive) Then mstrSystemDrive = "C:"
+        mstrWindowsDirectory = Environment.GetEnvironmentVariable("SystemRoot")
+        If String.IsNullOrWhiteSpace(mstrWindowsDirectory) Then mstrWindowsDirectory = mstrSystemDrive & "\Windows"
+        mstrAllUsersProfile = Environment.GetEnvironmentVariable("ALLUSERSPROFILE")
+        If String.IsNullOrWhiteSpace(mstrAllUsersProfile) Then mstrAllUsersProfile = mstrSystemDrive & "\Documents and Settings\All Users"
     End Sub
 
     'The main entry point for the application.

@@ -133,3 +133,115 @@ BOOL GlobalMemoryStatusEx(MEMORYSTATUSEX *m)
     m->dwMemoryLoad = total ? (uint32_t)((total - avail) * 100 / total) : 0;
     return 1;
 }
+
+/*
+ * CopyFileExA and GetLastError, which only the client setup (024 FenriLor, FileCopy) declares. The copy is made with read/write; the progress
+ * routine is called as Windows calls it (once with CALLBACK_STREAM_SWITCH, then with
+ * CALLBACK_CHUNK_FINISHED after each chunk) and its answer is followed (PROGRESS_CANCEL deletes
+ * the copy, PROGRESS_STOP keeps it, both fail the call with ERROR_REQUEST_ABORTED; PROGRESS_QUIET
+ * stops the calls). The permission bits and the last write time go with the copy, as Windows
+ * copies attributes and times. Windows paths are taken with backslashes turned into slashes.
+ */
+#include <errno.h>
+#include <fcntl.h>
+#include <stdint.h>
+#include <string.h>
+#include <sys/stat.h>
+#include <unistd.h>
+
+typedef uint32_t (*LPPROGRESS_ROUTINE)(int64_t TotalFileSize, int64_t TotalBytesTransferred,
+                                       int64_t StreamSize, int64_t StreamBytesTransferred,
+                                       uint32_t dwStreamNumber, uint32_t dwCallbackReason,
+                                       void *hSourceFile, void *hDestinationFile, void *lpData);
+
+#define COPY_FILE_FAIL_IF_EXISTS 0x1
+#define CALLBACK_CHUNK_FINISHED 0
+#define CALLBACK_STREAM_SWITCH 1
+#define PROGRESS_CONTINUE 0
+#define PROGRESS_CANCEL 1
+#define PROGRESS_STOP 2
+#define PROGRESS_QUIET 3
+#define ERROR_FILE_NOT_FOUND 2
+#define ERROR_PATH_NOT_FOUND 3
+#define ERROR_ACCESS_DENIED 5
+#define ERROR_WRITE_FAULT 29
+#define ERROR_FILE_EXISTS 80
+#define ERROR_REQUEST_ABORTED 1235
+
+static __thread uint32_t last_error;
+
+uint32_t GetLastError(void) { return last_error; }
+
+static int local_path(const char *in, char *out, size_t size)
+{
+    size_t i;
+    if (in == NULL || strlen(in) >= size) return 0;
+    for (i = 0; in[i] != '\0'; i++) out[i] = in[i] == '\\' ? '/' : in[i];
+    out[i] = '\0';
+    return 1;
+}
+
+static uint32_t error_of(int e)
+{
+    return e == ENOENT ? ERROR_FILE_NOT_FOUND : e == ENOTDIR ? ERROR_PATH_NOT_FOUND
+         : e == EEXIST ? ERROR_FILE_EXISTS : e == EACCES || e == EPERM ? ERROR_ACCESS_DENIED
+         : ERROR_WRITE_FAULT;
+}
+
+int32_t CopyFileExA(const char *lpExistingFileName, const char *lpNewFileName,
+                    LPPROGRESS_ROUTINE lpProgressRoutine, void *lpData, int32_t *pbCancel,
+                    uint32_t dwCopyFlags)
+{
+    char src[4096], dst[4096], buf[65536];
+    struct stat st;
+    int in, out, quiet = 0, answer = PROGRESS_CONTINUE;
+    int64_t done = 0;
+    ssize_t n;
+
+    if (!local_path(lpExistingFileName, src, sizeof src) || !local_path(lpNewFileName, dst, sizeof dst)) {
+        last_error = ERROR_PATH_NOT_FOUND;
+        return 0;
+    }
+    in = open(src, O_RDONLY);
+    if (in < 0 || fstat(in, &st) != 0) {
+        last_error = error_of(errno);
+        if (in >= 0) close(in);
+        return 0;
+    }
+    out = open(dst, O_WRONLY | O_CREAT | O_TRUNC | ((dwCopyFlags & COPY_FILE_FAIL_IF_EXISTS) ? O_EXCL : 0),
+               st.st_mode & 07777);
+    if (out < 0) {
+        last_error = error_of(errno);
+        close(in);
+        return 0;
+    }
+    if (lpProgressRoutine)
+        answer = lpProgressRoutine(st.st_size, 0, st.st_size, 0, 1, CALLBACK_STREAM_SWITCH, NULL, NULL, lpData);
+    while (answer != PROGRESS_CANCEL && answer != PROGRESS_STOP && !(pbCancel && *pbCancel)) {
+        if (answer == PROGRESS_QUIET) quiet = 1;
+        n = read(in, buf, sizeof buf);
+        if (n == 0) break;
+        if (n < 0 || write(out, buf, (size_t)n) != n) {
+            last_error = error_of(errno);
+            close(in); close(out); unlink(dst);
+            return 0;
+        }
+        done += n;
+        if (lpProgressRoutine && !quiet)
+            answer = lpProgressRoutine(st.st_size, done, st.st_size, done, 1, CALLBACK_CHUNK_FINISHED, NULL, NULL, lpData);
+    }
+    close(in);
+    if (answer == PROGRESS_CANCEL || answer == PROGRESS_STOP || (pbCancel && *pbCancel)) {
+        close(out);
+        if (answer != PROGRESS_STOP) unlink(dst);
+        last_error = ERROR_REQUEST_ABORTED;
+        return 0;
+    }
+    {
+        struct timespec times[2] = { st.st_atim, st.st_mtim };
+        futimens(out, times);
+    }
+    fchmod(out, st.st_mode & 07777);
+    close(out);
+    return 1;
+}

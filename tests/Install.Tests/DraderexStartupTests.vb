@@ -1,0 +1,143 @@
+Imports System.Threading
+
+''' <summary>
+''' J23: Draderex.exe (003), behind its checks (Module1.Main: install folder, single instance, 32-bit
+''' process), runs UpdateAndStartClient with bin/ as the client's folder, as Main does once they pass.
+''' </summary>
+Public Class DraderexStartupTests
+
+    Private Shared ReadOnly Module1 As Type = GetType(Draderex.Startup.Startup).Assembly.GetType("Draderex.Startup.Module1")
+    Private Shared ReadOnly ClientExe As String = Path.Combine(Bin, "ZalsaVio.exe")
+    Private Shared ReadOnly Updates As String = Path.Combine(Bin, "Updates")
+    Private Shared ReadOnly NorL As String = Path.Combine(Bin, "NorL.txt")
+
+    ''' <summary>
+    ''' Runs what Main does after its checks; gives back the command line of the ZalsaVio.exe it
+    ''' started (read from /proc while that runs), once that process has ended.
+    ''' </summary>
+    Private Shared Function RunBehindTheChecks() As String
+        Directory.SetCurrentDirectory(Bin)
+        SetField(Module1, Nothing, "mAppPath", Bin & "\")
+        Dim before As New HashSet(Of String)(Processes())
+        Dim started As String = Nothing
+        Dim watch As New Thread(Sub() started = WatchForClient(before, 20000))
+        watch.Start()
+        CallMember(Module1, Nothing, "UpdateAndStartClient", Stopwatch.StartNew())
+        watch.Join()
+        Return started
+    End Function
+
+    Private Shared Function Processes() As IEnumerable(Of String)
+        Return Directory.GetDirectories("/proc").Where(Function(d) Path.GetFileName(d).All(AddressOf Char.IsDigit))
+    End Function
+
+    ''' <summary>
+    ''' Looks at each process that starts (one shows this runner's command line, or none, until it
+    ''' has loaded its own program, so it is looked at again) until Mono runs ZalsaVio.exe in one.
+    ''' </summary>
+    Private Shared Function WatchForClient(ByVal known As HashSet(Of String), ByVal timeoutMs As Integer) As String
+        Dim sw As Stopwatch = Stopwatch.StartNew()
+        While sw.ElapsedMilliseconds < timeoutMs
+            For Each proc As String In Processes().Where(Function(p) Not known.Contains(p)).ToList()
+                Try
+                    Dim argv As String() = File.ReadAllText(Path.Combine(proc, "cmdline")).Split(ChrW(0))
+                    Dim cmdLine As String = String.Join(" ", argv)
+                    If argv.Length > 1 AndAlso argv(1).EndsWith("ZalsaVio.exe") Then
+                        While Directory.Exists(proc) AndAlso sw.ElapsedMilliseconds < timeoutMs
+                            Thread.Sleep(20)
+                        End While
+                        Return cmdLine
+                    End If
+                    If cmdLine.Trim().Length > 0 AndAlso Not cmdLine.Contains("xunit") Then known.Add(proc)
+                Catch ex As IOException
+                    known.Add(proc)
+                End Try
+            Next
+            Thread.Sleep(1)
+        End While
+        Return Nothing
+    End Function
+
+    <Fact>
+    Public Sub AppliesNewerUpdatesAfterLaterThreeTimesRegistersAndStartsTheClient()
+        Assert.True(File.Exists(ClientExe), "bin/ZalsaVio.exe (028) is needed: Draderex.exe starts it")
+        Dim installedTime As Date = File.GetLastWriteTime(ClientExe)
+        Dim newer As Date = installedTime.AddMinutes(5)
+        Dim dll As String = Path.Combine(Bin, "J23Update.dll")
+        Directory.CreateDirectory(Updates)
+        File.Copy(ClientExe, Path.Combine(Updates, "ZalsaVio.exe"), True)
+        File.SetLastWriteTime(Path.Combine(Updates, "ZalsaVio.exe"), newer)
+        File.WriteAllBytes(Path.Combine(Updates, "J23Update.dll"), New Byte() {77, 90, 0, 1})
+        File.Delete(NorL)
+        Dim list As String = Path.Combine(NewFolder("regsvr32"), "registered")
+        Dim asked As Integer = 0
+        Try
+            Using env As IDisposable = WindowsEnvironment("REGSVR32_LIST", list),
+                  person As New User(Function(f)
+                                         If Not TypeOf f Is Draderex.Utils.DraderexMessage Then Return False
+                                         asked += 1
+                                         DirectCast(f, Draderex.Utils.DraderexMessage).Button2.PerformClick()
+                                         Return True
+                                     End Function)
+                ' LATER is allowed three times (counted down in NorL.txt); nothing is copied then.
+                For round As Integer = 1 To 3
+                    RunBehindTheChecks()
+                    Assert.Equal(round, asked)
+                    Assert.Equal((3 - round).ToString(), File.ReadAllText(NorL))
+                    Assert.False(File.Exists(dll))
+                    Assert.Equal(installedTime, File.GetLastWriteTime(ClientExe))
+                Next
+
+                ' The fourth start asks no more: it copies and registers, then starts the client.
+                Dim started As String = RunBehindTheChecks()
+
+                Assert.Equal(3, asked)
+                Assert.DoesNotContain(person.Seen, Function(s) s.StartsWith("MessageBox"))
+                Dim window As Object = GetField(Module1, Nothing, "fStartup")
+                Assert.Equal("Finished!", GetField(window.GetType(), window, "lblInfo").Text)
+                Assert.Equal(2, GetField(window.GetType(), window, "pBar1").Value)
+                Assert.True(File.Exists(dll))
+                Assert.Equal(newer, File.GetLastWriteTime(ClientExe))
+                Assert.False(File.Exists(NorL))
+                Assert.Contains(Path.GetFullPath(dll), Registered(list))
+                Dim log As String = File.ReadAllText(Path.Combine(Bin, "FilesUpdated.txt"))
+                Assert.Contains("ZalsaVio.exe - Updated!", log)
+                Assert.Contains("J23Update.dll - Registered", log)
+                Assert.NotNull(started)
+                For Each arg As String In Environment.GetCommandLineArgs().Skip(1)
+                    Assert.Contains(arg, started)
+                Next
+            End Using
+        Finally
+            File.Delete(Path.Combine(Updates, "ZalsaVio.exe"))
+            File.Delete(Path.Combine(Updates, "J23Update.dll"))
+            File.Delete(dll)
+            File.Delete(NorL)
+            File.Delete(Path.Combine(Bin, "FilesUpdated.txt"))
+            File.SetLastWriteTime(ClientExe, installedTime)
+            Directory.Delete(Path.GetDirectoryName(list), True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub BlockUpdateKeepsTheUpdatesWhereTheyAre()
+        Assert.True(File.Exists(ClientExe), "bin/ZalsaVio.exe (028) is needed: Draderex.exe starts it")
+        Directory.CreateDirectory(Updates)
+        File.WriteAllText(Path.Combine(Updates, "BlockUpdate"), "")
+        File.WriteAllBytes(Path.Combine(Updates, "J23Blocked.dll"), New Byte() {77, 90})
+        Try
+            Using person As New User(Function(f) False)
+                ' The fourth start asks no more: it copies and registers, then starts the client.
+                Dim started As String = RunBehindTheChecks()
+                Assert.Empty(person.Seen.Where(Function(s) Not s.StartsWith("Splash")))
+                Assert.NotNull(started)
+            End Using
+            Assert.False(File.Exists(Path.Combine(Bin, "J23Blocked.dll")))
+            Assert.False(File.Exists(NorL))
+        Finally
+            File.Delete(Path.Combine(Updates, "BlockUpdate"))
+            File.Delete(Path.Combine(Updates, "J23Blocked.dll"))
+        End Try
+    End Sub
+
+End Class
