@@ -5,7 +5,7 @@ Public Class AMSRVPreferencesForm
     Private mViewer As Viewer
     Private mReportFormatter As ReportFormatter
     Private mPreferences As TalmeLio.AMSRVPreferences
-    Private mColors As DRADEREXReportColors
+    Private mColors As AMSReportColors
     ''' <summary>
     ''' Joined with an "All Files" entry in the open and save dialogs.
     ''' </summary>
@@ -208,7 +208,7 @@ Public Class AMSRVPreferencesForm
                 End Select
                 Me.mchkShowMargins.Checked = .ShowMargins
             End With
-            Me.mColors = Me.mPreferences.DRADEREXReportColors
+            Me.mColors = Me.mPreferences.AMSReportColors
             With Me.mColors
                 Me.mlblLeft.BackColor = .LeftHeader
                 Me.mlblRight.BackColor = .RightHeader
@@ -288,8 +288,8 @@ Public Class AMSRVPreferencesForm
             ' Only the colours are copied into the viewer's preferences here. Page fit, continuity
             ' and margins stay in ModifiedPreferences for the caller. The viewer's preferences are
             ' then written to the INI file.
-            Viewer.mAMSRVPreferences.DRADEREXReportColors = Me.mPreferences.DRADEREXReportColors
-            Dim DRADEREXUserProfileDirectory As New DRADEREXUserProfileDirectory()
+            Viewer.mAMSRVPreferences.AMSReportColors = Me.mPreferences.AMSReportColors
+            Dim DRADEREXUserProfileDirectory As New AMSUserProfileDirectory()
             ' The settings file lives in the user's profile directory under this fixed name.
             Dim AMSRVPreferencesProfileFilePath As String = DRADEREXUserProfileDirectory.GetUserProfilePathName("AMSRVPreferences.INI")
             Viewer.mAMSRVPreferences.WriteINIFile(AMSRVPreferencesProfileFilePath)

@@ -667,7 +667,7 @@ Public Class AMSReport
                                 DefaultPageSettings.Landscape = False
                             Case CommandLine.ReportOrientation.LANDSCAPE
                                 DefaultPageSettings.Landscape = True
-                            Case CommandLine.ReportOrientation.DEFAULT
+                            Case CommandLine.ReportOrientation.NotSpecified
                                 fUseDefaultDeviceSettings = True
                         End Select
                     End If
@@ -747,7 +747,7 @@ Public Class AMSReport
     ''' </summary>
     Public Sub SetDefaultPageOrientation()
         Select Case mReportFormatter.GetPageOrientation
-            Case ReportFormatter.RFPaperOrientation.PO_PORTRAIT, ReportFormatter.RFPaperOrientation.PO_DEFAULT
+            Case ReportFormatter.RFPaperOrientation.PO_PORTRAIT, ReportFormatter.RFPaperOrientation.PO_NOT_DETERMINED
                 DefaultPageSettings.Landscape = False
             Case ReportFormatter.RFPaperOrientation.PO_LANDSCAPE
                 DefaultPageSettings.Landscape = True
@@ -1116,7 +1116,10 @@ Public Class AMSReport
                 End Try
             Else
                 '== PRINT ORIENTATION IS PORTRAIT =========================================================================
-                g = PrinterSettings.CreateMeasurementGraphics()
+                ' Mono has no PrinterSettings.CreateMeasurementGraphics; the printer's DC gives the same
+                ' measuring graphics, as in the landscape branch.
+                hPrinterDC = CreatePrinterDC()
+                g = System.Drawing.Graphics.FromHdc(hPrinterDC)
             End If
 
             'Get the DPI, in pixels, with which the graphics object is working.
@@ -1290,7 +1293,7 @@ Public Class AMSReport
             intResult = Win32GDI.GetClipBox(hdc, rect)
 
             ' Only a simple rectangular clip is accepted; any other region type throws.
-            If intResult = Win32GDI.Region.SIMPLEREGION Then
+            If intResult = Win32GDI.SIMPLEREGION Then
                 rectClipBox = New Rectangle(rect.left, rect.top, rect.right - rect.left, rect.bottom - rect.top)
             Else
                 Throw New RVException("Internal error: simple region not returned from call to GetClipBox", -1, "Win32GDI.GetClipBox")

@@ -29,8 +29,9 @@ Public Class AMSUserProfileDirectory
         Dim lRetVal As Integer
         If mblnWindows98 Or mblnWindowsNT Then
             strBigString = System.Windows.Forms.Application.ExecutablePath
-            ' Cuts at the last backslash so only the executable's folder remains.
-            intIndx = strBigString.LastIndexOf("\")
+            ' Cuts at the last folder separator (a backslash on Windows) so only the executable's
+            ' folder remains.
+            intIndx = strBigString.LastIndexOf(System.IO.Path.DirectorySeparatorChar)
             strBigString = strBigString.Substring(0, intIndx)
             'replace "c:\AMS\UserNumber.Exe" with "c:\AMS" and add File Name to end of path name
             strBigString = strBigString & "\" & strFileName

@@ -762,7 +762,7 @@ Public Class ApplicationStarterForm
         FindProgramForOpeningPDFs = ""
 
         Try
-            strPathName = AMS.Utils.ShellInfo.GetPDFPathName(strPdfDocName)
+            strPathName = Draderex.Utils.ShellInfo.GetPDFPathName(strPdfDocName)
             If strPathName Is Nothing Then
                 rslt = XtraMessageBox.Show(Me, "The document is a .PDF file.  " &
                                            "No viewing program could be located." & vbCrLf &

@@ -261,7 +261,9 @@ Public Class CommandLine
         If mstrCmdLineArgs.Length > 1 Then
             'Get first command line argument - this value must be
             'a valid pathspec to a vbreport layout
-            If mstrCmdLineArgs(1).Chars(0) <> "/"c Then
+            ' An absolute path of a system whose paths start with "/" is a report path too, when the
+            ' file is there.
+            If mstrCmdLineArgs(1).Chars(0) <> "/"c OrElse System.IO.File.Exists(mstrCmdLineArgs(1)) Then
                 mstrReportPathName = mstrCmdLineArgs(1)
             Else
                 Throw New CommandLineException( _

@@ -278,11 +278,11 @@ Friend MustInherit Class ReportView : Implements IComparer
  Protected Sub SetPageScale()
   ' Any other scale type leaves the current scale as it is.
   Select Case (mViewer.PageScale)
-   Case Viewer.PageScaleType.PST_FITWINDOW
+   Case Viewer.PageScaleType.FitInWindow
     ScaleFitInWindow()
-   Case Viewer.PageScaleType.PST_FITWIDTH
+   Case Viewer.PageScaleType.FitWidth
     ScaleFitWidth()
-   Case Viewer.PageScaleType.PST_PERCENTAGE
+   Case Viewer.PageScaleType.Zoom
     ScalePercentage(mViewer.ViewerToolbar.mcboZoom.GetZoomPercentage)
   End Select
 
@@ -628,7 +628,7 @@ Friend MustInherit Class ReportView : Implements IComparer
   Dim bmp As Bitmap = Nothing
   Dim gDisplay As Graphics = Nothing
   Dim pagesettings As PageSettings
-  Dim ReportPage As DRADEREXReportPage
+  Dim ReportPage As AMSReportPage
   Dim m As New Margins
 
   Try
@@ -654,7 +654,7 @@ Friend MustInherit Class ReportView : Implements IComparer
     gDisplay = Graphics.FromImage(bmp)
 
     'Set the page size for the user drawing area.
-    ReportPage = New DRADEREXReportPage
+    ReportPage = New AMSReportPage
     With ReportPage
      .ReportFormatterObject = mViewer.Report.ReportFormatterObject
      .Width = mScalablePaperSize.ScaledSizeInPixels.Width
@@ -679,7 +679,7 @@ Friend MustInherit Class ReportView : Implements IComparer
 
   Dim intPageNumber As Integer
   Dim pagesettings As PageSettings
-  Dim ReportPage As DRADEREXReportPage
+  Dim ReportPage As AMSReportPage
   Dim m As New Margins
 
   If (mintCurrentViewablePage <> 0) Then
@@ -700,7 +700,7 @@ Friend MustInherit Class ReportView : Implements IComparer
     End If
 
     'Set the page size for the user drawing area.
-    ReportPage = New DRADEREXReportPage()
+    ReportPage = New AMSReportPage()
     With ReportPage
      .ReportFormatterObject = mViewer.Report.ReportFormatterObject
      .Width = mScalablePaperSize.ScaledSizeInPixels.Width
@@ -762,14 +762,14 @@ Friend MustInherit Class ReportView : Implements IComparer
     ' and stop at the first neighbour that does not overlap, so overlapping pages must be
     ' adjacent in the array.
     For p = intIndex + 1 To mPageLocations.Length - 1
-     If (RectangleIntersectionCompare(mPageLocations(p), rctView) = 0) Then
+     If (icCompare(mPageLocations(p), rctView) = 0) Then
       mPagesInView.Add(p + 1)
      Else
       Exit For
      End If
     Next
     For p = intIndex - 1 To 0 Step -1
-     If (RectangleIntersectionCompare(mPageLocations(p), rctView) = 0) Then
+     If (icCompare(mPageLocations(p), rctView) = 0) Then
       ' Inserting at the front keeps mPagesInView in ascending page order.
       ' ComputeCurrentViewablePage relies on this, reading index 0 as the top page and index 1 as
       ' the next.

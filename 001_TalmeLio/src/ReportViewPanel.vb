@@ -432,7 +432,7 @@ Friend Class ReportViewPanel
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
         '--
         Try
-            ' Indeterminate is the "active" marker for the current mode. Custom scale clears both
+            ' Indeterminate is the "active" marker for the current mode. Zoom scale clears both
             ' fit items. Any other value leaves the previous states in place.
             Select Case mViewer.PageScale
                 Case Viewer.PageScaleType.FitInWindow
@@ -444,7 +444,7 @@ Friend Class ReportViewPanel
                 Case Viewer.PageScaleType.FitWidth
                     FindContextStripMenuItem("Fit In Window").CheckState = CheckState.Unchecked
                     FindContextStripMenuItem("Fit Width").CheckState = CheckState.Indeterminate
-                Case Viewer.PageScaleType.Custom
+                Case Viewer.PageScaleType.Zoom
                     FindContextStripMenuItem("Fit In Window").CheckState = CheckState.Unchecked
                     FindContextStripMenuItem("Fit Width").CheckState = CheckState.Unchecked
             End Select
@@ -1086,7 +1086,7 @@ Friend Class ReportViewPanel
                         Case Else
                             If (System.Windows.Forms.Control.ModifierKeys And System.Windows.Forms.Keys.Control) = System.Windows.Forms.Keys.Control Then
                                 Select Case mViewer.Tool
-                                    Case Viewer.ToolType.ZoomTool_In, Viewer.ToolType.ZoomTool_Out
+                                    Case Viewer.ToolType.ZoomInTool, Viewer.ToolType.ZoomOutTool
                                         mblnZoomToggle = True
                                         SetMouseCursor(mptLastMousePosition)
                                 End Select
@@ -1231,14 +1231,14 @@ Friend Class ReportViewPanel
                             mptLastDragScroll.Y = e.Y
                             Cursor = Viewer.mcurHandMove
                         End If
-                    Case Viewer.ToolType.ZoomTool_In
+                    Case Viewer.ToolType.ZoomInTool
                         ' An armed zoom toggle inverts the tool's direction.
                         If mblnZoomToggle Then
                             mViewer.ZoomOut()
                         Else
                             mViewer.ZoomIn()
                         End If
-                    Case Viewer.ToolType.ZoomTool_Out
+                    Case Viewer.ToolType.ZoomOutTool
                         If mblnZoomToggle Then
                             mViewer.ZoomIn()
                         Else
@@ -1556,13 +1556,13 @@ Friend Class ReportViewPanel
             Select Case mViewer.Tool
                 Case Viewer.ToolType.HandTool
                     Cursor = Viewer.mcurHandTool
-                Case Viewer.ToolType.ZoomTool_In
+                Case Viewer.ToolType.ZoomInTool
                     If mblnZoomToggle Then
                         Cursor = Viewer.mcurActiveZoomOutTool
                     Else
                         Cursor = Viewer.mcurActiveZoomInTool
                     End If
-                Case Viewer.ToolType.ZoomTool_Out
+                Case Viewer.ToolType.ZoomOutTool
                     If mblnZoomToggle Then
                         Cursor = Viewer.mcurActiveZoomInTool
                     Else
@@ -1621,13 +1621,13 @@ Friend Class ReportViewPanel
             Select Case mViewer.Tool
                 Case Viewer.ToolType.HandTool
                     Cursor = Viewer.mcurHandTool
-                Case Viewer.ToolType.ZoomTool_In
+                Case Viewer.ToolType.ZoomInTool
                     If mblnZoomToggle Then
                         Cursor = Viewer.mcurActiveZoomOutTool
                     Else
                         Cursor = Viewer.mcurActiveZoomInTool
                     End If
-                Case Viewer.ToolType.ZoomTool_Out
+                Case Viewer.ToolType.ZoomOutTool
                     If mblnZoomToggle Then
                         Cursor = Viewer.mcurActiveZoomInTool
                     Else

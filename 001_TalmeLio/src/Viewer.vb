@@ -1218,10 +1218,10 @@ Public Class Viewer
     ''' </summary>
     Private Shared Sub ComputePageSpacing()
         msizePageSpacingInPixels.Width = _
-            CType(Screen.PrimaryScreen.Bounds.Width \ 8 / _
+            CType((Screen.PrimaryScreen.Bounds.Width \ 8) / _
                 mScreenInformation.HorizontalSizeInInches, Integer)
         msizePageSpacingInPixels.Height = _
-            CType(Screen.PrimaryScreen.Bounds.Height \ 8 / _
+            CType((Screen.PrimaryScreen.Bounds.Height \ 8) / _
                 mScreenInformation.VerticalSizeInInches, Integer)
 
         'Ensure that page spacing is always an even number, otherwise there will

@@ -94,14 +94,14 @@ Partial Public NotInheritable Class ViewerToolbar
 
   Public Sub SetPageScale(ByVal ps As Viewer.PageScaleType)
     Select Case ps
-      ' FitPageWidth marks the Fit In Window button, and FillPageWidth marks the Fit Width button.
-      Case Viewer.PageScaleType.FitPageWidth
+      ' FitInWindow marks the Fit In Window button, and FitWidth marks the Fit Width button.
+      Case Viewer.PageScaleType.FitInWindow
         mtbbFitInWindow.CheckState = CheckState.Indeterminate
         mtbbFitWidth.CheckState = CheckState.Unchecked
-      Case Viewer.PageScaleType.FillPageWidth
+      Case Viewer.PageScaleType.FitWidth
         mtbbFitInWindow.CheckState = CheckState.Unchecked
         mtbbFitWidth.CheckState = CheckState.Indeterminate
-      Case Viewer.PageScaleType.Manual
+      Case Viewer.PageScaleType.Zoom
         mtbbFitInWindow.CheckState = CheckState.Unchecked
         mtbbFitWidth.CheckState = CheckState.Unchecked
     End Select
@@ -113,31 +113,31 @@ Partial Public NotInheritable Class ViewerToolbar
   ''' </summary>
   Public Sub SetTool(ByVal t As Viewer.ToolType)
     Select Case t
-      Case Viewer.ToolType.Hand
+      Case Viewer.ToolType.HandTool
         mtbbHandTool.CheckState = CheckState.Indeterminate
         mtbbZoomInTool.CheckState = CheckState.Unchecked
         mtbbZoomOutTool.CheckState = CheckState.Unchecked
         mtbbTextSelectTool.CheckState = CheckState.Unchecked
         mtbbColumnSelectTool.CheckState = CheckState.Unchecked
-      Case Viewer.ToolType.ZoomIn
+      Case Viewer.ToolType.ZoomInTool
         mtbbHandTool.CheckState = CheckState.Unchecked
         mtbbZoomInTool.CheckState = CheckState.Indeterminate
         mtbbZoomOutTool.CheckState = CheckState.Unchecked
         mtbbTextSelectTool.CheckState = CheckState.Unchecked
         mtbbColumnSelectTool.CheckState = CheckState.Unchecked
-      Case Viewer.ToolType.ZoomOut
+      Case Viewer.ToolType.ZoomOutTool
         mtbbHandTool.CheckState = CheckState.Unchecked
         mtbbZoomInTool.CheckState = CheckState.Unchecked
         mtbbZoomOutTool.CheckState = CheckState.Indeterminate
         mtbbTextSelectTool.CheckState = CheckState.Unchecked
         mtbbColumnSelectTool.CheckState = CheckState.Unchecked
-      Case Viewer.ToolType.TextSelect
+      Case Viewer.ToolType.TextSelectTool
         mtbbHandTool.CheckState = CheckState.Unchecked
         mtbbZoomInTool.CheckState = CheckState.Unchecked
         mtbbZoomOutTool.CheckState = CheckState.Unchecked
         mtbbTextSelectTool.CheckState = CheckState.Indeterminate
         mtbbColumnSelectTool.CheckState = CheckState.Unchecked
-      Case Viewer.ToolType.ColumnSelect
+      Case Viewer.ToolType.ColumnSelectTool
         mtbbHandTool.CheckState = CheckState.Unchecked
         mtbbZoomInTool.CheckState = CheckState.Unchecked
         mtbbZoomOutTool.CheckState = CheckState.Unchecked

@@ -76,11 +76,17 @@ Public Class Win32GDI
                 ByVal hdc As IntPtr) As IntPtr
     End Function
 
-    Public Declare Function CreateDC Lib "gdi32" Alias "CreateDCA" ( _
+    ''' <summary>
+    ''' The names go in as plain ANSI strings; Nothing passes a null pointer. (A Declare passes them
+    ''' by reference, which Mono cannot do for Nothing.)
+    ''' </summary>
+    <DllImport("gdi32.dll", EntryPoint:="CreateDCA", CharSet:=CharSet.Ansi)> _
+    Public Shared Function CreateDC( _
         ByVal lpDriverName As String, _
         ByVal lpDeviceName As String, _
         ByVal lpOutput As String, _
         ByVal lpInitData As IntPtr) As IntPtr
+    End Function
 
     ''' <summary>
     ''' Applies a changed DEVMODE, such as one filled by DocumentProperties, to an existing printer

@@ -518,7 +518,7 @@ Partial Class ReportViewerForm
         Me.mViewer.ShowMargins = False
         Me.mViewer.Size = New System.Drawing.Size(532, 351)
         Me.mViewer.TabIndex = 4
-        Me.mViewer.Tool = TalmeLio.Viewer.ToolType.Select
+        Me.mViewer.Tool = TalmeLio.Viewer.ToolType.HandTool
         Me.mViewer.ViewerToolbar = Nothing
         '
         'mViewerToolbar

@@ -81,7 +81,7 @@ Public Class ReportViewerForm
     ''' </summary>
     Public Shared ReadOnly Property FileFilter() As String
         Get
-            Return Viewer.DRADEREXReportFilter
+            Return Viewer.AMSReportFilter
         End Get
     End Property
 
@@ -155,7 +155,7 @@ Public Class ReportViewerForm
         Try
             Dim strProfilePath As String
 
-            Dim objDirectory As New DRADEREXUserProfileDirectory
+            Dim objDirectory As New AMSUserProfileDirectory
             strProfilePath = objDirectory.GetUserProfilePathName("AMSRVPreferences.INI")
 
             ' Unlike OnLoad, the path is used here without an empty check.
@@ -197,7 +197,7 @@ Public Class ReportViewerForm
             ' not wait for a real resize.
             OnResize(Nothing)
 
-            Dim objDirectory As New DRADEREXUserProfileDirectory
+            Dim objDirectory As New AMSUserProfileDirectory
             mstrUserProfilePathName = objDirectory.GetUserProfilePathName("AMSRVPreferences.INI")
             ' An empty profile path skips reading the INI file, and the viewer keeps its
             ' current colours.
@@ -206,9 +206,9 @@ Public Class ReportViewerForm
                 mViewer.UpdateColors()
 
                 'Added so that Fonts on ReportPreferences class are updated immediately
-                Viewer.AMSRVPreferences.DRADEREXReportColors.LeftHeader = Viewer.AMSRVPreferences.DRADEREXReportColors.LeftHeader
-                Viewer.AMSRVPreferences.DRADEREXReportColors.RightHeader = Viewer.AMSRVPreferences.DRADEREXReportColors.RightHeader
-                Viewer.AMSRVPreferences.DRADEREXReportColors.Line = Viewer.AMSRVPreferences.DRADEREXReportColors.Line
+                Viewer.AMSRVPreferences.AMSReportColors.LeftHeader = Viewer.AMSRVPreferences.AMSReportColors.LeftHeader
+                Viewer.AMSRVPreferences.AMSReportColors.RightHeader = Viewer.AMSRVPreferences.AMSReportColors.RightHeader
+                Viewer.AMSRVPreferences.AMSReportColors.Line = Viewer.AMSRVPreferences.AMSReportColors.Line
 
                 ' Colours are applied a second time so that the header and line values
                 ' reassigned above take effect.
@@ -226,7 +226,7 @@ Public Class ReportViewerForm
     ''' mReportHasError; all other exceptions go to the caller.
     ''' </summary>
     Private Sub OpenReport(ByVal strFileName As String, Optional ByVal cl As TalmeLio.CommandLine = Nothing)
-        Dim rvEx As Win32Printer.Win32PrinterException
+        Dim rvEx As TalmeLio.Win32Printer.Win32PrinterException
         Dim fiReport As FileInfo
         Try
             GarreFenDlg.LogMessage("ReportViewerForm.OpenReport")
@@ -259,14 +259,14 @@ Public Class ReportViewerForm
 
             mViewer.OpenReport(strFileName, Nothing)
             UpdateMenus()
-        Catch ex As Win32Printer.Win32PrinterException
+        Catch ex As TalmeLio.Win32Printer.Win32PrinterException
             rvEx = ex
             mReportHasError = True
             ' It's feasible although unlikely that these rv handlers
             ' believe they have someone else's exception object when they 
             ' really have one of their own.  Thus the need to REthrow if 
             ' this one has happened.
-            Dim rvEx2 As Win32Printer.Win32PrinterException = rvEx
+            Dim rvEx2 As TalmeLio.Win32Printer.Win32PrinterException = rvEx
             ' Only printer errors whose message starts with this text are handled here: they
             ' are logged to the server and shown as information. Any other printer error is
             ' rethrown as a UIHelperException with AllowSendToDRADEREX set to False, and
@@ -397,7 +397,7 @@ Public Class ReportViewerForm
             dlgSaveFile = New SaveFileDialog
             With dlgSaveFile
                 .Title = "Save DRADEREX Report File"
-                .Filter() = Viewer.DRADEREXReportFilter & "|All Files (*.*)|*.*"
+                .Filter() = Viewer.AMSReportFilter & "|All Files (*.*)|*.*"
 
                 Dim dr As DialogResult = .ShowDialog()
 
@@ -548,15 +548,15 @@ Public Class ReportViewerForm
                     mViewer.PageScale = Viewer.PageScaleType.FitWidth
                     SetPageScaleMenuItems(Viewer.PageScaleType.FitWidth)
                 Case 14  ' ("Select")
-                    mViewer.Tool = Viewer.ToolType.Select
+                    mViewer.Tool = Viewer.ToolType.HandTool
                 Case 15  ' ("Marque")
-                    mViewer.Tool = Viewer.ToolType.Marque
+                    mViewer.Tool = Viewer.ToolType.ZoomInTool
                 Case 16 '("Link")
-                    mViewer.Tool = Viewer.ToolType.Link
+                    mViewer.Tool = Viewer.ToolType.ZoomOutTool
                 Case 17 '("Hyperlink")
-                    mViewer.Tool = Viewer.ToolType.Hyperlink
+                    mViewer.Tool = Viewer.ToolType.TextSelectTool
                 Case 18  ' ("Print Highlights")
-                    mViewer.Tool = Viewer.ToolType.ReportHighlight
+                    mViewer.Tool = Viewer.ToolType.ColumnSelectTool
                 Case 20  ' ("FullScreen")
                     ToggleFullScreenMode()
             End Select
@@ -642,8 +642,8 @@ Public Class ReportViewerForm
 
     Private Sub mmiSinglePage_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mmiSinglePage.Click
         Try
-            mViewer.PageContinuity = Viewer.PageContinuityType.Single
-            SetPageContinuityMenuItems(TalmeLio.Viewer.PageContinuityType.Single)
+            mViewer.PageContinuity = Viewer.PageContinuityType.SinglePage
+            SetPageContinuityMenuItems(TalmeLio.Viewer.PageContinuityType.SinglePage)
         Catch ex As Exception
             Draderex.Utils.GarreFenDlg.ShowError("An error occurred in mmiSinglePage_Click", ex)
         End Try
@@ -767,7 +767,7 @@ Public Class ReportViewerForm
     Private Sub SetPageContinuityMenuItems(ByVal pc As Viewer.PageContinuityType)
         Try
             Select Case pc
-                Case Viewer.PageContinuityType.Single
+                Case Viewer.PageContinuityType.SinglePage
                     ' Indeterminate is the mark used for the chosen mode, and the other item
                     ' is Unchecked. The designer starts both items as Indeterminate until the
                     ' viewer or a click sets one.

@@ -32,7 +32,7 @@ Module Main
         Dim lFrmSplash As SplashForm
 
         Dim lCommandLine As TalmeLio.CommandLine
-        Dim lReport As TalmeLio.DRADEREXReport
+        Dim lReport As TalmeLio.AMSReport
 
         Try
 
@@ -68,14 +68,14 @@ Module Main
 
                 If Not lReportPathName.Equals(System.String.Empty) Then
                     If lCommandLine.PrintOnly OrElse lCommandLine.ExportToPDF Then
-                        lReport = New TalmeLio.DRADEREXReport(True)
+                        lReport = New TalmeLio.AMSReport(True)
 
                         With lReport
 
                             Try
                                 .Open(lReportPathName, lCommandLine)
-                                Dim lpathname As TalmeLio.DRADEREXUserProfileDirectory
-                                lpathname = New TalmeLio.DRADEREXUserProfileDirectory()
+                                Dim lpathname As TalmeLio.AMSUserProfileDirectory
+                                lpathname = New TalmeLio.AMSUserProfileDirectory()
                                 Dim lPreferencesPathName As String
                                 ' Preferences are loaded after the report opens and before
                                 ' SetColors runs.

@@ -556,7 +556,7 @@ Partial Class MainForm
         Me.mViewer.ShowMargins = False
         Me.mViewer.Size = New System.Drawing.Size(454, 298)
         Me.mViewer.TabIndex = 4
-        Me.mViewer.Tool = TalmeLio.Viewer.ToolType.Pan
+        Me.mViewer.Tool = TalmeLio.Viewer.ToolType.HandTool
         Me.mViewer.ViewerToolbar = Nothing
         '
         'mViewerToolbar

@@ -170,7 +170,7 @@ Public Class MainForm
         UpdateMenus()
 
         ' Read the user's preferences
-        Dim oUserProfile As New TalmeLio.DRADEREXUserProfileDirectory()
+        Dim oUserProfile As New TalmeLio.AMSUserProfileDirectory()
         mstrUserProfilePathName = oUserProfile.GetUserProfilePathName("AMSRVPreferences.INI")
 
         ' The same empty-path test guards the write in OnClosed, so no profile path means
@@ -263,9 +263,9 @@ Public Class MainForm
                 ' Specify the dialog's behaviour and defaults.
                 With ofd
                     .Title = "Open DRADEREX Report File"
-                    ' A filter is a chain of description|pattern pairs, so DRADEREXReportFilter
+                    ' A filter is a chain of description|pattern pairs, so AMSReportFilter
                     ' must itself hold whole pairs for the appended pair to line up.
-                    .Filter = TalmeLio.Viewer.DRADEREXReportFilter & "|All Files (*.*)|*.*"
+                    .Filter = TalmeLio.Viewer.AMSReportFilter & "|All Files (*.*)|*.*"
                 End With
 
                 ' Display the dialog.
@@ -325,7 +325,7 @@ Public Class MainForm
                     ' startup folder or cancels.
                     Do While Not blnOK AndAlso dr = DialogResult.OK
                         .Title = "Save DRADEREX Report File"
-                        .Filter = TalmeLio.Viewer.DRADEREXReportFilter & "|All Files (*.*)|*.*"
+                        .Filter = TalmeLio.Viewer.AMSReportFilter & "|All Files (*.*)|*.*"
 
                         ' Display the dialog.
                         dr = .ShowDialog()
@@ -467,11 +467,11 @@ Public Class MainForm
                     mViewer.GotoLastPage()
                 Case 7 ' Zoom Out
                     mViewer.ZoomOut()
-                    ' Any zoom step leaves the page scale at Custom, which clears both fit marks.
-                    SetPageScaleMenuItems(Viewer.PageScaleType.Custom)
+                    ' Any zoom step leaves the page scale at Zoom, which clears both fit marks.
+                    SetPageScaleMenuItems(Viewer.PageScaleType.Zoom)
                 Case 9 ' Zoom In
                     mViewer.ZoomIn()
-                    SetPageScaleMenuItems(Viewer.PageScaleType.Custom)
+                    SetPageScaleMenuItems(Viewer.PageScaleType.Zoom)
                 Case 11 ' Fit In Window
                     mViewer.PageScale = Viewer.PageScaleType.FitInWindow
                     SetPageScaleMenuItems(Viewer.PageScaleType.FitInWindow)
@@ -479,15 +479,15 @@ Public Class MainForm
                     mViewer.PageScale = Viewer.PageScaleType.FitWidth
                     SetPageScaleMenuItems(Viewer.PageScaleType.FitWidth)
                 Case 14 ' Pan Tool
-                    mViewer.Tool = Viewer.ToolType.Pan
+                    mViewer.Tool = Viewer.ToolType.HandTool
                 Case 15 ' Zoom In Tool
-                    mViewer.Tool = Viewer.ToolType.ZoomIn
+                    mViewer.Tool = Viewer.ToolType.ZoomInTool
                 Case 16 ' Zoom Out Tool
-                    mViewer.Tool = Viewer.ToolType.ZoomOut
+                    mViewer.Tool = Viewer.ToolType.ZoomOutTool
                 Case 17 ' Rectangle Selection Tool
-                    mViewer.Tool = Viewer.ToolType.RectangleSelection
+                    mViewer.Tool = Viewer.ToolType.TextSelectTool
                 Case 18 ' Text Selection Tool
-                    mViewer.Tool = Viewer.ToolType.TextSelection
+                    mViewer.Tool = Viewer.ToolType.ColumnSelectTool
                 Case 20 ' Full Screen
                     ToggleFullScreen()
             End Select
@@ -703,25 +703,25 @@ Public Class MainForm
 
     Private Sub mmiZoomIn_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mmiZoomIn.Click
         mViewer.ZoomIn()
-        SetPageScaleMenuItems(Viewer.PageScaleType.Custom)
+        SetPageScaleMenuItems(Viewer.PageScaleType.Zoom)
     End Sub
 
     Private Sub mmiZoomOut_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mmiZoomOut.Click
         mViewer.ZoomOut()
-        SetPageScaleMenuItems(Viewer.PageScaleType.Custom)
+        SetPageScaleMenuItems(Viewer.PageScaleType.Zoom)
     End Sub
 
     Private Sub mmiZoomTo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mmiZoomTo.Click
         mViewer.ShowZoomToDialog()
-        SetPageScaleMenuItems(Viewer.PageScaleType.Custom)
+        SetPageScaleMenuItems(Viewer.PageScaleType.Zoom)
     End Sub
 
     ''' <summary>
-    ''' Raised by the viewer toolbar's zoom control. Any zoom chosen there counts as Custom scale.
+    ''' Raised by the viewer toolbar's zoom control. Any zoom chosen there counts as Zoom scale.
     ''' </summary>
     Private Sub mViewerToolbar_ZoomChanged() Handles mViewerToolbar.ZoomChanged
         mViewer.ZoomTo()
-        SetPageScaleMenuItems(Viewer.PageScaleType.Custom)
+        SetPageScaleMenuItems(Viewer.PageScaleType.Zoom)
     End Sub
 
     Private Sub mmiSelectAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mmiSelectAll.Click
@@ -762,7 +762,7 @@ Public Class MainForm
     End Sub
 
     ''' <summary>
-    ''' Indeterminate is the marked state. Custom clears both items. The designer starts both
+    ''' Indeterminate is the marked state. Zoom clears both items. The designer starts both
     ''' Checked, so both show as marked until the first call.
     ''' </summary>
     Private Sub SetPageScaleMenuItems(ByVal ps As Viewer.PageScaleType)
@@ -774,7 +774,7 @@ Public Class MainForm
             Case Viewer.PageScaleType.FitWidth
                 mmiFitInWindow.CheckState = CheckState.Unchecked
                 mmiFitWidth.CheckState = CheckState.Indeterminate
-            Case Viewer.PageScaleType.Custom
+            Case Viewer.PageScaleType.Zoom
                 mmiFitInWindow.CheckState = CheckState.Unchecked
                 mmiFitWidth.CheckState = CheckState.Unchecked
         End Select

@@ -141,3 +141,94 @@ int DocumentPropertiesA(intptr_t hwnd, intptr_t h, const char *device, uint8_t *
     if ((mode & DM_OUT_BUFFER) && out) memcpy(out, dm, DM_SIZE);
     return 1;                                                      /* IDOK */
 }
+
+/* ---- raw jobs: StartDocPrinterA ... EndDocPrinter (the agent's PRINT) ----
+   A raw job goes byte for byte, as WritePrinter gets it, into a file: DOC_INFO_1's pOutputFile when the
+   caller gives one, else <spool folder>/<printer>-<process id>-<job id>.prn. The spool folder is
+   $WINSPOOL_SPOOL_FOLDER, else the folder Spool beside this library (bin/Spool). While the job is open
+   the file is named ....part; EndDocPrinter gives it its name, so a job appears whole. */
+#include <stdio.h>
+#include <sys/stat.h>
+#include <unistd.h>
+
+typedef struct { const char *pDocName, *pOutputFile, *pDatatype; } DOC_INFO_1A;
+typedef struct { const char *dli_fname; void *dli_fbase; const char *dli_sname; void *dli_saddr; } spool_dl_info;
+extern int dladdr(const void *address, spool_dl_info *info);
+
+enum { ERROR_INVALID_LEVEL = 124, ERROR_INVALID_PRINTER_STATE = 1906 };
+
+static struct { FILE *file; char path[1024]; char part[1040]; } jobs[MAX_PRINTERS];
+static uint32_t last_job;
+
+static void spool_folder(char *out, size_t size)
+{
+    const char *setting = getenv("WINSPOOL_SPOOL_FOLDER");
+    spool_dl_info info;
+    if (setting && *setting) { snprintf(out, size, "%s", setting); return; }
+    if (dladdr((const void *)spool_folder, &info) && info.dli_fname && strrchr(info.dli_fname, '/')) {
+        int folder = (int)(strrchr(info.dli_fname, '/') - info.dli_fname);
+        snprintf(out, size, "%.*s/Spool", folder, info.dli_fname);
+        return;
+    }
+    snprintf(out, size, "Spool");
+}
+
+static intptr_t job_slot(intptr_t h) { return printer_of(h) ? (intptr_t)(uint32_t)h - 1 : -1; }
+
+uint32_t StartDocPrinterA(intptr_t h, uint32_t level, const DOC_INFO_1A *doc)
+{
+    intptr_t i = job_slot(h);
+    if (i < 0) { errno = ERROR_INVALID_HANDLE; return 0; }
+    if (level != 1) { errno = ERROR_INVALID_LEVEL; return 0; }
+    if (jobs[i].file) { errno = ERROR_INVALID_PRINTER_STATE; return 0; }
+    uint32_t job = ++last_job;
+    char path[sizeof jobs[i].path];
+    if (doc && doc->pOutputFile && *doc->pOutputFile) {
+        snprintf(path, sizeof path, "%s", doc->pOutputFile);
+    } else {
+        char folder[900], printer[64];
+        spool_folder(folder, sizeof folder);
+        mkdir(folder, 0777);
+        snprintf(printer, sizeof printer, "%s", printers[i]);
+        for (char *c = printer; *c; c++) if (*c == '/' || *c == '\\') *c = '_';
+        snprintf(path, sizeof path, "%s/%s-%d-%u.prn", folder, printer, (int)getpid(), job);
+    }
+    memcpy(jobs[i].path, path, sizeof path);
+    snprintf(jobs[i].part, sizeof jobs[i].part, "%s.part", path);
+    jobs[i].file = fopen(jobs[i].part, "wb");
+    return jobs[i].file ? job : 0;
+}
+
+BOOL StartPagePrinter(intptr_t h)
+{
+    intptr_t i = job_slot(h);
+    if (i < 0 || !jobs[i].file) { errno = ERROR_INVALID_HANDLE; return 0; }
+    return 1;
+}
+
+BOOL WritePrinter(intptr_t h, const void *buffer, uint32_t count, uint32_t *written)
+{
+    intptr_t i = job_slot(h);
+    if (written) *written = 0;
+    if (i < 0 || !jobs[i].file) { errno = ERROR_INVALID_HANDLE; return 0; }
+    size_t done = count ? fwrite(buffer, 1, count, jobs[i].file) : 0;
+    if (written) *written = (uint32_t)done;
+    return done == count;
+}
+
+BOOL EndPagePrinter(intptr_t h)
+{
+    intptr_t i = job_slot(h);
+    if (i < 0 || !jobs[i].file) { errno = ERROR_INVALID_HANDLE; return 0; }
+    return 1;
+}
+
+BOOL EndDocPrinter(intptr_t h)
+{
+    intptr_t i = job_slot(h);
+    if (i < 0 || !jobs[i].file) { errno = ERROR_INVALID_HANDLE; return 0; }
+    int failed = fclose(jobs[i].file) != 0;
+    jobs[i].file = 0;
+    if (rename(jobs[i].part, jobs[i].path) != 0) failed = 1;
+    return !failed;
+}

@@ -1,0 +1,186 @@
+Imports System.IO
+Imports Xunit
+
+''' <summary>J19-J22: the report viewer BelreLin.exe and its engine TalmeLio, on the sample report.</summary>
+Public Class ReportViewerTests
+
+    ''' <summary>J22 /PDF: the PDF beside the report holds the report's pages with their text; the
+    ''' report may be named relative to the current folder or by its absolute path.</summary>
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub PdfOptionWritesTheReportBesideIt(ByVal absolute As Boolean)
+        Dim report As String = ReportRun.SampleCopy()
+        Dim folder As String = Path.GetDirectoryName(report)
+
+        ReportRun.BelreLin(folder, If(absolute, report, "sample.arf"), "/PDF")
+
+        Dim pdf As String = Path.Combine(folder, "sample.pdf")
+        Assert.True(File.Exists(pdf))
+        Dim expected As List(Of String()) = ReportRun.ReportPageWords(report)
+        Dim written As List(Of String()) = ReportRun.PdfPageWords(pdf)
+        Assert.Equal(expected.Count, written.Count)
+        For p As Integer = 0 To expected.Count - 1
+            Assert.Equal(expected(p), written(p))
+        Next
+    End Sub
+
+    ''' <summary>J21 /P: the chosen pages go to the printer as many times as asked.</summary>
+    <Fact>
+    Public Sub PrintOptionPrintsThePagesAndCopiesAsked()
+        Dim report As String = ReportRun.SampleCopy()
+        Dim spool As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
+        Dim before As New HashSet(Of String)(If(Directory.Exists(spool), Directory.GetFiles(spool, "*.pdf"), New String() {}))
+
+        ReportRun.BelreLin(Path.GetDirectoryName(report), "sample.arf", "/P", "PDF", "/C", "2", "/PB", "2", "/PE", "2")
+
+        ' The printer writes the job a little after it is handed over.
+        Dim pages As List(Of String()) = Nothing
+        Dim sw As Stopwatch = Stopwatch.StartNew()
+        Do While pages Is Nothing AndAlso sw.ElapsedMilliseconds < 60000
+            Threading.Thread.Sleep(500)
+            Dim printed As String = If(Directory.Exists(spool), Directory.GetFiles(spool, "*.pdf").FirstOrDefault(Function(f) Not before.Contains(f)), Nothing)
+            Try
+                If printed IsNot Nothing Then pages = ReportRun.PdfPageWords(printed)
+            Catch ex As Exception
+                ' Not yet written whole.
+            End Try
+        Loop
+        Assert.NotNull(pages)
+        Assert.Equal(2, pages.Count)
+        For Each words As String() In pages
+            Assert.Contains("Harbor", words)
+            Assert.DoesNotContain("East", words)
+        Next
+    End Sub
+
+    ''' <summary>J19, J20, J22: the viewer opens the report, pages forward and back, zooms, finds a word
+    ''' and marks the hit, copies the page and exports CSV by the report's columns; a file that is no
+    ''' report gets the formatter's error.</summary>
+    <Fact>
+    Public Sub ViewerPagesZoomsFindsCopiesAndExports()
+        Dim report As String = ReportRun.SampleCopy()
+        Dim ini As String = Path.Combine(ReportRun.BinFolder, "AMSRVPreferences.INI")
+        Dim hadIni As Boolean = File.Exists(ini)
+        Dim main As BelreLin.MainForm = ReportRun.Show(Function() New BelreLin.MainForm() With {.CommandLine = New TalmeLio.CommandLine({"BelreLin.exe", report})})
+        Dim viewer As TalmeLio.Viewer = ReportRun.Find(Of TalmeLio.Viewer)(main, "mViewer")
+        Dim pageOfPages As Control = ReportRun.Find(Of Control)(viewer, "mtxtPageOfPages")
+        Try
+            main.Invoke(Sub()
+                            Assert.True(viewer.ReportOpen)
+                            Assert.Equal("1 of 2", pageOfPages.Text)
+                            viewer.GotoNextPage()
+                            Assert.Equal("2 of 2", pageOfPages.Text)
+                            viewer.GotoPreviousPage()
+                            Assert.Equal("1 of 2", pageOfPages.Text)
+
+                            Dim zoom As TalmeLio.ZoomComboBox = viewer.ViewerToolbar.Items.OfType(Of TalmeLio.ZoomComboBox)().First()
+                            Dim fitted As Single = zoom.GetZoomPercentage()
+                            viewer.ZoomIn()
+                            Assert.Equal(TalmeLio.Viewer.PageScaleType.Zoom, viewer.PageScale)
+                            Assert.True(zoom.GetZoomPercentage() > fitted)
+                        End Sub)
+
+            ' Find: the hits are listed by page; choosing one marks it on its page.
+            main.Invoke(Sub() viewer.Find())
+            Dim finder As Form = Application.OpenForms.Cast(Of Form)().First(Function(f) f.Name = "FindForm")
+            Dim hitColorPixels As Integer
+            finder.Invoke(Sub()
+                              ReportRun.Find(Of TextBox)(finder, "mtxtFind").Text = "gizmo"
+                              ReportRun.Find(Of Button)(finder, "mbtnFindAll").PerformClick()
+                              Dim hits As ListView = ReportRun.Find(Of ListView)(finder, "mlvFind")
+                              Assert.Equal(12, hits.Items.Count)
+                              Assert.Equal("2", hits.Items(11).Text)
+                              Assert.Contains("Gizmo", hits.Items(11).SubItems(1).Text)
+                              hits.Items(0).Selected = False
+                              hits.Items(1).Selected = True
+                          End Sub)
+            main.Invoke(Sub()
+                            Dim panel As Control = ReportRun.Find(Of Control)(viewer, "mReportViewPanel")
+                            Using shot As New Bitmap(panel.Width, panel.Height)
+                                panel.DrawToBitmap(shot, New Rectangle(Point.Empty, panel.Size))
+                                For x As Integer = 0 To shot.Width - 1 Step 2
+                                    For y As Integer = 0 To shot.Height - 1 Step 2
+                                        Dim c As Color = shot.GetPixel(x, y)
+                                        If c.R > 240 AndAlso c.G > 150 AndAlso c.G < 190 AndAlso c.B < 80 Then hitColorPixels += 1
+                                    Next
+                                Next
+                            End Using
+                        End Sub)
+            Assert.True(hitColorPixels > 0, "The chosen hit is not marked")
+
+            ' Copy the current page, and export CSV by the column template.
+            Dim copied As String = Nothing
+            Dim csv As String = Path.ChangeExtension(report, "csv")
+            main.Invoke(Sub()
+                            viewer.Tool = TalmeLio.Viewer.ToolType.TextSelectTool
+                            viewer.SelectCurrentPage()
+                            viewer.CopyToClipboard()
+                            copied = Clipboard.GetText()
+                            viewer.Report.ExportReportToCSV(csv)
+                        End Sub)
+            Assert.StartsWith("DRADEREX Sample Sales Report" & vbCrLf & "Run 12/10/2026", copied)
+            Assert.Contains("East     Gadget", copied)
+            Dim rows As String() = File.ReadAllLines(csv)
+            Assert.Equal("Region,Product,Q1,Q2,Q3,Q4,Total", rows(0))
+            Assert.Equal("East,Gadget,600,300,700,150,""1,750""", rows(1))
+            Assert.Equal(61, rows.Length)
+
+            ' A file that is not a report is refused with the formatter's message.
+            Dim notReport As String = Path.ChangeExtension(report, "txt")
+            File.WriteAllText(notReport, "Hello, this is plain text." & vbCrLf)
+            Dim refused As Exception = Nothing
+            main.Invoke(Sub()
+                            Try
+                                viewer.OpenReport(notReport)
+                            Catch ex As Exception
+                                refused = ex
+                            End Try
+                        End Sub)
+            Assert.IsType(Of TalmeLio.RVException)(refused)
+            Assert.Equal("Report file has an unknown format. (FMTERR 004)", refused.Message)
+        Finally
+            ' Closing writes the preferences beside the program.
+            main.Invoke(Sub() main.Close())
+            If Not hadIni Then File.Delete(ini)
+        End Try
+    End Sub
+
+    ''' <summary>J22 preferences: what the viewer is left with is written at close and read at the next
+    ''' start.</summary>
+    <Fact>
+    Public Sub PreferencesAreReadAtTheNextStart()
+        Dim report As String = ReportRun.SampleCopy()
+        Dim ini As String = Path.Combine(ReportRun.BinFolder, "AMSRVPreferences.INI")
+        Dim prefs As TalmeLio.AMSRVPreferences = TalmeLio.Viewer.AMSRVPreferences
+        Dim kept As TalmeLio.AMSRVPreferences = DirectCast(prefs.Clone(), TalmeLio.AMSRVPreferences)
+        Try
+            Dim first As BelreLin.MainForm = ReportRun.Show(Function() New BelreLin.MainForm())
+            first.Invoke(Sub()
+                             prefs.PageScale = TalmeLio.Viewer.PageScaleType.FitInWindow
+                             prefs.PageContinuity = TalmeLio.Viewer.PageContinuityType.SinglePage
+                             prefs.AMSReportColors.Line = Color.FromArgb(255, 10, 20, 30)
+                             first.Close()
+                         End Sub)
+            Assert.True(File.Exists(ini))
+            prefs.PageScale = TalmeLio.Viewer.PageScaleType.FitWidth
+            prefs.PageContinuity = TalmeLio.Viewer.PageContinuityType.Continuous
+            prefs.AMSReportColors.Line = Color.Black
+
+            Dim second As BelreLin.MainForm = ReportRun.Show(Function() New BelreLin.MainForm() With {.CommandLine = New TalmeLio.CommandLine({"BelreLin.exe", report})})
+            Dim viewer As TalmeLio.Viewer = ReportRun.Find(Of TalmeLio.Viewer)(second, "mViewer")
+            second.Invoke(Sub()
+                              Assert.Equal(TalmeLio.Viewer.PageScaleType.FitInWindow, viewer.PageScale)
+                              Assert.Equal(TalmeLio.Viewer.PageContinuityType.SinglePage, viewer.PageContinuity)
+                              Assert.Equal(Color.FromArgb(255, 10, 20, 30).ToArgb(), prefs.AMSReportColors.Line.ToArgb())
+                              second.Close()
+                          End Sub)
+        Finally
+            File.Delete(ini)
+            prefs.PageScale = kept.PageScale
+            prefs.PageContinuity = kept.PageContinuity
+            prefs.AMSReportColors = kept.AMSReportColors
+        End Try
+    End Sub
+
+End Class
