@@ -3,7 +3,7 @@ using System.Collections;
 using System.Drawing;
 using System.Windows.Forms;
 using Draderex.Utils;
-using GarreFen;
+using GarreFenDlg = Draderex.Utils.GarreFenDlg;
 
 namespace BelvaDor
 {
@@ -338,6 +338,11 @@ namespace BelvaDor
         }
     }
 
+}
+
+// The client uses this class as Draderex.Utils.TreeNodeTag, so it stands in that namespace.
+namespace Draderex.Utils
+{
     /// <summary>
     /// This holds the data stored with each menu tree node.
     /// </summary>

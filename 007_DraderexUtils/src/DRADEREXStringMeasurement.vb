@@ -2,6 +2,7 @@
 ''' Measures how large text will be drawn, using the font of the assigned control.
 ''' </summary>
 Public Class DRADEREXStringMeasurement
+    Implements IDisposable
     Private mControl As System.Windows.Forms.Control
 
     Public Property Control() As Windows.Forms.Control
@@ -56,4 +57,8 @@ Public Class DRADEREXStringMeasurement
             Throw ex
         End Try
     End Function
+    ''' <summary>Lets go of the measured control; Measure then returns an empty Size.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        mControl = Nothing
+    End Sub
 End Class

@@ -584,6 +584,8 @@ Partial Public Class GarreFenDlg
                 DeQueLogFileRecords()
             End While
 
+        Catch errExc As ThreadAbortException
+            ' Mono aborts this background thread when the process ends: that is no error to show.
         Catch errExc As Exception
             ' Any exception leaves the loop and ends the thread, and after that nothing more
             ' is written to the log file.

@@ -1113,7 +1113,7 @@ Public Class cUtils
             Dim iLastSlash, iLastDot, iLength As Integer
 
             'find the position of the last slash, last dot, and length between them
-            iLastSlash = FileName.LastIndexOf("\")
+            iLastSlash = FileName.LastIndexOfAny({"\"c, "/"c})
             iLastDot = FileName.LastIndexOf(".")
             ' Example: "C:\amsnet\amsfiles.mdb" has its last slash at 9 and its last dot at
             ' 18, so 8 characters taken from index 10 give "amsfiles".

@@ -9,7 +9,7 @@ Imports Draderex.Utils
 
 ''' <summary>
 ''' Holds one user's environment. Display, keyboard and window settings live in fields and in
-''' the MainAppSettings table of mDS. The current scheme colours come from an .AmsESF file. mDS
+''' the MainAppSettings table of mDS. The current scheme colours come from a .DraderexESF file. mDS
 ''' is stored as Schemes.xml under the user's folder: GetAppSettings loads it and
 ''' WriteMainAppSettings saves it.
 ''' </summary>
@@ -773,8 +773,8 @@ Imports Draderex.Utils
             End With
             If mConvertedToSchemeFiles = True Then
                 'Create Ams default environment file.
-                If Not (System.IO.File.Exists(System.Windows.Forms.Application.StartupPath + "\AmsDefault.AmsESF")) Then
-                    ' Only recreated when missing, so an existing AmsDefault.AmsESF keeps its
+                If Not (System.IO.File.Exists(System.Windows.Forms.Application.StartupPath + "\AmsDefault.DraderexESF")) Then
+                    ' Only recreated when missing, so an existing AmsDefault.DraderexESF keeps its
                     ' contents.
                     CreateAmsDefaultSchemeFile()
                 End If
@@ -818,7 +818,7 @@ Imports Draderex.Utils
 
     End Sub
     ''' <summary>
-    ''' Writes one .AmsESF file per UserSchemes row into the startup folder, taking colours from
+    ''' Writes one .DraderexESF file per UserSchemes row into the startup folder, taking colours from
     ''' the row's first detail row. An existing file of the same scheme name is overwritten.
     ''' </summary>
     Friend Sub ConvertUserSchemesToSchemeFiles()
@@ -853,9 +853,9 @@ Imports Draderex.Utils
                             .UserName = mUserName
                         End If
                         ' The file is named after the scheme; for example, scheme "Dark" gives
-                        ' <startup folder>\Dark.AmsESF. Windows file names ignore case, so
+                        ' <startup folder>\Dark.DraderexESF. Windows file names ignore case, so
                         ' "AmsDefault" and "AMSDEFAULT" end up in the same file.
-                        .SchemeFile = System.Windows.Forms.Application.StartupPath + "\" & iRow.Item("Scheme") & ".AmsESF"
+                        .SchemeFile = System.Windows.Forms.Application.StartupPath + "\" & iRow.Item("Scheme") & ".DraderexESF"
                         ' The built-in row stores the text "1"; under Option Strict Off,
                         ' assigning it to a Boolean gives True.
                         .DefaultScheme = iRow.Item("DefaultScheme")
@@ -894,7 +894,7 @@ Imports Draderex.Utils
     End Sub
     ''' <summary>
     ''' Writes only the first UserSchemes row named AmsDefault (any case) to &lt;startup
-    ''' folder&gt;\&lt;Scheme&gt;.AmsESF. With the built-in row that file is AmsDefault.AmsESF,
+    ''' folder&gt;\&lt;Scheme&gt;.DraderexESF. With the built-in row that file is AmsDefault.DraderexESF,
     ''' the path every fallback in this class opens. Without such a row nothing is written.
     ''' </summary>
     Private Sub CreateAmsDefaultSchemeFile()
@@ -932,7 +932,7 @@ Imports Draderex.Utils
                             .ColorFGGridLines = ColorTranslator.FromWin32(iOrigRow.Item("ColorFGGridLines"))
                             .ColorFGFieldHeadings = ColorTranslator.FromWin32(iOrigRow.Item("ColorBGGridHeading"))
                             .ColorFGFieldHeadings = ColorTranslator.FromWin32(iOrigRow.Item("ColorFGGridHeading"))
-                            saveName = System.Windows.Forms.Application.StartupPath & "\" & iRow.Item("Scheme") & ".AmsESF"
+                            saveName = System.Windows.Forms.Application.StartupPath & "\" & iRow.Item("Scheme") & ".DraderexESF"
                         End With
                         WriteEnvironmentSettingsFile(saveName, env.CompanyName, env.UserName,
                                                      iRow.Item("DefaultScheme"), env)
@@ -1003,7 +1003,7 @@ Imports Draderex.Utils
 
     ''' <summary>
     ''' Picks the scheme file in this order: the row for the current company and user, then the
-    ''' AMSDefault row, then a recreated AmsDefault.AmsESF. When several rows fit, the first
+    ''' AMSDefault row, then a recreated AmsDefault.DraderexESF. When several rows fit, the first
     ''' match wins.
     ''' </summary>
     Private Sub FindDefaultSchemeFile()
@@ -1031,13 +1031,13 @@ Imports Draderex.Utils
             If Not (defaultSchemeFileName Is Nothing) Then
                 ' Only the file name of the stored path is used, looked up in the startup
                 ' folder, so a path saved from another install folder still resolves. A failed
-                ' load falls back to AmsDefault.AmsESF.
+                ' load falls back to AmsDefault.DraderexESF.
                 If Not (LoadDefaultSchemeFile(System.Windows.Forms.Application.StartupPath & "\" & System.IO.Path.GetFileName(defaultSchemeFileName))) Then
-                    LoadDefaultSchemeFile(System.Windows.Forms.Application.StartupPath + "\AmsDefault.AmsESF")
+                    LoadDefaultSchemeFile(System.Windows.Forms.Application.StartupPath + "\AmsDefault.DraderexESF")
                 End If
             Else
                 'could not find a default scheme file - load amsdefault.
-                LoadDefaultSchemeFile(System.Windows.Forms.Application.StartupPath + "\AmsDefault.AmsESF")
+                LoadDefaultSchemeFile(System.Windows.Forms.Application.StartupPath + "\AmsDefault.DraderexESF")
             End If
 
 
@@ -1068,7 +1068,7 @@ Imports Draderex.Utils
                     ' The stale row is removed from the in-memory table only; Schemes.xml
                     ' changes when WriteMainAppSettings next runs.
                     eStream = New FileStream(System.Windows.Forms.Application.StartupPath +
-                                           "\AmsDefault.AmsESF",
+                                           "\AmsDefault.DraderexESF",
                                            FileMode.Open, FileAccess.Read, FileShare.Read)
                     'the file that we thought was the default was missing, so we'd better delete that reference in the xml file, and make amsdefault the scheme file.
                     DeleteSchemeFileFromXml(UserName, CompanyName, SchemeFileName)
@@ -1078,7 +1078,7 @@ Imports Draderex.Utils
                     ' If recreating fails as well, this open throws FileNotFoundException to
                     ' the Catch below, and the method returns False.
                     eStream = New FileStream(System.Windows.Forms.Application.StartupPath +
-                                            "\AmsDefault.AmsESF",
+                                            "\AmsDefault.DraderexESF",
                                             FileMode.Open, FileAccess.Read, FileShare.Read)
                 End Try
             End Try
@@ -1119,9 +1119,9 @@ Imports Draderex.Utils
                     eStream = Nothing
                 End If
                 DeleteSchemeFileFromXml(mUserName, mCompanyName, SchemeFileName)
-                ' Copying with overwrite replaces any earlier copy; for example, Blue.AmsESF
-                ' is copied to Blue.AmsESF-corrupt. Once the original is deleted, a later load
-                ' of a missing AmsDefault.AmsESF recreates it.
+                ' Copying with overwrite replaces any earlier copy; for example, Blue.DraderexESF
+                ' is copied to Blue.DraderexESF-corrupt. Once the original is deleted, a later load
+                ' of a missing AmsDefault.DraderexESF recreates it.
                 System.IO.File.Copy(SchemeFileName, SchemeFileName & "-corrupt", True)
                 System.IO.File.Delete(SchemeFileName)
                 ' Thrown to the general Catch below, which shows the message and returns
@@ -1733,13 +1733,13 @@ Imports Draderex.Utils
             iRow.Item("ColorBGGridHeading") = RGB(&HB5, &HBE, &HDF)
             iRow.Item("ColorFGGridHeading") = RGB(0, 0, 0)
             mDS.Tables("UserSchemesDetail").Rows.Add(iRow)
-            'create AmsDefault .AmsESF file
+            'create AmsDefault .DraderexESF file
             iRow = mDS.Tables("UserSchemeFiles").NewRow
             iRow.Item("Company") = "AMSDefault"
             iRow.Item("UserName") = "AMSDefault"
             ' When loading, only the file name of this path is used, re-rooted at the startup
             ' folder.
-            iRow.Item("SchemeFile") = System.Windows.Forms.Application.StartupPath & "\AmsDefault.AmsESF"
+            iRow.Item("SchemeFile") = System.Windows.Forms.Application.StartupPath & "\AmsDefault.DraderexESF"
             mDS.Tables("UserSchemeFiles").Rows.Add(iRow)
 
         Catch excep As Exception

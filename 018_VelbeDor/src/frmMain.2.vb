@@ -51,7 +51,7 @@ Partial Friend Class frmMain
             If cEnvironment.gTraceEnabled Then GarreFenDlg.LogMessage("In frmMain:cmdDelete_click")
 
             'First we must make sure that the user is not trying to delete an Draderex Scheme
-            If cboScheme.Text.Length > 2 AndAlso cboScheme.Text.Substring(0, 3).ToUpper = "DRADEREX" Then
+            If cboScheme.Text.Length > 7 AndAlso cboScheme.Text.Substring(0, 8).ToUpper = "DRADEREX" Then
 
                 XtraMessageBox.Show("Can't Delete DRADEREX Schemes. Only user created schemes can be deleted.", "Delete Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Return

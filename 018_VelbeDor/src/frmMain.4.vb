@@ -85,7 +85,7 @@ Partial Friend Class frmMain
 
                 ' Scheme names are checked against a reserved prefix before the existence check
                 ' runs.
-                If schemeName.Length > 2 AndAlso schemeName.Substring(0, 3).ToUpper = "DRADEREX" Then
+                If schemeName.Length > 7 AndAlso schemeName.Substring(0, 8).ToUpper = "DRADEREX" Then
                     DevExpress.XtraEditors.XtraMessageBox.Show("User scheme names cannot begin with DRADEREX.  Please select another name.", "Bad Scheme Name!", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Else
                     validSchemeName = False

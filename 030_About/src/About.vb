@@ -309,6 +309,15 @@ Public Class About
 
             Dim AttributeType As String
 
+            ' An attribute the assembly lacks reads as empty text, so SetFieldDefaults falls back
+            ' to its defaults for it.
+            GetAssemblyAttributes.Title = ""
+            GetAssemblyAttributes.Description = ""
+            GetAssemblyAttributes.Product = ""
+            GetAssemblyAttributes.Company = ""
+            GetAssemblyAttributes.Copyright = ""
+            GetAssemblyAttributes.Trademark = ""
+
             Attributes = gAssembly.GetCustomAttributes(False)
             For count As Integer = 0 To Attributes.Length - 1
                 ' Type names are matched exactly as strings, so a subclass of these attributes is
