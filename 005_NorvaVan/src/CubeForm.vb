@@ -12,7 +12,7 @@ Public Class CubeForm
 #Region "Variables"
     Dim mCubeFileName As String
     Dim mblnCubeFileOpen As Boolean = False
-    Dim mErrorDialog As New GarreFen.GarreFenDlg
+    Dim mErrorDialog As New Draderex.Utils.GarreFenDlg
 #End Region
 
     Public Property CubeFileName() As String
@@ -211,7 +211,9 @@ Public Class CubeForm
             strArf = CType(enumFiles.Current, String)
 
             mCube.ExportToDRADEREXReport(strArf)
-            Shell("C:\Program Files\BelreLin\BelreLin.exe " + strArf, AppWinStyle.MaximizedFocus)
+            ' The report viewer is installed beside this program; the report path is quoted as it
+            ' may hold spaces.
+            Shell("""" + Application.StartupPath + "\BelreLin.exe"" """ + strArf + """", AppWinStyle.MaximizedFocus)
 
         Catch exp
             mErrorDialog.ShowError("Open DRADEREX Report", exp)
@@ -274,7 +276,7 @@ Public Class CubeForm
         End Get
     End Property
 
-    Private Sub mCube_OnMapChanged()
+    Private Sub mCube_OnMapChanged() Handles mCube.OnMapChanged
         UpdateMenus()
     End Sub
 
@@ -307,6 +309,8 @@ Public Class CubeForm
 
     Protected Overrides Sub OnResize(ByVal e As System.EventArgs)
         MyBase.OnResize(e)
+        ' The base form sets its size in its constructor, before InitializeComponent makes mCube.
+        If mCube Is Nothing Then Exit Sub
         With mCube
             ' Leaves a 1% margin on each side and gives mCube 98% of the client area. A 1000x500
             ' client gives Left 10, Top 5, Width 980, Height 490.

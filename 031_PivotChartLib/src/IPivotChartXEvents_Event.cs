@@ -7,27 +7,21 @@ namespace PivotChartLib
   /// These delegates are managed-only event types and are kept out of COM visibility.
   /// </summary>
   [ ComVisible(false) ]
-  [ TypeLibType(0x10) ]
   public delegate void IPivotChartXEvents_OnActivateEventHandler () ;
 
   [ ComVisible(false) ]
-  [ TypeLibType(0x10) ]
   public delegate void IPivotChartXEvents_OnClickEventHandler () ;
 
   [ ComVisible(false) ]
-  [ TypeLibType(0x10) ]
   public delegate void IPivotChartXEvents_OnCreateEventHandler () ;
 
   [ ComVisible(false) ]
-  [ TypeLibType(0x10) ]
   public delegate void IPivotChartXEvents_OnDblClickEventHandler () ;
 
   [ ComVisible(false) ]
-  [ TypeLibType(0x10) ]
   public delegate void IPivotChartXEvents_OnDestroyEventHandler () ;
 
   [ ComVisible(false) ]
-  [ TypeLibType(0x10) ]
   public delegate void IPivotChartXEvents_OnDeactivateEventHandler () ;
 
   /// <summary>
@@ -35,11 +29,9 @@ namespace PivotChartLib
   /// control.
   /// </summary>
   [ ComVisible(false) ]
-  [ TypeLibType(0x10) ]
   public delegate void IPivotChartXEvents_OnKeyPressEventHandler ([ In, Out ] ref Int16 Key);
 
   [ ComVisible(false) ]
-  [ TypeLibType(0x10) ]
   public delegate void IPivotChartXEvents_OnPaintEventHandler () ;
 
 

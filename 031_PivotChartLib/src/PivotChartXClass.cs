@@ -72,5 +72,25 @@ namespace PivotChartLib
     [ MethodImpl ( MethodImplOptions.InternalCall,
                    MethodCodeType = MethodCodeType.Runtime ) ]
     public virtual extern void FreePivotCubeXLink () ;
+
+    /// <summary>
+    /// Event accessors of IPivotChartXEvents_Event; the runtime routes them to the event provider.
+    /// </summary>
+    public virtual extern void add_OnActivate ( IPivotChartXEvents_OnActivateEventHandler h ) ;
+    public virtual extern void remove_OnActivate ( IPivotChartXEvents_OnActivateEventHandler h ) ;
+    public virtual extern void add_OnClick ( IPivotChartXEvents_OnClickEventHandler h ) ;
+    public virtual extern void remove_OnClick ( IPivotChartXEvents_OnClickEventHandler h ) ;
+    public virtual extern void add_OnCreate ( IPivotChartXEvents_OnCreateEventHandler h ) ;
+    public virtual extern void remove_OnCreate ( IPivotChartXEvents_OnCreateEventHandler h ) ;
+    public virtual extern void add_OnDblClick ( IPivotChartXEvents_OnDblClickEventHandler h ) ;
+    public virtual extern void remove_OnDblClick ( IPivotChartXEvents_OnDblClickEventHandler h ) ;
+    public virtual extern void add_OnDestroy ( IPivotChartXEvents_OnDestroyEventHandler h ) ;
+    public virtual extern void remove_OnDestroy ( IPivotChartXEvents_OnDestroyEventHandler h ) ;
+    public virtual extern void add_OnDeactivate ( IPivotChartXEvents_OnDeactivateEventHandler h ) ;
+    public virtual extern void remove_OnDeactivate ( IPivotChartXEvents_OnDeactivateEventHandler h ) ;
+    public virtual extern void add_OnKeyPress ( IPivotChartXEvents_OnKeyPressEventHandler h ) ;
+    public virtual extern void remove_OnKeyPress ( IPivotChartXEvents_OnKeyPressEventHandler h ) ;
+    public virtual extern void add_OnPaint ( IPivotChartXEvents_OnPaintEventHandler h ) ;
+    public virtual extern void remove_OnPaint ( IPivotChartXEvents_OnPaintEventHandler h ) ;
   }
 }

@@ -1,6 +1,6 @@
 Partial Public Class CubePanel
 
-	Private mCubeControl As AMSCubeControl
+	Private mCubeControl As DRADEREXCubeControl
 	Private mblnShowingFullScreen As Boolean = False
 	Private mblnGotFocus As Boolean = False
 
@@ -12,11 +12,11 @@ Partial Public Class CubePanel
 
 	End Sub
 
-	Public Property AMSCubeControl() As AMSCubeControl
+	Public Property DRADEREXCubeControl() As DRADEREXCubeControl
 		Get
 			Return mCubeControl
 		End Get
-		Set(ByVal NewValue As AMSCubeControl)
+		Set(ByVal NewValue As DRADEREXCubeControl)
 			mCubeControl = NewValue
 		End Set
 	End Property
@@ -89,7 +89,7 @@ Partial Public Class CubePanel
 
 			'We just grab the first filename.			
 			strFullPath = CType(stringArray.GetValue(0), String)
-			' Only the first dropped file is passed on; AMSCubeControl must be set before a
+			' Only the first dropped file is passed on; DRADEREXCubeControl must be set before a
 			' drop.
 			mCubeControl.OnCubePanelDragDrop(strFullPath)
 

@@ -446,46 +446,35 @@ namespace PivotCubeXLib
     /// control.
     /// </summary>
     [ComVisible(false)]
-    [TypeLibType(TypeLibTypeFlags.FHidden)]
     public delegate void IPivotCubeXEvents_MapCalcMeasureGetFunctionEventHandler([In()] int MeasureIndex, [In()] int Col, [In()] int Row, [In()] [MarshalAs(UnmanagedType.BStr)] string FunctionName, [In()] int ParamCount, [In()] [MarshalAs(UnmanagedType.Struct)] object Params, [In] [Out] ref double Value);
 
     [ComVisible(false)]
-    [TypeLibType(TypeLibTypeFlags.FHidden)]
     public delegate void IPivotCubeXEvents_MapCalcMeasureSetVarEventHandler([In()] int MeasureIndex, [In()] int Col, [In()] int Row, [In()] [MarshalAs(UnmanagedType.BStr)] string VarName, [In] [Out] ref double Value);
 
     [ComVisible(false)]
-    [TypeLibType(TypeLibTypeFlags.FHidden)]
     public delegate void IPivotCubeXEvents_OnActivateEventHandler();
 
     [ComVisible(false)]
-    [TypeLibType(TypeLibTypeFlags.FHidden)]
     public delegate void IPivotCubeXEvents_OnClickEventHandler();
 
     [ComVisible(false)]
-    [TypeLibType(TypeLibTypeFlags.FHidden)]
     public delegate void IPivotCubeXEvents_OnCreateEventHandler();
 
     [ComVisible(false)]
-    [TypeLibType(TypeLibTypeFlags.FHidden)]
     public delegate void IPivotCubeXEvents_OnCustomWrapDataEventHandler([In()] [MarshalAs(UnmanagedType.BStr)] string AliasName, [In()] [MarshalAs(UnmanagedType.Struct)] object Value, [In] [Out] ref int ID, [In] [Out] [MarshalAs(UnmanagedType.BStr)] ref string Name);
 
     [ComVisible(false)]
-    [TypeLibType(TypeLibTypeFlags.FHidden)]
     public delegate void IPivotCubeXEvents_OnDblClickEventHandler();
 
     [ComVisible(false)]
-    [TypeLibType(TypeLibTypeFlags.FHidden)]
     public delegate void IPivotCubeXEvents_OnDeactivateEventHandler();
 
     [ComVisible(false)]
-    [TypeLibType(TypeLibTypeFlags.FHidden)]
     public delegate void IPivotCubeXEvents_OnDestroyEventHandler();
 
     [ComVisible(false)]
-    [TypeLibType(TypeLibTypeFlags.FHidden)]
     public delegate void IPivotCubeXEvents_OnDropDownChartEventHandler([In()] [MarshalAs(UnmanagedType.Interface)] zCube.ICell Column, [In()] [MarshalAs(UnmanagedType.Interface)] zCube.ICell Row, [In()] int Measure, [In()] int View, [In] [Out] ref bool Allow);
 
     [ComVisible(false)]
-    [TypeLibType(TypeLibTypeFlags.FHidden)]
     public delegate void IPivotCubeXEvents_OnFocusedCellEventHandler([In()] int Col, [In()] int Row, [In()] int Measure, [In()] int View);
 }

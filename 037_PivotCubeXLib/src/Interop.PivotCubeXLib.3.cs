@@ -4,14 +4,13 @@ namespace PivotCubeXLib
     using System.Runtime.InteropServices;
     
     /// <summary>
-    /// Hidden type-library flag (16) and ComVisible(false) keep this delegate out of COM. The grid
+    /// ComVisible(false) keeps this delegate out of COM. The grid
     /// raises it for each cell it asks about. Value and CellString are passed by reference, so
     /// whatever the handler leaves in them goes back to the component. The four ints are indexes
     /// the component supplies, and Cell is an interface the component owns for the length of the
     /// call.
     /// </summary>
     [System.Runtime.InteropServices.ComVisibleAttribute(false)]
-    [System.Runtime.InteropServices.TypeLibTypeAttribute(((short)(16)))]
     public delegate void IPivotCubeXEvents_OnGetCellValueEventHandler([System.Runtime.InteropServices.In] int RowIndex, [System.Runtime.InteropServices.In] int ColumnIndex, [System.Runtime.InteropServices.In] int MeasureIndex, [System.Runtime.InteropServices.In] int ViewIndex, [System.Runtime.InteropServices.In] bool Focused, [System.Runtime.InteropServices.In] bool Selected, [System.Runtime.InteropServices.In] bool Sorted, [System.Runtime.InteropServices.In] [System.Runtime.InteropServices.Out] ref double Value, [System.Runtime.InteropServices.In] [System.Runtime.InteropServices.Out] [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.BStr)] ref string CellString, [System.Runtime.InteropServices.In] [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Interface)] ICellDrawing Cell);
     
     /// <summary>
@@ -19,7 +18,6 @@ namespace PivotCubeXLib
     /// it before returning.
     /// </summary>
     [System.Runtime.InteropServices.ComVisibleAttribute(false)]
-    [System.Runtime.InteropServices.TypeLibTypeAttribute(((short)(16)))]
     public delegate void IPivotCubeXEvents_OnKeyPressEventHandler([System.Runtime.InteropServices.In] [System.Runtime.InteropServices.Out] ref short Key);
     
     /// <summary>
@@ -27,7 +25,6 @@ namespace PivotCubeXLib
     /// needs the new layout has to query the component again.
     /// </summary>
     [System.Runtime.InteropServices.ComVisibleAttribute(false)]
-    [System.Runtime.InteropServices.TypeLibTypeAttribute(((short)(16)))]
     public delegate void IPivotCubeXEvents_OnMapChangeEventHandler();
     
     /// <summary>
@@ -36,7 +33,6 @@ namespace PivotCubeXLib
     /// chosen by the component.
     /// </summary>
     [System.Runtime.InteropServices.ComVisibleAttribute(false)]
-    [System.Runtime.InteropServices.TypeLibTypeAttribute(((short)(16)))]
     public delegate void IPivotCubeXEvents_OnMapFilterEventHandler([System.Runtime.InteropServices.In] int Dimension, [System.Runtime.InteropServices.In] [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Struct)] object Data);
     
     /// <summary>
@@ -44,14 +40,12 @@ namespace PivotCubeXLib
     /// through the call itself.
     /// </summary>
     [System.Runtime.InteropServices.ComVisibleAttribute(false)]
-    [System.Runtime.InteropServices.TypeLibTypeAttribute(((short)(16)))]
     public delegate void IPivotCubeXEvents_OnNextRecordEventHandler();
     
     /// <summary>
     /// This takes no arguments; any drawing state has to be read from the component.
     /// </summary>
     [System.Runtime.InteropServices.ComVisibleAttribute(false)]
-    [System.Runtime.InteropServices.TypeLibTypeAttribute(((short)(16)))]
     public delegate void IPivotCubeXEvents_OnPaintEventHandler();
     
     /// <summary>
@@ -61,7 +55,6 @@ namespace PivotCubeXLib
     /// string.
     /// </summary>
     [System.Runtime.InteropServices.ComVisibleAttribute(false)]
-    [System.Runtime.InteropServices.TypeLibTypeAttribute(((short)(16)))]
     public delegate void IPivotCubeXEvents_OnSeriesClickEventHandler([System.Runtime.InteropServices.In] int X, [System.Runtime.InteropServices.In] int Y, [System.Runtime.InteropServices.In] double XValue, [System.Runtime.InteropServices.In] double YValue, [System.Runtime.InteropServices.In] [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.BStr)] string Mark, [System.Runtime.InteropServices.In] [System.Runtime.InteropServices.Out] ref int Color, [System.Runtime.InteropServices.In] [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Interface)] IChart Chart);
     
     /// <summary>
@@ -69,7 +62,6 @@ namespace PivotCubeXLib
     /// leaves in it is returned to the component once the call ends.
     /// </summary>
     [System.Runtime.InteropServices.ComVisibleAttribute(false)]
-    [System.Runtime.InteropServices.TypeLibTypeAttribute(((short)(16)))]
     public delegate void IPivotCubeXEvents_OnToolbarDropDownEventHandler([System.Runtime.InteropServices.In] TxToolBarType ToolbarType, [System.Runtime.InteropServices.In] int Left, [System.Runtime.InteropServices.In] int Top, [System.Runtime.InteropServices.In] [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Struct)] object Data, [System.Runtime.InteropServices.In] [System.Runtime.InteropServices.Out] ref bool Apply);
     
     /// <summary>

@@ -204,5 +204,46 @@ namespace PivotCubeXLib
         public virtual extern void ExecuteMapManager([In] int X, [In] int Y);
         [DispId(0x127), MethodImpl(MethodImplOptions.InternalCall)]
         public virtual extern void ExecuteMeasureManager([In] int X, [In] int Y);
+        /// <summary>
+        /// Event accessors of IPivotCubeXEvents_Event; the runtime routes them to the event provider.
+        /// </summary>
+        public virtual extern void add_OnNextRecord(IPivotCubeXEvents_OnNextRecordEventHandler handler);
+        public virtual extern void remove_OnNextRecord(IPivotCubeXEvents_OnNextRecordEventHandler handler);
+        public virtual extern void add_MapCalcMeasureSetVar(IPivotCubeXEvents_MapCalcMeasureSetVarEventHandler handler);
+        public virtual extern void remove_MapCalcMeasureSetVar(IPivotCubeXEvents_MapCalcMeasureSetVarEventHandler handler);
+        public virtual extern void add_MapCalcMeasureGetFunction(IPivotCubeXEvents_MapCalcMeasureGetFunctionEventHandler handler);
+        public virtual extern void remove_MapCalcMeasureGetFunction(IPivotCubeXEvents_MapCalcMeasureGetFunctionEventHandler handler);
+        public virtual extern void add_OnToolbarDropDown(IPivotCubeXEvents_OnToolbarDropDownEventHandler handler);
+        public virtual extern void remove_OnToolbarDropDown(IPivotCubeXEvents_OnToolbarDropDownEventHandler handler);
+        public virtual extern void add_OnSeriesClick(IPivotCubeXEvents_OnSeriesClickEventHandler handler);
+        public virtual extern void remove_OnSeriesClick(IPivotCubeXEvents_OnSeriesClickEventHandler handler);
+        public virtual extern void add_OnFocusedCell(IPivotCubeXEvents_OnFocusedCellEventHandler handler);
+        public virtual extern void remove_OnFocusedCell(IPivotCubeXEvents_OnFocusedCellEventHandler handler);
+        public virtual extern void add_OnMapFilter(IPivotCubeXEvents_OnMapFilterEventHandler handler);
+        public virtual extern void remove_OnMapFilter(IPivotCubeXEvents_OnMapFilterEventHandler handler);
+        public virtual extern void add_OnMapChange(IPivotCubeXEvents_OnMapChangeEventHandler handler);
+        public virtual extern void remove_OnMapChange(IPivotCubeXEvents_OnMapChangeEventHandler handler);
+        public virtual extern void add_OnDropDownChart(IPivotCubeXEvents_OnDropDownChartEventHandler handler);
+        public virtual extern void remove_OnDropDownChart(IPivotCubeXEvents_OnDropDownChartEventHandler handler);
+        public virtual extern void add_OnGetCellValue(IPivotCubeXEvents_OnGetCellValueEventHandler handler);
+        public virtual extern void remove_OnGetCellValue(IPivotCubeXEvents_OnGetCellValueEventHandler handler);
+        public virtual extern void add_OnCustomWrapData(IPivotCubeXEvents_OnCustomWrapDataEventHandler handler);
+        public virtual extern void remove_OnCustomWrapData(IPivotCubeXEvents_OnCustomWrapDataEventHandler handler);
+        public virtual extern void add_OnPaint(IPivotCubeXEvents_OnPaintEventHandler handler);
+        public virtual extern void remove_OnPaint(IPivotCubeXEvents_OnPaintEventHandler handler);
+        public virtual extern void add_OnKeyPress(IPivotCubeXEvents_OnKeyPressEventHandler handler);
+        public virtual extern void remove_OnKeyPress(IPivotCubeXEvents_OnKeyPressEventHandler handler);
+        public virtual extern void add_OnDeactivate(IPivotCubeXEvents_OnDeactivateEventHandler handler);
+        public virtual extern void remove_OnDeactivate(IPivotCubeXEvents_OnDeactivateEventHandler handler);
+        public virtual extern void add_OnDestroy(IPivotCubeXEvents_OnDestroyEventHandler handler);
+        public virtual extern void remove_OnDestroy(IPivotCubeXEvents_OnDestroyEventHandler handler);
+        public virtual extern void add_OnDblClick(IPivotCubeXEvents_OnDblClickEventHandler handler);
+        public virtual extern void remove_OnDblClick(IPivotCubeXEvents_OnDblClickEventHandler handler);
+        public virtual extern void add_OnCreate(IPivotCubeXEvents_OnCreateEventHandler handler);
+        public virtual extern void remove_OnCreate(IPivotCubeXEvents_OnCreateEventHandler handler);
+        public virtual extern void add_OnClick(IPivotCubeXEvents_OnClickEventHandler handler);
+        public virtual extern void remove_OnClick(IPivotCubeXEvents_OnClickEventHandler handler);
+        public virtual extern void add_OnActivate(IPivotCubeXEvents_OnActivateEventHandler handler);
+        public virtual extern void remove_OnActivate(IPivotCubeXEvents_OnActivateEventHandler handler);
     }
 }

@@ -214,6 +214,10 @@ namespace PivotCubeXLib
         /// The member name is kept as spelled because clients may bind to it by name.
         /// </summary>
         gpqBlackWite = 2,
+        /// <summary>
+        /// Name the cube control code uses for printing as the grid is drawn on screen.
+        /// </summary>
+        gpqAdaptive = gpqNative,
     }
 
     [Guid("65EFC83E-846A-4167-8AD5-4940D11C0C40")]
@@ -299,6 +303,10 @@ namespace PivotCubeXLib
         pvgtFixed = 1,
         pvgtAtEnd = 2,
         pvgtAtStart = 3,
+        /// <summary>
+        /// Name the cube control code uses for totals shown after the rows and columns they sum.
+        /// </summary>
+        gtRunTotals3 = pvgtAtEnd,
     }
 
     [Guid("1B538371-C661-4AF7-8EEB-59EB489BD9FD")]
@@ -343,6 +351,12 @@ namespace PivotCubeXLib
         /// </summary>
         stWinXP = 2,
         stCtrl3D = 1,
+        /// <summary>
+        /// Names the cube control code uses for the same styles: a plain colour fill is the flat
+        /// style, a gradient fill the XP style.
+        /// </summary>
+        gssColor = stFlat,
+        gssGradient = stWinXP,
     }
 
     [Guid("4CACF5DE-C040-49C2-95CD-7DEFA5B1C8AF")]

@@ -14,6 +14,10 @@ namespace PivotCubeXLib
         afbNone,
         afbSingle,
         afbSunken,
-        afbRaised
+        afbRaised,
+        /// <summary>
+        /// Name the cube control code uses for no border.
+        /// </summary>
+        bsNone = afbNone
     }
 }

@@ -1,0 +1,42 @@
+Imports NorvaVan
+Imports ObviTia
+Imports TelvaRen
+
+''' <summary>
+''' J30 through the cube viewer's start, cube.exe (005 CubeMain): the sample cube given on the
+''' command line opens in CubeForm and shows its grid; a changed view saved and opened again shows
+''' the same layout.
+''' </summary>
+Public Class CubeViewerTests
+    <Fact>
+    Public Sub CubeExeOpensTheCubeOnItsCommandLineAndShowsItsSums()
+        Dim frm As CubeForm = CubeMain.StartCubeForm({Sample})
+        Assert.Equal("DRADEREX Cube - " & Sample, frm.Text)
+        Dim lines() As String = GridLines(frm)
+        Assert.Equal(String.Join(vbTab, "Region", "Sales", "Units", "Sales", "Units", "Sales", "Units"), lines(2))
+        Assert.Equal(String.Join(vbTab, "East", N(2000), N(56), N(2450), N(67), N(4450), N(123)), lines(3))
+        Assert.Equal(String.Join(vbTab, "Total by COLUMNS", N(3000), N(87), N(3950), N(101), N(6950), N(188)), lines.Last())
+        Assert.True(frm.RebarBandChild.Visible)
+        Assert.False(TelvaRenMDIChildForm.mtbbMainSave.Enabled)
+        frm.MdiParent.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ViewChangedAndSavedOpensAgainWithTheSameLayout()
+        Dim frm As CubeForm = CubeMain.StartCubeForm({Sample})
+        MoveDimension(frm, "Product", "Rows")
+        ' The change reaches the form: its Save button is enabled for the changed view.
+        Assert.True(TelvaRenMDIChildForm.mtbbMainSave.Enabled)
+        Dim changed() As String = GridLines(frm)
+        Assert.Equal(String.Join(vbTab, "East", "Gadgets", N(800), N(16), N(950), N(19), N(1750), N(35)), changed(3))
+        Dim view As String = Path.Combine(Path.GetTempPath(), "CubeViewerTest.zcd")
+        Find(Of DRADEREXCubeControl)(frm).SaveMap(view)
+        frm.MdiParent.Close()
+
+        Dim again As CubeForm = CubeMain.StartCubeForm({view})
+        Assert.Equal("DRADEREX Cube View - " & view, again.Text)
+        Assert.Equal(changed, GridLines(again))
+        Assert.False(TelvaRenMDIChildForm.mtbbMainSave.Enabled)
+        again.MdiParent.Close()
+    End Sub
+End Class
