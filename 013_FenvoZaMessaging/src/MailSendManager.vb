@@ -186,9 +186,11 @@ Public Module MailSendManager
 #Region " Constructors "
 
   Sub New()
-    Dim uri As String = System.Reflection.Assembly.GetExecutingAssembly().CodeBase
+    ' The local path of the code base URI, so the folder is right wherever the path separators
+    ' and URI form differ (trimming "file:\" off the URI's folder only gives it on Windows).
+    Dim uri As String = New Uri(System.Reflection.Assembly.GetExecutingAssembly().CodeBase).LocalPath
     Dim assemblyDirectoryName As String = Path.GetDirectoryName(uri)
-    _currentAssemblyFilePath = TrimPathDescriptor("file:\", assemblyDirectoryName)
+    _currentAssemblyFilePath = assemblyDirectoryName
     _mailHandlerType = MailHandlerType.Automatic
     _mailSendType = MailSendType.Modal
   End Sub
@@ -710,10 +712,12 @@ Public Module MailSendManager
 
     ' The launcher build must match the mail client's bitness, because MAPI is loaded
     ' in-process. Any value other than Bit32 selects the 64-bit launcher.
+    ' The path is joined with the system's separator: the runtime takes the launcher's
+    ' application folder (where it finds its DLLs) from it.
     If _mapiInfo.MailClientBitness = Bitness.Bit32 Then
-      executableFilePath = _currentAssemblyFilePath & Convert.ToString("\FenvoZaLauncher32.exe")
+      executableFilePath = Path.Combine(_currentAssemblyFilePath, "FenvoZaLauncher32.exe")
     Else
-      executableFilePath = _currentAssemblyFilePath & Convert.ToString("\FenvoZaLauncher64.exe")
+      executableFilePath = Path.Combine(_currentAssemblyFilePath, "FenvoZaLauncher64.exe")
     End If
 
     '-- Build the start process object ....

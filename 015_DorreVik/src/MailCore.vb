@@ -360,18 +360,18 @@ Public Class MailCore
                 Throw New Exception(MailSendManager.MAPIInfo.ClientMessage)
             End If
 
-            GarreFen.GarreFenDlg.LogMessage(logPrefix & " : Received a Request to send mail through " & MailSendManager.MAPIInfo.DefaultMailClient)
+            Draderex.Utils.GarreFenDlg.LogMessage(logPrefix & " : Received a Request to send mail through " & MailSendManager.MAPIInfo.DefaultMailClient)
 
             '---[ELSE CASE 1]--- Runaway state logged. A runaway state indicates that the MSM has entered an unrecoverable state from which it cannot automatically self-correct.
             If MailSendManager.RunawayState Then
-                GarreFen.GarreFenDlg.LogMessage(logPrefix & " : A Mail Send Request was received but it cannot be enacted because the Runaway State is in effect.")
-                GarreFen.GarreFenDlg.ShowError(logPrefix & " : The DRADEREX Mail System is currently disabled. A client restart is required to re-enable mail sending.")
+                Draderex.Utils.GarreFenDlg.LogMessage(logPrefix & " : A Mail Send Request was received but it cannot be enacted because the Runaway State is in effect.")
+                Draderex.Utils.GarreFenDlg.ShowError(logPrefix & " : The DRADEREX Mail System is currently disabled. A client restart is required to re-enable mail sending.")
                 Return False
             End If
 
             '---[ELSE CASE 2]--- Busy state logged.
             If MailSendManager.Busy Then
-                GarreFen.GarreFenDlg.LogMessage(logPrefix & " : Process was busy. Unable to fulfill Start Request at this time.")
+                Draderex.Utils.GarreFenDlg.LogMessage(logPrefix & " : Process was busy. Unable to fulfill Start Request at this time.")
                 Return False
             End If
 
@@ -388,7 +388,7 @@ Public Class MailCore
 
 
             '---[MARK]---Delegate here.
-            Dim result As Boolean = MailSendManager.SendMail(theEmail, resultSendType, sendMailCompleteCallbackMethod)
+            Dim result As Boolean = MailSendManager.SendMail(theEmail, sendMailCompleteCallbackMethod, resultSendType)
 
             '[ACCEPTED SEND REQUEST CASE] - Request was accepted, so the completion callback will eventually be called when the send is completed.
             If result Then
@@ -397,20 +397,20 @@ Public Class MailCore
                 ' builders and RemoveSafeAttachmentsFromLastEmailSent read this state.
                 mLastEmailSent = theEmail
                 mLastMailSendType = resultSendType
-                GarreFen.GarreFenDlg.LogMessage(logPrefix & " : Request Accepted")
+                Draderex.Utils.GarreFenDlg.LogMessage(logPrefix & " : Request Accepted")
 
             Else
 
                 '---[RUNAWAY STATE CASE] - Runaway state logged. A runaway state indicates that the MSM has entered an unrecoverable state from which it cannot automatically self-correct.
                 If MailSendManager.RunawayState Then
-                    GarreFen.GarreFenDlg.LogMessage(logPrefix & " : WARNING MailSendManager has entered the Runaway State! A client restart is required to re-enable mail sending.")
-                    GarreFen.GarreFenDlg.ShowError(logPrefix & " : WARNING - A problem has been detected in the Mail System in which multiple requests to send the most recent email were enountered. Consequentially, the DRADEREX Email System has been locked down and will not permit sending further Email in the current session. Please restart DRADEREX if you wish to send Email again.")
+                    Draderex.Utils.GarreFenDlg.LogMessage(logPrefix & " : WARNING MailSendManager has entered the Runaway State! A client restart is required to re-enable mail sending.")
+                    Draderex.Utils.GarreFenDlg.ShowError(logPrefix & " : WARNING - A problem has been detected in the Mail System in which multiple requests to send the most recent email were enountered. Consequentially, the DRADEREX Email System has been locked down and will not permit sending further Email in the current session. Please restart DRADEREX if you wish to send Email again.")
                     Return False
 
                     '[BUSY CASE] - Busy state logged.
                 ElseIf MailSendManager.Busy Then
 
-                    GarreFen.GarreFenDlg.LogMessage(logPrefix & " : Request NOT Accepted because the MailSendManager Process was busy.")
+                    Draderex.Utils.GarreFenDlg.LogMessage(logPrefix & " : Request NOT Accepted because the MailSendManager Process was busy.")
                     Return False
 
                 End If
@@ -433,9 +433,9 @@ Public Class MailCore
     ''' Both logs the full exception text and shows it to the user in a dialog.
     ''' </summary>
     Private Sub HandleError(ex As Exception)
-        GarreFen.GarreFenDlg.LogMessage("An error occurred in MailCore.SendMail: " & ex.ToString)
+        Draderex.Utils.GarreFenDlg.LogMessage("An error occurred in MailCore.SendMail: " & ex.ToString)
 
-        GarreFen.GarreFenDlg.ShowError(ex.ToString, ex)
+        Draderex.Utils.GarreFenDlg.ShowError(ex.ToString, ex)
     End Sub
 
     Private Function GenerateDefaultSubjectText(attachmentFileName As String) As String

@@ -48,7 +48,7 @@ Public Interface IRDOSession
     ''' so any of them may be omitted.
     ''' </summary>
     <DispId(4)>
-    Sub Logon(<[In](), [Optional], MarshalAs(UnmanagedType.Struct)> ProfileName As Object, <[In](), [Optional], MarshalAs(UnmanagedType.Struct)> Password As Object, <[In](), [Optional], MarshalAs(UnmanagedType.Struct)> ShowDialog As Object, <[In](), [Optional], MarshalAs(UnmanagedType.Struct)> NewSession As Object, <[In](), [Optional], MarshalAs(UnmanagedType.Struct)> ParentWindowHandle As Object, <[In](), [Optional], MarshalAs(UnmanagedType.Struct)> NoMail As Object)
+    Sub Logon(<[In](), MarshalAs(UnmanagedType.Struct)> Optional ProfileName As Object = Nothing, <[In](), MarshalAs(UnmanagedType.Struct)> Optional Password As Object = Nothing, <[In](), MarshalAs(UnmanagedType.Struct)> Optional ShowDialog As Object = Nothing, <[In](), MarshalAs(UnmanagedType.Struct)> Optional NewSession As Object = Nothing, <[In](), MarshalAs(UnmanagedType.Struct)> Optional ParentWindowHandle As Object = Nothing, <[In](), MarshalAs(UnmanagedType.Struct)> Optional NoMail As Object = Nothing)
     <DispId(7)>
     Function GetDefaultFolder(<[In]()> FolderType As rdoDefaultFolders) As <MarshalAs(UnmanagedType.Interface)> RDOFolder
     <DispId(18)>
@@ -71,14 +71,14 @@ Public Interface IRDORecipients
     Default ReadOnly Property _Item(<[In](), MarshalAs(UnmanagedType.Struct)> Index As Object) As <MarshalAs(UnmanagedType.Interface)> RDORecipient
 
     <DispId(5)>
-    Function ResolveAll(<[In](), [Optional], MarshalAs(UnmanagedType.Struct)> ShowDialog As Object, <[In](), [Optional], MarshalAs(UnmanagedType.Struct)> ParentWndHandle As Object) As Boolean
+    Function ResolveAll(<[In](), MarshalAs(UnmanagedType.Struct)> Optional ShowDialog As Object = Nothing, <[In](), MarshalAs(UnmanagedType.Struct)> Optional ParentWndHandle As Object = Nothing) As Boolean
 End Interface
 <Guid("9ED8DA28-908D-4DA3-B7AC-8DF8587A9DD0"), TypeIdentifier, ComImport()> _
 Public Interface IRDOAttachments
     Inherits System.Collections.IEnumerable
 
     <DispId(101)>
-    Function Add(<[In](), MarshalAs(UnmanagedType.Struct)> Source As Object, <[In](), [Optional], MarshalAs(UnmanagedType.Struct)> [Type] As Object, <[In](), [Optional], MarshalAs(UnmanagedType.Struct)> Position As Object, <[In](), [Optional], MarshalAs(UnmanagedType.Struct)> DisplayName As Object) As <MarshalAs(UnmanagedType.Interface)> RDOAttachment
+    Function Add(<[In](), MarshalAs(UnmanagedType.Struct)> Source As Object, <[In](), MarshalAs(UnmanagedType.Struct)> Optional [Type] As Object = Nothing, <[In](), MarshalAs(UnmanagedType.Struct)> Optional Position As Object = Nothing, <[In](), MarshalAs(UnmanagedType.Struct)> Optional DisplayName As Object = Nothing) As <MarshalAs(UnmanagedType.Interface)> RDOAttachment
 
     <DispId(0)>
     Default ReadOnly Property _Item(<[In](), MarshalAs(UnmanagedType.Struct)> Index As Object) As <MarshalAs(UnmanagedType.Interface)> RDOAttachment
@@ -88,7 +88,7 @@ Public Interface IRDOItems
     Inherits System.Collections.IEnumerable
 
     <DispId(4)>
-    Function Add(<[In](), [Optional], MarshalAs(UnmanagedType.Struct)> [Type] As Object) As <MarshalAs(UnmanagedType.Interface)> RDOMail
+    Function Add(<[In](), MarshalAs(UnmanagedType.Struct)> Optional [Type] As Object = Nothing) As <MarshalAs(UnmanagedType.Interface)> RDOMail
 
     <DispId(0)>
     Default ReadOnly Property _Item(<[In](), MarshalAs(UnmanagedType.Struct)> Index As Object) As <MarshalAs(UnmanagedType.Interface)> RDOMail

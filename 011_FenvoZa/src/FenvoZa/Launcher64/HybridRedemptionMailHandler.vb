@@ -158,8 +158,9 @@ Namespace FenvoZa.Launcher64
                             ' avoids problems if the version of MsOutl.tlb on the client differs from the one used
                             ' to develop Fenvoza.
 
-                            t = Type.GetTypeFromProgID("Outlook.Application")
-                            _Outlook = Activator.CreateInstance(t)
+                            ' CreateObject finds the program by its ProgId, as GetTypeFromProgID with
+                            ' CreateInstance does, and also where the runtime has no COM registry.
+                            _Outlook = CreateObject("Outlook.Application")
                             _NS = _Outlook.GetNamespace("MAPI") ' Outlook & Redemption
 
                             ' Profile and password are omitted. The two True arguments are
@@ -595,10 +596,12 @@ Namespace FenvoZa.Launcher64
 
             Klucz = Registry.ClassesRoot
             Klucz2 = Klucz.OpenSubKey("Outlook.Application\CurVer")
-            If Klucz2 Is Nothing Then Return ""
+            ' Without a registered version the result is 0 (the function returns a number), so
+            ' the plain body is used.
+            If Klucz2 Is Nothing Then Return 0
             OutlookCurrClass = Klucz2.GetValue("") ' Get current Outlook version in registry
-            If OutlookCurrClass Is Nothing Then Return ""
-            If OutlookCurrClass.Length = 0 Then Return ""
+            If OutlookCurrClass Is Nothing Then Return 0
+            If OutlookCurrClass.Length = 0 Then Return 0
             OutlookPureName = OutlookCurrClass.Replace("Outlook.Application.", "")
             ' Convert.ToInt32 throws if the text after the prefix is not a number. In DoSend that
             ' exception goes to HandleException like any other send error.

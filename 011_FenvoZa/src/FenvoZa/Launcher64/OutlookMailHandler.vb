@@ -147,8 +147,9 @@ Public Class OutlookMailHandler
 				Dim canContinueLogon As Boolean = False
 				While Not canContinueLogon
 					Try
-						Dim mpwType As Type = Type.GetTypeFromProgID("Outlook.Application")
-						_Outlook = Activator.CreateInstance(mpwType)
+						' CreateObject finds the program by its ProgId, as GetTypeFromProgID with
+						' CreateInstance does, and also where the runtime has no COM registry.
+						_Outlook = CreateObject("Outlook.Application")
 						'----
 						'initialize MAPI
 						_NS = _Outlook.GetNamespace("MAPI")
@@ -521,13 +522,15 @@ Public Class OutlookMailHandler
 		Dim version As String
 
 		'If  RegistryKey will be null if reginfo not found!
+		' Without a registered version the result is 0 (the function returns a number), so the
+		' plain body is used.
 		If redsKey Is Nothing Then
-			Return ""
+			Return 0
 		Else
 			' An empty name reads the key's default value.
 			versionString = redsKey.GetValue("")
 			If versionString Is Nothing OrElse versionString.Length = 0 Then
-				Return ""
+				Return 0
 			Else
 				version = versionString.Replace("Outlook.Application.", "")
 				Return Convert.ToInt32(version)
