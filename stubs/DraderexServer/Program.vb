@@ -1,7 +1,9 @@
 ' Stand-in for the DRADEREX server (the host the client reaches through its tunnel on TCP 50100).
 ' DraderexServer.exe <data folder>: reads <data folder>/settings.txt, listens for tunnels and serves
 ' channels through the services registered below, relaying other ports as the settings say.
-' Console commands (one a line on standard input): hold, drop, quit. See TunnelServer.
+' Console commands (one a line on standard input): hold, drop, quit. See TunnelServer. Commands to
+' the signed-on clients (keepalive, status, shutdown, error, expire): see SessionControl.
+
 Module Program
 
     Public Function Main(ByVal args As String()) As Integer
@@ -13,8 +15,16 @@ Module Program
         Dim settings = ServerSettings.Load(args(0))
         Dim server As New TunnelServer(settings)
 
-        ' Services on channel ports. A later service is added here, e.g.
-        ' server.Services.Register(50001, Function() New MenuProcessor()).
+        ' Services on channel ports: the menu processor on the authentication channel, the delivery
+        ' process on the port STARTDELIVERY names. A later service is added here.
+        server.Services.Register(MenuProcessor.Port, Function() New MenuProcessor())
+        server.Services.Register(DeliveryService.PortOf(settings), Function() New DeliveryService())
+        ' The agent: a channel to Agent.RequestPort has the client's agent run the command list (AgentService).
+        server.Services.Register(AgentService.RequestPortOf(settings), Function() New AgentRequestService())
+        ' A menu option's screen: the sample screen's module process (ScreenModuleService).
+        server.Services.Register(ScreenModuleService.PortOf(settings), Function() New ScreenModuleService())
+
+        ServerDatabase.Prepare(settings, ServerUsers.Companies(settings))
 
         Try
             server.Start()
@@ -35,7 +45,9 @@ Module Program
                     Exit While
                 Case ""
                 Case Else
-                    TunnelServer.Log("Unknown command {0}. Commands: hold, drop, quit.", line)
+                    ' keepalive, status, shutdown, error, expire: SessionControl.Run.
+                    If Not SessionControl.Run(server, line) Then TunnelServer.Log("Unknown command {0}. Commands: hold, drop, quit.", line)
+
             End Select
             line = Console.ReadLine()
         End While

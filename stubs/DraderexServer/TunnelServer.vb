@@ -25,6 +25,9 @@ Public Class TunnelServer
     Public Sub Start()
         ' The key pair is made before listening, so the first handshake does not wait for it.
         Dim unused = New Crypto().RsaOurPublicKeyBytesEncrypted
+        ' Under Mono, ReuseAddress also lets a second process listen on the same port, the two then
+        ' sharing the clients between them; a port where a server already answers is refused.
+        If PortAnswers() Then Throw New SocketException(SocketError.AddressAlreadyInUse)
         m_Listener = New TcpListener(IPAddress.Parse(Settings.ListenAddress), Settings.ListenPort)
         m_Listener.Server.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, True)
         m_Listener.Start()
@@ -34,6 +37,17 @@ Public Class TunnelServer
         acceptor.Start()
         Log("Listening on {0}:{1}, data folder {2}", Settings.ListenAddress, Settings.ListenPort, Settings.DataFolder)
     End Sub
+
+    Private Function PortAnswers() As Boolean
+        Using probe As New TcpClient()
+            Try
+                probe.Connect(IPAddress.Parse(Settings.ListenAddress), Settings.ListenPort)
+                Return True
+            Catch ex As SocketException
+                Return False
+            End Try
+        End Using
+    End Function
 
     Public Sub [Stop]()
         m_Listener.Stop()

@@ -1,6 +1,9 @@
 /* Stand-in for the Windows user32.dll (outside code), built by win32.proj into bin/libuser32.so: the
-   functions the client declares, with the plain result a Windows desktop without input gives.
+   functions the client declares, with the plain result a Windows desktop without input gives, but
+   keyboard hooks, SendInput and PostMessageW, which work on Mono's message queue (see below).
    MessageBoxExA writes the box to stderr and answers with its default button, as Enter would. */
+#define _GNU_SOURCE
+#include <dlfcn.h>
 #include <stdint.h>
 #include <stdio.h>
 #include <string.h>
@@ -10,14 +13,64 @@ typedef void *HANDLE;
 typedef intptr_t LRESULT;
 typedef int (*HOOKPROC)(int, intptr_t, intptr_t);
 
-/* Hooks: the handle is the slot + 1; no window system calls them here. */
+/* Windows' input queue is, under Mono, Mono's WinForms message queue. Its managed half is
+   Win32Input.dll beside this library (stubs/win32/Win32Input): loaded through the Mono embedding API
+   the first time a keyboard hook is set or input is sent, it filters the message loop so that every
+   key message passes the WH_KEYBOARD hooks (user32_run_keyboard_hooks), and it posts SendInput's key
+   events and PostMessageW's messages to that queue. */
+typedef void *(*mono_fn)();
+static int (*post_key)(int message, int vk, intptr_t lParam);
+static int (*post_message)(intptr_t hWnd, int message, intptr_t wParam, intptr_t lParam);
+
+void user32_set_input_queue(void *postKey, void *postMessage)
+{
+    post_key = (int (*)(int, int, intptr_t))postKey;
+    post_message = (int (*)(intptr_t, int, intptr_t, intptr_t))postMessage;
+}
+
+static int load_input_queue(void)
+{
+    static int tried;
+    if (post_key) return 1;
+    if (tried) return 0;
+    tried = 1;
+    mono_fn domain_get = (mono_fn)dlsym(RTLD_DEFAULT, "mono_domain_get");
+    mono_fn assembly_open = (mono_fn)dlsym(RTLD_DEFAULT, "mono_domain_assembly_open");
+    mono_fn get_image = (mono_fn)dlsym(RTLD_DEFAULT, "mono_assembly_get_image");
+    mono_fn class_from_name = (mono_fn)dlsym(RTLD_DEFAULT, "mono_class_from_name");
+    mono_fn method_from_name = (mono_fn)dlsym(RTLD_DEFAULT, "mono_class_get_method_from_name");
+    mono_fn runtime_invoke = (mono_fn)dlsym(RTLD_DEFAULT, "mono_runtime_invoke");
+    if (!domain_get || !assembly_open || !get_image || !class_from_name || !method_from_name || !runtime_invoke) return 0;
+    Dl_info info;
+    char path[4096];
+    if (!dladdr((void *)load_input_queue, &info) || !info.dli_fname) return 0;
+    snprintf(path, sizeof path, "%s", info.dli_fname);
+    char *slash = strrchr(path, '/');
+    if (slash) slash[1] = 0; else path[0] = 0;
+    strncat(path, "Win32Input.dll", sizeof path - strlen(path) - 1);
+    void *assembly = assembly_open(domain_get(), path);
+    if (!assembly) { fprintf(stderr, "[user32] %s cannot be loaded\n", path); return 0; }
+    void *klass = class_from_name(get_image(assembly), "Win32Input", "KeyboardInput");
+    void *install = klass ? method_from_name(klass, "Install", 0) : 0;
+    if (!install) return 0;
+    void *exc = 0;
+    runtime_invoke(install, (void *)0, (void *)0, &exc);
+    return post_key != 0;
+}
+
+/* Hooks: the handle is the slot + 1. The keyboard hooks (WH_KEYBOARD) are called by the message
+   loop through user32_run_keyboard_hooks, the most recently set first. */
 #define MAX_HOOKS 64
+#define WH_KEYBOARD 2
 static HOOKPROC hooks[MAX_HOOKS];
+static int hook_types[MAX_HOOKS];
+static int hook_order[MAX_HOOKS], hook_serial;
 
 HANDLE SetWindowsHookExA(int idHook, HOOKPROC lpfn, HANDLE hMod, uint32_t dwThreadId)
 {
+    if (idHook == WH_KEYBOARD) load_input_queue();
     for (int i = 0; i < MAX_HOOKS; i++)
-        if (!hooks[i]) { hooks[i] = lpfn; return (HANDLE)(intptr_t)(i + 1); }
+        if (!hooks[i]) { hooks[i] = lpfn; hook_types[i] = idHook; hook_order[i] = ++hook_serial; return (HANDLE)(intptr_t)(i + 1); }
     return 0;
 }
 HANDLE SetWindowsHookExW(int idHook, HOOKPROC lpfn, HANDLE hMod, uint32_t dwThreadId)
@@ -31,17 +84,45 @@ BOOL UnhookWindowsHookEx(HANDLE hhk)
     hooks[i] = 0;
     return 1;
 }
+/* The rest of the chain is run by user32_run_keyboard_hooks itself. */
 LRESULT CallNextHookEx(HANDLE hhk, int nCode, intptr_t wParam, intptr_t lParam) { return 0; }
 
-/* No events can be put into an input stream here. */
-uint32_t SendInput(uint32_t nInputs, void *pInputs, int cbSize) { return 0; }
+int user32_run_keyboard_hooks(int code, intptr_t wParam, intptr_t lParam)
+{
+    int done[MAX_HOOKS] = {0};
+    for (;;) {
+        int next = -1;
+        for (int i = 0; i < MAX_HOOKS; i++)
+            if (hooks[i] && hook_types[i] == WH_KEYBOARD && !done[i] && (next < 0 || hook_order[i] > hook_order[next])) next = i;
+        if (next < 0) return 0;
+        done[next] = 1;
+        if (hooks[next](code, wParam, lParam)) return 1;
+    }
+}
 
-/* No key is down and no toggle is on. */
-int16_t GetAsyncKeyState(int vKey) { return 0; }
-int16_t GetKeyState(int nVirtKey) { return 0; }
-BOOL GetKeyboardState(uint8_t *lpKeyState) { if (lpKeyState) memset(lpKeyState, 0, 256); return 1; }
-BOOL SetKeyboardState(const uint8_t *lpKeyState) { return 1; }
-intptr_t GetMessageExtraInfo(void) { return 0; }
+/* The keys SendInput has pressed and not released, for GetAsyncKeyState and GetKeyState. */
+static uint8_t key_down[256];
+
+/* Keyboard INPUTs (type 1) become WM_KEYDOWN/WM_KEYUP for the focused window: the virtual key, or
+   VK_PACKET for a KEYEVENTF_UNICODE character; lParam holds repeat count 1, the scan code, the
+   extended flag and, for a release, the previous-state and transition bits. */
+uint32_t SendInput(uint32_t nInputs, void *pInputs, int cbSize)
+{
+    uint32_t sent = 0;
+    if (!pInputs || cbSize < 24 || !load_input_queue()) return 0;
+    for (uint32_t n = 0; n < nInputs; n++) {
+        uint8_t *input = (uint8_t *)pInputs + (size_t)n * cbSize;
+        if (*(int32_t *)input != 1) continue;
+        uint16_t vk = *(uint16_t *)(input + 8), scan = *(uint16_t *)(input + 10);
+        uint32_t flags = *(uint32_t *)(input + 12);
+        int up = (flags & 2) != 0;
+        if (vk == 0 && (flags & 4)) vk = 0xE7;
+        key_down[vk & 0xFF] = !up;
+        uintptr_t lParam = 1 | ((uintptr_t)(scan & 0xFF) << 16) | ((flags & 1) ? (1u << 24) : 0) | (up ? 0xC0000000u : 0);
+        if (post_key(up ? 0x101 : 0x100, vk, (intptr_t)(int32_t)lParam)) sent++;
+    }
+    return sent;
+}
 
 /* The GDI and USER handle counts are not kept here. */
 uint32_t GetGuiResources(HANDLE hProcess, uint32_t uiFlags) { return 0; }
@@ -78,4 +159,26 @@ int MessageBoxExA(intptr_t hWnd, const char *lpText, const char *lpCaption, uint
     if (def > 2 || sets[set][def] == 0) def = 0;
     fprintf(stderr, "[MessageBox] %s: %s\n", lpCaption ? lpCaption : "", lpText ? lpText : "");
     return sets[set][def];
+}
+
+/* The caret: Mono's text boxes draw their own, so these keep only the position that was set. */
+static int caret_x, caret_y;
+BOOL DestroyCaret(void) { return 1; }
+BOOL HideCaret(intptr_t hWnd) { return 1; }
+BOOL SetCaretBlinkTime(uint32_t uMSeconds) { return 1; }
+BOOL SetCaretPos(int x, int y) { caret_x = x; caret_y = y; return 1; }
+BOOL GetCaretPos(int32_t *lpPoint) { if (!lpPoint) return 0; lpPoint[0] = caret_x; lpPoint[1] = caret_y; return 1; }
+
+/* Mono's windows have no Windows system menu: GetSystemMenu finds none (NULL), so callers leave the
+   menu alone; the calls on a menu handle fail as they do for an invalid one. */
+intptr_t GetSystemMenu(intptr_t hWnd, BOOL bRevert) { return 0; }
+BOOL GetMenuItemInfoA(intptr_t hMenu, uint32_t uItem, BOOL fByPosition, void *lpmii) { return 0; }
+BOOL SetMenuItemInfoA(intptr_t hMenu, uint32_t uItem, BOOL fByPosition, const void *lpmii) { return 0; }
+BOOL DrawMenuBar(intptr_t hWnd) { return 0; }
+
+/* The message joins the queue of the window's thread in Mono's WinForms. */
+BOOL PostMessageW(intptr_t hWnd, uint32_t Msg, intptr_t wParam, intptr_t lParam)
+{
+    if (!load_input_queue() || !post_message) return 0;
+    return post_message(hWnd, (int)Msg, wParam, lParam);
 }
