@@ -2,7 +2,7 @@ Imports Draderex.Utils, System.ComponentModel, System.IO
 
 <ToolboxBitmap(GetType(AMSImage), "AMSImage.bmp")> _
 Public Class AMSImage
-    Implements iAmsBufferControl
+    Implements iDraderexBufferControl
 
     ''' <summary>
     ''' Holds a name only while its image is loaded.
@@ -32,14 +32,14 @@ Public Class AMSImage
         ' Dropping files onto the picture is turned off, so images come in only through
         ' amsTextBuffer.
         Me.AllowDrop = False
-        ctxSave.Glyph = My.Resources.Icons.save
+        ctxSave.Glyph = Draderex.Utils.My.Resources.Icons.save
         ctxSave.ToolTip = "Save"
         ctxSave.Name = "Save"
         ' Both buttons stay hidden until a file is loaded and copy/save is allowed.
         ctxSave.Visibility = DevExpress.Utils.ContextItemVisibility.Hidden
         ctxSave.Alignment = DevExpress.Utils.ContextItemAlignment.NearBottom
 
-        ctxCopyToClipboard.Glyph = My.Resources.Icons.copy_to_clipboard
+        ctxCopyToClipboard.Glyph = Draderex.Utils.My.Resources.Icons.copy_to_clipboard
         ctxCopyToClipboard.ToolTip = "Copy to clipboard"
         ctxCopyToClipboard.Name = "CopyToClipboard"
         ctxCopyToClipboard.Visibility = DevExpress.Utils.ContextItemVisibility.Hidden
@@ -59,9 +59,9 @@ Public Class AMSImage
         Dim mnuItems(1) As ToolStripItem
         Try
             mnuItems(0) = New ToolStripMenuItem("Copy to clipboard", Nothing, New EventHandler(AddressOf CopyToClipboard))
-            mnuItems(0).Image = My.Resources.Icons.copy_to_clipboard
+            mnuItems(0).Image = Draderex.Utils.My.Resources.Icons.copy_to_clipboard
             mnuItems(1) = New ToolStripMenuItem("Save to file", Nothing, New EventHandler(AddressOf SaveToFile))
-            mnuItems(1).Image = My.Resources.Icons.save
+            mnuItems(1).Image = Draderex.Utils.My.Resources.Icons.save
 
             mContextMenu = New ContextMenuStrip()
             With mContextMenu
@@ -261,12 +261,12 @@ Public Class AMSImage
             DevExpress.XtraEditors.XtraMessageBox.Show(Me, "The file could not be saved.  The spcific error is: " & ex.Message, "Could not save file", MessageBoxButtons.OK, MessageBoxIcon.[Error])
         End Try
     End Sub
-    Public Event ProcessControl As iAmsBufferControl.ProcessControlEventHandler Implements iAmsBufferControl.ProcessControl
+    Public Event ProcessControl As iDraderexBufferControl.ProcessControlEventHandler Implements iDraderexBufferControl.ProcessControl
 
     Private mAmsAutoEnterField As Boolean = False
 
     <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
-    Public Property amsAutoEnterField As Boolean Implements iAmsBufferControl.amsAutoEnterField
+    Public Property amsAutoEnterField As Boolean Implements iDraderexBufferControl.draderexAutoEnterField
         Get
             Return mAmsAutoEnterField
         End Get
@@ -276,25 +276,25 @@ Public Class AMSImage
     End Property
 
     <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
-  Public Property amsControlState() As iAmsBufferControl.buffCtlState Implements iAmsBufferControl.amsControlState
+  Public Property amsControlState() As iDraderexBufferControl.buffCtlState Implements iDraderexBufferControl.draderexControlState
     Public Property amsDataSource() As String
     <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
-    Public Property amsEnhancement() As String = "HI" Implements iAmsBufferControl.amsEnhancement
+    Public Property amsEnhancement() As String = "HI" Implements iDraderexBufferControl.draderexEnhancement
     <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
-  Public Property garreFenString() As String Implements iAmsBufferControl.garreFenString
+  Public Property garreFenString() As String Implements iDraderexBufferControl.garreFenString
     <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
-  Public Property amsFieldChanged() As Boolean Implements iAmsBufferControl.amsFieldChanged
+  Public Property amsFieldChanged() As Boolean Implements iDraderexBufferControl.draderexFieldChanged
     <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
-  Public Property amsFieldPosition() As Integer Implements iAmsBufferControl.amsFieldPosition
+  Public Property amsFieldPosition() As Integer Implements iDraderexBufferControl.draderexFieldPosition
     <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
-    Property amsHasError() As Boolean Implements iAmsBufferControl.amsHasError
-    Property amsInBuffer() As Boolean = True Implements iAmsBufferControl.amsInBuffer
+    Property amsHasError() As Boolean Implements iDraderexBufferControl.draderexHasError
+    Property amsInBuffer() As Boolean = True Implements iDraderexBufferControl.draderexInBuffer
 
     'This is the list of Parent/Child Screens this control will be enabled on.
     <Browsable(True), Description("A comma separated list of the Parent/Child Screens this control will be enabled on.")> _
-    Public Property amsKeyableScreens() As String Implements iAmsBufferControl.amsKeyableScreens
+    Public Property amsKeyableScreens() As String Implements iDraderexBufferControl.draderexKeyableScreens
     <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
-    Public Property amsLength() As Integer Implements iAmsBufferControl.amsLength
+    Public Property amsLength() As Integer Implements iDraderexBufferControl.draderexLength
 
     Private mReadonly As Boolean = True
 
@@ -313,7 +313,7 @@ Public Class AMSImage
     End Property
 
     ' The idea here is that im case of an imageedit is the filename or url.
-    Property amsTextBuffer() As String Implements iAmsBufferControl.amsTextBuffer
+    Property amsTextBuffer() As String Implements iDraderexBufferControl.draderexTextBuffer
         Set(ByVal value As String)
             ' Setting the buffer loads the picture at once; a failed load leaves the buffer
             ' reading as "".
@@ -329,28 +329,28 @@ Public Class AMSImage
         End Get
     End Property
 
-    Function amsValidate() As Boolean Implements iAmsBufferControl.amsValidate
+    Function amsValidate() As Boolean Implements iDraderexBufferControl.draderexValidate
         Return True
     End Function
 
     'for buffCtlProperties
     <Browsable(False)> _
-    Property amsColumn() As Integer Implements iAmsBufferControl.amsColumn
+    Property amsColumn() As Integer Implements iDraderexBufferControl.draderexColumn
 
-    Property amsName() As String Implements iAmsBufferControl.amsName
-    Property amsNumber() As Integer Implements iAmsBufferControl.amsNumber
+    Property amsName() As String Implements iDraderexBufferControl.draderexName
+    Property amsNumber() As Integer Implements iDraderexBufferControl.draderexNumber
     <Browsable(False)> _
-    Property amsOriginalDimensions() As Rectangle Implements iAmsBufferControl.amsOriginalDimensions
+    Property amsOriginalDimensions() As Rectangle Implements iDraderexBufferControl.draderexOriginalDimensions
     <Browsable(False)> _
-    Property amsRow() As Integer Implements iAmsBufferControl.amsRow
+    Property amsRow() As Integer Implements iDraderexBufferControl.draderexRow
 
     'for filemaint user controls
-    Property amsFieldType() As Main.amsFieldTypes = Main.amsFieldTypes.ftDisplay Implements iAmsBufferControl.amsFieldType
-    Property amsMaxLength() As Integer = 256 Implements iAmsBufferControl.amsMaxLength
+    Property amsFieldType() As Main.draderexFieldTypes = Main.draderexFieldTypes.ftDisplay Implements iDraderexBufferControl.draderexFieldType
+    Property amsMaxLength() As Integer = 256 Implements iDraderexBufferControl.draderexMaxLength
     <Browsable(False)> _
-    Property amsOriginalEnhancement() As String Implements iAmsBufferControl.amsOriginalEnhancement
+    Property amsOriginalEnhancement() As String Implements iDraderexBufferControl.draderexOriginalEnhancement
     <Browsable(False)> _
-    Property amsOriginalReadOnlyState() As Boolean Implements iAmsBufferControl.amsOriginalReadOnlyState
+    Property amsOriginalReadOnlyState() As Boolean Implements iDraderexBufferControl.draderexOriginalReadOnlyState
 
     Protected Overrides Sub OnLocationChanged(e As System.EventArgs)
         MyBase.OnLocationChanged(e)

@@ -3,9 +3,9 @@ Imports System.Windows.Forms
 Imports C1.Win.C1FlexGrid
 Imports Draderex.Utils
 
-Partial Public Class amsGrid
+Partial Public Class draderexGrid
     Inherits C1.Win.C1FlexGrid.C1FlexGrid
-    Implements iAmsBufferControl
+    Implements iDraderexBufferControl
 
     '  mEditMode records the current editing state.
     ' It does NOT record all user edits, but edits since the last server snap-shot.
@@ -29,7 +29,7 @@ Partial Public Class amsGrid
                 Exit Sub
             End If
             If mSendOnSingleClick Then
-                mUserAction = iAmsBufferControl.UserAction.SnglClick
+                mUserAction = iDraderexBufferControl.UserAction.SnglClick
                 RaiseEvent ProcessControl(Me, mUserAction)
             End If
         Catch ex As Exception
@@ -39,8 +39,7 @@ Partial Public Class amsGrid
 
 
     End Sub
-    ' Click timer ensures that the clicks do not prevent OnAfterRowColChange from getting a turn.
-    Private WithEvents clickTimer As System.Windows.Forms.Timer
+    ' Click timer (declared in draderexGrid.2.vb) ensures that the clicks do not prevent OnAfterRowColChange from getting a turn.
 
     Protected Overrides Sub OnMouseUp(ByVal e As System.Windows.Forms.MouseEventArgs)
         Try
@@ -73,14 +72,14 @@ Partial Public Class amsGrid
                         ' When the grid's current row is not the row that was pressed, the press
                         ' is reported as a single click.
                         If Me.RowSel >= Me.Rows.Fixed AndAlso Me.Row <> mMouseDownHitTest.Row Then
-                            mUserAction = iAmsBufferControl.UserAction.SnglClick
+                            mUserAction = iDraderexBufferControl.UserAction.SnglClick
                             RaiseEvent ProcessControl(Me, mUserAction)
                             Exit Sub
                         End If
                     End If
                     ' In hidden-check mode every left click on a cell is reported.
                     If mMouseDownHitTest.Type = HitTestTypeEnum.Cell AndAlso mMutiSelectMode = MutiSelectModes.MultiSelectHidenCheck Then
-                        mUserAction = iAmsBufferControl.UserAction.SnglClick
+                        mUserAction = iDraderexBufferControl.UserAction.SnglClick
                         RaiseEvent ProcessControl(Me, mUserAction)
                         Exit Sub
                     End If
@@ -134,7 +133,7 @@ Partial Public Class amsGrid
                         Me.SetCellImage(e.OldRange.r1, 0, il.Images(0))
                     End If
                 End If
-            ElseIf mAmsAllowAddNewRows Then
+            ElseIf mDraderexAllowAddNewRows Then
                 ' On the add row, a move to the very next row is cancelled. Example: with
                 ' TotalRows 10 and mServerRowToLocalRowAdj 1, any row above 11 is a local add row.
                 If (Me.Row > TotalRows + mServerRowToLocalRowAdj) AndAlso e.OldRange.r1 + 1 = e.NewRange.r1 Then
@@ -207,7 +206,7 @@ Partial Public Class amsGrid
                         Dim CurrentRowOfLoopA As Integer
 
                         Select Case CurrentSelectingState
-                            Case SelectingState.SelectingD
+                            Case SelectingState.Selecting
                                 BeginningRowToSelect = e.OldRange.r1
                                 ' The step follows the direction of the drag. With Step 1 and a
                                 ' start above the end, the loop would not run at all. Both end
@@ -215,7 +214,7 @@ Partial Public Class amsGrid
                                 For CurrentRowOfLoop = BeginningRowToSelect To e.NewRange.r1 Step If(BeginningRowToSelect > e.NewRange.r1, -1, 1)
                                     Me.SetRowSelection(CurrentRowOfLoop, True)
                                 Next
-                            Case SelectingState.SelectingU
+                            Case SelectingState.UnSelecting
 
                                 BeginningRowToSelectA = e.OldRange.r1
                                 For CurrentRowOfLoopA = BeginningRowToSelectA To e.NewRange.r1 Step If(BeginningRowToSelectA > e.NewRange.r1, -1, 1)
@@ -234,11 +233,11 @@ Partial Public Class amsGrid
                 If Not mMouseDown Then
                     If mNotifyOfRowChange Then
                         If e.NewRange.r1 > e.OldRange.r1 Then
-                            mUserAction = iAmsBufferControl.UserAction.RowNavDown
+                            mUserAction = iDraderexBufferControl.UserAction.RowNavDown
                         ElseIf (e.NewRange.r1 < e.OldRange.r1) Then
-                            mUserAction = iAmsBufferControl.UserAction.RowNavUp
+                            mUserAction = iDraderexBufferControl.UserAction.RowNavUp
                         Else
-                            mUserAction = iAmsBufferControl.UserAction.RowNav
+                            mUserAction = iDraderexBufferControl.UserAction.RowNav
                         End If
                         RequestRowsIfNeeded(e)
 
@@ -281,11 +280,11 @@ Partial Public Class amsGrid
     Public Function UserChangedRowData(ByVal RowNumber As Integer) As Boolean
         Dim col As Integer
         Dim RetValue As Boolean
-        Dim ThisColumn As AmsGridColumn
+        Dim ThisColumn As DraderexGridColumn
         Try
             ' A row outside the data rows resets the edit mode to N and reports no change.
             If (RowNumber < Me.Rows.Fixed OrElse RowNumber >= Me.Rows.Count) Then
-                mEditMode = amsGridEditMode.N
+                mEditMode = draderexGridEditMode.N
                 Return False
             End If
             ' The editor's pending value is copied into the cell first. Otherwise the comparison
@@ -297,27 +296,27 @@ Partial Public Class amsGrid
             If Me.Row > mTotalRows + mServerRowToLocalRowAdj Then
                 ' We are adding a line.
                 For col = Me.Cols.Fixed To Me.Cols.Count - 1
-                    ThisColumn = CType(Me.Cols(col).UserData, AmsGridColumn)
+                    ThisColumn = CType(Me.Cols(col).UserData, DraderexGridColumn)
                     ' On an add row, any non-blank cell counts as a change. A Boolean False counts
                     ' as blank.
                     If (Me(RowNumber, col) Is Nothing OrElse Me(RowNumber, col).ToString().Trim.Length = 0) OrElse (Me.Cols(col).DataType.Name = "Boolean" AndAlso Me(RowNumber, col).ToString = "False") Then
                         ' If the type is BOOLean, and false, ignore the false(Null marked as false) since the grid can not represent it as null.
-                        ThisColumn.amsFieldChanged = False
+                        ThisColumn.draderexFieldChanged = False
                     Else
                         RetValue = True
-                        ThisColumn.amsFieldChanged = True
+                        ThisColumn.draderexFieldChanged = True
                     End If
                 Next
             Else
                 For col = Me.Cols.Fixed To Me.Cols.Count - 1
                     Dim NewData As String
-                    ThisColumn = CType(Me.Cols(col).UserData, AmsGridColumn)
-                    ThisColumn.amsFieldChanged = False
+                    ThisColumn = CType(Me.Cols(col).UserData, DraderexGridColumn)
+                    ThisColumn.draderexFieldChanged = False
                     ' Cell user data holds the server's value for that cell. A cell with no user
                     ' data is treated as unchanged, which is why CancelAnyChangesOnRow clears it.
                     If Not Me.GetUserData(RowNumber, col) Is Nothing Then
                         NewData = CStr(Me.GetUserData(RowNumber, col))
-                        If ThisColumn.ColType = AmsGridColumn.ColumnType.NumericControl Then
+                        If ThisColumn.ColType = DraderexGridColumn.ColumnType.NumericControl Then
                             Dim NewDataValue As Double
                             Dim cleanedData As Double
                             ' Non-numeric text compares as 0. Example: a snapshot of "" and a cell
@@ -334,13 +333,13 @@ Partial Public Class amsGrid
                             End If
                             If cleanedData <> NewDataValue Then
                                 RetValue = True
-                                ThisColumn.amsFieldChanged = True
+                                ThisColumn.draderexFieldChanged = True
                             End If
 
                         Else
                             If Me(RowNumber, col) <> NewData Then
                                 RetValue = True
-                                ThisColumn.amsFieldChanged = True
+                                ThisColumn.draderexFieldChanged = True
                             End If
                         End If
 
@@ -354,22 +353,22 @@ Partial Public Class amsGrid
             If Me.Row > mTotalRows + mServerRowToLocalRowAdj Then
                 ' Only row additions can be new rows.
                 If RetValue Then
-                    mEditMode = amsGridEditMode.A
+                    mEditMode = draderexGridEditMode.A
                 Else
-                    mEditMode = amsGridEditMode.N
+                    mEditMode = draderexGridEditMode.N
                 End If
 
             ElseIf mRowNeedingServersApproval <> -1 Then
                 ' The server has to approve this row, so it is submitted as a change.
-                mEditMode = amsGridEditMode.C
+                mEditMode = draderexGridEditMode.C
             ElseIf RetValue Then
                 '  The client code is pushing the state of data to effect a change with this
                 ' change command.
-                mEditMode = amsGridEditMode.C
+                mEditMode = draderexGridEditMode.C
             Else
                 '  No data has changed. We are just moving on to the next row of data
                 ' without modifying anything.
-                mEditMode = amsGridEditMode.N
+                mEditMode = draderexGridEditMode.N
             End If
 
         Catch ex As System.Exception
@@ -414,7 +413,7 @@ Partial Public Class amsGrid
                 If Me.Row = -1 OrElse Me.Col = -1 Then
                     Me.Select(e.Row, e.Col)
                 End If
-                mUserAction = iAmsBufferControl.UserAction.SnglClick
+                mUserAction = iDraderexBufferControl.UserAction.SnglClick
                 mRowNumberOfUserFocus = e.Row
                 ' This records that the click was already reported here while the mouse was still
                 ' down.
@@ -461,7 +460,7 @@ Partial Public Class amsGrid
                 ' Rows.Selected.
                 LastRowUpInTimeButFirstInListSelected = Me.Rows.Selected(0)
                 If e.Row = LastRowUpInTimeButFirstInListSelected.Index Then
-                    mUserAction = iAmsBufferControl.UserAction.SnglClick
+                    mUserAction = iDraderexBufferControl.UserAction.SnglClick
                     mRowNumberOfUserFocus = Me.Row
                     RaiseEvent ProcessControl(Me, mUserAction)
                 End If
@@ -472,7 +471,7 @@ Partial Public Class amsGrid
     End Sub
     Public Sub AppendAddRow()
         Dim LastRowIndex As Integer
-        If Not mAmsAllowAddNewRows Then Exit Sub
+        If Not mDraderexAllowAddNewRows Then Exit Sub
 
         LastRowIndex = Me.Rows.Count - 1
         ' There is at most one add row, always last, and it is recognised by its UserData being
@@ -504,7 +503,7 @@ Partial Public Class amsGrid
         ' There could be a abandoned add row, now gone, to adjust the selection row in the grid.
         Try
             ' The function returns False unless a row was actually removed.
-            If mAmsAllowAddNewRows Then
+            If mDraderexAllowAddNewRows Then
                 If mRowNumberOfUserFocus > TotalRows + mServerRowToLocalRowAdj Then ' If we were editing a add row....
                     ' This flag makes OnBeforeRowColChange exit early while RemoveItem moves the
                     ' cursor, so the removal does not trigger a save of its own.
@@ -547,7 +546,7 @@ Partial Public Class amsGrid
                     If Not CurrentStyle Is Nothing Then
                         ' The row's bold, underline, italic and fore colour are kept. Only the
                         ' back colour changes to the highlight colour.
-                        ThisRow.Style = GetAmsStyle(CurrentStyle.Font.Bold, CurrentStyle.Font.Underline, CurrentStyle.Font.Italic, CurrentStyle.ForeColor.Name, mRowHighlightStyle.BackColor.Name)
+                        ThisRow.Style = GetDraderexStyle(CurrentStyle.Font.Bold, CurrentStyle.Font.Underline, CurrentStyle.Font.Italic, CurrentStyle.ForeColor.Name, mRowHighlightStyle.BackColor.Name)
                     Else
                         ThisRow.Style = mRowHighlightStyle
                     End If
@@ -559,7 +558,7 @@ Partial Public Class amsGrid
                         If CurrentStyle Is mRowHighlightStyle Then
                             ThisRow.Style = Nothing
                         Else
-                            ThisRow.Style = GetAmsStyle(CurrentStyle.Font.Bold, CurrentStyle.Font.Underline, CurrentStyle.Font.Italic, CurrentStyle.ForeColor.Name, "")
+                            ThisRow.Style = GetDraderexStyle(CurrentStyle.Font.Bold, CurrentStyle.Font.Underline, CurrentStyle.Font.Italic, CurrentStyle.ForeColor.Name, "")
                         End If
                     End If
                     mRowsSelected -= 1

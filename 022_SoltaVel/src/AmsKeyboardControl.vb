@@ -53,7 +53,7 @@ Public Class amsKeyboardControl
     Private DeferedAction As DeferedActionEnum
 
     'associate contructs for defining colors/renderer
-    Dim MyRenderer As amsKeyboardStandardLayouts.ThreeDRenderer
+    Dim MyRenderer As draderexKeyboardStandardLayouts.ThreeDRenderer
 
     Private mKeyboardActive As Boolean
 
@@ -72,7 +72,7 @@ Public Class amsKeyboardControl
     ''' </summary>
     Public Sub New()
 
-        AddHandler amsKeyboardStandardLayouts.KeyboardBecomingvisible, AddressOf OnKeyboardBecomingvisible
+        AddHandler draderexKeyboardStandardLayouts.KeyboardBecomingvisible, AddressOf OnKeyboardBecomingvisible
 
         Me.IsTopBarVisible = False
         Me.TouchEnabled = False     'Set to true for touch screen.  Note that with Mode = Full (TRUE) on Dell 11 touch screen, 
@@ -80,13 +80,13 @@ Public Class amsKeyboardControl
 
         'Call user defined subs which creates groups 
         'of keys in each of the "layouts" and assigns physical arrangements. 
-        amsKeyboardStandardLayouts.CreateLayouts(Me.Keyboard)
+        draderexKeyboardStandardLayouts.CreateLayouts(Me.Keyboard)
 
         'At this point the layouts exist.
         'Set the highlighted start layout.
         Me.Keyboard.CurrentLayoutIndex = 5
         'create our own renderer
-        MyRenderer = New amsKeyboardStandardLayouts.ThreeDRenderer(Me)
+        MyRenderer = New draderexKeyboardStandardLayouts.ThreeDRenderer(Me)
 
         'associate the DotNetBar control with our own renderer
         Me.Renderer = MyRenderer
@@ -94,7 +94,7 @@ Public Class amsKeyboardControl
         mKeyboardActive = Me.Visible
 
         'set our own colors
-        amsKeyboardStandardLayouts.SetAmsColors(Me)
+        draderexKeyboardStandardLayouts.SetDraderexColors(Me)
     End Sub
 
     'Ams keyboard in Layouts Group is added to a specified parent in amsKeyboardPOC
@@ -118,7 +118,7 @@ Public Class amsKeyboardControl
         MyBase.Dispose(disposing)
         ' Unsubscribing stops a disposed keyboard from still being called when another keyboard
         ' shows.
-        RemoveHandler amsKeyboardStandardLayouts.KeyboardBecomingvisible, AddressOf OnKeyboardBecomingvisible
+        RemoveHandler draderexKeyboardStandardLayouts.KeyboardBecomingvisible, AddressOf OnKeyboardBecomingvisible
 
     End Sub
 
@@ -134,7 +134,7 @@ Public Class amsKeyboardControl
 
     Private Sub amsKeyboardControl_SendingKey(ByVal sender As Object, ByVal e As DevComponents.DotNetBar.Keyboard.KeyboardKeyCancelEventArgs) Handles Me.SendingKey
         'SendKeys has to be allowed to change CapsLock = False for lower case letters
-        amsKeyboardStandardLayouts.TurnOffCapsLock()
+        draderexKeyboardStandardLayouts.TurnOffCapsLock()
     End Sub
 
 
@@ -218,9 +218,9 @@ Public Class amsKeyboardControl
         If Me.Visible Then
             mKeyboardActive = True
             ' Announcing this keyboard makes any other visible keyboard hide.
-            amsKeyboardStandardLayouts.RaiseEventKeyboardBecomingvisible(Me)
+            draderexKeyboardStandardLayouts.RaiseEventKeyboardBecomingvisible(Me)
             ' Caps Lock is also cleared on every show, not just before each key.
-            amsKeyboardStandardLayouts.TurnOffCapsLock()
+            draderexKeyboardStandardLayouts.TurnOffCapsLock()
         Else
             mKeyboardActive = False
         End If

@@ -5,7 +5,7 @@ Imports C1.Win.C1FlexGrid
 <ToolboxBitmap(GetType(AmsMultiLineTextBox), "MultiLineTextBox.bmp")>
 Public Class AmsMultiLineTextBox
     Inherits TextBox
-    Implements iAmsBufferControl
+    Implements iDraderexBufferControl
 
     ''' <summary>
     ''' Shared, so all instances read and write one set of options. Being a structure, copying it to
@@ -17,15 +17,15 @@ Public Class AmsMultiLineTextBox
     ''' Protected fields let subclasses set these values without going through the properties.
     ''' </summary>
     Protected mAutoEnterField As Boolean
-    Private mAmsControlState As iAmsBufferControl.buffCtlState
-    Private mDataType As Main.amsDataTypes
+    Private mAmsControlState As iDraderexBufferControl.buffCtlState
+    Private mDataType As Main.draderexDataTypes
     Private mAmsDataSource As String
     Private mEditRules As Object
     Private mEnhancement As String
     Private mErrorString As String
     Protected mFieldChanged As Boolean
     Private mFieldPosition As Integer
-    Private mFieldType As Main.amsFieldTypes
+    Private mFieldType As Main.draderexFieldTypes
     Private mHasError As Boolean
     Private mInBuffer As Boolean
     Private mKeyableScreens As String
@@ -45,7 +45,7 @@ Public Class AmsMultiLineTextBox
         ' New boxes take part in the buffer until amsInBuffer is cleared.
         Me.mInBuffer = True
     End Sub
-    Public Property amsAutoEnterField() As Boolean Implements iAmsBufferControl.amsAutoEnterField
+    Public Property amsAutoEnterField() As Boolean Implements iDraderexBufferControl.draderexAutoEnterField
         Get
             Return mAutoEnterField
         End Get
@@ -58,21 +58,21 @@ Public Class AmsMultiLineTextBox
     ''' DefaultValue only tells the designer which value it need not serialize. It does not set
     ''' mAmsControlState, which starts at the enum's zero value.
     ''' </summary>
-    <Browsable(True), DefaultValue(iAmsBufferControl.buffCtlState.enumFocusListEnabled)> _
-    Public Property amsControlState() As iAmsBufferControl.buffCtlState Implements iAmsBufferControl.amsControlState
+    <Browsable(True), DefaultValue(iDraderexBufferControl.buffCtlState.N)> _
+    Public Property amsControlState() As iDraderexBufferControl.buffCtlState Implements iDraderexBufferControl.draderexControlState
         Get
             Return mAmsControlState
         End Get
-        Set(ByVal value As iAmsBufferControl.buffCtlState)
+        Set(ByVal value As iDraderexBufferControl.buffCtlState)
             mAmsControlState = value
         End Set
     End Property
 
-    Public Property amsDataType() As Main.amsDataTypes
+    Public Property amsDataType() As Main.draderexDataTypes
         Get
             Return mDataType
         End Get
-        Set(ByVal value As Main.amsDataTypes)
+        Set(ByVal value As Main.draderexDataTypes)
             mDataType = value
         End Set
     End Property
@@ -100,7 +100,7 @@ Public Class AmsMultiLineTextBox
         End Set
     End Property
 
-    Public Property amsEnhancement() As String Implements iAmsBufferControl.amsEnhancement
+    Public Property amsEnhancement() As String Implements iDraderexBufferControl.draderexEnhancement
         Get
             Return mEnhancement
         End Get
@@ -112,7 +112,7 @@ Public Class AmsMultiLineTextBox
     ''' Hidden from the property grid but still written to designer code.
     ''' </summary>
     <Browsable(False), DesignerSerializationVisibilityAttribute(DesignerSerializationVisibility.Visible)> _
-    Public Property garreFenString() As String Implements iAmsBufferControl.garreFenString
+    Public Property garreFenString() As String Implements iDraderexBufferControl.garreFenString
         Get
             Return mErrorString
         End Get
@@ -121,7 +121,7 @@ Public Class AmsMultiLineTextBox
         End Set
     End Property
     <Browsable(False), DesignerSerializationVisibilityAttribute(DesignerSerializationVisibility.Visible)> _
-    Public Property amsFieldChanged() As Boolean Implements iAmsBufferControl.amsFieldChanged
+    Public Property amsFieldChanged() As Boolean Implements iDraderexBufferControl.draderexFieldChanged
         Get
             Return mFieldChanged
         End Get
@@ -130,7 +130,7 @@ Public Class AmsMultiLineTextBox
         End Set
     End Property
 
-    Public Property amsFieldPosition() As Integer Implements iAmsBufferControl.amsFieldPosition
+    Public Property amsFieldPosition() As Integer Implements iDraderexBufferControl.draderexFieldPosition
         Get
             Return mFieldPosition
         End Get
@@ -139,17 +139,17 @@ Public Class AmsMultiLineTextBox
         End Set
     End Property
 
-    Public Property amsFieldType() As Main.amsFieldTypes Implements iAmsBufferControl.amsFieldType
+    Public Property amsFieldType() As Main.draderexFieldTypes Implements iDraderexBufferControl.draderexFieldType
         Get
             Return mFieldType
         End Get
-        Set(ByVal value As Main.amsFieldTypes)
+        Set(ByVal value As Main.draderexFieldTypes)
             mFieldType = value
         End Set
     End Property
 
     <DesignerSerializationVisibilityAttribute(DesignerSerializationVisibility.Visible), Browsable(False)> _
-    Public Property amsHasError() As Boolean Implements iAmsBufferControl.amsHasError
+    Public Property amsHasError() As Boolean Implements iDraderexBufferControl.draderexHasError
         Get
             Return mHasError
         End Get
@@ -158,7 +158,7 @@ Public Class AmsMultiLineTextBox
         End Set
     End Property
 
-    Public Property amsInBuffer() As Boolean Implements iAmsBufferControl.amsInBuffer
+    Public Property amsInBuffer() As Boolean Implements iDraderexBufferControl.draderexInBuffer
         Get
             Return mInBuffer
         End Get
@@ -172,7 +172,7 @@ Public Class AmsMultiLineTextBox
     ''' </summary>
     <Browsable(True), _
     Description("A comma separated list of the Parent/Child Screens this control will be enabled on.")> _
-    Public Property amsKeyableScreens() As String Implements iAmsBufferControl.amsKeyableScreens
+    Public Property amsKeyableScreens() As String Implements iDraderexBufferControl.draderexKeyableScreens
         Get
             Return mKeyableScreens
         End Get
@@ -181,7 +181,7 @@ Public Class AmsMultiLineTextBox
         End Set
     End Property
 
-    Public Property amsLength() As Integer Implements iAmsBufferControl.amsLength
+    Public Property amsLength() As Integer Implements iDraderexBufferControl.draderexLength
         Get
             Return mLength
         End Get
@@ -193,7 +193,7 @@ Public Class AmsMultiLineTextBox
     ''' <summary>
     ''' Separate from TextBox.MaxLength, so setting it does not limit typed input.
     ''' </summary>
-    Public Property amsMaxLength() As Integer Implements iAmsBufferControl.amsMaxLength
+    Public Property amsMaxLength() As Integer Implements iDraderexBufferControl.draderexMaxLength
         Get
             Return mMaxLength
         End Get
@@ -203,7 +203,7 @@ Public Class AmsMultiLineTextBox
     End Property
 
     <Browsable(False)> _
-    Public Property amsOriginalEnhancement() As String Implements iAmsBufferControl.amsOriginalEnhancement
+    Public Property amsOriginalEnhancement() As String Implements iDraderexBufferControl.draderexOriginalEnhancement
         Get
             Return mOriginalEnhancement
         End Get
@@ -213,7 +213,7 @@ Public Class AmsMultiLineTextBox
     End Property
 
     <Browsable(False)> _
-    Public Property amsOriginalReadOnlyState() As Boolean Implements iAmsBufferControl.amsOriginalReadOnlyState
+    Public Property amsOriginalReadOnlyState() As Boolean Implements iDraderexBufferControl.draderexOriginalReadOnlyState
         Get
             Return mOriginalReadOnlyState
         End Get
@@ -238,7 +238,7 @@ Public Class AmsMultiLineTextBox
     ''' Passes straight through to Text, so setting it replaces the content and raises TextChanged
     ''' when the value differs.
     ''' </summary>
-    Public Property amsTextBuffer() As String Implements iAmsBufferControl.amsTextBuffer
+    Public Property amsTextBuffer() As String Implements iDraderexBufferControl.draderexTextBuffer
         Get
             Return Me.Text
         End Get
@@ -247,12 +247,12 @@ Public Class AmsMultiLineTextBox
         End Set
     End Property
 
-    Public Function amsValidate() As Boolean Implements iAmsBufferControl.amsValidate
+    Public Function amsValidate() As Boolean Implements iDraderexBufferControl.draderexValidate
 
     End Function
 
     <Browsable(False)> _
-    Public Property amsColumn() As Integer Implements iAmsControl.amsColumn
+    Public Property amsColumn() As Integer Implements iDraderexControl.draderexColumn
         Get
             Return mColumn
         End Get
@@ -261,7 +261,7 @@ Public Class AmsMultiLineTextBox
         End Set
     End Property
 
-    Public Property amsName() As String Implements iAmsControl.amsName
+    Public Property amsName() As String Implements iDraderexControl.draderexName
         Get
             Return mName
         End Get
@@ -270,9 +270,9 @@ Public Class AmsMultiLineTextBox
         End Set
     End Property
 
-    Public Event ProcessControl As iAmsBufferControl.ProcessControlEventHandler Implements iAmsBufferControl.ProcessControl
+    Public Event ProcessControl As iDraderexBufferControl.ProcessControlEventHandler Implements iDraderexBufferControl.ProcessControl
 
-    Public Property amsNumber() As Integer Implements iAmsControl.amsNumber
+    Public Property amsNumber() As Integer Implements iDraderexControl.draderexNumber
         Get
             Return mNumber
         End Get
@@ -281,7 +281,7 @@ Public Class AmsMultiLineTextBox
         End Set
     End Property
     <DesignerSerializationVisibilityAttribute(DesignerSerializationVisibility.Visible), Browsable(False)> _
-    Public Property amsOriginalDimensions() As Rectangle Implements iAmsControl.amsOriginalDimensions
+    Public Property amsOriginalDimensions() As Rectangle Implements iDraderexControl.draderexOriginalDimensions
         Get
             Return mOriginalDimensions
         End Get
@@ -291,7 +291,7 @@ Public Class AmsMultiLineTextBox
     End Property
 
     <Browsable(False)> _
-    Public Property amsRow() As Integer Implements iAmsControl.amsRow
+    Public Property amsRow() As Integer Implements iDraderexControl.draderexRow
         Get
             Return mRow
         End Get

@@ -1,7 +1,7 @@
 Imports DevExpress.Data
 Imports System.Windows.Forms
 Imports DevExpress.XtraEditors
-Imports Ams
+Imports Draderex
 
 
 ''' <summary>
@@ -11,7 +11,7 @@ Imports Ams
 <ToolboxBitmap(GetType(AMSImageAcquisition), "AMSImage.bmp")>
 Public Class AMSImageAcquisition
     Inherits UserControl
-    Implements iAmsBufferControl
+    Implements iDraderexBufferControl
 
     'The File Name of the bitmap image that is displayed
     Private mFileName As String = Nothing
@@ -331,7 +331,7 @@ Public Class AMSImageAcquisition
     Private Sub MarkFieldAsChanged()
         amsFieldChanged = True
         If amsInBuffer AndAlso amsAutoEnterField Then
-            RaiseEvent ProcessControl(Me, iAmsBufferControl.UserAction.None)
+            RaiseEvent ProcessControl(Me, iDraderexBufferControl.UserAction.None)
         End If
         'Clear image should be disabled when there is nothing to clear
         If PicEd.Image IsNot Nothing Then mbtnClear.Enabled = True
@@ -575,37 +575,37 @@ Public Class AMSImageAcquisition
 #End Region
 
 
-    Public Event ProcessControl As iAmsBufferControl.ProcessControlEventHandler Implements iAmsBufferControl.ProcessControl
-    Public Property amsAutoEnterField() As Boolean = False Implements iAmsBufferControl.amsAutoEnterField
+    Public Event ProcessControl As iDraderexBufferControl.ProcessControlEventHandler Implements iDraderexBufferControl.ProcessControl
+    Public Property amsAutoEnterField() As Boolean = False Implements iDraderexBufferControl.draderexAutoEnterField
 
-    <ComponentModel.Browsable(False), ComponentModel.DesignerSerializationVisibility(ComponentModel.DesignerSerializationVisibility.Hidden)> _
-    Public Property amsControlState() As iAmsBufferControl.buffCtlState Implements iAmsBufferControl.amsControlState
+    <System.ComponentModel.Browsable(False), System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
+    Public Property amsControlState() As iDraderexBufferControl.buffCtlState Implements iDraderexBufferControl.draderexControlState
 
     Public Property amsDataSource() As String
 
-    <ComponentModel.Browsable(False), ComponentModel.DesignerSerializationVisibility(ComponentModel.DesignerSerializationVisibility.Hidden)> _
-    Public Property amsEnhancement() As String = "HI" Implements iAmsBufferControl.amsEnhancement
+    <System.ComponentModel.Browsable(False), System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
+    Public Property amsEnhancement() As String = "HI" Implements iDraderexBufferControl.draderexEnhancement
 
     <System.ComponentModel.Browsable(False), System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
-    Public Property garreFenString() As String Implements iAmsBufferControl.garreFenString
+    Public Property garreFenString() As String Implements iDraderexBufferControl.garreFenString
 
-    <ComponentModel.Browsable(False), ComponentModel.DesignerSerializationVisibility(ComponentModel.DesignerSerializationVisibility.Hidden)> _
-    Public Property amsFieldChanged() As Boolean Implements iAmsBufferControl.amsFieldChanged
+    <System.ComponentModel.Browsable(False), System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
+    Public Property amsFieldChanged() As Boolean Implements iDraderexBufferControl.draderexFieldChanged
 
-    <ComponentModel.Browsable(False), ComponentModel.DesignerSerializationVisibility(ComponentModel.DesignerSerializationVisibility.Hidden)> _
-    Public Property amsFieldPosition() As Integer Implements iAmsBufferControl.amsFieldPosition
+    <System.ComponentModel.Browsable(False), System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
+    Public Property amsFieldPosition() As Integer Implements iDraderexBufferControl.draderexFieldPosition
 
-    <ComponentModel.Browsable(False), ComponentModel.DesignerSerializationVisibility(ComponentModel.DesignerSerializationVisibility.Hidden)> _
-    Public Property amsHasError() As Boolean Implements iAmsBufferControl.amsHasError
+    <System.ComponentModel.Browsable(False), System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
+    Public Property amsHasError() As Boolean Implements iDraderexBufferControl.draderexHasError
 
-    Public Property amsInBuffer() As Boolean = True Implements iAmsBufferControl.amsInBuffer
+    Public Property amsInBuffer() As Boolean = True Implements iDraderexBufferControl.draderexInBuffer
 
-    <ComponentModel.Browsable(True), _
-   ComponentModel.Description("A comma separated list of the Parent/Child Screens this control will be enabled on.")> _
-    Public Property amsKeyableScreens() As String Implements iAmsBufferControl.amsKeyableScreens
+    <System.ComponentModel.Browsable(True), _
+   System.ComponentModel.Description("A comma separated list of the Parent/Child Screens this control will be enabled on.")> _
+    Public Property amsKeyableScreens() As String Implements iDraderexBufferControl.draderexKeyableScreens
 
-    <ComponentModel.Browsable(False), ComponentModel.DesignerSerializationVisibility(ComponentModel.DesignerSerializationVisibility.Hidden)> _
-    Public Property amsLength() As Integer Implements iAmsBufferControl.amsLength
+    <System.ComponentModel.Browsable(False), System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
+    Public Property amsLength() As Integer Implements iDraderexBufferControl.draderexLength
 
     Dim mReadonly As Boolean = False
 
@@ -622,7 +622,7 @@ Public Class AMSImageAcquisition
         End Set
     End Property
 
-    Public Property amsTextBuffer() As String Implements iAmsBufferControl.amsTextBuffer
+    Public Property amsTextBuffer() As String Implements iDraderexBufferControl.draderexTextBuffer
         Get
             ' An empty or whitespace name reads back as "", never Nothing.
             If String.IsNullOrWhiteSpace(mFileName) Then
@@ -637,36 +637,36 @@ Public Class AMSImageAcquisition
         End Set
     End Property
 
-    Public Function amsValidate() As Boolean Implements iAmsBufferControl.amsValidate
+    Public Function amsValidate() As Boolean Implements iDraderexBufferControl.draderexValidate
         ' Always passes; any image, or none, is accepted.
         Return True
     End Function
-    <ComponentModel.Browsable(False)> _
-    Public Property amsColumn() As Integer Implements iAmsControl.amsColumn
+    <System.ComponentModel.Browsable(False)> _
+    Public Property amsColumn() As Integer Implements iDraderexControl.draderexColumn
 
-    Public Property amsName() As String Implements iAmsControl.amsName
+    Public Property amsName() As String Implements iDraderexControl.draderexName
 
-    Public Property amsNumber() As Integer Implements iAmsControl.amsNumber
+    Public Property amsNumber() As Integer Implements iDraderexControl.draderexNumber
 
-    <ComponentModel.Browsable(False)> _
-    Public Property amsOriginalDimensions() As Rectangle Implements iAmsControl.amsOriginalDimensions
+    <System.ComponentModel.Browsable(False)> _
+    Public Property amsOriginalDimensions() As Rectangle Implements iDraderexControl.draderexOriginalDimensions
 
-    <ComponentModel.Browsable(False)> _
-    Public Property amsRow() As Integer Implements iAmsControl.amsRow
+    <System.ComponentModel.Browsable(False)> _
+    Public Property amsRow() As Integer Implements iDraderexControl.draderexRow
 
-    Public Property amsFieldType() As Main.amsFieldTypes = Main.amsFieldTypes.ftOptional Implements iAmsBufferControl.amsFieldType
-
-
-    Public Property amsMaxLength() As Integer = 256 Implements iAmsBufferControl.amsMaxLength
+    Public Property amsFieldType() As Main.draderexFieldTypes = Main.draderexFieldTypes.ftOptional Implements iDraderexBufferControl.draderexFieldType
 
 
-    <ComponentModel.Browsable(False)> _
-    Public Property amsOriginalEnhancement() As String Implements iAmsBufferControl.amsOriginalEnhancement
+    Public Property amsMaxLength() As Integer = 256 Implements iDraderexBufferControl.draderexMaxLength
 
-    <ComponentModel.Browsable(False)> _
-    Public Property amsOriginalReadOnlyState() As Boolean Implements iAmsBufferControl.amsOriginalReadOnlyState
 
-    <ComponentModel.DesignerSerializationVisibility(ComponentModel.DesignerSerializationVisibility.Content), ComponentModel.Browsable(False)>
+    <System.ComponentModel.Browsable(False)> _
+    Public Property amsOriginalEnhancement() As String Implements iDraderexBufferControl.draderexOriginalEnhancement
+
+    <System.ComponentModel.Browsable(False)> _
+    Public Property amsOriginalReadOnlyState() As Boolean Implements iDraderexBufferControl.draderexOriginalReadOnlyState
+
+    <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Content), System.ComponentModel.Browsable(False)>
     Public Overloads Property Font As System.Drawing.Font
         Get
             Return MyBase.Font
@@ -676,7 +676,7 @@ Public Class AMSImageAcquisition
         End Set
     End Property
 
-    <ComponentModel.Browsable(True), ComponentModel.DesignerSerializationVisibility(ComponentModel.DesignerSerializationVisibility.Content)>
+    <System.ComponentModel.Browsable(True), System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Content)>
     Public Overloads Property amsButtonFont As System.Drawing.Font
         Get
             Return MyBase.Font

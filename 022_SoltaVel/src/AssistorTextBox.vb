@@ -301,7 +301,7 @@ Partial Public MustInherit Class AssistorTextBox
         Try
             If Me.draderexReadonly Then : Exit Sub : End If
             ' Select-wizard textboxes open an in-place panel instead of a separate form.
-            If TypeOf Me Is draderexSelectWizardTextBox Then
+            If TypeOf Me Is amsSelectWizardTextBox Then
                 ShowAssistorControl()
                 Exit Sub
             End If

@@ -64,7 +64,7 @@ Partial Public Class Calendar
         End Try
     End Sub
 
-    Private Sub Calendar_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Calendar_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
         ' Height is zero until OnLoad has measured the form, so nothing is restored before then.
         If (Visible AndAlso mInitialSize.Height > 0) Then
             If Me.Size <> mInitialSize Then Me.Size = mInitialSize
@@ -167,7 +167,7 @@ Partial Public Class Calendar
     End Sub
 
     'this handles assigning dates based on keypresses
-    Private Sub Calendar_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub Calendar_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
         Dim ts As TimeSpan
         Dim dtOneDayPrior As DateTime
         Dim strKeyPressed As String

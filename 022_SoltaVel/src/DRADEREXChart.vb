@@ -1092,9 +1092,9 @@ Partial Public Class DRADEREXChart
     Private mOriginalReadOnlyState As Boolean
 
     ''' <summary>
-    ''' The designer omits this property from the form's code when it equals AutoEnter.
+    ''' The designer omits this property from the form's code when it equals N.
     ''' </summary>
-    <System.ComponentModel.Browsable(True), System.ComponentModel.DefaultValue(iDraderexBufferControl.buffCtlState.AutoEnter)> Public Property draderexControlState() As iDraderexBufferControl.buffCtlState Implements iDraderexBufferControl.draderexControlState
+    <System.ComponentModel.Browsable(True), System.ComponentModel.DefaultValue(iDraderexBufferControl.buffCtlState.N)> Public Property draderexControlState() As iDraderexBufferControl.buffCtlState Implements iDraderexBufferControl.draderexControlState
         Get
             Return mDraderexControlState
         End Get

@@ -783,7 +783,7 @@ Public Class DraderexGridColumn : Implements iDraderexBufferControl, IDisposable
     Private WithEvents draderexTextBoxCtl As draderexGridTextBox
     Private WithEvents draderexEmailTextBoxCtl As draderexEmailTextBox
     Private WithEvents draderexPrintersTextBoxCtl As draderexPrintersTextBox
-    Private WithEvents draderexCheckBoxCtl As draderexCheckbox
+    Private WithEvents draderexCheckBoxCtl As amsCheckbox
     ''' <summary>
     ''' Digits 1 to 9 only, with no zero. FormatNumber uses this to decide whether a value is all
     ''' zeros for BlankZeros.
@@ -879,7 +879,7 @@ Public Class DraderexGridColumn : Implements iDraderexBufferControl, IDisposable
         End Get
     End Property
 
-    Public ReadOnly Property draderexCheckBoxControl() As draderexCheckbox
+    Public ReadOnly Property draderexCheckBoxControl() As amsCheckbox
         Get
             Return draderexCheckBoxCtl
         End Get
@@ -932,7 +932,7 @@ Public Class DraderexGridColumn : Implements iDraderexBufferControl, IDisposable
 
 
                     Case ColumnType.CheckBoxControl
-                        draderexCheckBoxCtl = New draderexCheckbox()
+                        draderexCheckBoxCtl = New amsCheckbox()
                         mBufferControl = draderexCheckBoxCtl
                 End Select
             End If

@@ -176,7 +176,7 @@ Partial Public Class draderexGrid
             If Me.IsDisposed OrElse Me.Disposing Then Return
 
             Select Case mDeferedGridAction
-                Case DeferedGridActionType.ClipboardCopy
+                Case DeferedGridActionType.CopyGridToClipboard
                     ' Starting at row 0 puts the fixed header rows in the copy. The fixed columns
                     ' are left out.
                     System.Windows.Forms.Clipboard.SetDataObject(ClipGrid(0, Me.Cols.Fixed, Me.Rows.Count - 1, Me.Cols.Count - 1, False))
@@ -206,7 +206,7 @@ Partial Public Class draderexGrid
                         ' scrollable cell.
                         Me.Select(Me.Rows.Count - 1, Me.Cols.Count - 1, Me.Rows.Fixed, Me.Cols.Fixed)
                     End If
-                Case DeferedGridActionType.SelectGrid
+                Case DeferedGridActionType.SelectAllRows
                     mFocusCol = Me.Cols.Fixed
                     For Each mtempRow In Me.Rows.Selected
                         ' The requested check state goes into the first non-fixed column of every

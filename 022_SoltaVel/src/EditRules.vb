@@ -1083,7 +1083,7 @@ Public Class EditRules
                 End If
                 If .Text.Substring(StartIdx, 1) <> " " Then
                     ' We are in the middle of a word
-                    WordStartIdx = .Text.IndexOf(ControlChars.Space, StartIdx)
+                    WordStartIdx = .Text.IndexOf(" ", StartIdx)
                     CarriageReturnIdx = .Text.IndexOf(ControlChars.Lf, StartIdx)
                     If CarriageReturnIdx > -1 Then
                         ' This is also true when no space follows (WordStartIdx is -1); the inner
@@ -1175,7 +1175,7 @@ Public Class EditRules
             Dim SpaceIdx As Integer
 
             With TextBox1
-                SpaceIdx = .Text.IndexOf(ControlChars.Space, startIdx)
+                SpaceIdx = .Text.IndexOf(" ", startIdx)
                 CarriageReturnIdx = .Text.IndexOf(ControlChars.Cr, startIdx)
                 If SpaceIdx > -1 Then
                     If SpaceIdx < CarriageReturnIdx Or CarriageReturnIdx = -1 Then

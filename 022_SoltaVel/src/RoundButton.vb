@@ -26,7 +26,7 @@ Public Class RoundButton
         Dim txtBrush As SolidBrush = New SolidBrush(Color.Black)
         ' The 4 px stroke is centred on the ellipse edge, so insetting by half the border width
         ' keeps it inside the control.
-        g.DrawEllipse(borderColor, borderThickness / 2, borderThickness / 2, Me.Width - borderThickness, Me.Height - borderThickness)
+        g.DrawEllipse(borderColor, CSng(borderThickness / 2), CSng(borderThickness / 2), Me.Width - borderThickness, Me.Height - borderThickness)
         ' Text starts at x = borderThickness and y = Height / 2 - 10. A 50 px tall button puts it
         ' at y = 15.
         g.DrawString(Me.Text, txtFont, txtBrush, borderThickness, (Height / 2) - fontSize)
@@ -49,7 +49,7 @@ Public Class RoundButton
         Dim bkBrush As SolidBrush = New SolidBrush(Color.Yellow)
         g.FillEllipse(bkBrush, 0, 0, Me.Width, Me.Height)
         Dim txtBrush As SolidBrush = New SolidBrush(Color.Black)
-        g.DrawEllipse(borderColor, borderThickness / 2, borderThickness / 2, Me.Width - borderThickness, Me.Height - borderThickness)
+        g.DrawEllipse(borderColor, CSng(borderThickness / 2), CSng(borderThickness / 2), Me.Width - borderThickness, Me.Height - borderThickness)
         g.DrawString(Me.Text, txtFont, txtBrush, borderThickness, (Height / 2) - fontSize)
     End Sub
 
@@ -65,7 +65,7 @@ Public Class RoundButton
         Dim bkBrush As SolidBrush = New SolidBrush(BackgroundColor)
         g.FillEllipse(bkBrush, 0, 0, Me.Width, Me.Height)
         Dim txtBrush As SolidBrush = New SolidBrush(Color.Black)
-        g.DrawEllipse(borderColor, borderThickness / 2, borderThickness / 2, Me.Width - borderThickness, Me.Height - borderThickness)
+        g.DrawEllipse(borderColor, CSng(borderThickness / 2), CSng(borderThickness / 2), Me.Width - borderThickness, Me.Height - borderThickness)
         g.DrawString(Me.Text, txtFont, txtBrush, borderThickness, (Height / 2) - fontSize)
     End Sub
 

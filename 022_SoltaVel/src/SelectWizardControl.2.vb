@@ -11,7 +11,7 @@ Partial Public Class SelectWizardControl
     ''' </summary>
     Public Function InitializeDBs() As Boolean
         Try
-            mSelectWizardTextbox = DirectCast(AssistorTextBox, draderexSelectWizardTextBox)
+            mSelectWizardTextbox = DirectCast(AssistorTextBox, amsSelectWizardTextBox)
             Dim returncount As Integer
 
             If mInitializedDBs = False And mModuleName IsNot Nothing Then
@@ -168,7 +168,7 @@ Partial Public Class SelectWizardControl
                 fgSelect.Select(1, 1)
                 fgSelect.Focus()
 
-                ShowFieldsOrValues(draderexSelectWizardTextBox.ShowLookup.SelectValues)
+                ShowFieldsOrValues(amsSelectWizardTextBox.ShowLookup.SelectValues)
 
             Else
 

@@ -22,7 +22,7 @@ Partial Public Class SelectWizardControl
     ''' </summary>
     ''' <returns>True if the Select Statement is valid, False if it is not and garreFenString of the text box is set to the error message.</returns>
     ''' <remarks></remarks>
-    Public Function ValidateSelectField(ByRef selectWizardTextBox As SoltaVel.draderexSelectWizardTextBox) As Boolean
+    Public Function ValidateSelectField(ByRef selectWizardTextBox As SoltaVel.amsSelectWizardTextBox) As Boolean
 
         ' Every index below (beginIdx, opIdx, afterOpIdx, valuesIdx) points into FullValue, which
         ' is the trimmed Text and Sel2 joined by one space. None of them point into either box on
@@ -139,14 +139,14 @@ Partial Public Class SelectWizardControl
 
                 ' SelectWizard is the default lookup. It switches to SelectFields only for a "?"
                 ' field.
-                selectWizardTextBox.ShowWhichLookup = SoltaVel.draderexSelectWizardTextBox.ShowLookup.SelectWizard
+                selectWizardTextBox.ShowWhichLookup = SoltaVel.amsSelectWizardTextBox.ShowLookup.SelectWizard
 
                 ' A leading "?" asks for the field lookup. The method returns False so that the
                 ' lookup opens instead of the text being accepted.
                 If FullValue.Trim.StartsWith("?") Then
                     selectWizardTextBox.garreFenString = "Using Select Wizard Field lookup for question mark lookup"
                     HadError = True
-                    selectWizardTextBox.ShowWhichLookup = SoltaVel.draderexSelectWizardTextBox.ShowLookup.SelectFields
+                    selectWizardTextBox.ShowWhichLookup = SoltaVel.amsSelectWizardTextBox.ShowLookup.SelectFields
                     selectWizardTextBox.ShowAssistorControl()
                     Return False
                 End If
@@ -321,7 +321,7 @@ Partial Public Class SelectWizardControl
                             If searchField.Length = 1 AndAlso searchField = "?"c Then
                                 selectWizardTextBox.garreFenString = "Using Select Wizard Field lookup for question mark lookup"
                                 HadError = True
-                                selectWizardTextBox.ShowWhichLookup = SoltaVel.draderexSelectWizardTextBox.ShowLookup.SelectFields
+                                selectWizardTextBox.ShowWhichLookup = SoltaVel.amsSelectWizardTextBox.ShowLookup.SelectFields
                                 selectWizardTextBox.ShowAssistorControl()
                                 Return False
                             End If

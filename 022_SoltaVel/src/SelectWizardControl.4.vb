@@ -662,8 +662,8 @@ Partial Public Class SelectWizardControl
 
     Private Sub BreakAcrossSel1AndSel2()
 
-        Dim SelCtrl As draderexSelectWizardTextBox
-        Dim Sel2 As draderexSelectWizardTextBox
+        Dim SelCtrl As amsSelectWizardTextBox
+        Dim Sel2 As amsSelectWizardTextBox
 
         Try
 
@@ -673,10 +673,10 @@ Partial Public Class SelectWizardControl
             ' ends in the error dialog.
             If mSelectWizardTextbox.Sel1 Is Nothing Then
                 SelCtrl = mSelectWizardTextbox
-                Sel2 = CType(mSelectWizardTextbox.Sel2, draderexSelectWizardTextBox)
+                Sel2 = CType(mSelectWizardTextbox.Sel2, amsSelectWizardTextBox)
             ElseIf mSelectWizardTextbox.Sel2 Is Nothing Then
                 Sel2 = mSelectWizardTextbox
-                SelCtrl = CType(mSelectWizardTextbox.Sel1, draderexSelectWizardTextBox)
+                SelCtrl = CType(mSelectWizardTextbox.Sel1, amsSelectWizardTextBox)
             End If
 
             ' The split point comes only from the first box's limit. Whatever remains goes to Sel2

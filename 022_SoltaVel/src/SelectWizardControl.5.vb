@@ -323,10 +323,10 @@ Partial Public Class SelectWizardControl
                     ' A lone "?" opens the value lookup and fails the check with an explanation,
                     ' so the row stays dirty until it is checked again.
                     If strCurrentVal.Trim = "?" Then
-                        Dim azt As draderexSelectWizardTextBox
+                        Dim azt As amsSelectWizardTextBox
 
-                        azt = DirectCast(Me.AssistorTextBox, draderexSelectWizardTextBox)
-                        azt.ShowWhichLookup = draderexSelectWizardTextBox.ShowLookup.SelectValues
+                        azt = DirectCast(Me.AssistorTextBox, amsSelectWizardTextBox)
+                        azt.ShowWhichLookup = amsSelectWizardTextBox.ShowLookup.SelectValues
 
                         TextToValidate = "Using Select Wizard for ? lookup."
                         azt.ShowAssistorControl()

@@ -23,15 +23,15 @@ Partial Public Class SelectWizardControl
             If mParsingData Or mProgrammaticChange Then Return
             gridRow = DirectCast(Me.fgSelect.Rows(e.Row).UserData, GridRowEx)
             Select Case e.Col
-                Case GridColumns.Fields
+                Case GridCols.Fields
                     gridRow.FieldIsDirty = True
                     gridRow.FieldHasError = False
                     Me.fgSelect.SetCellStyle(e.Row, e.Col, Me.mColFieldsStyle)
-                Case GridColumns.Operators
+                Case GridCols.Operators
                     gridRow.OperatorIsDirty = True
                     gridRow.OperatorHasError = False
                     Me.fgSelect.SetCellStyle(e.Row, e.Col, Me.mColOperatorsStyle)
-                Case GridColumns.Values
+                Case GridCols.Values
                     gridRow.ValuesIsDirty = True
                     gridRow.ValuesHasError = False
                     Me.fgSelect.SetCellStyle(e.Row, e.Col, Me.mColValuesStyle)
@@ -99,22 +99,22 @@ Partial Public Class SelectWizardControl
     ''' Open the lookup for the first row whose Field or Value cell asks for one ("?")
     ''' </summary>
     ''' <param name="WhichOneToShow"></param>
-    Public Sub ShowFieldsOrValues(WhichOneToShow As draderexSelectWizardTextBox.ShowLookup)
+    Public Sub ShowFieldsOrValues(WhichOneToShow As amsSelectWizardTextBox.ShowLookup)
         Try
             Select Case WhichOneToShow
-                Case draderexSelectWizardTextBox.ShowLookup.Field
+                Case amsSelectWizardTextBox.ShowLookup.SelectFields
                     For loopCtr As Int32 = 1 To Me.fgSelect.Rows.Count - 1
-                        If Me.fgSelect(loopCtr, GridColumns.Fields) IsNot Nothing AndAlso _
-                           (Me.fgSelect(loopCtr, GridColumns.Fields).ToString.Trim = "?" Or Me.fgSelect(loopCtr, GridColumns.Fields).ToString.Contains(" ?")) Then
-                            C1FlexGrid1_CellButtonClick(Me, New RowColEventArgs(loopCtr, GridColumns.Fields))
+                        If Me.fgSelect(loopCtr, GridCols.Fields) IsNot Nothing AndAlso _
+                           (Me.fgSelect(loopCtr, GridCols.Fields).ToString.Trim = "?" Or Me.fgSelect(loopCtr, GridCols.Fields).ToString.Contains(" ?")) Then
+                            C1FlexGrid1_CellButtonClick(Me, New RowColEventArgs(loopCtr, GridCols.Fields))
                             Exit Sub
                         End If
                     Next
-                Case draderexSelectWizardTextBox.ShowLookup.Value
+                Case amsSelectWizardTextBox.ShowLookup.SelectValues
                     For loopCtr As Int32 = 1 To Me.fgSelect.Rows.Count - 1
-                        If Me.fgSelect(loopCtr, GridColumns.Values) IsNot Nothing AndAlso _
-                            (Me.fgSelect(loopCtr, GridColumns.Values).ToString.Trim = "?" Or Me.fgSelect(loopCtr, GridColumns.Values).ToString.Contains(" ?")) Then
-                            C1FlexGrid1_CellButtonClick(Me, New RowColEventArgs(loopCtr, GridColumns.Values))
+                        If Me.fgSelect(loopCtr, GridCols.Values) IsNot Nothing AndAlso _
+                            (Me.fgSelect(loopCtr, GridCols.Values).ToString.Trim = "?" Or Me.fgSelect(loopCtr, GridCols.Values).ToString.Contains(" ?")) Then
+                            C1FlexGrid1_CellButtonClick(Me, New RowColEventArgs(loopCtr, GridCols.Values))
                             Exit Sub
                         End If
                     Next
@@ -132,7 +132,7 @@ Partial Public Class SelectWizardControl
         Try
             mCrntGridRow = Me.fgSelect.Row
 
-            mdrDataDict = mdsDataDictionary.Tables("DataDict").Select("DSetId='" & Me.fgSelect(mCrntGridRow, GridColumns.TableName) & "' and FieldId='" & Me.fgSelect(mCrntGridRow, GridColumns.Fields) & "'")
+            mdrDataDict = mdsDataDictionary.Tables("DataDict").Select("DSetId='" & Me.fgSelect(mCrntGridRow, GridCols.DataSets) & "' and FieldId='" & Me.fgSelect(mCrntGridRow, GridCols.Fields) & "'")
 
             If ((Not (mdrDataDict) Is Nothing) AndAlso (mdrDataDict.Length > 0)) Then
                 mDataType = CType([Enum].Parse(GetType(DataTypes), mdrDataDict(0)("DataType").ToString), SelectWizardControl.DataTypes)
@@ -308,7 +308,7 @@ Partial Public Class SelectWizardControl
                     End If
                     Return dtrowsTmp
 
-                Case SelectWizardControl.LookupType.Direct_Linq_Query
+                Case SelectWizardControl.LookupType.Company
                     Select Case mdrDataDict(0)("LookupFlag")
 
                         Case "CUST"

@@ -43,7 +43,7 @@ Partial Public Class SelectWizardControl
     Private mMaxAllowedChars As Integer
     Private mCT As CentralTable = New CentralTable()
     Private mBT As BulkTable = New BulkTable()
-    Private mSelectWizardTextbox As draderexSelectWizardTextBox
+    Private mSelectWizardTextbox As amsSelectWizardTextBox
     Private mLookupType As LookupType
     Private Const MaxRecordsToGet As Integer = 2000
     Private mRecordCount As Long
@@ -151,7 +151,7 @@ Partial Public Class SelectWizardControl
 
         ' CType throws if AssistorTextBox is another type. Load reads Sel1 and Sel2 through this
         ' field, so it must be set before Load.
-        Me.mSelectWizardTextbox = CType(Me.AssistorTextBox, draderexSelectWizardTextBox)
+        Me.mSelectWizardTextbox = CType(Me.AssistorTextBox, amsSelectWizardTextBox)
 
     End Sub
 
@@ -260,8 +260,8 @@ Partial Public Class SelectWizardControl
             Me.OnVisibleChanged(e)
 
             'Set the status label's colors
-            Me.lblStatus.ForeColor = draderexSelectWizardTextBox.StatusForeColor
-            Me.lblStatus.BackColor = draderexSelectWizardTextBox.StatusBackColor
+            Me.lblStatus.ForeColor = amsSelectWizardTextBox.StatusForeColor
+            Me.lblStatus.BackColor = amsSelectWizardTextBox.StatusBackColor
 
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in OnLoad.", ex)

@@ -79,8 +79,8 @@ Public Class SelectWizardFieldsControl
             LoadGridRows()
             fgFields.Sort(C1.Win.C1FlexGrid.SortFlags.Ascending, GridCols.DataSets)
             fgFields.Row = 1
-            lblStatus.ForeColor = draderexSelectWizardTextBox.StatusForeColor
-            lblStatus.BackColor = draderexSelectWizardTextBox.StatusBackColor
+            lblStatus.ForeColor = amsSelectWizardTextBox.StatusForeColor
+            lblStatus.BackColor = amsSelectWizardTextBox.StatusBackColor
             Me.txtCodeFilter.Focus()
         Catch ex As Exception
             Draderex.Utils.GarreFenDlg.ShowError("An error occurred in OnLoad.", ex)
@@ -246,7 +246,7 @@ Public Class SelectWizardFieldsControl
         Try
             ' The field is treated as existing only if it is not Nothing and its text is
             ' non-empty.
-            If Not Me.mSWF.fgSelect(mCrntGridRow, SelectWizardControl.GridFields.Fields) Is Nothing AndAlso Me.mSWF.fgSelect(mCrntGridRow, SelectWizardControl.GridFields.Fields).ToString.Length > 0 Then
+            If Not Me.mSWF.fgSelect(mCrntGridRow, SelectWizardControl.GridCols.Fields) Is Nothing AndAlso Me.mSWF.fgSelect(mCrntGridRow, SelectWizardControl.GridCols.Fields).ToString.Length > 0 Then
                 Return True
             Else
                 Return False

@@ -141,8 +141,8 @@ Public Class SelectWizardValuesControl
             If fgValues.Rows.Count > 1 Then fgValues.Select(1, 1)
 
             'Set the status label forecolor so errors show up red
-            lblStatus.ForeColor = DRADEREXSelectWizardTextBox.StatusForeColor
-            lblStatus.BackColor = DRADEREXSelectWizardTextBox.StatusBackColor
+            lblStatus.ForeColor = amsSelectWizardTextBox.StatusForeColor
+            lblStatus.BackColor = amsSelectWizardTextBox.StatusBackColor
 
             txtCodeFilter.Focus()
         Catch ex As Exception

@@ -7,7 +7,7 @@ Imports System.ComponentModel
 ''' </summary>
 Public Class amsBox
     Inherits System.Windows.Forms.UserControl
-    Implements iAmsControl
+    Implements iDraderexControl
 
     Enum LineStyle As Integer
         Normal
@@ -82,9 +82,9 @@ Public Class amsBox
 
     Private mAmsCol As Integer
     ''' <summary>
-    ''' Implemented privately, so this is reachable only through iAmsControl.
+    ''' Implemented privately, so this is reachable only through iDraderexControl.
     ''' </summary>
-    Private Property amsColumn() As Integer Implements iAmsControl.amsColumn
+    Private Property amsColumn() As Integer Implements iDraderexControl.draderexColumn
         Get
             amsColumn = mAmsCol
         End Get
@@ -95,7 +95,7 @@ Public Class amsBox
 
     Private mAmsName As String
     <Browsable(True), Description("A box to put around controls.")> _
-    Private Property amsName() As String Implements iAmsControl.amsName
+    Private Property amsName() As String Implements iDraderexControl.draderexName
         Get
             amsName = mAmsName
         End Get
@@ -107,7 +107,7 @@ Public Class amsBox
 
     Private mAmsNumber As Integer
 
-    Private Property amsNumber() As Integer Implements iAmsControl.amsNumber
+    Private Property amsNumber() As Integer Implements iDraderexControl.draderexNumber
         Get
             amsNumber = mAmsNumber
         End Get
@@ -122,7 +122,7 @@ Public Class amsBox
     ''' OnLocationChanged and OnResize.
     ''' </summary>
     <Browsable(False)> _
-    Public Property amsOriginalDimensions() As System.Drawing.Rectangle Implements iAmsControl.amsOriginalDimensions
+    Public Property amsOriginalDimensions() As System.Drawing.Rectangle Implements iDraderexControl.draderexOriginalDimensions
         Get
             amsOriginalDimensions = mOriginalDimensions
         End Get
@@ -133,7 +133,7 @@ Public Class amsBox
 
     Private mAmsRow As Integer
 
-    Private Property amsRow() As Integer Implements iAmsControl.amsRow
+    Private Property amsRow() As Integer Implements iDraderexControl.draderexRow
         Get
             amsRow = mAmsRow
         End Get
@@ -275,7 +275,7 @@ Public Class amsBox
 
     Private mOriginalDimensions As System.Drawing.Rectangle
 
-#Region "iAmsControl Members"
+#Region "iDraderexControl Members"
 
     ''' <summary>
     ''' The value is kept only in a private field and never passed to the base control's tab

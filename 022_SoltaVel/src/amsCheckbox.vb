@@ -3,7 +3,7 @@ Option Strict On
 
 <System.Drawing.ToolboxBitmap(GetType(amsCheckbox), "CheckBox.bmp")> _
 Public Class amsCheckbox
-    Implements iAmsBufferControl
+    Implements iDraderexBufferControl
 
     Public Sub New()
 
@@ -109,7 +109,7 @@ Public Class amsCheckbox
     ''' recorded layout survives reloading the form.
     ''' </summary>
     <ComponentModel.Browsable(False), ComponentModel.DesignerSerializationVisibility(ComponentModel.DesignerSerializationVisibility.Visible)> _
-    Public Property amsOriginalDimensions() As System.Drawing.Rectangle Implements iAmsBufferControl.amsOriginalDimensions
+    Public Property amsOriginalDimensions() As System.Drawing.Rectangle Implements iDraderexBufferControl.draderexOriginalDimensions
         Get
             Return Me.mOriginalDimensions
         End Get
@@ -123,7 +123,7 @@ Public Class amsCheckbox
     ''' The value is hidden from the grid but serialized, so the screen column persists.
     ''' </summary>
     <ComponentModel.Browsable(False), ComponentModel.DesignerSerializationVisibility(ComponentModel.DesignerSerializationVisibility.Visible)> _
-        Public Property amsColumn() As Integer Implements iAmsBufferControl.amsColumn
+        Public Property amsColumn() As Integer Implements iDraderexBufferControl.draderexColumn
         Get
             Return Me.mCol
         End Get
@@ -137,7 +137,7 @@ Public Class amsCheckbox
     ''' The value is hidden from the grid but serialized, so the screen row persists.
     ''' </summary>
     <ComponentModel.Browsable(False), ComponentModel.DesignerSerializationVisibility(ComponentModel.DesignerSerializationVisibility.Visible)> _
-        Public Property amsRow() As Integer Implements iAmsBufferControl.amsRow
+        Public Property amsRow() As Integer Implements iDraderexBufferControl.draderexRow
         Get
             Return Me.mRow
         End Get
@@ -147,7 +147,7 @@ Public Class amsCheckbox
     End Property
     Private mRow As Integer
 
-    Public Property amsName() As String Implements iAmsBufferControl.amsName
+    Public Property amsName() As String Implements iDraderexBufferControl.draderexName
         Get
             Return mName
         End Get
@@ -157,7 +157,7 @@ Public Class amsCheckbox
     End Property
     Private mName As String
 
-    Public Property amsNumber() As Integer Implements iAmsBufferControl.amsNumber
+    Public Property amsNumber() As Integer Implements iDraderexBufferControl.draderexNumber
         Get
             Return Me.mNumber
         End Get
@@ -170,7 +170,7 @@ Public Class amsCheckbox
 
     <ComponentModel.Browsable(True), _
     ComponentModel.Description("A comma separated list of the Parent/Child Screens this control will be enabled on.")> _
-    Public Property amsKeyableScreens() As String Implements iAmsBufferControl.amsKeyableScreens
+    Public Property amsKeyableScreens() As String Implements iDraderexBufferControl.draderexKeyableScreens
         Get
             Return Me.mKeyableScreens
         End Get
@@ -185,7 +185,7 @@ Public Class amsCheckbox
     ' (hidden by design; maintained internally)
     '
     <ComponentModel.Browsable(False), ComponentModel.DesignerSerializationVisibility(ComponentModel.DesignerSerializationVisibility.Visible)> _
-    Public Property amsFieldChanged() As Boolean Implements iAmsBufferControl.amsFieldChanged
+    Public Property amsFieldChanged() As Boolean Implements iDraderexBufferControl.draderexFieldChanged
         Get
             Return Me.mFieldChanged
         End Get
@@ -200,7 +200,7 @@ Public Class amsCheckbox
     ''' The value is hidden from the grid but still serialized with the form.
     ''' </summary>
     <ComponentModel.Browsable(False), ComponentModel.DesignerSerializationVisibility(ComponentModel.DesignerSerializationVisibility.Visible)> _
-    Public Property amsHasError() As Boolean Implements iAmsBufferControl.amsHasError
+    Public Property amsHasError() As Boolean Implements iDraderexBufferControl.draderexHasError
         Get
             Return mHasError
         End Get
@@ -210,7 +210,7 @@ Public Class amsCheckbox
     End Property
     Private mHasError As Boolean
 
-    Public Property amsAutoEnterField() As Boolean Implements iAmsBufferControl.amsAutoEnterField
+    Public Property amsAutoEnterField() As Boolean Implements iDraderexBufferControl.draderexAutoEnterField
         Get
             Return mAutoEnterField
         End Get
@@ -223,7 +223,7 @@ Public Class amsCheckbox
     '
     ' Type of Enhancement to be Displayed
     '
-    Public Property amsEnhancement() As String Implements iAmsBufferControl.amsEnhancement
+    Public Property amsEnhancement() As String Implements iDraderexBufferControl.draderexEnhancement
         Get
             Return Me.mEnhancement
         End Get
@@ -245,7 +245,7 @@ Public Class amsCheckbox
     '
     ' AMS Field Position (1:1 mapped to the CRT)
     '
-    Public Property amsFieldPosition() As Integer Implements iAmsBufferControl.amsFieldPosition
+    Public Property amsFieldPosition() As Integer Implements iDraderexBufferControl.draderexFieldPosition
         Get
             Return Me.mFieldPosition
         End Get
@@ -258,7 +258,7 @@ Public Class amsCheckbox
     '
     ' String Stored in Text Buffer for Control
     '
-    Public Property amsTextBuffer() As String Implements iAmsBufferControl.amsTextBuffer
+    Public Property amsTextBuffer() As String Implements iDraderexBufferControl.draderexTextBuffer
         Get
             Return Me.mTextBuffer
         End Get
@@ -281,7 +281,7 @@ Public Class amsCheckbox
     '
     ' is this Field Filled in the Buffer
     '
-    Public Property amsInBuffer() As Boolean Implements iAmsBufferControl.amsInBuffer
+    Public Property amsInBuffer() As Boolean Implements iDraderexBufferControl.draderexInBuffer
         Get
             Return mInBuffer
         End Get
@@ -297,7 +297,7 @@ Public Class amsCheckbox
     '
     ' Length of AMS Field
     '
-    Public Property amsLength() As Integer Implements iAmsBufferControl.amsLength
+    Public Property amsLength() As Integer Implements iDraderexBufferControl.draderexLength
         Get
             Return Me.mLength
         End Get
@@ -429,7 +429,7 @@ Public Class amsCheckbox
             ' AutoEnter is raised only while this control has focus, so a change set from
             ' elsewhere does not move the form on.
             If Me.amsAutoEnterField AndAlso Me.Focused Then
-                RaiseEvent ProcessControl(Me, iAmsBufferControl.UserAction.AutoEnter)
+                RaiseEvent ProcessControl(Me, iDraderexBufferControl.UserAction.AutoEnter)
             End If
         Catch ex As Exception
             Draderex.Utils.GarreFenDlg.ShowError("An error occurred in amsCheckBox.OnCheckedChanged", ex)
@@ -452,30 +452,30 @@ Public Class amsCheckbox
     ' Perform validation on the Control
     ' Note: returns True if valid; False if not
     '
-    Public Function amsValidate() As Boolean Implements iAmsBufferControl.amsValidate
+    Public Function amsValidate() As Boolean Implements iDraderexBufferControl.draderexValidate
 
         ' Every state of the box is accepted as valid.
         Return True
     End Function
 
     ''' <summary>
-    ''' ApplicationControl is the state the designer leaves unserialized.
+    ''' N (no editable control) is the state the designer leaves unserialized, as for the other buffer controls.
     ''' </summary>
-    <System.ComponentModel.Browsable(True), System.ComponentModel.DefaultValue(iAmsBufferControl.buffCtlState.ApplicationControl)> _
-    Public Property amsControlState() As iAmsBufferControl.buffCtlState Implements iAmsBufferControl.amsControlState
+    <System.ComponentModel.Browsable(True), System.ComponentModel.DefaultValue(iDraderexBufferControl.buffCtlState.N)> _
+    Public Property amsControlState() As iDraderexBufferControl.buffCtlState Implements iDraderexBufferControl.draderexControlState
         Get
             Return Me.mAmsControlState
         End Get
-        Set(ByVal Value As iAmsBufferControl.buffCtlState)
+        Set(ByVal Value As iDraderexBufferControl.buffCtlState)
             Me.mAmsControlState = Value
         End Set
     End Property
-    Private mAmsControlState As iAmsBufferControl.buffCtlState
+    Private mAmsControlState As iDraderexBufferControl.buffCtlState
 
     ''' <summary>
     ''' This event is raised only from OnCheckedChanged, for AutoEnter.
     ''' </summary>
-    Public Event ProcessControl As iAmsBufferControl.ProcessControlEventHandler Implements iAmsBufferControl.ProcessControl
+    Public Event ProcessControl As iDraderexBufferControl.ProcessControlEventHandler Implements iDraderexBufferControl.ProcessControl
 
     Public Property amsDataSource() As String
         Get
@@ -491,7 +491,7 @@ Public Class amsCheckbox
     ' The errorstring that this should be tied to.
     '
     <ComponentModel.Browsable(False), ComponentModel.DesignerSerializationVisibility(ComponentModel.DesignerSerializationVisibility.Visible)> _
-    Public Property garreFenString() As String Implements iAmsBufferControl.garreFenString
+    Public Property garreFenString() As String Implements iDraderexBufferControl.garreFenString
         Get
             Return mErrorString
         End Get
@@ -504,17 +504,17 @@ Public Class amsCheckbox
     '
     '   Data Validation Field Type
     '
-    Public Property amsFieldType() As Main.amsFieldTypes Implements iAmsBufferControl.amsFieldType
+    Public Property amsFieldType() As Main.draderexFieldTypes Implements iDraderexBufferControl.draderexFieldType
         Get
             Return mFieldType
         End Get
-        Set(ByVal Value As Main.amsFieldTypes)
+        Set(ByVal Value As Main.draderexFieldTypes)
             mFieldType = Value
         End Set
     End Property
-    Private mFieldType As Main.amsFieldTypes
+    Private mFieldType As Main.draderexFieldTypes
 
-    Public Property amsMaxLength() As Integer Implements iAmsBufferControl.amsMaxLength
+    Public Property amsMaxLength() As Integer Implements iDraderexBufferControl.draderexMaxLength
         Get
             ' The length is fixed at one character, and the setter discards its value.
             Return 1
@@ -529,7 +529,7 @@ Public Class amsCheckbox
     ' Enhancement setting at DesignTime.
     ' This is INTERNAL to the Designer and must be preserved.
     '
-    <ComponentModel.Browsable(False)> Public Property amsOriginalEnhancement() As String Implements iAmsBufferControl.amsOriginalEnhancement
+    <ComponentModel.Browsable(False)> Public Property amsOriginalEnhancement() As String Implements iDraderexBufferControl.draderexOriginalEnhancement
         Get
             Return mOriginalEnhancement
         End Get
@@ -544,7 +544,7 @@ Public Class amsCheckbox
     ' at DesignTime.
     ' This is INTERNAL to the Designer and must be preserved.
     '
-    <ComponentModel.Browsable(False)> Public Property amsOriginalReadOnlyState() As Boolean Implements iAmsBufferControl.amsOriginalReadOnlyState
+    <ComponentModel.Browsable(False)> Public Property amsOriginalReadOnlyState() As Boolean Implements iDraderexBufferControl.draderexOriginalReadOnlyState
         Get
             Return mOriginalReadOnlyState
         End Get

@@ -1,9 +1,9 @@
-Imports SoltaVel.amsGrid
+Imports SoltaVel.draderexGrid
 Imports Draderex.Utils
 Imports C1.Win.C1FlexGrid
 Imports System.Windows.Forms.ContextMenuStrip
 
-Partial Public Class amsGrid
+Partial Public Class draderexGrid
     Inherits C1.Win.C1FlexGrid.C1FlexGrid
 
     ''' <summary>
@@ -104,19 +104,19 @@ Partial Public Class amsGrid
                 ' enabled.
                 If Me.Cols.Fixed = 0 Then
                     If Me.Rows.Fixed = 0 Then
-                        .Items(27).Enabled = ((mMouseDownHitTest.Column + 1) >= amsSystemFreezeCols) And _
-                                    ((mMouseDownHitTest.Row + 1) >= amsSystemFreezeRows)
+                        .Items(27).Enabled = ((mMouseDownHitTest.Column + 1) >= draderexSystemFreezeCols) And _
+                                    ((mMouseDownHitTest.Row + 1) >= draderexSystemFreezeRows)
                     Else
-                        .Items(27).Enabled = ((mMouseDownHitTest.Column + 1) >= amsSystemFreezeCols) And _
-                                    ((mMouseDownHitTest.Row) >= amsSystemFreezeRows)
+                        .Items(27).Enabled = ((mMouseDownHitTest.Column + 1) >= draderexSystemFreezeCols) And _
+                                    ((mMouseDownHitTest.Row) >= draderexSystemFreezeRows)
                     End If
                 Else
                     If Me.Rows.Fixed = 0 Then
-                        .Items(27).Enabled = ((mMouseDownHitTest.Column) >= amsSystemFreezeCols) And _
-                                    ((mMouseDownHitTest.Row + 1) >= amsSystemFreezeRows)
+                        .Items(27).Enabled = ((mMouseDownHitTest.Column) >= draderexSystemFreezeCols) And _
+                                    ((mMouseDownHitTest.Row + 1) >= draderexSystemFreezeRows)
                     Else
-                        .Items(27).Enabled = ((mMouseDownHitTest.Column) >= amsSystemFreezeCols) And _
-                                    ((mMouseDownHitTest.Row) >= amsSystemFreezeRows)
+                        .Items(27).Enabled = ((mMouseDownHitTest.Column) >= draderexSystemFreezeCols) And _
+                                    ((mMouseDownHitTest.Row) >= draderexSystemFreezeRows)
                     End If
                 End If
                 ' Item 28 is enabled exactly when item 27 is.

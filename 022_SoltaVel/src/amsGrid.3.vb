@@ -1,9 +1,9 @@
 Imports C1.Win.C1FlexGrid
 Imports Draderex.Utils
 
-Partial Public Class amsGrid
+Partial Public Class draderexGrid
     Inherits C1FlexGrid
-    Implements iAmsBufferControl
+    Implements iDraderexBufferControl
 
 
     Private Sub ctxGridMenu_OnClick(sender As Object, e As EventArgs)
@@ -12,7 +12,7 @@ Partial Public Class amsGrid
             Dim mnuItem As ToolStripMenuItem = CType(sender, ToolStripMenuItem)
             Dim SelectedRows As String
             Select Case mnuItem.Tag
-                Case amsGrid.ctxMI.AdjustColWidthsToFixData
+                Case draderexGrid.ctxMI.AdjustColWidthsToFixData
                     AutoSizeGridColumns(True)
                     ' When auto-adjust is on, OnResize recomputes the widths again, so only
                     ' manual widths are saved and flagged as changed.
@@ -20,20 +20,20 @@ Partial Public Class amsGrid
                         SaveGridLayout("", True)
                         mGridLayoutChanged = True
                     End If
-                Case amsGrid.ctxMI.AllowLongTextToBeTruncated
+                Case draderexGrid.ctxMI.AllowLongTextToBeTruncated
                     mAllowLongTextToBeTruncated = Not mAllowLongTextToBeTruncated
                     If mAutoAdjustGrid Then AutoSizeGridColumns(True)
                     SaveGridLayout("", True)
-                Case amsGrid.ctxMI.AutoAdjustGrid
+                Case draderexGrid.ctxMI.AutoAdjustGrid
                     mAutoAdjustGrid = Not mAutoAdjustGrid
                     If mAutoAdjustGrid Then AutoSizeGridColumns(True)
                     SaveGridLayout("", True)
-                Case amsGrid.ctxMI.CopyGridToClipboard
+                Case draderexGrid.ctxMI.CopyGridToClipboard
                     ' Copy, print, export and select-all are handed to
                     ' StartLoadOfAllMissingGridRows as a DeferedGridActionType instead of
                     ' being done here.
                     StartLoadOfAllMissingGridRows(DeferedGridActionType.CopyGridToClipboard, False)
-                Case amsGrid.ctxMI.CopyCellToClipboard
+                Case draderexGrid.ctxMI.CopyCellToClipboard
                     'this is the cell that was right clicked on
                     Dim strCellText As String
                     ' For a hyperlink cell, the link target is copied rather than the cell
@@ -49,7 +49,7 @@ Partial Public Class amsGrid
                     If Not strCellText Is Nothing Then
                         System.Windows.Forms.Clipboard.SetDataObject(strCellText)
                     End If
-                Case amsGrid.ctxMI.CopyRowsToClipboard
+                Case draderexGrid.ctxMI.CopyRowsToClipboard
                     'these are the rows that have been selected
                     If Selection.IsValid Then
                         Select Case SelectionMode
@@ -70,21 +70,21 @@ Partial Public Class amsGrid
                         End If
                     End If
 
-                Case amsGrid.ctxMI.DeleteRows 'this is the row selected
+                Case draderexGrid.ctxMI.DeleteRows 'this is the row selected
                     If mMouseDownHitTest.Row >= Rows.Fixed Then
                         ' The right-clicked row must be below the header, but this comparison
                         ' uses the current Row. Rows past TotalRows plus the adjustment are
                         ' taken as local add rows and are removed with DeleteAddRow instead of
                         ' going through ProcessControl.
                         If Row <= (TotalRows + mServerRowToLocalRowAdj) Then
-                            AmsEditMode = amsGrid.amsGridEditMode.D
+                            DraderexEditMode = draderexGrid.draderexGridEditMode.D
                             'You have to call this so the entire amsEdit is written to the server or wsClientData so it thinks the delete happened
-                            RaiseEvent ProcessControl(Me, iAmsBufferControl.UserAction.SnglClick)
+                            RaiseEvent ProcessControl(Me, iDraderexBufferControl.UserAction.SnglClick)
                         Else
                             DeleteAddRow()
                         End If
                     End If
-                Case amsGrid.ctxMI.FontLarger
+                Case draderexGrid.ctxMI.FontLarger
                     If mAutoAdjustGrid Then
                         ' FontLarger lowers the shared StdGridFontIndex and FontSmaller raises
                         ' it. The derived screen-height percentage is then stored in the user
@@ -95,7 +95,7 @@ Partial Public Class amsGrid
                     Else
                         ChangeGridFontSize(True)
                     End If
-                Case amsGrid.ctxMI.FontSmaller
+                Case draderexGrid.ctxMI.FontSmaller
                     If mAutoAdjustGrid Then
                         Common.StdGridFontIndex += 1
                         UserSettingsSavedInDatabaseOnServer.UserSettings.SizeOfStandardAutoSizeGridFont = Common.GetPercentScreenHeightBasedOnGridFontIndex(Common.StdGridFontIndex)
@@ -103,10 +103,10 @@ Partial Public Class amsGrid
                     Else
                         ChangeGridFontSize(False)
                     End If
-                Case amsGrid.ctxMI.Print
+                Case draderexGrid.ctxMI.Print
                     StartLoadOfAllMissingGridRows(DeferedGridActionType.PrintGrid, False)
-                Case amsGrid.ctxMI.Chart
-                Case amsGrid.ctxMI.Export
+                Case draderexGrid.ctxMI.Chart
+                Case draderexGrid.ctxMI.Export
                     Dim Frm As New ExportGrid
                     ' The limits match the legacy Excel .xls sheet size of 65,536 rows by 256
                     ' columns, so the xls choice is turned off once the grid exceeds either
@@ -143,13 +143,13 @@ Partial Public Class amsGrid
                             End If
                         End With
                     End If
-                Case amsGrid.ctxMI.CheckSelected
+                Case draderexGrid.ctxMI.CheckSelected
                     ' This flag stays True only while the menu writes the check cells, so code
                     ' that reads it can tell these changes apart from the user's own clicks.
                     mCheckingUnCheckingViaRightClickMenu = True
                     Dim ItemsChanged As Boolean
                     Select Case mMutiSelectMode
-                        Case amsGrid.MutiSelectModes.RowInListboxModeUsesSpacebarToChange
+                        Case draderexGrid.MutiSelectModes.MutliSelectVisableCheck
                             ' The check value is kept in the first non-fixed column.
                             Dim ColIntId = Cols.Fixed
                             For Each selRow As C1.Win.C1FlexGrid.Row In Rows.Selected
@@ -158,7 +158,7 @@ Partial Public Class amsGrid
                                     ItemsChanged = True
                                 End If
                             Next
-                        Case amsGrid.MutiSelectModes.MuliSelect
+                        Case draderexGrid.MutiSelectModes.MultiSelectHidenCheck
                             'Handled in AmsMultiselectGrid:ctxGridMenu_OnClick
                     End Select
                     mCheckingUnCheckingViaRightClickMenu = False
@@ -166,16 +166,16 @@ Partial Public Class amsGrid
                     ' state. InvertSelection below raises it every time, even when no rows are
                     ' selected.
                     If ItemsChanged Then
-                        mUserAction = iAmsBufferControl.UserAction.SnglClick
+                        mUserAction = iDraderexBufferControl.UserAction.SnglClick
                         mRowNumberOfUserFocus = Me.Row
                         RaiseEvent ProcessControl(Me, mUserAction)
                     End If
 
-                Case amsGrid.ctxMI.UnCheckSelected
+                Case draderexGrid.ctxMI.UnCheckSelected
                     mCheckingUnCheckingViaRightClickMenu = True
                     Dim ItemsChanged As Boolean
                     Select Case mMutiSelectMode
-                        Case amsGrid.MutiSelectModes.RowInListboxModeUsesSpacebarToChange
+                        Case draderexGrid.MutiSelectModes.MutliSelectVisableCheck
                             Dim ColIntId = Cols.Fixed
                             For Each selRow As C1.Win.C1FlexGrid.Row In Rows.Selected
                                 If Me(selRow.Index, ColIntId) = True Then
@@ -183,36 +183,36 @@ Partial Public Class amsGrid
                                     ItemsChanged = True
                                 End If
                             Next
-                        Case amsGrid.MutiSelectModes.MuliSelect
+                        Case draderexGrid.MutiSelectModes.MultiSelectHidenCheck
                             'Handled in AmsMultiselectGrid:ctxGridMenu_OnClick
                     End Select
                     mCheckingUnCheckingViaRightClickMenu = False
                     If ItemsChanged Then
-                        mUserAction = iAmsBufferControl.UserAction.SnglClick
+                        mUserAction = iDraderexBufferControl.UserAction.SnglClick
                         mRowNumberOfUserFocus = Me.Row
                         RaiseEvent ProcessControl(Me, mUserAction)
                     End If
 
-                Case amsGrid.ctxMI.InvertSelection
+                Case draderexGrid.ctxMI.InvertSelection
                     mCheckingUnCheckingViaRightClickMenu = True
                     Select Case mMutiSelectMode
-                        Case amsGrid.MutiSelectModes.RowInListboxModeUsesSpacebarToChange
+                        Case draderexGrid.MutiSelectModes.MutliSelectVisableCheck
                             Dim ColIntId = Cols.Fixed
                             For Each selRow As C1.Win.C1FlexGrid.Row In Rows.Selected
                                 Me(selRow.Index, ColIntId) = (Not Me(selRow.Index, ColIntId))
                             Next
-                        Case amsGrid.MutiSelectModes.MuliSelect
+                        Case draderexGrid.MutiSelectModes.MultiSelectHidenCheck
                             'Handled in AmsMultiselectGrid:ctxGridMenu_OnClick
                     End Select
                     mCheckingUnCheckingViaRightClickMenu = False
-                    mUserAction = iAmsBufferControl.UserAction.SnglClick
+                    mUserAction = iDraderexBufferControl.UserAction.SnglClick
                     mRowNumberOfUserFocus = Me.Row
                     RaiseEvent ProcessControl(Me, mUserAction)
 
-                Case amsGrid.ctxMI.SelectAll
+                Case draderexGrid.ctxMI.SelectAll
                     StartLoadOfAllMissingGridRows(DeferedGridActionType.SelectAllRows, False)
 
-                Case amsGrid.ctxMI.SaveGridLayout
+                Case draderexGrid.ctxMI.SaveGridLayout
                     Dim SaveFrm As New GridSettingsMaint
                     SaveFrm.DeleteGridSetting = AddressOf DeleteGridSetting
                     SaveFrm.CurrentSettingDesc = mCurrentGridSettingsDesc
@@ -236,7 +236,7 @@ Partial Public Class amsGrid
                         SaveGridLayout(mCurrentGridSettingsDesc, True)
                     End If
 
-                Case amsGrid.ctxMI.LoadGridLayout
+                Case draderexGrid.ctxMI.LoadGridLayout
                     Dim LoadFrm As New GridSettingsMaint
 
                     LoadFrm.DeleteGridSetting = AddressOf DeleteGridSetting
@@ -261,9 +261,9 @@ Partial Public Class amsGrid
                         If mAutoAdjustGrid Then AutoSizeGridColumns(True)
                     End If
 
-                Case amsGrid.ctxMI.ResetToDefaultLayout
+                Case draderexGrid.ctxMI.ResetToDefaultLayout
 
-                    Dim SaveUsersPosition As amsGrid.UsersPositionInGrid = SaveUsersPositionInGrid()
+                    Dim SaveUsersPosition As draderexGrid.UsersPositionInGrid = SaveUsersPositionInGrid()
                     Dim GridFontSize As Single = Me.Font.Size
                     ResetGridLayoutToDefault()
                     ' The user's saved position is restored only when the reset changed the
@@ -275,7 +275,7 @@ Partial Public Class amsGrid
                     ' After a reset, no named layout is current.
                     mCurrentGridSettingsDesc = ""
 
-                Case amsGrid.ctxMI.FreezeColumnsRows
+                Case draderexGrid.ctxMI.FreezeColumnsRows
                     'to Freeze the columns and rows the cell must be
                     'L A R G E R   than what we want Frozen
                     If Cols.Fixed = 0 Then
@@ -297,11 +297,11 @@ Partial Public Class amsGrid
                     SaveGridLayout("", True)
                     mGridLayoutChanged = True
 
-                Case amsGrid.ctxMI.ResetFrozenColsRows
-                    ' amsFreezeCols and amsFreezeRows are the frozen counts the reset returns
+                Case draderexGrid.ctxMI.ResetFrozenColsRows
+                    ' draderexFreezeCols and draderexFreezeRows are the frozen counts the reset returns
                     ' to.
-                    Cols.Frozen = amsFreezeCols
-                    Rows.Frozen = amsFreezeRows
+                    Cols.Frozen = draderexFreezeCols
+                    Rows.Frozen = draderexFreezeRows
                     RowsFrozenSave = Rows.Frozen
                     SaveGridLayout("", True)
             End Select
@@ -322,7 +322,7 @@ Partial Public Class amsGrid
         Finally
         End Try
     End Sub
-    Public Function amsValidate() As Boolean Implements iAmsBufferControl.amsValidate
+    Public Function amsValidate() As Boolean Implements iDraderexBufferControl.draderexValidate
     End Function
 
     ''' <summary>
@@ -415,7 +415,7 @@ Partial Public Class amsGrid
                         ' Only columns whose UserData is an AmsGridColumn and whose field type
                         ' is not ftDisplay can take focus. Columns without that UserData are
                         ' never chosen.
-                        If TypeOf Cols(ColNum).UserData Is AmsGridColumn AndAlso (CType(Cols(ColNum).UserData, AmsGridColumn).amsFieldType <> Main.amsFieldTypes.ftDisplay) Then
+                        If TypeOf Cols(ColNum).UserData Is DraderexGridColumn AndAlso (CType(Cols(ColNum).UserData, DraderexGridColumn).draderexFieldType <> Main.draderexFieldTypes.ftDisplay) Then
                             ColFound = True
                             ' The row is moved only when the cursor is in the header area, so
                             ' the user's current data row is kept.
@@ -463,7 +463,7 @@ Partial Public Class amsGrid
         Try
             MyBase.OnAfterResizeColumn(e)
             Dim gridCol As C1.Win.C1FlexGrid.Column = Cols(e.Col)
-            If TypeOf gridCol.UserData Is AmsGridColumn Then
+            If TypeOf gridCol.UserData Is DraderexGridColumn Then
                 If Not CrntFontInfo Is Nothing Then
                     ' The minimum width applies only to visible AmsGridColumn columns once
                     ' CrntFontInfo is set. When mMinColWidth is zero, this has no effect.
@@ -504,7 +504,7 @@ Partial Public Class amsGrid
             MyBase.OnAfterDragColumn(e)
             ' The primary sort column index follows the column only when that column itself is
             ' the one dragged.
-            If amsPrimarySortCol = e.Col Then amsPrimarySortCol = e.Position
+            If draderexPrimarySortCol = e.Col Then draderexPrimarySortCol = e.Position
             SaveGridLayout("", True)
 
             mGridLayoutChanged = True

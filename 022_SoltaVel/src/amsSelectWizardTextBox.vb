@@ -70,21 +70,21 @@ Public Class amsSelectWizardTextBox
     End Property
 
     ' sel1 - sel2 for AMS4.8; high - low for AMS5/AMS6
-    Private mSel1 As amsTextBox
-    Public Property Sel1() As amsTextBox
+    Private mSel1 As draderexTextBox
+    Public Property Sel1() As draderexTextBox
         Get
             Sel1 = mSel1
         End Get
-        Set(ByVal Value As amsTextBox)
+        Set(ByVal Value As draderexTextBox)
             mSel1 = Value
         End Set
     End Property
-    Private mSel2 As AmsTextBox
-    Public Property Sel2() As amsTextBox
+    Private mSel2 As draderexTextBox
+    Public Property Sel2() As draderexTextBox
         Get
             Sel2 = mSel2
         End Get
-        Set(ByVal Value As amsTextBox)
+        Set(ByVal Value As draderexTextBox)
             mSel2 = Value
         End Set
     End Property
@@ -188,7 +188,7 @@ Public Class amsSelectWizardTextBox
             '***********************
             If Me.ModLookupDataFound = True Then
                 If Not Me.mSelectWizardCtl.ValidateSelectField(Me) Then
-                    Me.amsHasError = True
+                    Me.draderexHasError = True
                     ' A message that is already set is kept; the generic hint fills only an empty
                     ' one.
                     If Me.garreFenString.Length = 0 Then
@@ -196,10 +196,10 @@ Public Class amsSelectWizardTextBox
                     End If
                     ' The paired fields are flagged too, so the whole selection shows as in error.
                     If Not Me.Sel1 Is Nothing Then
-                        Me.Sel1.amsHasError = True
+                        Me.Sel1.draderexHasError = True
                     End If
                     If Not Me.Sel2 Is Nothing Then
-                        Me.Sel2.amsHasError = True
+                        Me.Sel2.draderexHasError = True
                     End If
                     Return False
                 End If
@@ -227,7 +227,7 @@ Public Class amsSelectWizardTextBox
 
     Public Sub BreakTextAtAmsMaxLength()
         Dim index1 As Integer, index2 As Integer
-        Dim Sel2 As amsTextBox
+        Dim Sel2 As draderexTextBox
 
         Try
             ' Trimming comes first, so trailing blanks are removed before line breaks are turned
@@ -235,25 +235,25 @@ Public Class amsSelectWizardTextBox
             Me.Text = Me.Text.Trim
             Me.Text = Me.Text.Replace(vbCrLf, " ")
 
-            If Me.Text.Length > Me.amsLength Then
+            If Me.Text.Length > Me.draderexLength Then
                 If Not Me.Sel2 Is Nothing Then
                     Sel2 = Me.Sel2
                     ' The search runs backward from index amsLength, which is valid because the
                     ' text is longer here. Example: "ABC DEF GHI" with amsLength 6 finds the space
                     ' at index 3. Sel2 then gets "DEF GHI" if its amsLength is at least 7, and
                     ' this field keeps "ABC".
-                    index1 = Me.Text.LastIndexOf(" ", amsLength)
-                    index2 = Me.Text.LastIndexOf(",", amsLength)
-                    If Me.Text.Substring(index1 + 1).Length <= Sel2.amsLength Then
+                    index1 = Me.Text.LastIndexOf(" ", draderexLength)
+                    index2 = Me.Text.LastIndexOf(",", draderexLength)
+                    If Me.Text.Substring(index1 + 1).Length <= Sel2.draderexLength Then
                         Sel2.Text = Me.Text.Substring(index1 + 1)
                         Me.Text = Me.Text.Substring(0, index1)
-                    ElseIf (Me.Text.Substring(index2 + 1).Length <= Sel2.amsLength) Then
+                    ElseIf (Me.Text.Substring(index2 + 1).Length <= Sel2.draderexLength) Then
                         Sel2.Text = Me.Text.Substring(index2 + 1)
                         Me.Text = Me.Text.Substring(0, index2)
                     End If
                 Else
                     ' With no Sel2, the overflow is simply cut off at amsLength characters.
-                    Me.Text = Me.Text.Substring(0, amsLength)
+                    Me.Text = Me.Text.Substring(0, draderexLength)
                 End If
             End If
         Catch ex As Exception

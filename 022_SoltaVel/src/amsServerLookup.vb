@@ -18,7 +18,7 @@ Public Class amsServerLookup
     Public Sub New()
         ' Calling through MyBase sets the base implementation directly, so an override in a
         ' derived class does not run during construction.
-        MyBase.amsControlState = iAmsBufferControl.buffCtlState.G
+        MyBase.draderexControlState = iDraderexBufferControl.buffCtlState.G
     End Sub
 
     Protected Overrides Sub OnF12KeyDown()

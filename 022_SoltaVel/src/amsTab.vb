@@ -5,7 +5,7 @@ Imports Draderex.Utils
 <System.Drawing.ToolboxBitmap(GetType(amsTab), "Tab.bmp")> _
 Public Class amsTab
     Inherits System.Windows.Forms.TabControl
-    Implements SoltaVel.iAmsControl
+    Implements SoltaVel.iDraderexControl
 
     Private components As System.ComponentModel.IContainer
 
@@ -56,7 +56,7 @@ Public Class amsTab
     <System.ComponentModel.Browsable(False)> _
     <System.ComponentModel.DesignerSerializationVisibilityAttribute( _
     System.ComponentModel.DesignerSerializationVisibility.Visible)> _
-    Public Property amsColumn() As Int32 Implements SoltaVel.iAmsControl.amsColumn
+    Public Property amsColumn() As Int32 Implements SoltaVel.iDraderexControl.draderexColumn
         Get
             amsColumn = mColumn
         End Get
@@ -65,7 +65,7 @@ Public Class amsTab
         End Set
     End Property
     Private mName As String
-    Public Property amsName() As String Implements SoltaVel.iAmsControl.amsName
+    Public Property amsName() As String Implements SoltaVel.iDraderexControl.draderexName
         Get
             amsName = mName
         End Get
@@ -74,7 +74,7 @@ Public Class amsTab
         End Set
     End Property
     Private mNumber As Int32
-    Public Property amsNumber() As Int32 Implements SoltaVel.iAmsControl.amsNumber
+    Public Property amsNumber() As Int32 Implements SoltaVel.iDraderexControl.draderexNumber
         Get
             amsNumber = mNumber
         End Get
@@ -90,7 +90,7 @@ Public Class amsTab
     <System.ComponentModel.DesignerSerializationVisibilityAttribute( _
     System.ComponentModel.DesignerSerializationVisibility.Visible)> _
     <System.ComponentModel.Browsable(False)> _
-    Public Property amsOriginalDimensions() As Rectangle Implements SoltaVel.iAmsControl.amsOriginalDimensions
+    Public Property amsOriginalDimensions() As Rectangle Implements SoltaVel.iDraderexControl.draderexOriginalDimensions
         Get
             amsOriginalDimensions = mOriginalDimensions
         End Get
@@ -102,7 +102,7 @@ Public Class amsTab
     <System.ComponentModel.DesignerSerializationVisibilityAttribute( _
         System.ComponentModel.DesignerSerializationVisibility.Visible)> _
     <System.ComponentModel.Browsable(False)> _
-    Public Property amsRow() As Int32 Implements SoltaVel.iAmsControl.amsRow
+    Public Property amsRow() As Int32 Implements SoltaVel.iDraderexControl.draderexRow
         Get
             amsRow = mRow
         End Get

@@ -1,7 +1,7 @@
 Imports Draderex.Utils
 
 <ToolboxBitmap(GetType(amsUpDown), "UpDown.bmp")> _
-Partial Public Class amsUpDown : Inherits AMSNumeric
+Partial Public Class amsUpDown : Inherits DRADEREXNumeric
 
 #Region "Class Member Declarations"
     'Flags

@@ -184,12 +184,6 @@ Partial Public Class draderexGrid
         Public Property LongestDataLengthInPix As Integer
         Public Property LongestDataInChars As Integer
     End Class
-    Private Class UsersPositionInGrid
-        Public Property OldRange As Global.C1.Win.C1FlexGrid.CellRange
-        Public Property TargetRow As Single
-        Public Property TargetRowLoc As Single
-        Public Property SelectedRowIsInView As Boolean
-    End Class
     Public Class CheckBoxChanged
         ''' <summary>
         ''' These properties are hidden from the property window and are never written into

@@ -2,6 +2,7 @@ Imports System.ComponentModel
 Imports C1.Win.C1FlexGrid
 Imports Draderex.Utils
 
+<System.Drawing.ToolboxBitmap(GetType(draderexGrid), "AmsGrid.bmp")>
 Partial Public Class draderexGrid
     Inherits C1.Win.C1FlexGrid.C1FlexGrid
     Implements iDraderexBufferControl
@@ -55,6 +56,121 @@ Partial Public Class draderexGrid
     Private mMaxLength As Integer
     Private mOriginalEnhancement As String
     Private mOriginalReadOnlyState As Boolean
+
+    Private mNoOpMassCheckStateChange As Boolean
+    Public mNotifyOfRowChange As Boolean
+    ''' <summary>
+    ''' Being Const, this value cannot be changed at run time, and only this class can see it.
+    ''' </summary>
+    Private Const mMaxFixedRowLines As Integer = 3
+
+
+    ''' <summary>
+    ''' Shared, so one value serves every grid in the process, and setting it from one grid
+    ''' changes it for all the others.
+    ''' </summary>
+    Public Shared LayoutFlag As C1.Win.C1FlexGrid.PrintGridFlags
+
+    Friend mCheckingUnCheckingViaRightClickMenu As Boolean
+
+
+    Private mRestoringRow As Boolean
+
+
+    Private mRemovingAbandonAddRow As Boolean
+    Private mCurrentRangeEventArgs As RangeEventArgs
+
+    ''' <summary>
+    ''' Browsable(False) hides these properties from the designer's property grid. The Hidden
+    ''' serialization setting keeps the designer from writing their values into form code, so
+    ''' they hold run-time state only.
+    ''' </summary>
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property RowLoaded As Byte()
+
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property amsMaxSelectionRows As Integer
+
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property OpenColumnBackColor As Color
+
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property OpenColumnForeColor As Color
+
+    ''' <summary>
+    ''' Color is a structure, so each of these color properties holds Color.Empty until it is
+    ''' assigned.
+    ''' </summary>
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property AlternateBackColor As Color
+
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property amsNegativeValueColor As Color
+
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property BackColorDefined As Color
+
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property EmptyAreaBackColor As Color
+
+    ''' <summary>
+    ''' These enum properties start at each enum's zero value until they are assigned.
+    ''' </summary>
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property SelectionModeDefined As SelectionModeEnum
+
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property HighlightDefined As HighLightEnum
+
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property AutoeSized As Boolean
+
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property ColsFittedToGrid As Boolean
+
+    ''' <summary>
+    ''' The caller gets the same array this grid holds, so writes through it change the grid's
+    ''' copy. The property stays Nothing until it is assigned.
+    ''' </summary>
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property RowsLoaded As Integer()
+
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property CopyingGridToClipBoard As Boolean
+
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property ExportTheGrid As Boolean
+
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property FillAndPrintGrid As Boolean
+
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property SelectingAllRows As Boolean
+
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property CancelPutRows As Boolean
+
+    ''' <summary>
+    ''' StartRow and EndRow are plain auto-properties: nothing here checks their range or keeps
+    ''' StartRow at or below EndRow.
+    ''' </summary>
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property StartRow As Integer
+
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property EndRow As Integer
+
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property GridIsEnabled As Boolean
+
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property GridIsDirty As Boolean
+
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property CheckChanged As CheckBoxChanged
+
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
+    Public Property RowIsDirty As Boolean
 
     ''' <summary>
     ''' Runtime editing and validation state. Browsable(False) keeps it out of the property

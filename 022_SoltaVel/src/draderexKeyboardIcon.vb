@@ -253,7 +253,7 @@ Public Class draderexKeyboardIcon : Inherits System.Windows.Forms.PictureBox
                 Case DeferedActionEnum.HideKeyboard
                     mKeyboard.HideKeyboard()
                 Case DeferedActionEnum.ShowConfigDialog
-                    Dim ConfigDialg As New draderexKeyboardConfig
+                    Dim ConfigDialg As New amsKeyboardConfig
                     ConfigDialg.ShowDialog(mKeyboard.FloatingKeyboardForm)
             End Select
         End If

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 Imports Draderex.Utils
 
-<System.Drawing.ToolboxBitmap(GetType(draderexTab), "TabControlEx.ico")> Partial Public Class draderexTabEx
+<System.Drawing.ToolboxBitmap(GetType(amsTab), "TabControlEx.ico")> Partial Public Class draderexTabEx
     Implements iDraderexBufferControl
 
 #Region "Declarations"

@@ -24,8 +24,8 @@ Public Class draderexTextBox
 
 #Region "Events added to parent TextBox Class"
 
-    Public Event AutoEnter(ByVal e As draderexAutoEventArgs)
-    Public Event AutoTab(ByVal e As draderexAutoEventArgs)
+    Public Event AutoEnter(ByVal e As amsAutoEventArgs)
+    Public Event AutoTab(ByVal e As amsAutoEventArgs)
     Public Event ClearFieldsFromThisField(ByVal draderexTxtBox As draderexTextBox)
 
 #End Region
@@ -979,7 +979,7 @@ Public Class draderexTextBox
                     If EffectiveMaxLength() > 1 AndAlso draderexAutoEnterField AndAlso Me.GetType.Name.ToUpper = "AMSTEXTBOX" Then
                         mSavedSelectionLength = SelectionLength
                         mSavedSelectionStart = SelectionStart
-                        RaiseEvent AutoEnter(New draderexAutoEventArgs(Me))
+                        RaiseEvent AutoEnter(New amsAutoEventArgs(Me))
                     End If
                 End If
             End If
@@ -988,7 +988,7 @@ Public Class draderexTextBox
             ' derived from that type under another name does not get this AutoEnter.
             If Me.GetType.Name = "draderexPrintersTextBox" Then
 
-                If draderexAutoEnterField Then RaiseEvent AutoEnter(New draderexAutoEventArgs(Me))
+                If draderexAutoEnterField Then RaiseEvent AutoEnter(New amsAutoEventArgs(Me))
             End If
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in OnTextChanged.", ex)
@@ -1014,9 +1014,9 @@ Public Class draderexTextBox
                 If mAutoEnterField OrElse mTextBoxOptions.blnAutoTab Then
                     If Me.CanAutoExit() Then
                         If Me.draderexAutoEnterField Then
-                            RaiseEvent AutoEnter(New draderexAutoEventArgs(Me))
+                            RaiseEvent AutoEnter(New amsAutoEventArgs(Me))
                         ElseIf mTextBoxOptions.blnAutoTab Then
-                            RaiseEvent AutoTab(New draderexAutoEventArgs(Me))
+                            RaiseEvent AutoTab(New amsAutoEventArgs(Me))
                         Else
                             Beep()
                         End If
@@ -1030,7 +1030,7 @@ Public Class draderexTextBox
     End Sub
     Public Sub AutoTabRaiseEvent()
         Try
-            RaiseEvent AutoTab(New draderexAutoEventArgs(Me))
+            RaiseEvent AutoTab(New amsAutoEventArgs(Me))
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in AutoTabRaiseEvent.", ex)
         Finally
@@ -1039,7 +1039,7 @@ Public Class draderexTextBox
     End Sub
     Public Sub AutoEnterRaiseEvent()
         Try
-            RaiseEvent AutoEnter(New draderexAutoEventArgs(Me))
+            RaiseEvent AutoEnter(New amsAutoEventArgs(Me))
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in AutoEnterRaiseEvent.", ex)
         Finally
@@ -1913,7 +1913,7 @@ Public Class draderexTextBox
 #End Region
 
     Private Sub AutoCompleteAutoTab()
-        RaiseEvent AutoTab(New draderexAutoEventArgs(Me))
+        RaiseEvent AutoTab(New amsAutoEventArgs(Me))
     End Sub
 
 

@@ -4,7 +4,7 @@
 ''' </summary>
 <System.Drawing.ToolboxBitmap(GetType(lanviLio), "TextViewer.ico")> _
 Public Class lanviLio
-    Implements iAmsBufferControl
+    Implements iDraderexBufferControl
 
     ' *************************************************************************************************************
     ' *************************************************************************************************************
@@ -70,13 +70,13 @@ Public Class lanviLio
 
     ' *** Private Members ...
     Private mAutoEnter As Boolean
-    Private mControlState As iAmsBufferControl.buffCtlState
+    Private mControlState As iDraderexBufferControl.buffCtlState
     Private mDataSource As String
     Private mEnhancement As String
     Private mErrorStr As String
     Private mFieldChanged As Boolean
     Private mFieldPos As Integer
-    Private mFieldType As Main.amsFieldTypes
+    Private mFieldType As Main.draderexFieldTypes
     Private mHasError As Boolean
     Private mInBuff As Boolean
     Private mKeyableScreens As String
@@ -88,7 +88,7 @@ Public Class lanviLio
     Private mTextBuff As String
 
     ' *** Properties and Methods Implemented for the Interface ...
-    Public Property amsAutoEnterField() As Boolean Implements iAmsBufferControl.amsAutoEnterField
+    Public Property amsAutoEnterField() As Boolean Implements iDraderexBufferControl.draderexAutoEnterField
         Get
             Return mAutoEnter
         End Get
@@ -96,11 +96,11 @@ Public Class lanviLio
             mAutoEnter = Value
         End Set
     End Property
-    Public Property amsControlState() As iAmsBufferControl.buffCtlState Implements iAmsBufferControl.amsControlState
+    Public Property amsControlState() As iDraderexBufferControl.buffCtlState Implements iDraderexBufferControl.draderexControlState
         Get
             Return mControlState
         End Get
-        Set(ByVal Value As iAmsBufferControl.buffCtlState)
+        Set(ByVal Value As iDraderexBufferControl.buffCtlState)
             mControlState = Value
         End Set
     End Property
@@ -112,7 +112,7 @@ Public Class lanviLio
             mDataSource = Value
         End Set
     End Property
-    Public Property amsEnhancement() As String Implements iAmsBufferControl.amsEnhancement
+    Public Property amsEnhancement() As String Implements iDraderexBufferControl.draderexEnhancement
         Get
             Return mEnhancement
         End Get
@@ -121,7 +121,7 @@ Public Class lanviLio
         End Set
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public Property garreFenString() As String Implements iAmsBufferControl.garreFenString
+    Public Property garreFenString() As String Implements iDraderexBufferControl.garreFenString
         Get
             Return mErrorStr
         End Get
@@ -130,7 +130,7 @@ Public Class lanviLio
         End Set
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public Property amsFieldChanged() As Boolean Implements iAmsBufferControl.amsFieldChanged
+    Public Property amsFieldChanged() As Boolean Implements iDraderexBufferControl.draderexFieldChanged
         Get
             Return mFieldChanged
         End Get
@@ -139,7 +139,7 @@ Public Class lanviLio
         End Set
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public Property amsFieldPosition() As Integer Implements iAmsBufferControl.amsFieldPosition
+    Public Property amsFieldPosition() As Integer Implements iDraderexBufferControl.draderexFieldPosition
         Get
             Return mFieldPos
         End Get
@@ -147,16 +147,16 @@ Public Class lanviLio
             mFieldPos = Value
         End Set
     End Property
-    Public Property amsFieldType() As Main.amsFieldTypes Implements iAmsBufferControl.amsFieldType
+    Public Property amsFieldType() As Main.draderexFieldTypes Implements iDraderexBufferControl.draderexFieldType
         Get
             Return mFieldType
         End Get
-        Set(ByVal Value As Main.amsFieldTypes)
+        Set(ByVal Value As Main.draderexFieldTypes)
             mFieldType = Value
         End Set
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public Property amsHasError() As Boolean Implements iAmsBufferControl.amsHasError
+    Public Property amsHasError() As Boolean Implements iDraderexBufferControl.draderexHasError
         Get
             Return mHasError
         End Get
@@ -164,7 +164,7 @@ Public Class lanviLio
             mHasError = Value
         End Set
     End Property
-    Public Property amsInBuffer() As Boolean Implements iAmsBufferControl.amsInBuffer
+    Public Property amsInBuffer() As Boolean Implements iDraderexBufferControl.draderexInBuffer
         Get
             Return mInBuff
         End Get
@@ -172,7 +172,7 @@ Public Class lanviLio
             mInBuff = Value
         End Set
     End Property
-    Public Property amsKeyableScreens() As String Implements iAmsBufferControl.amsKeyableScreens
+    Public Property amsKeyableScreens() As String Implements iDraderexBufferControl.draderexKeyableScreens
         Get
             Return mKeyableScreens
         End Get
@@ -180,7 +180,7 @@ Public Class lanviLio
             mKeyableScreens = Value
         End Set
     End Property
-    Public Property amsLength() As Integer Implements iAmsBufferControl.amsLength
+    Public Property amsLength() As Integer Implements iDraderexBufferControl.draderexLength
         Get
             Return mLength
         End Get
@@ -188,7 +188,7 @@ Public Class lanviLio
             mLength = Value
         End Set
     End Property
-    Public Property amsMaxLength() As Integer Implements iAmsBufferControl.amsMaxLength
+    Public Property amsMaxLength() As Integer Implements iDraderexBufferControl.draderexMaxLength
         Get
             Return mMaxLength
         End Get
@@ -197,7 +197,7 @@ Public Class lanviLio
         End Set
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public Property amsOriginalEnhancement() As String Implements iAmsBufferControl.amsOriginalEnhancement
+    Public Property amsOriginalEnhancement() As String Implements iDraderexBufferControl.draderexOriginalEnhancement
         Get
             Return mOrigEnhance
         End Get
@@ -206,7 +206,7 @@ Public Class lanviLio
         End Set
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public Property amsOriginalReadOnlyState() As Boolean Implements iAmsBufferControl.amsOriginalReadOnlyState
+    Public Property amsOriginalReadOnlyState() As Boolean Implements iDraderexBufferControl.draderexOriginalReadOnlyState
         Get
             Return mOrigReadOnlyState
         End Get
@@ -222,7 +222,7 @@ Public Class lanviLio
             mReadonly = Value
         End Set
     End Property
-    Public Property amsTextBuffer() As String Implements iAmsBufferControl.amsTextBuffer
+    Public Property amsTextBuffer() As String Implements iDraderexBufferControl.draderexTextBuffer
         Get
             Return mTextBuff
         End Get
@@ -265,10 +265,11 @@ Public Class lanviLio
     ' **************************
     ' *** Validate and ProcessControl works
     ' **************************
-    Public Function amsValidate() As Boolean Implements iAmsBufferControl.amsValidate
-        Return amsValidate()
+    Public Function amsValidate() As Boolean Implements iDraderexBufferControl.draderexValidate
+        ' A viewer field has nothing keyed to check (as AMSImage).
+        Return True
     End Function
-    Public Event ProcessControl As iAmsBufferControl.ProcessControlEventHandler Implements iAmsBufferControl.ProcessControl
+    Public Event ProcessControl As iDraderexBufferControl.ProcessControlEventHandler Implements iDraderexBufferControl.ProcessControl
 
 #End Region
 
@@ -283,7 +284,7 @@ Public Class lanviLio
     ' *** Values from the Component Designer ...
 
     Private mName As String
-    Public Property amsName() As String Implements iAmsControl.amsName
+    Public Property amsName() As String Implements iDraderexControl.draderexName
         Get
             Return mName
         End Get
@@ -293,7 +294,7 @@ Public Class lanviLio
         End Set
     End Property
     Private mNumber As Integer
-    Public Property amsNumber() As Integer Implements iAmsControl.amsNumber
+    Public Property amsNumber() As Integer Implements iDraderexControl.draderexNumber
         Get
             Return mNumber
         End Get
@@ -304,7 +305,7 @@ Public Class lanviLio
     End Property
     Private mOrigDimensions As System.Drawing.Rectangle
     <System.ComponentModel.Browsable(False)> _
-    Public Property amsOriginalDimensions() As System.Drawing.Rectangle Implements iAmsControl.amsOriginalDimensions
+    Public Property amsOriginalDimensions() As System.Drawing.Rectangle Implements iDraderexControl.draderexOriginalDimensions
         Get
             Return mOrigDimensions
         End Get
@@ -319,7 +320,7 @@ Public Class lanviLio
 
     ' *** Properties and Methods Implemented for the Interface ...
     <System.ComponentModel.Browsable(False)> _
-    Public Property amsColumn() As Integer Implements iAmsControl.amsColumn
+    Public Property amsColumn() As Integer Implements iDraderexControl.draderexColumn
         Get
             Return mCol
         End Get
@@ -328,7 +329,7 @@ Public Class lanviLio
         End Set
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public Property amsRow() As Integer Implements iAmsControl.amsRow
+    Public Property amsRow() As Integer Implements iDraderexControl.draderexRow
         Get
             Return mRow
         End Get

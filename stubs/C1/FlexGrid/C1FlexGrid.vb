@@ -452,7 +452,9 @@ Namespace C1.Win.C1FlexGrid
             d.Value = value
             If mAutoResize AndAlso mRedraw Then AutoSizeRow(row)
             InvalidateCell(row, col)
-            OnCellChanged(New RowColEventArgs(row, col))
+            ' Cells filled while the form designer's code initializes the grid (ColumnInfo captions
+            ' between BeginInit and EndInit) raise no event.
+            If Not mInitializing Then OnCellChanged(New RowColEventArgs(row, col))
             Return True
         End Function
 

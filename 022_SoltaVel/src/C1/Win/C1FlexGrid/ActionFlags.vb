@@ -1,4 +1,4 @@
-Namespace C1.Win.C1FlexGrid
+Namespace Global.C1.Win.C1FlexGrid
     ''' <summary>
     ''' Each value is a separate bit, so flags can be combined. MaskAll sets all bits.
     ''' </summary>

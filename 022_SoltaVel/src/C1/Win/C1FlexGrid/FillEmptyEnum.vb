@@ -1,4 +1,4 @@
-Namespace C1.Win.C1FlexGrid
+Namespace Global.C1.Win.C1FlexGrid
     ''' <summary>
     ''' Sets how fixed cells and gridlines are extended to fill empty space after the
     ''' last column.

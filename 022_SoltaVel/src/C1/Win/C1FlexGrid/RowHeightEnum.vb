@@ -1,4 +1,4 @@
-Namespace C1.Win.C1FlexGrid
+Namespace Global.C1.Win.C1FlexGrid
     ''' <summary>
     ''' Sets how the row heights will be determined.
     ''' </summary>

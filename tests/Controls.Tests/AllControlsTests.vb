@@ -1,0 +1,70 @@
+Imports SoltaVel
+Imports Xunit
+
+''' <summary>
+''' J36: a screen holding one of each SoltaVel control opens without an error dialog.
+''' </summary>
+Public Class AllControlsTests
+
+    <Fact>
+    Public Sub FormWithOneOfEachControl_OpensWithoutErrorDialog()
+        Using f As New ScreenForm
+            Dim y As Integer = 5
+            Dim place = Sub(c As Control)
+                            f.Add(c, 5, y)
+                            y += Math.Max(c.Height, 20) + 4
+                        End Sub
+            place(New draderexTextBox)
+            place(New draderexDateBox)
+            place(New DRADEREXNumeric)
+            place(New draderexDropDown)
+            place(New DRADEREXChoice)
+            place(New amsCheckbox)
+            place(New draderexLookupTextBox)
+            place(New amsSelectWizardTextBox)
+            place(New draderexWizardTextBox)
+            place(New amsServerLookup)
+            place(New amsUpDown)
+            place(New AmsMultiLineTextBox)
+            place(New amsRichTextBox)
+            place(New draderexLabel)
+            place(New draderexButton)
+            place(New draderexMessageLabel)
+            place(New draderexLine)
+            place(New amsBox)
+            place(New draderexProgressBar)
+            place(New draderexLinkLabel)
+            place(New draderexListBox)
+            place(New draderexListView)
+            Dim x As Integer = 320
+            y = 5
+            place = Sub(c As Control)
+                        f.Add(c, x, y)
+                        y += Math.Max(c.Height, 20) + 4
+                    End Sub
+            place(New draderexGrid With {.Size = New Size(300, 120)})
+            place(New AMSImage With {.Size = New Size(100, 80)})
+            place(New AMSImageAcquisition)
+            place(New lanviLio)
+            place(New DRADEREXChart With {.Size = New Size(200, 120)})
+            place(New draderexKeyboardIcon)
+            place(New draderexTabEx)
+            place(New amsTab)
+            place(New draderexTreeViewCtl)
+            place(New ProgressBarLooping)
+            place(New RoundButton)
+            place(New GlassButton)
+            place(New draderexOutlookBar With {.Size = New Size(200, 100)})
+            place(New amsKeyboardControl With {.Size = New Size(300, 100)})
+            place(New draderexWebBrowser With {.Size = New Size(200, 60)})
+            place(New amsScrollBar)
+            place(New amsToolStrip)
+            place(New draderexMenuStrip)
+            f.Show()
+            Dim errors = ScreenForm.ErrorDialogs()
+            Assert.Empty(errors)
+            Assert.True(f.Visible)
+        End Using
+    End Sub
+
+End Class

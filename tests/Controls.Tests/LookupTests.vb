@@ -1,0 +1,44 @@
+Imports System.IO
+Imports SoltaVel
+Imports Xunit
+
+''' <summary>
+''' J36: a lookup field opens its lookup form over the table the server sent (a tab-delimited
+''' TBLxxx_nnnn file with a caption line and a header), and the code picked there goes into the field.
+''' </summary>
+Public Class LookupTests
+
+    <Fact>
+    Public Sub LookupTextBox_OpensItsFormOverTheServersTableFile_AndTakesThePickedCode()
+        Dim folder = Path.Combine(Path.GetTempPath(), "lookup" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        ' The server sends a newer sequence number than the screen names; the form takes it.
+        File.WriteAllText(Path.Combine(folder, "TBLSTA_0002.TXT"),
+                          ":ST-STATE CODES" & vbCrLf & "Code" & vbTab & "Description" & vbCrLf &
+                          "CA" & vbTab & "California" & vbCrLf & "NY" & vbTab & "New York" & vbCrLf & "TX" & vbTab & "Texas" & vbCrLf)
+        Try
+            Using f As New ScreenForm
+                Dim lk = f.Add(New draderexLookupTextBox With {.draderexMaxLength = 2}, 10, 10)
+                lk.draderexDataSource = Path.Combine(folder, "TBLSTA_0001.TXT")
+                f.Show()
+                lk.ShowAssistorForm()
+                Dim lookup As Form = lk.AssistorForm
+                Assert.True(ScreenForm.WaitFor(Function() lookup.Visible))
+                Assert.Equal("Central Table STA -STATE CODES", lookup.Text)
+                Dim list = ScreenForm.Descendants(Of ListView)(lookup).First()
+                Assert.Equal({"CA", "NY", "TX"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray())
+                Assert.Equal("New York", list.Items(1).SubItems(1).Text)
+
+                list.Items(1).Selected = True
+                CType(lookup.Controls.Find("mbtnOK", True)(0), Button).PerformClick()
+                Assert.Equal("NY", lk.Text)
+                Assert.True(lk.draderexFieldChanged)
+                Assert.False(lookup.Visible)
+                Assert.Empty(ScreenForm.ErrorDialogs())
+            End Using
+        Finally
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+
+End Class
