@@ -18,13 +18,13 @@ Public NotInheritable Class ServerDatabase
         Return settings.Value("ServerVersion", "V1")
     End Function
 
-    ''' <summary>The company database's name as the client builds it: server version and company.</summary>
+    ''' <summary>The company database's name as the client builds it: server version and company, in lower case (Pervasive's names ignore case).</summary>
     Public Shared Function CompanyDatabaseName(ByVal settings As ServerSettings, ByVal company As String) As String
-        Return ServerVersion(settings) & company
+        Return (ServerVersion(settings) & company).ToLowerInvariant()
     End Function
 
     Public Shared Function PgmsDatabaseName(ByVal settings As ServerSettings) As String
-        Return ServerVersion(settings) & "Pgms"
+        Return (ServerVersion(settings) & "Pgms").ToLowerInvariant()
     End Function
 
     ''' <summary>Makes the missing databases and tables. Failures are logged; the server runs on.</summary>

@@ -1,14 +1,22 @@
 ' Stand-in for the Pervasive PSQL ADO.NET provider (Pervasive.Data.SqlClient, outside code): turns the
 ' Pervasive-only SQL that the client sends into PostgreSQL. Handled: "SELECT [DISTINCT] TOP n ..." (a LIMIT n
-' at the end), "Convert(x, SQL_INTEGER)" (a CAST), and the system catalogue tables X$File (Xf$Id, Xf$Name) and
+' at the end), "Convert(x, SQL_INTEGER)" and "Convert(x, SQL_CHAR)" (a CAST), "Now()" (the server's local
+' time, LOCALTIMESTAMP) and "Now() - n" (n days before it), "UPDATE t a SET a.col = ..." (the alias taken
+' off the SET targets, which PostgreSQL refuses), and the system catalogue tables X$File (Xf$Id, Xf$Name) and
 ' X$Field (Xe$Id, Xe$File, Xe$Name), read from pg_catalog for the current schema; their names are compared in
-' lower case, as PostgreSQL keeps unquoted names.
+' lower case, as PostgreSQL keeps unquoted names. Text inside '...' literals is left as it is. The result
+' columns take back the spelling the statement gives them (PostgreSQL hands them back in lower case).
 Namespace Pervasive.Data.SqlClient
 
     Friend NotInheritable Class PervasiveSql
 
         Private Shared ReadOnly TopRegex As New Regex("^(\s*select\s+(?:distinct\s+)?)top\s+(\d+)\s+", RegexOptions.IgnoreCase)
-        Private Shared ReadOnly ConvertRegex As New Regex("\bconvert\s*\(\s*([^(),]+?)\s*,\s*SQL_INTEGER\s*\)", RegexOptions.IgnoreCase)
+        Private Shared ReadOnly ConvertRegex As New Regex("\bconvert\s*\(\s*([^(),]+?)\s*,\s*(SQL_INTEGER|SQL_CHAR|SQL_VARCHAR)\s*\)", RegexOptions.IgnoreCase)
+        Private Shared ReadOnly NowRegex As New Regex("\bnow\s*\(\s*\)(?:\s*([-+])\s*(\d+(?:\.\d+)?)(?![\w.]))?", RegexOptions.IgnoreCase)
+        Private Shared ReadOnly UpdateAliasRegex As New Regex("^\s*update\s+[\w$]+\s+(?:as\s+)?(?!set\b)(\w+)\s+set\b", RegexOptions.IgnoreCase)
+        Private Shared ReadOnly WhereRegex As New Regex("\bwhere\b", RegexOptions.IgnoreCase)
+        Private Shared ReadOnly LiteralRegex As New Regex("('(?:[^']|'')*')")
+        Private Shared ReadOnly NameRegex As New Regex("(\bas\s+)?([A-Za-z_][\w$]*)", RegexOptions.IgnoreCase)
         Private Shared ReadOnly XFileRegex As New Regex("\bX\$File\b", RegexOptions.IgnoreCase)
         Private Shared ReadOnly XFieldRegex As New Regex("\bX\$Field\b", RegexOptions.IgnoreCase)
         Private Shared ReadOnly XNameLiteralRegex As New Regex("(\bX[fe]\$Name\s*=\s*)'((?:[^']|'')*)'", RegexOptions.IgnoreCase)
@@ -39,7 +47,24 @@ Namespace Pervasive.Data.SqlClient
                 result = body & " LIMIT " & top.Groups(2).Value & If(semicolon, ";", "")
             End If
 
-            result = ConvertRegex.Replace(result, "CAST($1 AS INTEGER)")
+            ' The SET clause runs up to the first WHERE outside the literals.
+            Dim update As Match = UpdateAliasRegex.Match(result)
+            Dim setTarget As Regex = If(update.Success, New Regex("(\bset|^|,)(\s*)" & update.Groups(1).Value & "\.", RegexOptions.IgnoreCase), Nothing)
+            Dim inSet As Boolean = update.Success
+            Dim parts As String() = LiteralRegex.Split(result)
+            For i As Integer = 0 To parts.Length - 1 Step 2
+                Dim code As String = parts(i)
+                If inSet Then
+                    Dim where As Match = WhereRegex.Match(code, If(i = 0, update.Length, 0))
+                    Dim setEnd As Integer = If(where.Success, where.Index, code.Length)
+                    code = setTarget.Replace(code.Substring(0, setEnd), "$1$2") & code.Substring(setEnd)
+                    inSet = Not where.Success
+                End If
+                code = ConvertRegex.Replace(code, Function(m) "CAST(" & m.Groups(1).Value & If(m.Groups(2).Value.ToUpperInvariant() = "SQL_INTEGER", " AS INTEGER)", " AS VARCHAR)"))
+                code = NowRegex.Replace(code, Function(m) If(m.Groups(1).Success, "(LOCALTIMESTAMP " & m.Groups(1).Value & " " & m.Groups(2).Value & " * INTERVAL '1 day')", "LOCALTIMESTAMP"))
+                parts(i) = code
+            Next
+            result = String.Concat(parts)
 
             If XFileRegex.IsMatch(result) OrElse XFieldRegex.IsMatch(result) Then
                 result = XNameLiteralRegex.Replace(result, Function(m) m.Groups(1).Value & "'" & m.Groups(2).Value.ToLowerInvariant() & "'")
@@ -48,6 +73,24 @@ Namespace Pervasive.Data.SqlClient
             End If
             Return result
         End Function
+
+        ''' <summary>
+        ''' Gives the columns that PostgreSQL named in lower case the spelling of the same name in the
+        ''' statement (outside its literals), an alias ("... as DateTimeRun") before any other, e.g. "select
+        ''' ButtonText from ..." gives the column ButtonText.
+        ''' </summary>
+        Friend Shared Sub RestoreColumnNames(table As DataTable, sql As String)
+            If table Is Nothing OrElse String.IsNullOrEmpty(sql) Then Return
+            Dim names As List(Of Match) = LiteralRegex.Split(sql).Where(Function(part, i) i Mod 2 = 0).
+                SelectMany(Function(part) NameRegex.Matches(part).Cast(Of Match)()).ToList()
+            For Each column As DataColumn In table.Columns
+                If column.ColumnName <> column.ColumnName.ToLowerInvariant() Then Continue For
+                Dim name As String = column.ColumnName
+                Dim same As List(Of Match) = names.FindAll(Function(m) String.Equals(m.Groups(2).Value, name, StringComparison.OrdinalIgnoreCase))
+                Dim spelled As Match = If(same.Find(Function(m) m.Groups(1).Success), same.FirstOrDefault())
+                If spelled IsNot Nothing Then column.ColumnName = spelled.Groups(2).Value
+            Next
+        End Sub
     End Class
 
 End Namespace

@@ -1,6 +1,7 @@
 ' Stand-in for the Pervasive PSQL ADO.NET provider (Pervasive.Data.SqlClient, outside code): a PsqlCommand
 ' that runs on the Npgsql connection of its PsqlConnection, after turning the Pervasive-only SQL the client
-' sends into PostgreSQL (see PervasiveSql.ToPostgreSql).
+' sends into PostgreSQL (see PervasiveSql.ToPostgreSql), and a PsqlDataAdapter whose tables keep the column
+' names as the statement spells them.
 Namespace Pervasive.Data.SqlClient
 
     Public Class PsqlCommand
@@ -101,9 +102,15 @@ Namespace Pervasive.Data.SqlClient
             Return mInner.CreateParameter()
         End Function
 
+        ''' <summary>The rows changed; a batch that only reads gives the rows it read.</summary>
         Public Overrides Function ExecuteNonQuery() As Integer
             Try
-                Return Ready().ExecuteNonQuery()
+                Dim command As Npgsql.NpgsqlCommand = Ready()
+                Dim rows As Integer = command.ExecuteNonQuery()
+                If rows = -1 AndAlso command.Statements.Any(Function(s) s.StatementType = Npgsql.StatementType.Select) Then
+                    rows = CInt(command.Statements.Where(Function(s) s.StatementType = Npgsql.StatementType.Select).Sum(Function(s) CLng(s.Rows)))
+                End If
+                Return rows
             Catch ex As Exception
                 Throw PsqlException.From(ex)
             End Try
@@ -159,6 +166,20 @@ Namespace Pervasive.Data.SqlClient
         Public Sub New(selectCommand As PsqlCommand)
             Me.SelectCommand = selectCommand
         End Sub
+
+        Protected Overrides Function Fill(dataTables As DataTable(), startRecord As Integer, maxRecords As Integer, command As IDbCommand, behavior As CommandBehavior) As Integer
+            Dim rows As Integer = MyBase.Fill(dataTables, startRecord, maxRecords, command, behavior)
+            For Each table As DataTable In dataTables
+                PervasiveSql.RestoreColumnNames(table, command.CommandText)
+            Next
+            Return rows
+        End Function
+
+        Protected Overrides Function Fill(dataSet As DataSet, startRecord As Integer, maxRecords As Integer, srcTable As String, command As IDbCommand, behavior As CommandBehavior) As Integer
+            Dim rows As Integer = MyBase.Fill(dataSet, startRecord, maxRecords, srcTable, command, behavior)
+            PervasiveSql.RestoreColumnNames(dataSet.Tables(srcTable), command.CommandText)
+            Return rows
+        End Function
     End Class
 
 End Namespace

@@ -94,7 +94,7 @@ Namespace Pervasive.Data.SqlClient
                 Dim key As String = part.Substring(0, eq).Trim().ToUpperInvariant()
                 Dim value As String = part.Substring(eq + 1).Trim()
                 Select Case key
-                    Case "SERVERDSN", "DBQ", "DATABASE" : b.Database = value
+                    Case "SERVERDSN", "DBQ", "DATABASE" : b.Database = value.ToLowerInvariant() ' Pervasive's names ignore case; the server keeps them lower case
                     Case "UID", "USER ID" : b.Username = value
                     Case "PWD", "PASSWORD" : b.Password = value
                     Case "HOST", "SERVER", "SERVERNAME" : b.Host = value
