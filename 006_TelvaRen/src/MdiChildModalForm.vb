@@ -36,6 +36,11 @@ Public Class MdiChildModalForm
         Normal
         Modal
         ModalWizard
+        ' The names the screen code also uses for these modes.
+        NonModal = Normal
+        Standard = Normal
+        Modeless = Normal
+        ModalWizardForm = ModalWizard
     End Enum
 
 #End Region 'User Interface

@@ -332,6 +332,7 @@ Public Class TelvaRenMDIChildForm
     End Sub
 
     Private mLegacy As Boolean = True
+    Private mSettingLegacyFont As Boolean
     ''' <summary>
     ''' Tells Whether it is a Legacy Controls form, default to true value.
     ''' </summary>
@@ -343,10 +344,13 @@ Public Class TelvaRenMDIChildForm
             Return mLegacy
         End Get
         Set(ByVal Value As Boolean)
-            ' Assigning Font re-enters this setter through OnFontChanged, and the nested call
-            ' assigns the same name and size again.
+            ' Assigning Font re-enters this setter through OnFontChanged. The nested call only
+            ' records the mode: a runtime that raises FontChanged for every new Font object (Mono
+            ' compares the reference) would otherwise assign fonts without end.
+            mLegacy = Value
+            If mSettingLegacyFont Then Exit Property
             Try
-                mLegacy = Value
+                mSettingLegacyFont = True
                 If mLegacy Then
                     Me.Font = New Font("DRADEREX01", 9.75, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point)
                 Else
@@ -357,6 +361,8 @@ Public Class TelvaRenMDIChildForm
                 End If
             Catch ex As Exception
                 GarreFenDlg.ShowError("An error occurred in TelvaRenMDIChildForm:draderexLegacy", ex)
+            Finally
+                mSettingLegacyFont = False
             End Try
         End Set
     End Property
@@ -693,7 +699,7 @@ Public Class TelvaRenMDIChildForm
             Dim ctl As Control = ActiveControl
             ' No menu appears while an image acquisition control or PDF viewer is the active
             ' control.
-            If ctl IsNot Nothing AndAlso (TypeOf ctl Is DRADEREXImageAcquisition OrElse TypeOf ctl Is PelveLix) Then
+            If ctl IsNot Nothing AndAlso (TypeOf ctl Is AMSImageAcquisition OrElse TypeOf ctl Is PelveLix) Then
                 e.Cancel = True
                 Return
             End If

@@ -14,34 +14,34 @@ Imports IMainInterface
 Public Class AmsFieldsByNumber
     Inherits DictionaryBase
 
-    Public Sub Add(ByVal pField As iAmsControl)
+    Public Sub Add(ByVal pField As iDraderexControl)
         Dim lprompt As String
 
         ' Dictionary.Add throws ArgumentException when the number is already a key, so a second
         ' field with the same number is not stored.
         If Not Dictionary.Contains(pField) Then
             'If key (number) is not present, add this field and its contained grids and fields
-            Dictionary.Add(pField.amsNumber, pField)
+            Dictionary.Add(pField.draderexNumber, pField)
         Else    'key has already been added
             ' The cast to iAmsBufferControl requires the field to implement that interface as
             ' well, or building the message throws InvalidCastException.
-            lprompt = "A field with the amsNumber of " & pField.amsNumber & " and name of " & pField.amsName & _
-                        " and keyable screen(s) of " & CType(pField, iAmsBufferControl).amsKeyableScreens & _
+            lprompt = "A field with the amsNumber of " & pField.draderexNumber & " and name of " & pField.draderexName & _
+                        " and keyable screen(s) of " & CType(pField, iDraderexBufferControl).draderexKeyableScreens & _
                         " has already been added to the collection."
             Throw New Exception(lprompt)
         End If
     End Sub
 
-    Public Sub Remove(ByVal pfield As iAmsControl)
-        Dictionary.Remove(pfield.amsNumber)
+    Public Sub Remove(ByVal pfield As iDraderexControl)
+        Dictionary.Remove(pfield.draderexNumber)
     End Sub
 
-    Default Public Property Item(ByVal pFieldNumber As Integer) As iAmsControl
+    Default Public Property Item(ByVal pFieldNumber As Integer) As iDraderexControl
         Get
             ' A number that is not a key returns Nothing rather than throwing.
-            Return CType(Dictionary(pFieldNumber), iAmsControl)
+            Return CType(Dictionary(pFieldNumber), iDraderexControl)
         End Get
-        Set(ByVal Value As iAmsControl)
+        Set(ByVal Value As iDraderexControl)
             Dictionary(pFieldNumber) = Value
         End Set
     End Property
@@ -56,23 +56,23 @@ End Class
 Public Class FormAmsFieldsDictionary
     Inherits DictionaryBase
 
-    Public Sub Add(ByVal pField As iAmsBufferControl)
+    Public Sub Add(ByVal pField As iDraderexBufferControl)
 
-        If Not Dictionary.Contains(pField.amsNumber) Then
+        If Not Dictionary.Contains(pField.draderexNumber) Then
             'If key (number) is not present, add this field and its contained grids and fields
-            Dictionary.Add(pField.amsNumber, pField)
+            Dictionary.Add(pField.draderexNumber, pField)
         End If
     End Sub
 
-    Public Sub Remove(ByVal pfield As iAmsBufferControl)
-        Dictionary.Remove(pfield.amsNumber)
+    Public Sub Remove(ByVal pfield As iDraderexBufferControl)
+        Dictionary.Remove(pfield.draderexNumber)
     End Sub
 
-    Default Public Property Item(ByVal pFieldNumber As Integer) As iAmsBufferControl
+    Default Public Property Item(ByVal pFieldNumber As Integer) As iDraderexBufferControl
         Get
-            Return CType(Dictionary(pFieldNumber), iAmsBufferControl)
+            Return CType(Dictionary(pFieldNumber), iDraderexBufferControl)
         End Get
-        Set(ByVal value As iAmsBufferControl)
+        Set(ByVal value As iDraderexBufferControl)
             Dictionary(pFieldNumber) = value
         End Set
     End Property
@@ -86,30 +86,30 @@ End Class
 Public Class AmsFieldsByPosition
     Inherits DictionaryBase
 
-    Public Sub Add(ByVal pField As iAmsBufferControl)
+    Public Sub Add(ByVal pField As iDraderexBufferControl)
         Dim lErrMsg As String
 
         ' Dictionary.Add throws ArgumentException on a position that is already a key.
         If Not Dictionary.Contains(pField) Then
             'If key (position) is not present, add this field and its contained grids and fields
-            Dictionary.Add(pField.amsFieldPosition, pField)
+            Dictionary.Add(pField.draderexFieldPosition, pField)
         Else   'key has already been added
-            lErrMsg = "A field with the amsFieldPosition of " & pField.amsFieldPosition & " has already been added to the collection."
+            lErrMsg = "A field with the amsFieldPosition of " & pField.draderexFieldPosition & " has already been added to the collection."
             Throw New Exception(lErrMsg)
         End If
     End Sub
 
-    Public Sub Remove(ByVal pField As iAmsBufferControl)
+    Public Sub Remove(ByVal pField As iDraderexBufferControl)
         ' Removal uses the field's current position, so the position must not change while the
         ' field is in the collection.
-        Dictionary.Remove(pField.amsFieldPosition)
+        Dictionary.Remove(pField.draderexFieldPosition)
     End Sub
 
-    Default Public Property Item(ByVal pFieldPos As Integer) As iAmsBufferControl
+    Default Public Property Item(ByVal pFieldPos As Integer) As iDraderexBufferControl
         Get
-            Return CType(Dictionary(pFieldPos), iAmsBufferControl)
+            Return CType(Dictionary(pFieldPos), iDraderexBufferControl)
         End Get
-        Set(ByVal Value As iAmsBufferControl)
+        Set(ByVal Value As iDraderexBufferControl)
             Dictionary(pFieldPos) = Value
         End Set
     End Property
@@ -136,36 +136,36 @@ End Class
 Public Class AmsBufferControlsByAmsName
     Inherits DictionaryBase
 
-    Public Sub Add(ByVal pField As iAmsBufferControl)
+    Public Sub Add(ByVal pField As iDraderexBufferControl)
         Dim lErrMsg As String
 
         ' Dictionary.Add throws ArgumentException when the upper-cased name is already a key.
         If Not Dictionary.Contains(pField) Then
             'If key (name) is not present, add this field
-            If CType(pField, iAmsControl).amsName Is Nothing Then
+            If CType(pField, iDraderexControl).draderexName Is Nothing Then
                 ' The field must also be a Control for the message to be built.
                 lErrMsg = "The control '" & DirectCast(pField, Control).Name & "' is missing its amsName property. Assign a name to the amsName property!"
                 Throw New Exception(lErrMsg)
             End If
 
-            Dictionary.Add(CType(pField, iAmsControl).amsName.ToUpper, pField)
+            Dictionary.Add(CType(pField, iDraderexControl).draderexName.ToUpper, pField)
         Else    'key has already been added
             lErrMsg = "The control '" & DirectCast(pField, Control).Name & "' with amsName '" & _
-                CType(pField, iAmsControl).amsName & "' has already been added to the collection."
+                CType(pField, iDraderexControl).draderexName & "' has already been added to the collection."
             Throw New Exception(lErrMsg)
         End If
     End Sub
 
-    Public Sub Remove(ByVal pfield As iAmsBufferControl)
-        Dictionary.Remove(pfield.amsName.ToUpper)
+    Public Sub Remove(ByVal pfield As iDraderexBufferControl)
+        Dictionary.Remove(pfield.draderexName.ToUpper)
     End Sub
 
-    Default Public Property Item(ByVal pFieldName As String) As iAmsBufferControl
+    Default Public Property Item(ByVal pFieldName As String) As iDraderexBufferControl
         Get
             ' pFieldName must not be Nothing, because it is upper-cased before the lookup.
-            Return CType(Dictionary(pFieldName.ToUpper), iAmsBufferControl)
+            Return CType(Dictionary(pFieldName.ToUpper), iDraderexBufferControl)
         End Get
-        Set(ByVal Value As iAmsBufferControl)
+        Set(ByVal Value As iDraderexBufferControl)
             Dictionary(pFieldName.ToUpper) = Value
         End Set
     End Property
@@ -294,16 +294,16 @@ Public Class AmsFormPropertyExtention
     Public mFieldRules As New FieldRules
 
 
-    Public Property BuffCtlsLefts As iAmsBufferControl()
-    Public Property BuffCtlsTops As iAmsBufferControl()
+    Public Property BuffCtlsLefts As iDraderexBufferControl()
+    Public Property BuffCtlsTops As iDraderexBufferControl()
     Public Property Grids As Hashtable
     
-    Private mForm As amsFormBase
-    Public Property Form() As amsFormBase
+    Private mForm As draderexFormBase
+    Public Property Form() As draderexFormBase
         Get
             Return mForm
         End Get
-        Set(ByVal value As amsFormBase)
+        Set(ByVal value As draderexFormBase)
             mForm = value
 
             ' Registration only happens when focus tracking was turned on at construction, because
@@ -432,7 +432,7 @@ Public Class AmsFormPropertyExtention
     Public Property LastAttributeIdx As Integer
     Public Property FirstKeyableField As Integer
     Public Property LastKeyableField As Integer
-    Public Property FirstErrorField As iAmsBufferControl
+    Public Property FirstErrorField As iDraderexBufferControl
     Public Property FieldsAndGridsByAmsFieldNumber As AmsFieldsByNumber
     Public Property FieldAndGridsByPosition As AmsFieldsByPosition
     Public Property FieldsAndGridsByTabIndex As AmsFieldsByTabIndex
@@ -460,12 +460,12 @@ Public Class FieldRules
     Public Class FieldRule
         Public Property TokenIndex As Short
         Public Property FieldNum As Integer
-        Public Property FieldType As amsFieldTypes
-        Public Property DataType As amsDataTypes
+        Public Property FieldType As draderexFieldTypes
+        Public Property DataType As draderexDataTypes
     End Class
 
     Public Function Create(ByVal FieldNum As Integer, ByVal TokenIndex As Short, _
-                            ByVal FieldType As amsFieldTypes, ByVal DataType As amsDataTypes) As FieldRule
+                            ByVal FieldType As draderexFieldTypes, ByVal DataType As draderexDataTypes) As FieldRule
         Dim lItem As New FieldRule
 
         With lItem
@@ -525,7 +525,7 @@ End Class
 <CLSCompliant(True)>
 Public Class AmsLiteral
 
-    Public Property NonKeyableField As amsLabel
+    Public Property NonKeyableField As draderexLabel
     Public Property Blink As Boolean
     Public Property Index As Integer
 

@@ -13,13 +13,13 @@ Partial Public NotInheritable Class ClientForServerProcess
 #Region "Helper Functions"
     Private Function GetHighestGridNumber() As Int32
         Try
-            Dim outGrid As SoltaVel.amsGrid
+            Dim outGrid As SoltaVel.draderexGrid
             Dim highestNumber As Int32
             For i As Int32 = 0 To mAmsFormPropertyExtention.FieldAndGridsByPosition.Count - 1
-                If TypeOf (mAmsFormPropertyExtention.FieldAndGridsByPosition.Item(i)) Is amsGrid Then
-                    outGrid = DirectCast(mAmsFormPropertyExtention.FieldAndGridsByPosition.Item(i), SoltaVel.amsGrid)
-                    If outGrid.amsNumber > highestNumber Then
-                        highestNumber = outGrid.amsNumber
+                If TypeOf (mAmsFormPropertyExtention.FieldAndGridsByPosition.Item(i)) Is draderexGrid Then
+                    outGrid = DirectCast(mAmsFormPropertyExtention.FieldAndGridsByPosition.Item(i), SoltaVel.draderexGrid)
+                    If outGrid.draderexNumber > highestNumber Then
+                        highestNumber = outGrid.draderexNumber
                     End If
                 End If
             Next
@@ -64,17 +64,17 @@ Partial Public NotInheritable Class ClientForServerProcess
         Dim propertyParams() As String
         Try
             If TraceEnabled Then GarreFenDlg.LogMessage("In ClientForServerProcess:SetProperty")
-            Dim pnCtl = DirectCast(Me.AmsFormPropertyExtention.Form, TelvaRenMDIChildForm).PanelCtl
+            Dim pnCtl = DirectCast(Me.DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).PanelCtl
             If Not pnCtl Is Nothing Then
                 propertyParams = pCommandParams.Split(CChar(Chr(28)))
                 Dim ctl As Control
                 Dim prop As PropertyInfo
-                Dim tmpLookUpTB As SoltaVel.amsTextBox
-                Dim tmpGrid As SoltaVel.amsGrid
-                Dim tmpBtn As SoltaVel.amsButton
+                Dim tmpLookUpTB As SoltaVel.draderexTextBox
+                Dim tmpGrid As SoltaVel.draderexGrid
+                Dim tmpBtn As SoltaVel.draderexButton
                 Dim tmpUpDown As SoltaVel.amsUpDown
                 Dim tmpChkbox As SoltaVel.amsCheckbox
-                Dim tmpDropDown As SoltaVel.amsDropDown
+                Dim tmpDropDown As SoltaVel.draderexDropDown
                 Dim i As Integer
                 'We want to check for the length, if the command contains a length over 1 then a split array element has been
                 'rejoined.
@@ -82,12 +82,12 @@ Partial Public NotInheritable Class ClientForServerProcess
                     ReDim Preserve propertyParams(propertyParams.Length - 2)
                 End If
                 For i = 0 To propertyParams.Length - 1 Step 2
-                    ctl = DirectCast(Me.AmsFormPropertyExtention.FieldsAndGridColsByAmsName.Item(ctlName), Control)
+                    ctl = DirectCast(Me.DraderexFormPropertyExtention.FieldsAndGridColsByAmsName.Item(ctlName), Control)
                     If ctl Is Nothing Then
                         SendErrorToServer("SetProperty", "SetProperty - Control not Found: " & ctlName, Me.MenuOption & Chr(28) & Me.Token & Chr(28) & Me.PortNumber)
                     Else
-                        If TypeOf (ctl) Is SoltaVel.amsLookupTextBox Then
-                            tmpLookUpTB = CType(ctl, SoltaVel.amsLookupTextBox)
+                        If TypeOf (ctl) Is SoltaVel.draderexLookupTextBox Then
+                            tmpLookUpTB = CType(ctl, SoltaVel.draderexLookupTextBox)
                             prop = tmpLookUpTB.GetType().GetProperty(propertyParams(0), BindingFlags.IgnoreCase Or _
                             BindingFlags.Instance Or BindingFlags.Public Or _
                             BindingFlags.NonPublic)
@@ -98,15 +98,15 @@ Partial Public NotInheritable Class ClientForServerProcess
                                     Case "AMSDATASOURCE"
                                         prop.SetValue(tmpLookUpTB, CheckForDriveAndPath(propertyParams(1)), Nothing)
                                     Case "AMSTEXTBUFFER" 'This special case is normal property but the check for the value is different.
-                                        DirectCast(ctl, SoltaVel.amsLookupTextBox).MapTextBuffer = True
+                                        DirectCast(ctl, SoltaVel.draderexLookupTextBox).MapTextBuffer = True
                                         SetStandardProperties(tmpLookUpTB, prop, propertyParams)
-                                        DirectCast(ctl, SoltaVel.amsLookupTextBox).MapTextBuffer = False
+                                        DirectCast(ctl, SoltaVel.draderexLookupTextBox).MapTextBuffer = False
                                     Case Else
                                         SetStandardProperties(tmpLookUpTB, prop, propertyParams)
                                 End Select
                             End If
-                        ElseIf TypeOf (ctl) Is SoltaVel.amsGrid Then
-                            tmpGrid = CType(ctl, SoltaVel.amsGrid)
+                        ElseIf TypeOf (ctl) Is SoltaVel.draderexGrid Then
+                            tmpGrid = CType(ctl, SoltaVel.draderexGrid)
                             prop = tmpGrid.GetType().GetProperty(propertyParams(i), BindingFlags.IgnoreCase Or _
                             BindingFlags.Instance Or BindingFlags.Public Or _
                             BindingFlags.NonPublic)
@@ -129,8 +129,8 @@ Partial Public NotInheritable Class ClientForServerProcess
                                         SetStandardProperties(tmpGrid, prop, propertyParams)
                                 End Select
                             End If
-                        ElseIf TypeOf (ctl) Is SoltaVel.amsButton Then
-                            tmpBtn = CType(ctl, SoltaVel.amsButton)
+                        ElseIf TypeOf (ctl) Is SoltaVel.draderexButton Then
+                            tmpBtn = CType(ctl, SoltaVel.draderexButton)
                             prop = tmpBtn.GetType().GetProperty(propertyParams(0), BindingFlags.IgnoreCase Or _
                             BindingFlags.Instance Or BindingFlags.Public Or _
                             BindingFlags.NonPublic)
@@ -149,8 +149,8 @@ Partial Public NotInheritable Class ClientForServerProcess
                             Else
                                 SetStandardProperties(tmpChkbox, prop, propertyParams)
                             End If
-                        ElseIf TypeOf (ctl) Is SoltaVel.amsDropDown Then
-                            tmpDropDown = CType(ctl, SoltaVel.amsDropDown)
+                        ElseIf TypeOf (ctl) Is SoltaVel.draderexDropDown Then
+                            tmpDropDown = CType(ctl, SoltaVel.draderexDropDown)
                             prop = tmpDropDown.GetType().GetProperty(propertyParams(0), BindingFlags.IgnoreCase Or _
                             BindingFlags.Instance Or BindingFlags.Public Or _
                             BindingFlags.NonPublic)
@@ -192,7 +192,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             End If
         Catch ex As Exception
             If Not propertyParams(0) Is Nothing Then
-                Draderex.Utils.GarreFenDlg.ShowError("Error setting property" & vbCrLf & "Control " & ctlName & ", Property " & propertyParams(0), ex, Me.MenuOption, Me.AmsFormPropertyExtention.ScreenName)
+                Draderex.Utils.GarreFenDlg.ShowError("Error setting property" & vbCrLf & "Control " & ctlName & ", Property " & propertyParams(0), ex, Me.MenuOption, Me.DraderexFormPropertyExtention.ScreenName)
             Else
                 Draderex.Utils.GarreFenDlg.ShowError("Error setting property" & vbCrLf & "Control " & ctlName & ", Property Unknown", ex)
             End If
@@ -214,11 +214,11 @@ Partial Public NotInheritable Class ClientForServerProcess
             Dim tmpCaptionPropertyString As String
             Dim propertyList(0, 1) As Object
             Select Case True
-                Case TypeOf (ctl) Is amsGrid
+                Case TypeOf (ctl) Is draderexGrid
                     propertyList(0, 0) = propertyTblGrid(propPosition, 0)
                     propertyList(0, 1) = propertyTblGrid(propPosition, 1)
 
-                Case TypeOf (ctl) Is amsLookupTextBox
+                Case TypeOf (ctl) Is draderexLookupTextBox
                     propertyList(0, 0) = propertyTblLookupTB(propPosition, 0)
                     propertyList(0, 1) = propertyTblLookupTB(propPosition, 1)
             End Select
@@ -242,7 +242,7 @@ Partial Public NotInheritable Class ClientForServerProcess
     ''' the grid data associated with each row</param>
     ''' <remarks></remarks>
     Private Sub ProcessServersPutRowsCommand(ByVal pCommandParams As String())
-        Dim outGrid As amsGrid
+        Dim outGrid As draderexGrid
         Dim outGridName As String = "Not set"
         Try
             If Closing Then
@@ -250,7 +250,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             End If
             If pCommandParams.Length >= 2 AndAlso pCommandParams(1) IsNot Nothing Then
                 outGridName = pCommandParams(1).ToUpper
-                outGrid = DirectCast(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName.Item(outGridName), amsGrid)
+                outGrid = DirectCast(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName.Item(outGridName), draderexGrid)
             Else
                 Throw New Exception("The Grid's name is missing from the passed in parameters")
             End If
@@ -281,7 +281,7 @@ Partial Public NotInheritable Class ClientForServerProcess
     ''' <param name="pCommandParams">String array [0]=FunKeys [1]= # + enabled/disabled [2]=text</param>
     ''' <remarks></remarks>
     Private Sub ProcessServersFunKeysCommand(ByVal pCommandParams As String())
-        Dim thisBtn As SoltaVel.amsButton
+        Dim thisBtn As SoltaVel.draderexButton
         Dim msgDavData As New System.Text.StringBuilder(2048)
         Dim textDavData As New System.Text.StringBuilder(2048)
         Dim funkeys(24) As String
@@ -341,15 +341,15 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                         If i = 0 Then
                             'Right now the first element of funkeys doesn't have enabled disabled in the control
-                            thisBtn = DirectCast(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName.Item("FKEY0"), amsButton)
+                            thisBtn = DirectCast(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName.Item("FKEY0"), draderexButton)
                             If Not thisBtn Is Nothing Then
-                                thisBtn.amsControlState = CType(splitElements(1), SoltaVel.iAmsBufferControl.buffCtlState)
+                                thisBtn.draderexControlState = CType(splitElements(1), SoltaVel.iDraderexBufferControl.buffCtlState)
                             End If
                         Else
-                            thisBtn = DirectCast(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName.Item("FKEY" & splitElements(0)), amsButton)
+                            thisBtn = DirectCast(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName.Item("FKEY" & splitElements(0)), draderexButton)
                             If Not thisBtn Is Nothing Then
-                                thisBtn.amsTextBuffer = ""
-                                thisBtn.amsControlState = CType(splitElements(1), SoltaVel.iAmsBufferControl.buffCtlState)
+                                thisBtn.draderexTextBuffer = ""
+                                thisBtn.draderexControlState = CType(splitElements(1), SoltaVel.iDraderexBufferControl.buffCtlState)
                             End If
                         End If
 
@@ -394,16 +394,16 @@ Partial Public NotInheritable Class ClientForServerProcess
                         End If
                         If seperator(x).Length > 0 Then
                             If x > 1 Then
-                                thisBtn = DirectCast(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName.Item("FKEY" & seperator(0)), amsButton)
+                                thisBtn = DirectCast(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName.Item("FKEY" & seperator(0)), draderexButton)
                                 If Not thisBtn Is Nothing Then
-                                    thisBtn.amsTextBuffer &= vbCrLf
+                                    thisBtn.draderexTextBuffer &= vbCrLf
                                 Else
                                     Throw New FunctionKeyCouldNotBeFound("FKEY " & seperator(0))
                                 End If
                             End If
-                            thisBtn = DirectCast(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName.Item("FKEY" & seperator(0)), amsButton)
+                            thisBtn = DirectCast(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName.Item("FKEY" & seperator(0)), draderexButton)
                             If Not thisBtn Is Nothing Then
-                                thisBtn.amsTextBuffer &= seperator(x)
+                                thisBtn.draderexTextBuffer &= seperator(x)
                             Else
                                 Throw New FunctionKeyCouldNotBeFound("FKEY " & seperator(x))
                             End If

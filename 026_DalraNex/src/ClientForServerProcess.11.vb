@@ -28,29 +28,29 @@ Partial Public NotInheritable Class ClientForServerProcess
 
             ' This Throw is caught by the method's own Catch, so a missing form shows the error
             ' dialog instead of leaving the method.
-            If AmsFormPropertyExtention Is Nothing OrElse AmsFormPropertyExtention.Form Is Nothing Then Throw New ScrnHndlrExceptions.FormNotFound("FunctionKeysWrite")
+            If DraderexFormPropertyExtention Is Nothing OrElse DraderexFormPropertyExtention.Form Is Nothing Then Throw New ScrnHndlrExceptions.FormNotFound("FunctionKeysWrite")
 
             Trace.Indent()
 
             Trace.Unindent()
             Dim uts As New Draderex.Utils.cUtils
-            Dim rForm As TelvaRen.TelvaRenMDIChildForm = DirectCast(AmsFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm)
-            Dim pnl As amsPanel = rForm.PanelCtl
+            Dim rForm As TelvaRen.TelvaRenMDIChildForm = DirectCast(DraderexFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm)
+            Dim pnl As draderexPanel = rForm.PanelCtl
             ' Only buttons directly on the panel are considered. Buttons inside nested containers
             ' are not reached.
             For Each x As Control In pnl.Controls
-                Dim amsBtn As amsButton
-                If TypeOf x Is amsButton Then
-                    amsBtn = DirectCast(x, amsButton)
-                    If amsBtn.amsButtonType = amsButton.amsButtonTypeEnum.amsFncKy Then
+                Dim amsBtn As draderexButton
+                If TypeOf x Is draderexButton Then
+                    amsBtn = DirectCast(x, draderexButton)
+                    If amsBtn.draderexButtonType = draderexButton.draderexButtonTypeEnum.FunctionKey Then
                         amsBtn.TabStop = False
                         ' Each function key is looked up by its amsName. The caption changes only
                         ' when the buffer has text, and the key stays enabled unless the state is
                         ' TextDisabled.
-                        If AmsFormPropertyExtention.FieldsAndGridColsByAmsName(amsBtn.amsName).amsTextBuffer IsNot Nothing Then
-                            amsBtn.Text = uts.ProperCase(AmsFormPropertyExtention.FieldsAndGridColsByAmsName(amsBtn.amsName).amsTextBuffer)
+                        If DraderexFormPropertyExtention.FieldsAndGridColsByAmsName(amsBtn.draderexName).draderexTextBuffer IsNot Nothing Then
+                            amsBtn.Text = uts.ProperCase(DraderexFormPropertyExtention.FieldsAndGridColsByAmsName(amsBtn.draderexName).draderexTextBuffer)
                         End If
-                        If AmsFormPropertyExtention.FieldsAndGridColsByAmsName(amsBtn.amsName).amsControlState = iAmsBufferControl.buffCtlState.TextDisabled Then
+                        If DraderexFormPropertyExtention.FieldsAndGridColsByAmsName(amsBtn.draderexName).draderexControlState = iDraderexBufferControl.buffCtlState.N Then
                             amsBtn.Enabled = False
                         Else
                             amsBtn.Enabled = True
@@ -59,8 +59,8 @@ Partial Public NotInheritable Class ClientForServerProcess
                 End If
             Next
         Catch ex As Exception
-            If AmsFormPropertyExtention IsNot Nothing Then
-                GarreFenDlg.ShowError("An error occurred setting up the Function Keys.", ex, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If DraderexFormPropertyExtention IsNot Nothing Then
+                GarreFenDlg.ShowError("An error occurred setting up the Function Keys.", ex, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("An error occurred setting up the Function Keys.", ex)
             End If
@@ -82,17 +82,17 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' is never read. For example, "12{1C}15{1C}" splits into "12", "15" and "", and only
             ' 12 and 15 are flagged.
             For ix = 0 To fieldNumbers.Length - 2
-                Dim tmpCntl As iAmsBufferControl = mAmsFormPropertyExtention.FieldsAndGridColsDictionary(CInt(fieldNumbers(ix)))
+                Dim tmpCntl As iDraderexBufferControl = mAmsFormPropertyExtention.FieldsAndGridColsDictionary(CInt(fieldNumbers(ix)))
                 If Not tmpCntl Is Nothing Then
                     ' Once set, FirstErrorField is never replaced here, so it keeps the first
                     ' flagged control in list order.
                     If mAmsFormPropertyExtention.FirstErrorField Is Nothing Then mAmsFormPropertyExtention.FirstErrorField = tmpCntl
-                    If TypeOf tmpCntl Is AmsGridColumn Then
-                        Dim grdCol As AmsGridColumn = CType(tmpCntl, AmsGridColumn)
-                        Dim grd As AmsGrid = grdCol.Grid
-                        grdCol.amsHasError = True
+                    If TypeOf tmpCntl Is DraderexGridColumn Then
+                        Dim grdCol As DraderexGridColumn = CType(tmpCntl, DraderexGridColumn)
+                        Dim grd As DraderexGrid = grdCol.Grid
+                        grdCol.draderexHasError = True
                     Else
-                        tmpCntl.amsHasError = True
+                        tmpCntl.draderexHasError = True
                     End If
                 Else
                     ' A number missing from the dictionary is reported to the server only when no
@@ -125,17 +125,17 @@ Partial Public NotInheritable Class ClientForServerProcess
             Dim c As Control = mFrm.PanelCtl
             If Not c Is Nothing Then
                 For ix As Integer = 0 To c.Controls.Count - 1
-                    If TypeOf c.Controls.Item(ix) Is SoltaVel.iAmsBufferControl Then
-                        Dim bc As iAmsBufferControl = DirectCast(c.Controls.Item(ix), iAmsBufferControl)
-                        If TypeOf bc Is AmsGrid Then
-                            Dim g As AmsGrid = DirectCast(bc, AmsGrid)
+                    If TypeOf c.Controls.Item(ix) Is SoltaVel.iDraderexBufferControl Then
+                        Dim bc As iDraderexBufferControl = DirectCast(c.Controls.Item(ix), iDraderexBufferControl)
+                        If TypeOf bc Is DraderexGrid Then
+                            Dim g As DraderexGrid = DirectCast(bc, DraderexGrid)
                             For ix2 As Integer = 0 To g.Cols.Count - 1
-                                If TypeOf g.Cols(ix2).UserData Is AmsGridColumn Then
-                                    Dim gc As AmsGridColumn = DirectCast(g.Cols(ix2).UserData, AmsGridColumn)
-                                    If gc.amsNumber = fieldNumber Then Return True
+                                If TypeOf g.Cols(ix2).UserData Is DraderexGridColumn Then
+                                    Dim gc As DraderexGridColumn = DirectCast(g.Cols(ix2).UserData, DraderexGridColumn)
+                                    If gc.draderexNumber = fieldNumber Then Return True
                                 End If
                             Next
-                        ElseIf bc.amsNumber = fieldNumber Then
+                        ElseIf bc.draderexNumber = fieldNumber Then
                             Return True
                         End If
                     End If
@@ -154,14 +154,14 @@ Partial Public NotInheritable Class ClientForServerProcess
 
             ' AmsFormPropertyExtention itself is not tested here. If it is Nothing, the exception
             ' goes to the Catch, which shows the error without a screen name.
-            If AmsFormPropertyExtention.Form IsNot Nothing Then
-                If CType(CType(AmsFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm).PanelCtl.MessageLabel, SoltaVel.amsLabel) IsNot Nothing Then
-                    CType(CType(AmsFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm).PanelCtl.MessageLabel, SoltaVel.amsLabel).amsText = msg
+            If DraderexFormPropertyExtention.Form IsNot Nothing Then
+                If CType(CType(DraderexFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm).PanelCtl.MessageLabel, SoltaVel.draderexMessageLabel) IsNot Nothing Then
+                    CType(CType(DraderexFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm).PanelCtl.MessageLabel, SoltaVel.draderexMessageLabel).draderexText = msg
                 End If
             End If
         Catch ex As Exception
-            If AmsFormPropertyExtention IsNot Nothing Then
-                GarreFenDlg.ShowError("Error screen write message", ex, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If DraderexFormPropertyExtention IsNot Nothing Then
+                GarreFenDlg.ShowError("Error screen write message", ex, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error screen write message", ex)
             End If
@@ -362,25 +362,25 @@ Partial Public NotInheritable Class ClientForServerProcess
             Dim fieldInfo As String() = pEnhanceTbl.Split(Chr(30)) 'fieldnum,enhancement,{1E} (},{th chr} added by screencapturefromserver)
             Dim fieldTypes As String() = pFieldTypeTbl.Split(Chr(30)) 'fields.amsNumber,fieldOptionCodes)
             Dim i, j As Integer
-            Dim vTbx As SoltaVel.amsTextBox
-            Dim cntl As SoltaVel.iAmsBufferControl
+            Dim vTbx As SoltaVel.draderexTextBox
+            Dim cntl As SoltaVel.iDraderexBufferControl
             Dim ctrl As Control
             Dim fld As String()
-            Dim cmb As SoltaVel.amsDropDown
-            Dim grdCol As AmsGridColumn
+            Dim cmb As SoltaVel.draderexDropDown
+            Dim grdCol As DraderexGridColumn
 
             ' On legacy forms the attributes are reset before either table is applied, so the
             ' changes below land on the reset state.
-            If DirectCast(AmsFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm).amsLegacy Then ScrnResetFieldAttributes()
+            If DirectCast(DraderexFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm).draderexLegacy Then ScrnResetFieldAttributes()
 
             For i = 0 To fieldInfo.Length - 1
                 Dim tmpFi As String() = fieldInfo(i).Split(Chr(28))  'fieldNum,EnhancementCode
                 ' Entries with fewer than two parts are skipped, such as the empty text after a
                 ' trailing Chr(30).
                 If tmpFi.Length > 1 Then
-                    cntl = AmsFormPropertyExtention.FieldsAndGridColsDictionary(CInt(tmpFi(0)))
+                    cntl = DraderexFormPropertyExtention.FieldsAndGridColsDictionary(CInt(tmpFi(0)))
                     If cntl IsNot Nothing Then
-                        cntl.amsEnhancement = tmpFi(1)
+                        cntl.draderexEnhancement = tmpFi(1)
                     End If
                 End If
             Next
@@ -390,73 +390,73 @@ Partial Public NotInheritable Class ClientForServerProcess
                 If fld.Length > 1 Then
                     ' The result is not checked for Nothing. TypeOf Nothing is False, so a missing
                     ' field passes every branch unchanged.
-                    cntl = AmsFormPropertyExtention.FieldsAndGridColsDictionary(CInt(fld(0)))
-                    If TypeOf cntl Is SoltaVel.amsTextBox Then
-                        vTbx = DirectCast(cntl, SoltaVel.amsTextBox)
+                    cntl = DraderexFormPropertyExtention.FieldsAndGridColsDictionary(CInt(fld(0)))
+                    If TypeOf cntl Is SoltaVel.draderexTextBox Then
+                        vTbx = DirectCast(cntl, SoltaVel.draderexTextBox)
                         ' "O", "R" and "P" make the field enterable, and "D" makes it
                         ' display-only. Any other code leaves the control as it was.
                         Select Case fld(1)
                             Case "O", "R", "P"
-                                vTbx.amsReadonly = False
+                                vTbx.draderexReadonly = False
                                 vTbx.ReadOnly = False
                                 vTbx.TabStop = True
-                                vTbx.amsFieldType = Main.amsFieldTypes.Alpha
+                                vTbx.draderexFieldType = Main.draderexFieldTypes.ftOptional
                                 'I don't think this is necessary. If entry not permitted, they cannot press ENTER
-                                If cntl.amsFieldPosition > AmsFormPropertyExtention.LastKeyableField Then
-                                    AmsFormPropertyExtention.LastKeyableField = cntl.amsFieldPosition
+                                If cntl.draderexFieldPosition > DraderexFormPropertyExtention.LastKeyableField Then
+                                    DraderexFormPropertyExtention.LastKeyableField = cntl.draderexFieldPosition
                                 End If
                             Case "D"
-                                vTbx.amsReadonly = True
+                                vTbx.draderexReadonly = True
                                 vTbx.ReadOnly = True
                                 vTbx.TabStop = False
-                                vTbx.amsFieldType = Main.amsFieldTypes.Display
+                                vTbx.draderexFieldType = Main.draderexFieldTypes.ftDisplay
                         End Select
-                    ElseIf TypeOf cntl Is SoltaVel.amsCheckbox Or TypeOf cntl Is SoltaVel.AMSChoice Or TypeOf cntl Is SoltaVel.amsTabEx Then
+                    ElseIf TypeOf cntl Is SoltaVel.amsCheckbox Or TypeOf cntl Is SoltaVel.DRADEREXChoice Or TypeOf cntl Is SoltaVel.draderexTabEx Then
                         ctrl = DirectCast(cntl, Control)
                         Select Case fld(1)
                             Case "O", "R", "P"
-                                cntl.amsReadonly = False
+                                ReadonlyOf(cntl) = False
                                 ctrl.TabStop = True
-                                cntl.amsFieldType = Main.amsFieldTypes.Alpha
+                                cntl.draderexFieldType = Main.draderexFieldTypes.ftOptional
                                 'I don't think this is necessary. If entry not permitted, they cannot press ENTER
-                                If cntl.amsFieldPosition > AmsFormPropertyExtention.LastKeyableField Then
-                                    AmsFormPropertyExtention.LastKeyableField = cntl.amsFieldPosition
+                                If cntl.draderexFieldPosition > DraderexFormPropertyExtention.LastKeyableField Then
+                                    DraderexFormPropertyExtention.LastKeyableField = cntl.draderexFieldPosition
                                 End If
                             Case "D"
-                                cntl.amsReadonly = True
+                                ReadonlyOf(cntl) = True
                                 ctrl.TabStop = False
-                                cntl.amsFieldType = Main.amsFieldTypes.Display
+                                cntl.draderexFieldType = Main.draderexFieldTypes.ftDisplay
                         End Select
-                    ElseIf TypeOf cntl Is SoltaVel.amsDropDown Then
-                        cmb = DirectCast(cntl, SoltaVel.amsDropDown)
+                    ElseIf TypeOf cntl Is SoltaVel.draderexDropDown Then
+                        cmb = DirectCast(cntl, SoltaVel.draderexDropDown)
                         Select Case fld(1)
                             Case "O", "R", "P"
-                                cmb.amsReadonly = False
+                                cmb.draderexReadonly = False
                                 cmb.TabStop = True
-                                cmb.amsFieldType = Main.amsFieldTypes.Alpha
+                                cmb.draderexFieldType = Main.draderexFieldTypes.ftOptional
 
                                 'I don't think this is necessary. If entry not permitted, they cannot press ENTER
-                                If cntl.amsFieldPosition > AmsFormPropertyExtention.LastKeyableField Then
-                                    AmsFormPropertyExtention.LastKeyableField = cntl.amsFieldPosition
+                                If cntl.draderexFieldPosition > DraderexFormPropertyExtention.LastKeyableField Then
+                                    DraderexFormPropertyExtention.LastKeyableField = cntl.draderexFieldPosition
                                 End If
                             Case "D"
-                                cntl.amsReadonly = True
+                                ReadonlyOf(cntl) = True
                                 cmb.TabStop = False
-                                cntl.amsFieldType = Main.amsFieldTypes.Display
+                                cntl.draderexFieldType = Main.draderexFieldTypes.ftDisplay
                         End Select
 
                     Else
 
                         ' Grid columns get no TabStop change and do not move LastKeyableField.
-                        If TypeOf cntl Is AmsGridColumn Then
-                            grdCol = DirectCast(cntl, AmsGridColumn)
+                        If TypeOf cntl Is DraderexGridColumn Then
+                            grdCol = DirectCast(cntl, DraderexGridColumn)
                             Select Case fld(1)
                                 Case "O", "R", "P"
-                                    grdCol.amsReadonly = False
-                                    grdCol.amsFieldType = Main.amsFieldTypes.Alpha
+                                    grdCol.draderexReadonly = False
+                                    grdCol.draderexFieldType = Main.draderexFieldTypes.ftOptional
                                 Case "D"
-                                    grdCol.amsReadonly = True
-                                    grdCol.amsFieldType = Main.amsFieldTypes.Display
+                                    grdCol.draderexReadonly = True
+                                    grdCol.draderexFieldType = Main.draderexFieldTypes.ftDisplay
                             End Select
                         End If
                     End If
@@ -467,8 +467,8 @@ Partial Public NotInheritable Class ClientForServerProcess
 
 
         Catch ex As Exception
-            If AmsFormPropertyExtention IsNot Nothing Then
-                GarreFenDlg.ShowError("Error setting Field Attributes.", ex, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If DraderexFormPropertyExtention IsNot Nothing Then
+                GarreFenDlg.ShowError("Error setting Field Attributes.", ex, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error setting Field Attributes.", ex)
             End If

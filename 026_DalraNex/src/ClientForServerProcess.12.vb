@@ -36,34 +36,34 @@ Partial NotInheritable Class ClientForServerProcess
 
         Try
             If TraceEnabled Then LogMessage("In ClientForServerProcess:ScrnResetFieldAttributes")
-            Dim panel As amsPanel = DirectCast(AmsFormPropertyExtention.Form, TelvaRenMDIChildForm).PanelCtl
+            Dim panel As draderexPanel = DirectCast(DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).PanelCtl
 
             ' -1 means no keyable field. Both values stay -1 when nothing qualifies, and the
             ' screen read relies on this when it sets FormHasKeyableFields.
-            AmsFormPropertyExtention.FirstKeyableField = -1
-            AmsFormPropertyExtention.LastKeyableField = -1
+            DraderexFormPropertyExtention.FirstKeyableField = -1
+            DraderexFormPropertyExtention.LastKeyableField = -1
 
             ' The loop runs in position order, so the first qualifying control sets
             ' FirstKeyableField and the last one leaves LastKeyableField.
-            For i = 0 To AmsFormPropertyExtention.FieldAndGridsByPosition.Count() - 1
+            For i = 0 To DraderexFormPropertyExtention.FieldAndGridsByPosition.Count() - 1
 
-                If Not TypeOf AmsFormPropertyExtention.FieldAndGridsByPosition(i) Is amsGrid Then
-                    Dim aField As iAmsBufferControl = AmsFormPropertyExtention.FieldAndGridsByPosition.Item(i)
+                If Not TypeOf DraderexFormPropertyExtention.FieldAndGridsByPosition(i) Is draderexGrid Then
+                    Dim aField As iDraderexBufferControl = DraderexFormPropertyExtention.FieldAndGridsByPosition.Item(i)
                     With aField
-                        .amsEnhancement = .amsOriginalEnhancement
-                        .amsReadonly = .amsOriginalReadOnlyState
+                        .draderexEnhancement = .draderexOriginalEnhancement
+                        ReadonlyOf(aField) = .draderexOriginalReadOnlyState
                         ' Tab stops follow the restored read-only state, so read-only fields are
                         ' skipped when tabbing.
-                        DirectCast(aField, Control).TabStop = Not .amsReadonly
+                        DirectCast(aField, Control).TabStop = Not ReadonlyOf(aField)
 
                         ' Change the look if it has an underline
-                        If TypeOf aField Is amsTextBox Then
+                        If TypeOf aField Is draderexTextBox Then
                             ' Reset the font
                             With DirectCast(aField, Control)
                                 ' Only underlined text boxes get their font replaced. The regular
                                 ' font is chosen by the form's legacy flag.
                                 If .Font.Underline Then
-                                    If DirectCast(AmsFormPropertyExtention.Form, TelvaRenMDIChildForm).amsLegacy Then
+                                    If DirectCast(DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).draderexLegacy Then
                                         .Font = panel.FontInfo.RegFontL
                                     Else
                                         .Font = panel.FontInfo.RegFontNL
@@ -75,46 +75,46 @@ Partial NotInheritable Class ClientForServerProcess
 
                     ' Calculate first and last keyable fields.
                     If ShouldFieldBeEnabled_PerKeyableScreens(aField) Then
-                        If AmsFormPropertyExtention.FirstKeyableField = -1 Then
-                            AmsFormPropertyExtention.FirstKeyableField = aField.amsFieldPosition
-                            AmsFormPropertyExtention.LastKeyableField = aField.amsFieldPosition
+                        If DraderexFormPropertyExtention.FirstKeyableField = -1 Then
+                            DraderexFormPropertyExtention.FirstKeyableField = aField.draderexFieldPosition
+                            DraderexFormPropertyExtention.LastKeyableField = aField.draderexFieldPosition
                         Else
-                            AmsFormPropertyExtention.LastKeyableField = aField.amsFieldPosition
+                            DraderexFormPropertyExtention.LastKeyableField = aField.draderexFieldPosition
                         End If
                     End If
 
-                ElseIf TypeOf AmsFormPropertyExtention.FieldAndGridsByPosition(i) Is amsGrid Then
-                    Dim aGrid As amsGrid = AmsFormPropertyExtention.FieldAndGridsByPosition.Item(i)
+                ElseIf TypeOf DraderexFormPropertyExtention.FieldAndGridsByPosition(i) Is draderexGrid Then
+                    Dim aGrid As draderexGrid = DraderexFormPropertyExtention.FieldAndGridsByPosition.Item(i)
                     For Each agridColumn As C1.Win.C1FlexGrid.Column In aGrid.Cols
                         ' Columns without UserData have no AmsGridColumn attached and keep their
                         ' current attributes.
                         If agridColumn.UserData IsNot Nothing Then
-                            Dim c = DirectCast(agridColumn.UserData, SoltaVel.AmsGridColumn)
-                            c.amsEnhancement = c.amsOriginalEnhancement
-                            c.amsReadonly = c.amsOriginalReadOnlyState
+                            Dim c = DirectCast(agridColumn.UserData, SoltaVel.DraderexGridColumn)
+                            c.draderexEnhancement = c.draderexOriginalEnhancement
+                            c.draderexReadonly = c.draderexOriginalReadOnlyState
                         End If
 
                     Next
                     ' Calculate first and last keyable fields.
-                    If AmsFormPropertyExtention.FirstKeyableField = -1 Then
-                        AmsFormPropertyExtention.FirstKeyableField = aGrid.amsFieldPosition
-                        AmsFormPropertyExtention.LastKeyableField = aGrid.amsFieldPosition
+                    If DraderexFormPropertyExtention.FirstKeyableField = -1 Then
+                        DraderexFormPropertyExtention.FirstKeyableField = aGrid.draderexFieldPosition
+                        DraderexFormPropertyExtention.LastKeyableField = aGrid.draderexFieldPosition
                     Else
-                        AmsFormPropertyExtention.LastKeyableField = aGrid.amsFieldPosition
+                        DraderexFormPropertyExtention.LastKeyableField = aGrid.draderexFieldPosition
                     End If
 
 
                 Else
 
-                    Dim aField As iAmsBufferControl = AmsFormPropertyExtention.FieldAndGridsByPosition.Item(i)
+                    Dim aField As iDraderexBufferControl = DraderexFormPropertyExtention.FieldAndGridsByPosition.Item(i)
 
                     ' Calculate first and last keyable fields.
                     If ShouldFieldBeEnabled_PerKeyableScreens(aField) Then
-                        If AmsFormPropertyExtention.FirstKeyableField = -1 Then
-                            AmsFormPropertyExtention.FirstKeyableField = aField.amsFieldPosition
-                            AmsFormPropertyExtention.LastKeyableField = aField.amsFieldPosition
+                        If DraderexFormPropertyExtention.FirstKeyableField = -1 Then
+                            DraderexFormPropertyExtention.FirstKeyableField = aField.draderexFieldPosition
+                            DraderexFormPropertyExtention.LastKeyableField = aField.draderexFieldPosition
                         Else
-                            AmsFormPropertyExtention.LastKeyableField = aField.amsFieldPosition
+                            DraderexFormPropertyExtention.LastKeyableField = aField.draderexFieldPosition
                         End If
                     End If
 
@@ -122,8 +122,8 @@ Partial NotInheritable Class ClientForServerProcess
             Next
 
         Catch eX As Exception
-            If AmsFormPropertyExtention IsNot Nothing Then
-                ShowError("Error resetting field attributes", eX, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If DraderexFormPropertyExtention IsNot Nothing Then
+                ShowError("Error resetting field attributes", eX, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 ShowError("Error resetting field attributes", eX)
             End If
@@ -218,23 +218,23 @@ Partial NotInheritable Class ClientForServerProcess
                 For index = 0 To servers.Length - 1
                     ' Get the count of grids that exist in between fields in this session range.
                     ' This is used to skip over the grids
-                    Dim aField As iAmsBufferControl = AmsFormPropertyExtention.FieldAndGridsByPosition(index + skipFebsCnt)
+                    Dim aField As iDraderexBufferControl = DraderexFormPropertyExtention.FieldAndGridsByPosition(index + skipFebsCnt)
                     ' If there is a field check the fields
                     If Not aField Is Nothing Then
                         ' Check to see if there is a grid in the area.
-                        If TypeOf aField Is amsGrid Then
+                        If TypeOf aField Is draderexGrid Then
                             ' Increment the skipFebsCnt so the grid can be skipped next time through the FEBs loop
-                            While TypeOf aField Is amsGrid
+                            While TypeOf aField Is draderexGrid
                                 skipFebsCnt += 1
-                                aField = AmsFormPropertyExtention.FieldAndGridsByPosition(index + skipFebsCnt)
+                                aField = DraderexFormPropertyExtention.FieldAndGridsByPosition(index + skipFebsCnt)
                             End While
                         End If
 
-                        If Not (TypeOf aField Is amsGrid) Then
+                        If Not (TypeOf aField Is draderexGrid) Then
 
-                            If TypeOf aField Is amsLookupTextBox Then
+                            If TypeOf aField Is draderexLookupTextBox Then
                                 ' Set the property to map the servers text value from the data sent from server to control.
-                                DirectCast(aField, amsLookupTextBox).MapTextBuffer = True
+                                DirectCast(aField, draderexLookupTextBox).MapTextBuffer = True
                             End If
 
                             ' A single space is treated as blank. Only non-multiline, read-only
@@ -246,22 +246,22 @@ Partial NotInheritable Class ClientForServerProcess
                                 ' this as SPACES to prevent the field from displaying 0, and ending up at the server as 0
 
                                 ' Get the maximum length of the field
-                                Dim maxlength As Integer = aField.amsMaxLength
+                                Dim maxlength As Integer = aField.draderexMaxLength
 
                                 ' Clear out the field
-                                aField.amsTextBuffer = ""
+                                aField.draderexTextBuffer = ""
 
                                 ' Were we sent back a single 20?
-                                If TypeOf aField Is amsTextBox Then
-                                    If Not DirectCast(aField, amsTextBox).Multiline And _
-                                        aField.amsReadonly Then
-                                        If DirectCast(aField, amsTextBox).PasswordChar = ControlChars.NullChar Then
-                                            aField.amsTextBuffer = aField.amsTextBuffer.PadRight(maxlength, " "c)
+                                If TypeOf aField Is draderexTextBox Then
+                                    If Not DirectCast(aField, draderexTextBox).Multiline And _
+                                        ReadonlyOf(aField) Then
+                                        If DirectCast(aField, draderexTextBox).PasswordChar = ControlChars.NullChar Then
+                                            aField.draderexTextBuffer = aField.draderexTextBuffer.PadRight(maxlength, " "c)
                                         End If
                                     End If
 
                                 Else
-                                    aField.amsTextBuffer = aField.amsTextBuffer.PadRight(maxlength, " "c)
+                                    aField.draderexTextBuffer = aField.draderexTextBuffer.PadRight(maxlength, " "c)
                                 End If
 
                             ElseIf servers(index).Length <> 0 Then
@@ -273,22 +273,22 @@ Partial NotInheritable Class ClientForServerProcess
                                 End If
 
                                 ' Valid length is not zero, so we replace the field in the clipboard.
-                                aField.amsTextBuffer = servers(index)
+                                aField.draderexTextBuffer = servers(index)
                                 DirectCast(aField, Control).Enabled = True  'used to enable all controls to get data passed from server.
                             End If
                         End If
                         ' Every mapped field is reset, including those sent an empty segment, so
                         ' values written by the server do not count as user changes.
-                        aField.amsFieldChanged = False
+                        aField.draderexFieldChanged = False
                     End If
                 Next
             End If
 
             ' This runs after every write, even one with no data, so images and PDFs reload when
             ' their timestamp changed and grids return to their row.
-            For index = 0 To AmsFormPropertyExtention.FieldAndGridsByPosition.Count() - 1
+            For index = 0 To DraderexFormPropertyExtention.FieldAndGridsByPosition.Count() - 1
 
-                Dim aField As iAmsBufferControl = AmsFormPropertyExtention.FieldAndGridsByPosition(index)
+                Dim aField As iDraderexBufferControl = DraderexFormPropertyExtention.FieldAndGridsByPosition(index)
                 If aField IsNot Nothing AndAlso (TypeOf aField Is AMSImage) Then
                     Dim currentAMSImage As AMSImage = CType(aField, AMSImage)
                     currentAMSImage.ReLoadImageIfTimestampChanged()
@@ -298,16 +298,16 @@ Partial NotInheritable Class ClientForServerProcess
                 ElseIf TypeOf aField Is PelveLix Then
                     Dim currentPdfViewer As PelveLix = CType(aField, PelveLix)
                     currentPdfViewer.ReLoadPDfIfTimestampChanged()
-                ElseIf TypeOf aField Is SoltaVel.amsGrid Then
-                    DirectCast(aField, amsGrid).GotoGridRow()
+                ElseIf TypeOf aField Is SoltaVel.draderexGrid Then
+                    DirectCast(aField, draderexGrid).GotoGridRow()
                 End If
 
             Next
 
         Catch eX As Exception
 
-            If MenuOption IsNot Nothing AndAlso AmsFormPropertyExtention IsNot Nothing Then
-                ShowError("Error screen write", eX, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If MenuOption IsNot Nothing AndAlso DraderexFormPropertyExtention IsNot Nothing Then
+                ShowError("Error screen write", eX, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 ShowError("An error occurred in ClientForServerProcess:ScreenWrite.", eX)
             End If
@@ -342,7 +342,7 @@ Partial NotInheritable Class ClientForServerProcess
             ' Exit Sub inside the Try still runs the Finally block, so the cursor and round trip
             ' state are reset even when the form is closing.
             If Closing Then Exit Sub
-            If AmsFormPropertyExtention Is Nothing OrElse AmsFormPropertyExtention.Form Is Nothing Then
+            If DraderexFormPropertyExtention Is Nothing OrElse DraderexFormPropertyExtention.Form Is Nothing Then
                 LogMessage("ScreenRead - Form not found")
                 Throw New ScrnHndlrExceptions.FormNotFound
             End If
@@ -401,20 +401,20 @@ Partial NotInheritable Class ClientForServerProcess
             End If
 
             ' First the grids and other fields must be processed.
-            For index = 0 To AmsFormPropertyExtention.FieldAndGridsByPosition.Count() - 1
+            For index = 0 To DraderexFormPropertyExtention.FieldAndGridsByPosition.Count() - 1
 
                 ' Grids not listed are hidden, disabled and read-only. Listed grids are shown, but
                 ' they are keyable only when amsKeyableScreens is empty or contains the screen
                 ' name, which is a case-insensitive substring test.
-                If TypeOf AmsFormPropertyExtention.FieldAndGridsByPosition(index) Is amsGrid Then
+                If TypeOf DraderexFormPropertyExtention.FieldAndGridsByPosition(index) Is draderexGrid Then
 
 
-                    Dim aGrid As amsGrid = DirectCast(AmsFormPropertyExtention.FieldAndGridsByPosition(index), amsGrid)
+                    Dim aGrid As draderexGrid = DirectCast(DraderexFormPropertyExtention.FieldAndGridsByPosition(index), draderexGrid)
                     Dim gridToShow As Boolean = False
                     ' Look for a grid id in the table of grids that should display.
                     If gridSessionsToEnable IsNot Nothing Then
                         For i = 0 To gridSessionsToEnable.Length - 1
-                            If aGrid.amsGridNumber = gridSessionsToEnable(i) Then
+                            If aGrid.draderexGridNumber = gridSessionsToEnable(i) Then
                                 gridToShow = True
                                 Exit For
                             End If
@@ -427,17 +427,17 @@ Partial NotInheritable Class ClientForServerProcess
                         aGrid.Visible = True
 
 
-                        If aGrid.amsKeyableScreens Is Nothing OrElse _
-                            aGrid.amsKeyableScreens.Trim.Length <= 0 OrElse _
-                            aGrid.amsKeyableScreens.ToUpper.Contains(AmsFormPropertyExtention.ScreenName.ToUpper) Then
+                        If aGrid.draderexKeyableScreens Is Nothing OrElse _
+                            aGrid.draderexKeyableScreens.Trim.Length <= 0 OrElse _
+                            aGrid.draderexKeyableScreens.ToUpper.Contains(DraderexFormPropertyExtention.ScreenName.ToUpper) Then
 
                             aGrid.Enabled = True
-                            If aGrid.mGridRowSelectionOption <> amsGrid.GridRowSelectionOptions.Hidden Then 'if hidden, cannot tab into scroll bar
+                            If aGrid.mGridRowSelectionOption <> draderexGrid.GridRowSelectionOptions.NoRowSelect Then 'if hidden, cannot tab into scroll bar
                                 aGrid.TabStop = True
-                                aGrid.amsReadonly = False
+                                aGrid.draderexReadonly = False
                             Else
                                 aGrid.TabStop = False
-                                aGrid.amsReadonly = True ' stop editing
+                                aGrid.draderexReadonly = True ' stop editing
                             End If
 
                             aGrid.mServerHasEnabledGrid = True
@@ -451,7 +451,7 @@ Partial NotInheritable Class ClientForServerProcess
                             aGrid.mServerHasEnabledGrid = False
                             ' Read-only is derived from mServerHasEnabledGrid, so the two flags
                             ' cannot disagree.
-                            aGrid.amsReadonly = Not aGrid.mServerHasEnabledGrid
+                            aGrid.draderexReadonly = Not aGrid.mServerHasEnabledGrid
                         End If
                         aGrid.BringToFront()
                         aGrid.GotoGridRow()
@@ -460,16 +460,16 @@ Partial NotInheritable Class ClientForServerProcess
                         aGrid.Enabled = False
                         aGrid.mServerHasEnabledGrid = False
                         aGrid.Visible = False
-                        aGrid.amsReadonly = Not aGrid.mServerHasEnabledGrid
+                        aGrid.draderexReadonly = Not aGrid.mServerHasEnabledGrid
                     End If
-                ElseIf TypeOf AmsFormPropertyExtention.FieldAndGridsByPosition(index) Is amsDropDown Then
+                ElseIf TypeOf DraderexFormPropertyExtention.FieldAndGridsByPosition(index) Is draderexDropDown Then
                     ' Clear the selected text to stop perf issue in WM_GETTEXT.
-                    DirectCast(AmsFormPropertyExtention.FieldAndGridsByPosition(index), amsDropDown).SelectionLength = 0
+                    DirectCast(DraderexFormPropertyExtention.FieldAndGridsByPosition(index), draderexDropDown).SelectionLength = 0
                 End If
             Next
 
             ' Set focus on the requested field
-            If AmsFormPropertyExtention.FirstErrorField Is Nothing Then
+            If DraderexFormPropertyExtention.FirstErrorField Is Nothing Then
                 ' When an error field exists, the requested field is not focused and focusOnField
                 ' stays False. Focus goes to the error field further down instead.
                 focusOnField = PutFocusOnControl(gotoFieldNumber)
@@ -493,9 +493,9 @@ Partial NotInheritable Class ClientForServerProcess
             If autoEnterFieldNumber.Length > 0 Then
                 ' autoEnterFieldNumber must be numeric, otherwise CInt throws and the error is
                 ' reported by the Catch below.
-                aControl = AmsFormPropertyExtention.FieldsAndGridsByAmsFieldNumber.Item(CInt(autoEnterFieldNumber))
-                If TypeOf aControl Is iAmsBufferControl Then
-                    DirectCast(aControl, iAmsBufferControl).amsAutoEnterField = True
+                aControl = DraderexFormPropertyExtention.FieldsAndGridsByAmsFieldNumber.Item(CInt(autoEnterFieldNumber))
+                If TypeOf aControl Is iDraderexBufferControl Then
+                    DirectCast(aControl, iDraderexBufferControl).draderexAutoEnterField = True
                 End If
             End If
 
@@ -503,12 +503,12 @@ Partial NotInheritable Class ClientForServerProcess
             UpdateFirstLastKeyableFields()
 
             ' If there is an error field, set the focus there.
-            If Not AmsFormPropertyExtention.FirstErrorField Is Nothing Then
+            If Not DraderexFormPropertyExtention.FirstErrorField Is Nothing Then
                 SetErrorFieldFocus()
             End If
 
             ' This unselects text in a dropdown control.
-            AmsFormPropertyExtention.Form.UnSelectDropDownText()
+            DraderexFormPropertyExtention.Form.UnSelectDropDownText()
 
             Dim apaths As New AMSApplicationDirectory
 
@@ -523,7 +523,7 @@ Partial NotInheritable Class ClientForServerProcess
             ' Sometimes following an amsReturnError, the last field (most likely the session)
             ' does not appear with focus on it. This is because the waiting on message window may have
             ' been in the foreground, and that event hasn't completed when the server replies.
-            If TypeOf ActiveForm.ActiveControl Is amsGrid AndAlso DirectCast(ActiveForm, TelvaRenMDIChildForm).Active Then
+            If TypeOf ActiveForm.ActiveControl Is draderexGrid AndAlso DirectCast(ActiveForm, TelvaRenMDIChildForm).Active Then
                 ActiveForm.ActiveControl.Focus()
             End If
 
@@ -538,36 +538,36 @@ Partial NotInheritable Class ClientForServerProcess
                 TypeAhead.StopQueue(True, ActiveForm.Handle, ActiveForm.ActiveControl)
                 ' This is True only when both ends of the keyable range were found, since -1 means
                 ' no keyable field.
-                TypeAhead.FormHasKeyableFields = (AmsFormPropertyExtention.FirstKeyableField > -1 And AmsFormPropertyExtention.LastKeyableField > -1)
+                TypeAhead.FormHasKeyableFields = (DraderexFormPropertyExtention.FirstKeyableField > -1 And DraderexFormPropertyExtention.LastKeyableField > -1)
             End If
 
             ' Look to see if we need initiate a server sort. If we do, then ALL sorting must be done by server.
             ' It may be that other, hidden, grids may need to be sorted locally, or they become messed up.
             ' So we force the server to sort when we click on a column heading.
-            Dim gridOneClick As amsGrid = Nothing
-            For index = 0 To AmsFormPropertyExtention.FieldAndGridsByPosition.Count() - 1
-                If TypeOf AmsFormPropertyExtention.FieldAndGridsByPosition(index) Is amsGrid Then
-                    Dim aGrid As amsGrid = DirectCast(AmsFormPropertyExtention.FieldAndGridsByPosition(index), amsGrid)
+            Dim gridOneClick As draderexGrid = Nothing
+            For index = 0 To DraderexFormPropertyExtention.FieldAndGridsByPosition.Count() - 1
+                If TypeOf DraderexFormPropertyExtention.FieldAndGridsByPosition(index) Is draderexGrid Then
+                    Dim aGrid As draderexGrid = DirectCast(DraderexFormPropertyExtention.FieldAndGridsByPosition(index), draderexGrid)
                     If aGrid.SortingGrid Then
                         ' Get current row and col so we can pass it to BuildAndSend. This makes the grid go to the "active" field.
-                        aGrid.Col = aGrid.GetColumnNumberByColServerSequence(aGrid.amsPrimarySortCol)
+                        aGrid.Col = aGrid.GetColumnNumberByColServerSequence(aGrid.draderexPrimarySortCol)
                         ' Rows.Count > Rows.Fixed requires at least one data row. If several grids
                         ' qualify, only the last one in position order is kept.
-                        If aGrid.amsOneClick AndAlso
+                        If aGrid.draderexOneClick AndAlso
                         aGrid.Rows.Count > aGrid.Rows.Fixed AndAlso aGrid.Row <> -1 Then
                             gridOneClick = aGrid    ' Save this grid. We will resend the sort after a one click read.
                         End If
                     End If
                     aGrid.mDoingRoundTrip = False
                     aGrid.SortingGrid = False 'reset global flag
-                    aGrid.UserAction = SoltaVel.iAmsBufferControl.UserAction.None
+                    aGrid.UserAction = SoltaVel.iDraderexBufferControl.UserAction.None
                     ' The focus row follows the current row only when no row is waiting for the
                     ' server's approval and a focus row was already set.
                     If aGrid.mRowNeedingServersApproval = -1 AndAlso aGrid.mRowNumberOfUserFocus <> -1 Then
                         aGrid.mRowNumberOfUserFocus = aGrid.Row
                     End If
 
-                    aGrid.AmsEditMode = amsGrid.amsGridEditMode.EndEdit
+                    aGrid.DraderexEditMode = draderexGrid.draderexGridEditMode.N
 
                 End If
             Next index
@@ -580,7 +580,7 @@ Partial NotInheritable Class ClientForServerProcess
             ' Test to see if there is a one click grid
             If Not gridOneClick Is Nothing Then
                 ' If there is a one click grid send a sort
-                Dim commandParams() As Object = {gridOneClick, iAmsBufferControl.UserAction.DoSort}
+                Dim commandParams() As Object = {gridOneClick, iDraderexBufferControl.UserAction.SnglClick}
                 ' BeginInvoke only posts the sort request to the message queue, so it runs after
                 ' this method and its Finally block have finished. By then mDoingRoundTrip and
                 ' mControlThatCausedSendToServer are already cleared for the new send.
@@ -588,8 +588,8 @@ Partial NotInheritable Class ClientForServerProcess
             End If
 
         Catch eX As Exception
-            If AmsFormPropertyExtention IsNot Nothing Then
-                ShowError("Error screen read. ", eX, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If DraderexFormPropertyExtention IsNot Nothing Then
+                ShowError("Error screen read. ", eX, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 ShowError("Error screen read - Port: " & CStr(PortNumber), eX)
             End If

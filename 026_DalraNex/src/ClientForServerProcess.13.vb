@@ -18,14 +18,14 @@ Partial Public NotInheritable Class ClientForServerProcess
     Friend Function PutFocusOnControl(ByVal gotoFieldNumber As String) As Boolean
         Dim retVal As Boolean
         Dim bRetVal As Boolean
-        Dim amsBufferControl As SoltaVel.iAmsBufferControl
+        Dim amsBufferControl As SoltaVel.iDraderexBufferControl
         If gotoFieldNumber.Length > 0 Then
             Try
                 ' Text that is not a number throws here; the catch logs it to the server and the
                 ' current-control fallback runs.
                 If CDbl(gotoFieldNumber) < 101 Then
-                    If AmsFormPropertyExtention.FieldsAndGridsByAmsFieldNumber(Convert.ToInt32(gotoFieldNumber)) IsNot Nothing Then
-                        ActiveForm.ActiveControl = AmsFormPropertyExtention.FieldsAndGridsByAmsFieldNumber(Convert.ToInt32(gotoFieldNumber))
+                    If DraderexFormPropertyExtention.FieldsAndGridsByAmsFieldNumber(Convert.ToInt32(gotoFieldNumber)) IsNot Nothing Then
+                        ActiveForm.ActiveControl = DraderexFormPropertyExtention.FieldsAndGridsByAmsFieldNumber(Convert.ToInt32(gotoFieldNumber))
                     Else
                         ActiveForm.ActiveControl = GetFirstKeyableField()
                     End If
@@ -55,29 +55,29 @@ Partial Public NotInheritable Class ClientForServerProcess
                 End If
 
                 ' Find which grid it is on
-                ActiveForm.ActiveControl = AmsFormPropertyExtention.Grids(gridNumber)
+                ActiveForm.ActiveControl = DraderexFormPropertyExtention.Grids(gridNumber)
                 ' If no grid has that number, the current-control fallback below runs.
                 If ActiveForm.ActiveControl IsNot Nothing Then
-                    Dim thisGrid As amsGrid = CType(ActiveForm.ActiveControl, amsGrid)
-                    Dim thisColumn As C1.Win.C1FlexGrid.Column = thisGrid.GetFieldByAmsNumber(Convert.ToInt32(gotoFieldNumber))
+                    Dim thisGrid As draderexGrid = CType(ActiveForm.ActiveControl, draderexGrid)
+                    Dim thisColumn As C1.Win.C1FlexGrid.Column = thisGrid.GetFieldByDraderexNumber(Convert.ToInt32(gotoFieldNumber))
                     If thisColumn IsNot Nothing Then
                         thisGrid.Col = thisColumn.Index
                     End If
                     Return bRetVal
                 End If
             Catch ex As Exception
-                GarreFenDlg.ErrorToServerOnly("In ClientForServerProcess:PutFocusOnControl; Goto Field #" + gotoFieldNumber + " on Screen " + AmsFormPropertyExtention.ScreenName + " was not found!" + vbCrLf + ex.Message + vbCrLf + ex.StackTrace)
+                GarreFenDlg.ErrorToServerOnly("In ClientForServerProcess:PutFocusOnControl; Goto Field #" + gotoFieldNumber + " on Screen " + DraderexFormPropertyExtention.ScreenName + " was not found!" + vbCrLf + ex.Message + vbCrLf + ex.StackTrace)
             End Try
         End If
         'Exercise caution in this if clause !!!
         Try
-            Dim thisControl As System.Windows.Forms.Control = AmsFormPropertyExtention.Form.CrntActiveControl
+            Dim thisControl As System.Windows.Forms.Control = DraderexFormPropertyExtention.Form.CrntActiveControl
             If thisControl IsNot Nothing Then
                 ' A grid cell editor hands focus to its owning grid. If the grid is hidden, the
                 ' checks below run on the editor itself.
-                If TypeOf thisControl Is AmsGridColumn.iGridCellEditor Then
-                    Dim cellEditor As AmsGridColumn.iGridCellEditor = CType(thisControl, AmsGridColumn.iGridCellEditor)
-                    Dim gridControl As amsGrid = cellEditor.Grid
+                If TypeOf thisControl Is DraderexGridColumn.iGridCellEditor Then
+                    Dim cellEditor As DraderexGridColumn.iGridCellEditor = CType(thisControl, DraderexGridColumn.iGridCellEditor)
+                    Dim gridControl As draderexGrid = cellEditor.Grid
                     If gridControl.Visible Then
                         gridControl.Focus()
                         Return bRetVal
@@ -85,61 +85,61 @@ Partial Public NotInheritable Class ClientForServerProcess
                 End If
                 ' A control that does not implement iAmsBufferControl makes this cast throw. The
                 ' catch logs it and the first-keyable-field fallback runs.
-                If Not CType(thisControl, iAmsBufferControl).amsReadonly AndAlso thisControl.Visible Then
-                    If TypeOf thisControl Is amsTextBox Then
+                If Not ReadonlyOf(CType(thisControl, iDraderexBufferControl)) AndAlso thisControl.Visible Then
+                    If TypeOf thisControl Is draderexTextBox Then
                         ActiveForm.ActiveControl = thisControl
                         ActiveForm.ActiveControl.Focus()
-                        Dim tbxControl As amsTextBox = CType(thisControl, amsTextBox)
+                        Dim tbxControl As draderexTextBox = CType(thisControl, draderexTextBox)
                         ' Only auto-enter fields with a max length get their selection back, and
                         ' only this makes the method return True.
-                        If tbxControl.amsAutoEnterField AndAlso tbxControl.amsMaxLength > 0 Then
+                        If tbxControl.draderexAutoEnterField AndAlso tbxControl.draderexMaxLength > 0 Then
                             tbxControl.RestoreSelectionStartAndLength()
                             bRetVal = True
                         End If
                         retVal = True : Exit Try
-                    ElseIf TypeOf thisControl Is amsGrid Then
-                        Dim gridControl As amsGrid = CType(thisControl, amsGrid)
+                    ElseIf TypeOf thisControl Is draderexGrid Then
+                        Dim gridControl As draderexGrid = CType(thisControl, draderexGrid)
                         ActiveForm.ActiveControl = gridControl
-                        AmsFormPropertyExtention.Form.CrntActiveControl = gridControl
+                        DraderexFormPropertyExtention.Form.CrntActiveControl = gridControl
                         With gridControl
                             ' A grid with only fixed rows or columns has no cell to key into. An
                             ' editable first keyable field is used instead; otherwise the grid
                             ' stays active.
                             If .Rows.Count <= .Rows.Fixed OrElse .Cols.Count <= .Cols.Fixed Then
                                 amsBufferControl = GetFirstKeyableField()
-                                If amsBufferControl IsNot Nothing AndAlso Not amsBufferControl.amsReadonly Then
+                                If amsBufferControl IsNot Nothing AndAlso Not ReadonlyOf(amsBufferControl) Then
                                     ActiveForm.ActiveControl = CType(amsBufferControl, Control)
                                     retVal = True : Exit Try
                                 End If
                             End If
                         End With
                         retVal = True : Exit Try
-                    ElseIf TypeOf thisControl Is amsDropDown OrElse TypeOf thisControl Is amsCheckbox Then
+                    ElseIf TypeOf thisControl Is draderexDropDown OrElse TypeOf thisControl Is amsCheckbox Then
                         ActiveForm.ActiveControl = thisControl
                         ActiveForm.ActiveControl.Focus()
                         retVal = True : Exit Try
-                    ElseIf TypeOf thisControl Is AMSChoice Then
-                        Dim thisChioceControl As AMSChoice = Nothing
+                    ElseIf TypeOf thisControl Is DRADEREXChoice Then
+                        Dim thisChioceControl As DRADEREXChoice = Nothing
                         ' A radio button belongs to its AMSChoice, so the focus goes to the
                         ' selected option of that choice.
                         If TypeOf ActiveForm.ActiveControl Is RadioButton Then
-                            thisChioceControl = CType(ActiveForm.ActiveControl.Parent, AMSChoice)
-                        ElseIf TypeOf thisControl Is AMSChoice Then
-                            thisChioceControl = CType(thisControl, AMSChoice)
+                            thisChioceControl = CType(ActiveForm.ActiveControl.Parent, DRADEREXChoice)
+                        ElseIf TypeOf thisControl Is DRADEREXChoice Then
+                            thisChioceControl = CType(thisControl, DRADEREXChoice)
                         ElseIf TypeOf thisControl Is RadioButton Then
-                            thisChioceControl = CType(thisControl.Parent, AMSChoice)
+                            thisChioceControl = CType(thisControl.Parent, DRADEREXChoice)
                         End If
                         If thisChioceControl IsNot Nothing Then
                             thisChioceControl.SetFocusToSelected()
                         End If
                         retVal = True : Exit Try
-                    ElseIf TypeOf thisControl Is amsTabEx Then
+                    ElseIf TypeOf thisControl Is draderexTabEx Then
                         ActiveForm.ActiveControl = thisControl
                         ActiveForm.ActiveControl.Focus()
                         retVal = True : Exit Try
                     Else
                         amsBufferControl = GetFirstKeyableField()
-                        If amsBufferControl IsNot Nothing AndAlso Not amsBufferControl.amsReadonly Then
+                        If amsBufferControl IsNot Nothing AndAlso Not ReadonlyOf(amsBufferControl) Then
                             ActiveForm.ActiveControl = GetFirstKeyableField()
                             ActiveForm.ActiveControl.Focus()
                             retVal = True : Exit Try
@@ -160,27 +160,27 @@ Partial Public NotInheritable Class ClientForServerProcess
                 amsBufferControl = FindFirstValidKeyableField()
             End If
             If IsBufferControlValid(amsBufferControl) Then
-                If Not TypeOf amsBufferControl Is amsGrid Then
-                    If TypeOf amsBufferControl Is AMSChoice Then
+                If Not TypeOf amsBufferControl Is draderexGrid Then
+                    If TypeOf amsBufferControl Is DRADEREXChoice Then
                         ActiveForm.ActiveControl = CType(amsBufferControl, Control)
                         ActiveForm.ActiveControl.Focus()
-                        CType(amsBufferControl, AMSChoice).SetFocusToSelected()
+                        CType(amsBufferControl, DRADEREXChoice).SetFocusToSelected()
                     Else
                         ActiveForm.ActiveControl = CType(amsBufferControl, Control)
                         ActiveForm.ActiveControl.Focus()
                     End If
                     retVal = True : Exit Try
-                ElseIf TypeOf amsBufferControl Is amsGrid Then
-                    Dim gridControl As amsGrid = CType(amsBufferControl, amsGrid)
+                ElseIf TypeOf amsBufferControl Is draderexGrid Then
+                    Dim gridControl As draderexGrid = CType(amsBufferControl, draderexGrid)
                     ActiveForm.ActiveControl = gridControl
-                    AmsFormPropertyExtention.Form.CrntActiveControl = gridControl
+                    DraderexFormPropertyExtention.Form.CrntActiveControl = gridControl
                     With gridControl
                         ' A column is only set when the grid has data rows and columns. A sorting
                         ' grid puts the cursor on its primary sort column.
                         If .Rows.Count > .Rows.Fixed And .Cols.Count > .Cols.Fixed Then
                             Try
                                 If .SortingGrid Then
-                                    .Col = .GetColumnNumberByColServerSequence(.amsPrimarySortCol)
+                                    .Col = .GetColumnNumberByColServerSequence(.draderexPrimarySortCol)
                                 End If
                             Catch ex As Exception
                                 ' The outer catch logs this and the panel fallback runs.
@@ -197,8 +197,8 @@ Partial Public NotInheritable Class ClientForServerProcess
         If retVal Then Return bRetVal
         Try
             ' Last resort: with no usable field, the panel itself takes the focus.
-            If Not retVal AndAlso Not AmsFormPropertyExtention.Form.PanelCtl Is Nothing Then
-                AmsFormPropertyExtention.Form.PanelCtl.Focus()
+            If Not retVal AndAlso Not DraderexFormPropertyExtention.Form.PanelCtl Is Nothing Then
+                DraderexFormPropertyExtention.Form.PanelCtl.Focus()
             End If
         Catch ex As Exception
             GarreFenDlg.ErrorToServerOnly("Error in ClientForServerProcess:PutFocusOnControl. Could not put focus to the panel. " + ex.ToString())
@@ -210,12 +210,12 @@ Partial Public NotInheritable Class ClientForServerProcess
     ''' Returns the first valid control in position order, or Nothing if none is valid or an error
     ''' is shown.
     ''' </summary>
-    Private Function FindFirstValidKeyableField() As iAmsBufferControl
+    Private Function FindFirstValidKeyableField() As iDraderexBufferControl
         Try
-            Dim xRetVal As iAmsBufferControl
+            Dim xRetVal As iDraderexBufferControl
             xRetVal = Nothing
-            For K As Integer = 0 To AmsFormPropertyExtention.FieldAndGridsByPosition.Count - 1
-                xRetVal = AmsFormPropertyExtention.FieldAndGridsByPosition.Item(K)
+            For K As Integer = 0 To DraderexFormPropertyExtention.FieldAndGridsByPosition.Count - 1
+                xRetVal = DraderexFormPropertyExtention.FieldAndGridsByPosition.Item(K)
                 If xRetVal IsNot Nothing Then If IsBufferControlValid(xRetVal) Then Return xRetVal
             Next
         Catch ex As Exception
@@ -224,15 +224,15 @@ Partial Public NotInheritable Class ClientForServerProcess
         Return Nothing
     End Function
 
-    Private Function GetFirstKeyableField() As iAmsBufferControl
+    Private Function GetFirstKeyableField() As iDraderexBufferControl
         Try
             ' A negative FirstKeyableField means the screen has no keyable field.
-            If AmsFormPropertyExtention Is Nothing OrElse AmsFormPropertyExtention.FirstKeyableField < 0 Then Return Nothing
+            If DraderexFormPropertyExtention Is Nothing OrElse DraderexFormPropertyExtention.FirstKeyableField < 0 Then Return Nothing
             ' Legacy screens index the first keyable field by position; others by tab index.
-            If AmsFormPropertyExtention.Form.amsLegacy Then
-                Return AmsFormPropertyExtention.FieldAndGridsByPosition(AmsFormPropertyExtention.FirstKeyableField)
+            If DraderexFormPropertyExtention.Form.draderexLegacy Then
+                Return DraderexFormPropertyExtention.FieldAndGridsByPosition(DraderexFormPropertyExtention.FirstKeyableField)
             Else
-                Return CType(AmsFormPropertyExtention.FieldsAndGridsByTabIndex(AmsFormPropertyExtention.FirstKeyableField), iAmsBufferControl)
+                Return CType(DraderexFormPropertyExtention.FieldsAndGridsByTabIndex(DraderexFormPropertyExtention.FirstKeyableField), iDraderexBufferControl)
             End If
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in GetFirstKeyableField.", ex)
@@ -241,8 +241,8 @@ Partial Public NotInheritable Class ClientForServerProcess
     End Function
 
     Private Sub ShowScreen()
-        Dim formToShow As IMainInterface.amsFormBase = AmsFormPropertyExtention.Form
-        Dim thisGrid As amsGrid
+        Dim formToShow As IMainInterface.draderexFormBase = DraderexFormPropertyExtention.Form
+        Dim thisGrid As draderexGrid
         Dim sourceToolTip As ToolTip
         Dim b As Color
         Dim toolTipMessage As String
@@ -250,23 +250,23 @@ Partial Public NotInheritable Class ClientForServerProcess
         Try
             ' A modal or wizard form already inside MainForm is only centered and shown again. The
             ' full load below is skipped, but the Finally block still runs.
-            If formToShow.amsFormMode <> MdiChildModalForm.FormMode.Modeless Then
+            If formToShow.draderexFormMode <> MdiChildModalForm.FormMode.Modeless Then
                 If MainForm IsNot Nothing AndAlso MainForm.Contains(formToShow) Then
-                    If formToShow.amsFormMode = MdiChildModalForm.FormMode.ModalWizardForm Then
+                    If formToShow.draderexFormMode = MdiChildModalForm.FormMode.ModalWizardForm Then
                         ' Other wizard forms are hidden before this one is centered over the last
                         ' visible form.
                         formToShow.HideModalWizardForms(LastVisibleForm)
                     End If
 
-                    If formToShow.amsFormMode = MdiChildModalForm.FormMode.Modal Then
-                        formToShow.CenterFormInForm(CType(formToShow.Parent, IMainInterface.amsFormBase))
-                    ElseIf formToShow.amsFormMode = MdiChildModalForm.FormMode.ModalWizardForm Then
+                    If formToShow.draderexFormMode = MdiChildModalForm.FormMode.Modal Then
+                        formToShow.CenterFormInForm(CType(formToShow.Parent, IMainInterface.draderexFormBase))
+                    ElseIf formToShow.draderexFormMode = MdiChildModalForm.FormMode.ModalWizardForm Then
                         formToShow.CenterFormInForm(LastVisibleForm)
                     End If
 
                     formToShow.Show()
 
-                    If Not formToShow.amsLegacy Then AmsResizePanel(formToShow)
+                    If Not formToShow.draderexLegacy Then AmsResizePanel(formToShow)
                     formToShow.RemoveModalForms(False)
                     Exit Try
                 End If
@@ -275,7 +275,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' Unless modal-on-modal stacking is asked for, hosted modal forms are cleared before a
             ' new screen is shown.
             If Not mStackModalOnModalFlag AndAlso MainForm IsNot Nothing Then
-                If MainForm.amsHostingModalControls Then
+                If MainForm.draderexHostingModalControls Then
                     MainForm.RemoveModalForms(False)
                 End If
             End If
@@ -286,7 +286,7 @@ Partial Public NotInheritable Class ClientForServerProcess
 
             mLoadingScreen = True
 
-            Select Case formToShow.amsFormMode
+            Select Case formToShow.draderexFormMode
                 Case MdiChildModalForm.FormMode.Modal
                     ActiveForm = formToShow
                     If Not MainForm.Visible Then
@@ -299,16 +299,16 @@ Partial Public NotInheritable Class ClientForServerProcess
                     formToShow.AddModalWizardForm(MainForm)
                 Case MdiChildModalForm.FormMode.Modeless
                     ActiveForm = MainForm
-                    If MainForm.amsHostingModalControls Then
+                    If MainForm.draderexHostingModalControls Then
                         MainForm.HideModalForms(MainForm)
                     End If
                     MainForm.Tag = formToShow.ProductName
                     MainForm.Name = formToShow.Name
-                    MainForm.amsLegacy = formToShow.amsLegacy
+                    MainForm.draderexLegacy = formToShow.draderexLegacy
                     ' The first show builds a placeholder panel so that the swap below always has
                     ' an old panel to remove.
                     If mFirstShowScreen Then
-                        MainForm.PanelCtl = New amsPanel()
+                        MainForm.PanelCtl = New draderexPanel()
                         MainForm.Controls.Add(MainForm.PanelCtl)
                         MainForm.ShowForm(mFormToPositionOver)
                         mFormToPositionOver = Nothing
@@ -325,7 +325,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                     ' color is put back unless colors are meant to change.
                     b = formToShow.PanelCtl.BackColor
                     MainForm.Controls.Add(formToShow.PanelCtl)
-                    If Not AmsFormPropertyExtention.bChangeForeAndBackColors Then formToShow.PanelCtl.BackColor = b
+                    If Not DraderexFormPropertyExtention.bChangeForeAndBackColors Then formToShow.PanelCtl.BackColor = b
                     ' The new panel is added before the old one is removed.
                     MainForm.Controls.Remove(MainForm.PanelCtl)
                     MainForm.PanelCtl = formToShow.PanelCtl
@@ -339,8 +339,8 @@ Partial Public NotInheritable Class ClientForServerProcess
                     sourceToolTip = formToShow.FormToolTip
                     For Each rent1 As Control In formToShow.PanelCtl.Controls
                         rent = rent1
-                        If TypeOf rent Is amsGrid Then
-                            thisGrid = CType(rent, amsGrid)
+                        If TypeOf rent Is draderexGrid Then
+                            thisGrid = CType(rent, draderexGrid)
                             ' Grids are given the ToolTip object itself rather than a copied text.
                             thisGrid.ToolTip = MainForm.FormToolTip
                         Else
@@ -366,7 +366,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' Only modeless forms become LastVisibleForm, so modal and wizard forms center over
             ' the last modeless screen.
             If formToShow IsNot LastVisibleForm Then
-                If formToShow.amsFormMode = MdiChildModalForm.FormMode.Modeless Then
+                If formToShow.draderexFormMode = MdiChildModalForm.FormMode.Modeless Then
                     LastVisibleForm = formToShow
                 End If
             End If
@@ -374,8 +374,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             mLoadingScreen = False
 
         Catch ex As Exception
-            If AmsFormPropertyExtention IsNot Nothing Then
-                GarreFenDlg.ShowError("Error show screen", ex, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If DraderexFormPropertyExtention IsNot Nothing Then
+                GarreFenDlg.ShowError("Error show screen", ex, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error show screen", ex)
             End If
@@ -384,12 +384,12 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' to DoNotChange. A borderless form with no MDI parent counts as full screen already,
             ' so it is not changed again.
             Select Case mChangeFullScreenMode
-                Case ChangeScreenModeEnum.ToFullScreen
+                Case ChangeScreenModeEnum.EnterFullScreen
                     If MainForm.MdiParent IsNot Nothing OrElse MainForm.FormBorderStyle <> FormBorderStyle.None Then
                         TelvaRenMDIChildForm.mFullScreenTheForm.Invoke(MainForm)
                     End If
                     mChangeFullScreenMode = ChangeScreenModeEnum.DoNotChange
-                Case ChangeScreenModeEnum.ToUnFullScreen
+                Case ChangeScreenModeEnum.ExitFullScreen
                     If MainForm.MdiParent Is Nothing AndAlso MainForm.FormBorderStyle = FormBorderStyle.None Then
                         TelvaRenMDIChildForm.mUnFullScreenTheForm.Invoke(MainForm)
                     End If

@@ -16,32 +16,32 @@ Partial Public NotInheritable Class ClientForServerProcess
     'Purpose :  Set dynamic(design time) field enhancements
     Public Sub ScrnSetDynamicEnhancements()
         Dim ctl As Control
-        Dim fld As iAmsBufferControl
-        Dim MessagLabel As amsMessageLabel
+        Dim fld As iDraderexBufferControl
+        Dim MessagLabel As draderexMessageLabel
         Dim FontRegular As Font
         Dim FontUnderline As Font
         Dim BackColor As Color
         Const txtpercentage As Single = 0.93F
-        Dim amsBtn As amsButton
+        Dim amsBtn As draderexButton
         Dim ImageAcquisition As AMSImageAcquisition
         Dim CtlTextViewer As lanviLio
-        Dim CtlProgressBar As amsProgressBar
-        Dim PanelCtl As amsPanel
+        Dim CtlProgressBar As draderexProgressBar
+        Dim PanelCtl As draderexPanel
         Dim i As Integer
-        Dim grid As amsGrid
+        Dim grid As draderexGrid
 
         If TraceEnabled Then LogMessage("In ClientForServerProcess:ScrnSetStaticEnhancements")
         Try
 
             '----------------------------------------------------------------
             If Closing Then Return
-            If AmsFormPropertyExtention Is Nothing OrElse AmsFormPropertyExtention.Form Is Nothing Then
+            If DraderexFormPropertyExtention Is Nothing OrElse DraderexFormPropertyExtention.Form Is Nothing Then
                 Return
             End If
 
             ' Form must be an TelvaRenMDIChildForm. Any other type throws here and ends in the
             ' error dialog.
-            If CType(AmsFormPropertyExtention.Form, TelvaRenMDIChildForm).PanelCtl Is Nothing Then Return
+            If CType(DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).PanelCtl Is Nothing Then Return
             'The MainForm is invisible this means its in the process of closing.
             'No need to set controls in this case.
             If MainForm Is Nothing OrElse Not MainForm.Visible Then
@@ -54,25 +54,25 @@ Partial Public NotInheritable Class ClientForServerProcess
             If isCommunicationError Then
                 BackColor = Colors.communicationErrorColor
             Else
-                If AmsFormPropertyExtention.bChangeForeAndBackColors Then
+                If DraderexFormPropertyExtention.bChangeForeAndBackColors Then
                     BackColor = Environ.ColorBgPanel
                 Else
-                    BackColor = CType(AmsFormPropertyExtention.Form, TelvaRenMDIChildForm).PanelCtl.BackColor
+                    BackColor = CType(DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).PanelCtl.BackColor
                 End If
             End If
 
-            PanelCtl = CType(AmsFormPropertyExtention.Form, TelvaRenMDIChildForm).PanelCtl
+            PanelCtl = CType(DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).PanelCtl
             ' FontInfo supplies both the legacy fonts and the non-legacy underline font. If it is
             ' missing, nothing on the panel is styled.
             If PanelCtl.FontInfo Is Nothing Then Return
 
             ' The list is emptied before the loop so that ScrnSetLabelReferences rebuilds it from
             ' the labels now on the panel.
-            AmsFormPropertyExtention.NonKeyableFields.Clear()
+            DraderexFormPropertyExtention.NonKeyableFields.Clear()
 
             ' FontUnderline is set only on legacy forms and stays Nothing otherwise. Every use of
             ' it is guarded by the same amsLegacy test.
-            If CType(AmsFormPropertyExtention.Form, TelvaRenMDIChildForm).amsLegacy Then
+            If CType(DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).draderexLegacy Then
                 'This is an issue for non-legacy now.
                 'In non-legacy we cant have 2 font sizes within the same control
                 'There fore labels can not be both bold and underlined
@@ -80,8 +80,8 @@ Partial Public NotInheritable Class ClientForServerProcess
                 FontUnderline = PanelCtl.FontInfo.UnderlineFontL
             End If
 
-            If AmsFormPropertyExtention.bChangeForeAndBackColors Then
-                CType(AmsFormPropertyExtention.Form, Form).BackColor = Environ.ColorBgForm
+            If DraderexFormPropertyExtention.bChangeForeAndBackColors Then
+                CType(DraderexFormPropertyExtention.Form, Form).BackColor = Environ.ColorBgForm
                 CType(MainForm, Form).BackColor = Environ.ColorBgForm
             End If
             'set all controls of the same back color
@@ -93,46 +93,46 @@ Partial Public NotInheritable Class ClientForServerProcess
                 ' matches several types is styled only by the earliest one, so specific types must
                 ' stay above Button and above the iAmsBufferControl catch-all at the end.
                 Select Case True
-                    Case TypeOf ctl Is amsLabel
+                    Case TypeOf ctl Is draderexLabel
                         'Load the names of all the labels intoa collection.
-                        ScrnSetLabelReferences(CType(ctl, amsLabel))
+                        ScrnSetLabelReferences(CType(ctl, draderexLabel))
                         'Set the label colors and underline as defined in the current skin
-                        If AmsFormPropertyExtention.bChangeForeAndBackColors Then
-                            SetLabelEnhancement(CType(ctl, amsLabel), FontUnderline, PanelCtl.FontInfo)
+                        If DraderexFormPropertyExtention.bChangeForeAndBackColors Then
+                            SetLabelEnhancement(CType(ctl, draderexLabel), FontUnderline, PanelCtl.FontInfo)
                         End If
                         ' SetLabelEnhancement has just set the label back colour to ColorBgPanel,
                         ' so this must follow it for labels to show the lost connection.
-                        If isCommunicationError AndAlso AmsFormPropertyExtention.bChangeForeAndBackColors Then
+                        If isCommunicationError AndAlso DraderexFormPropertyExtention.bChangeForeAndBackColors Then
                             ctl.BackColor = Colors.communicationErrorColor
                         End If
-                    Case TypeOf ctl Is amsMessageLabel
-                        MessagLabel = CType(ctl, amsMessageLabel)
-                        If AmsFormPropertyExtention.bChangeForeAndBackColors Then
+                    Case TypeOf ctl Is draderexMessageLabel
+                        MessagLabel = CType(ctl, draderexMessageLabel)
+                        If DraderexFormPropertyExtention.bChangeForeAndBackColors Then
                             MessagLabel.BackColor = Environ.ColorBgMessage
                             MessagLabel.ForeColor = Environ.ColorFgMessage
                         End If
-                    Case TypeOf ctl Is amsTextBox
+                    Case TypeOf ctl Is draderexTextBox
                         ' amsTextBox must implement iAmsBufferControl. A failed cast ends the
                         ' whole pass in the Catch, which skips the remaining controls and the
                         ' error highlighting.
-                        fld = CType(ctl, iAmsBufferControl)
-                        If fld.amsReadonly Then
+                        fld = CType(ctl, iDraderexBufferControl)
+                        If ReadonlyOf(fld) Then
                             ctl.BackColor = BackColor
                             ' A Nothing enhancement equals neither string and fails every check
                             ' below, so it ends in the field-headings colour.
-                            If fld.amsEnhancement = "NONE" Or fld.amsEnhancement = "HI" Then
+                            If fld.draderexEnhancement = "NONE" Or fld.draderexEnhancement = "HI" Then
                                 ctl.ForeColor = Environ.ColorFgNonKeyable
-                            ElseIf fld.amsEnhancement IsNot Nothing AndAlso CheckEnhancements("U", fld.amsEnhancement) Then 'underline
+                            ElseIf fld.draderexEnhancement IsNot Nothing AndAlso CheckEnhancements("U", fld.draderexEnhancement) Then 'underline
                                 ctl.ForeColor = Environ.ColorFgNonKeyable
-                                If CType(AmsFormPropertyExtention.Form, TelvaRenMDIChildForm).amsLegacy Then
+                                If CType(DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).draderexLegacy Then
                                     ctl.Font = FontUnderline
                                 End If
-                            ElseIf fld.amsEnhancement IsNot Nothing AndAlso CheckEnhancements("HU", fld.amsEnhancement) Then 'underline
+                            ElseIf fld.draderexEnhancement IsNot Nothing AndAlso CheckEnhancements("HU", fld.draderexEnhancement) Then 'underline
                                 ctl.ForeColor = Environ.ColorFGUnderLine
-                                If CType(AmsFormPropertyExtention.Form, TelvaRenMDIChildForm).amsLegacy Then
+                                If CType(DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).draderexLegacy Then
                                     ctl.Font = FontUnderline
                                 End If
-                            ElseIf fld.amsEnhancement IsNot Nothing AndAlso CheckEnhancements("HUI", fld.amsEnhancement) Then 'underline
+                            ElseIf fld.draderexEnhancement IsNot Nothing AndAlso CheckEnhancements("HUI", fld.draderexEnhancement) Then 'underline
                                 ctl.ForeColor = Environ.ColorFgFKeys
                                 ctl.BackColor = Environ.ColorBgFKeys
                             Else
@@ -151,7 +151,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                             ctl.ForeColor = Environ.ColorFgKeyable
                         End If
                         'If assistor textboxes, set the back color slightly different from the input textboxes
-                        If TypeOf fld Is AssistorTextBox And Not fld.amsReadonly Then
+                        If TypeOf fld Is AssistorTextBox And Not ReadonlyOf(fld) Then
                             CType(ctl, AssistorTextBox).Assistor.BackColor = Colors.GetColorPercentage(ctl.BackColor, txtpercentage)
                         End If
                         If TypeOf ctl Is amsSelectWizardTextBox Then
@@ -160,29 +160,29 @@ Partial Public NotInheritable Class ClientForServerProcess
                             amsSelectWizardTextBox.StatusBackColor = Environ.ColorBgMessage
                             amsSelectWizardTextBox.StatusForeColor = Environ.ColorFgMessage
                         End If
-                    Case TypeOf ctl Is amsButton
-                        amsBtn = CType(ctl, amsButton)
-                        If CType(AmsFormPropertyExtention.Form, TelvaRenMDIChildForm).amsLegacy Then
-                            amsBtn.amsButtonType = amsButton.amsButtonTypeEnum.amsGreyButton
+                    Case TypeOf ctl Is draderexButton
+                        amsBtn = CType(ctl, draderexButton)
+                        If CType(DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).draderexLegacy Then
+                            amsBtn.draderexButtonType = draderexButton.draderexButtonTypeEnum.FunctionKey
                         Else
                             ' The test ignores case: any name starting with "fkey" marks a
                             ' function-key button, which stays grey. Every other button on a
                             ' non-legacy form is drawn as a box.
-                            If amsBtn.amsName.ToUpper.StartsWith("FKEY") = False Then
-                                amsBtn.amsButtonType = amsButton.amsButtonTypeEnum.amsBox
+                            If amsBtn.draderexName.ToUpper.StartsWith("FKEY") = False Then
+                                amsBtn.draderexButtonType = draderexButton.draderexButtonTypeEnum.Standard
                             Else
-                                amsBtn.amsButtonType = amsButton.amsButtonTypeEnum.amsGreyButton
+                                amsBtn.draderexButtonType = draderexButton.draderexButtonTypeEnum.FunctionKey
                             End If
                         End If
 
                         'amsGreyButtons should always be light grey
-                        If amsBtn.amsButtonType = amsButton.amsButtonTypeEnum.amsGreyButton Then
+                        If amsBtn.draderexButtonType = draderexButton.draderexButtonTypeEnum.FunctionKey Then
                             ' all FKEY painted with reverse video type colors - black on white
                             ctl.TabStop = False
                             ' Grey buttons leave the tab order. A frozen one shows plain Gray
                             ' instead of the function-key back colour.
                             ctl.ForeColor = Environ.ColorFgFKeys
-                            If amsBtn.amsControlState = SoltaVel.iAmsBufferControl.buffCtlState.frozen Then
+                            If amsBtn.draderexControlState = SoltaVel.iDraderexBufferControl.buffCtlState.N Then
                                 ctl.BackColor = Color.Gray
                             Else
                                 ctl.BackColor = Environ.ColorBgFKeys
@@ -202,13 +202,13 @@ Partial Public NotInheritable Class ClientForServerProcess
                         CtlTextViewer = CType(ctl, lanviLio)
                         CtlTextViewer.ButtonsBackColor = Environ.ColorBgFKeys
                         CtlTextViewer.ButtonsForeColor = Environ.ColorFgFKeys
-                    Case TypeOf ctl Is amsProgressBar
+                    Case TypeOf ctl Is draderexProgressBar
                         'Set the buttons to the function key colors
-                        CtlProgressBar = CType(ctl, amsProgressBar)
+                        CtlProgressBar = CType(ctl, draderexProgressBar)
                         CtlProgressBar.ButtonsBackColor = Environ.ColorBgFKeys
                         CtlProgressBar.ButtonsForeColor = Environ.ColorFgFKeys
-                    Case TypeOf ctl Is amsGrid
-                        grid = CType(ctl, amsGrid)
+                    Case TypeOf ctl Is draderexGrid
+                        grid = CType(ctl, draderexGrid)
                         If grid.mAllowsDataChanges Then
                             'Set error field reference
                             If grid.mErrorFieldStyle IsNot Nothing Then
@@ -239,19 +239,19 @@ Partial Public NotInheritable Class ClientForServerProcess
                         End If
 
                     Case TypeOf ctl Is amsBox
-                        If AmsFormPropertyExtention.bChangeForeAndBackColors Then
+                        If DraderexFormPropertyExtention.bChangeForeAndBackColors Then
                             ctl.BackColor = BackColor
                         End If
                     Case TypeOf ctl Is amsCheckbox
                         'Make them the same color as non keyable Fields, if the display item has been set to 
                         'change back and fore colors
-                        If AmsFormPropertyExtention.bChangeForeAndBackColors Then
+                        If DraderexFormPropertyExtention.bChangeForeAndBackColors Then
                             ctl.ForeColor = Environ.ColorFGFieldHeadings
                             ctl.BackColor = BackColor
                         End If
-                    Case TypeOf ctl Is amsDropDown
-                        fld = CType(ctl, iAmsBufferControl)
-                        If fld.amsReadonly Then
+                    Case TypeOf ctl Is draderexDropDown
+                        fld = CType(ctl, iDraderexBufferControl)
+                        If ReadonlyOf(fld) Then
                             ctl.BackColor = BackColor
                             'Read only dropdowns get the panel back color and the non keyable fore color
                             ctl.ForeColor = Environ.ColorFgNonKeyable
@@ -260,19 +260,19 @@ Partial Public NotInheritable Class ClientForServerProcess
                             ctl.ForeColor = Environ.ColorFgKeyable
                         End If
                     Case _
-                        TypeOf ctl Is AMSChoice, _
-                        TypeOf ctl Is amsTabEx
-                        If AmsFormPropertyExtention.bChangeForeAndBackColors Then
+                        TypeOf ctl Is DRADEREXChoice, _
+                        TypeOf ctl Is draderexTabEx
+                        If DraderexFormPropertyExtention.bChangeForeAndBackColors Then
                             ctl.ForeColor = Environ.ColorFGFieldHeadings
                             ctl.BackColor = BackColor
                         End If
-                    Case TypeOf ctl Is amsLinkLabel
-                        fld = CType(ctl, iAmsBufferControl)
+                    Case TypeOf ctl Is draderexLinkLabel
+                        fld = CType(ctl, iDraderexBufferControl)
                         ctl.BackColor = BackColor
-                    Case TypeOf ctl Is iAmsBufferControl
-                        fld = CType(ctl, iAmsBufferControl)
+                    Case TypeOf ctl Is iDraderexBufferControl
+                        fld = CType(ctl, iDraderexBufferControl)
                         ctl.BackColor = BackColor
-                        If Not fld.amsReadonly Then
+                        If Not ReadonlyOf(fld) Then
                             ctl.ForeColor = Environ.ColorFgKeyable
                             ctl.TabStop = True
                         Else
@@ -288,8 +288,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             HighlightFieldsInError()
 
         Catch ex As Exception
-            If AmsFormPropertyExtention IsNot Nothing Then
-                GarreFenDlg.ShowError("Error setting field dynamic enhancements.", ex, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If DraderexFormPropertyExtention IsNot Nothing Then
+                GarreFenDlg.ShowError("Error setting field dynamic enhancements.", ex, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error setting field dynamic enhancements.", ex)
             End If
@@ -306,7 +306,7 @@ Partial Public NotInheritable Class ClientForServerProcess
     '--------------------------------------------------------------------
     '  sets the label font,color and underline as defined in current skin
     '--------------------------------------------------------------------
-    Private Sub SetLabelEnhancement(ByVal currentControl As amsLabel, _
+    Private Sub SetLabelEnhancement(ByVal currentControl As draderexLabel, _
                                   ByVal pUnderlineFont As Font, _
                                   ByVal FontInfo As Common.FontInfo)
 
@@ -320,8 +320,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             formIsUnderline = False
 
             'important to find out if label should be underlined
-            If currentControl.amsEnhancement IsNot Nothing Then
-                Enhancements = currentControl.amsEnhancement.ToUpper
+            If currentControl.draderexEnhancement IsNot Nothing Then
+                Enhancements = currentControl.draderexEnhancement.ToUpper
                 ' "NONE" is skipped because its letters N, O and E are all in the set below and
                 ' would otherwise mark the label as underlined.
                 If Enhancements <> "NONE" Then
@@ -343,7 +343,7 @@ Partial Public NotInheritable Class ClientForServerProcess
 
             If formIsUnderline Then
                 currentControl.ForeColor = Environ.ColorFGUnderLine
-                If CType(AmsFormPropertyExtention.Form, TelvaRenMDIChildForm).amsLegacy Then
+                If CType(DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).draderexLegacy Then
                     currentControl.Font = pUnderlineFont
                 Else
                     'If !!! the underline enhance is done in the skins using Label.Font.Underline = True,
@@ -354,12 +354,12 @@ Partial Public NotInheritable Class ClientForServerProcess
 
             ' On non-legacy forms, a font that is already underlined, for example by the skin,
             ' also gets the underline colour, even when no enhancement letter asked for it.
-            If Not CType(AmsFormPropertyExtention.Form, TelvaRenMDIChildForm).amsLegacy Then
+            If Not CType(DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).draderexLegacy Then
                 If currentControl.Font.Underline Then currentControl.ForeColor = Environ.ColorFGUnderLine
             End If
         Catch ex As Exception
-            If AmsFormPropertyExtention IsNot Nothing Then
-                GarreFenDlg.ShowError("Error setting label enhancement", ex, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If DraderexFormPropertyExtention IsNot Nothing Then
+                GarreFenDlg.ShowError("Error setting label enhancement", ex, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error setting label enhancement", ex)
             End If
@@ -404,8 +404,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             End If
 
         Catch ex As Exception
-            If AmsFormPropertyExtention IsNot Nothing Then
-                GarreFenDlg.ShowError("Error checking enhancements", ex, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If DraderexFormPropertyExtention IsNot Nothing Then
+                GarreFenDlg.ShowError("Error checking enhancements", ex, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error checking enhancements", ex)
             End If
@@ -417,7 +417,7 @@ Partial Public NotInheritable Class ClientForServerProcess
     '-------------------------------------------------------------------------
     ' Store the literal in a collection for quick access later
     '-------------------------------------------------------------------------
-    Private Sub ScrnSetLabelReferences(ByVal ctl As amsLabel)
+    Private Sub ScrnSetLabelReferences(ByVal ctl As draderexLabel)
         Dim al As AmsLiteral
         Try
             If TraceEnabled Then LogMessage("In ClientForServerProcess:ScrnSetLabelReferences")
@@ -425,12 +425,12 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' The label's TabIndex becomes the Index of its entry in NonKeyableFields.
             al.Index = CType(ctl, Control).TabIndex
             al.NonKeyableField = ctl
-            If AmsFormPropertyExtention.NonKeyableFields(al.Index) IsNot Nothing Then AmsFormPropertyExtention.NonKeyableFields.Remove(al)
-            AmsFormPropertyExtention.NonKeyableFields.Add(al)
+            If DraderexFormPropertyExtention.NonKeyableFields(al.Index) IsNot Nothing Then DraderexFormPropertyExtention.NonKeyableFields.Remove(al)
+            DraderexFormPropertyExtention.NonKeyableFields.Add(al)
 
         Catch ex As Exception
-            If AmsFormPropertyExtention IsNot Nothing Then
-                GarreFenDlg.ShowError("Error setting label references", ex, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If DraderexFormPropertyExtention IsNot Nothing Then
+                GarreFenDlg.ShowError("Error setting label references", ex, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error setting label references", ex)
             End If
@@ -442,11 +442,11 @@ Partial Public NotInheritable Class ClientForServerProcess
 
     Private Sub HighlightFieldsInError()
         Dim i As Integer
-        Dim buffctlFld As iAmsBufferControl
-        Dim grid As amsGrid
+        Dim buffctlFld As iDraderexBufferControl
+        Dim grid As draderexGrid
         Dim CurrentIsAmsGrid As Boolean
         Dim found As Boolean
-        Dim currCol As AmsGridColumn
+        Dim currCol As DraderexGridColumn
         Dim ctlGrid As Control
         Dim ctlFld As Control
         Dim row As Integer
@@ -455,8 +455,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             If TraceEnabled Then LogMessage("In ClientForServerProcess:HighlightFieldsInError")
 
             'loop through all fields and grids by position.
-            For i = 0 To AmsFormPropertyExtention.FieldAndGridsByPosition.Count - 1
-                buffctlFld = AmsFormPropertyExtention.FieldAndGridsByPosition(i)
+            For i = 0 To DraderexFormPropertyExtention.FieldAndGridsByPosition.Count - 1
+                buffctlFld = DraderexFormPropertyExtention.FieldAndGridsByPosition(i)
                 If buffctlFld IsNot Nothing Then
                     ' This is always True, so the Select below works as Select Case True. The
                     ' first Case takes grids, and Case Else takes every other buffer control.
@@ -472,9 +472,9 @@ Partial Public NotInheritable Class ClientForServerProcess
                         'Is it an updateable grid?
                         'data in error
                         '------------------------------------------------------------------
-                        Case TypeOf buffctlFld Is amsGrid
+                        Case TypeOf buffctlFld Is draderexGrid
                             'set reference to the updated grid
-                            grid = CType(buffctlFld, amsGrid)
+                            grid = CType(buffctlFld, draderexGrid)
                             ' Only updateable grids with at least one row and one column are
                             ' checked. Read-only grids keep their normal highlight.
                             If grid.mAllowsDataChanges AndAlso grid.TotalRows > 0 AndAlso grid.Cols.Count > 0 Then
@@ -490,8 +490,8 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                                 For Each gridCol In grid.Cols
                                     If Not gridCol.UserData Is Nothing Then
-                                        currCol = CType(gridCol.UserData, AmsGridColumn)
-                                        If currCol.amsHasError Then
+                                        currCol = CType(gridCol.UserData, DraderexGridColumn)
+                                        If currCol.draderexHasError Then
                                             found = True
                                             'Highlight the errored field in the row 
                                             grid.HighLight = HighLightEnum.Never
@@ -516,8 +516,8 @@ Partial Public NotInheritable Class ClientForServerProcess
                                     grid.HighLight = HighLightEnum.Never
                                     For Each gridCol In grid.Cols
                                         If Not gridCol.UserData Is Nothing Then
-                                            currCol = CType(gridCol.UserData, AmsGridColumn)
-                                            If currCol.amsHasError = False Then
+                                            currCol = CType(gridCol.UserData, DraderexGridColumn)
+                                            If currCol.draderexHasError = False Then
                                                 grid.SetCellStyle(row, gridCol.Index, grid.Styles.Highlight)
                                             End If
                                         End If
@@ -533,7 +533,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                             '---------------------------------------------------------------
                             'Dealing with a non-Ams Grid. - if a top level field in error, highlight it
                             '---------------------------------------------------------------
-                            If buffctlFld.amsInBuffer AndAlso buffctlFld.amsHasError Then
+                            If buffctlFld.draderexInBuffer AndAlso buffctlFld.draderexHasError Then
                                 'Highlight the error field back color
                                 ctlFld = CType(buffctlFld, Control)
                                 ' Only top-level fields that are in the buffer and in error are
@@ -546,8 +546,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             Next i
 
         Catch ex As Exception
-            If AmsFormPropertyExtention IsNot Nothing Then
-                GarreFenDlg.ShowError("Error setting up field errors.", ex, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If DraderexFormPropertyExtention IsNot Nothing Then
+                GarreFenDlg.ShowError("Error setting up field errors.", ex, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error setting up field errors.", ex)
             End If

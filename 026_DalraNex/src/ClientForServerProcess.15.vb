@@ -20,22 +20,22 @@ Partial Public NotInheritable Class ClientForServerProcess
 
 #Region "Methods"
 
-    Private Sub WireUpGridEventHandlers(ByVal grd As amsGrid)
+    Private Sub WireUpGridEventHandlers(ByVal grd As draderexGrid)
         '' To prevent adding multiple identical event handlers make sure each event is removed before it is added
-        RemoveHandler grd.OpenTextViewer, New amsGrid.OpenTextViewerEventHandler(AddressOf OpenLanviLio)
+        RemoveHandler grd.OpenTextViewer, New draderexGrid.OpenTextViewerEventHandler(AddressOf OpenLanviLio)
         ' Delegates compare by target and method, so removing a newly built delegate detaches the
         ' one added earlier. Removing one that was never added does nothing, so this method can
         ' run repeatedly.
-        AddHandler grd.OpenTextViewer, New amsGrid.OpenTextViewerEventHandler(AddressOf OpenLanviLio)
+        AddHandler grd.OpenTextViewer, New draderexGrid.OpenTextViewerEventHandler(AddressOf OpenLanviLio)
 
-        RemoveHandler grd.GetRows, New amsGrid.GetRowsEventHandler(AddressOf RequestGridRowsFromServer)
-        AddHandler grd.GetRows, New amsGrid.GetRowsEventHandler(AddressOf RequestGridRowsFromServer)
+        RemoveHandler grd.GetRows, New draderexGrid.GetRowsEventHandler(AddressOf RequestGridRowsFromServer)
+        AddHandler grd.GetRows, New draderexGrid.GetRowsEventHandler(AddressOf RequestGridRowsFromServer)
 
-        RemoveHandler grd.BeforeSort, New SortColEventHandler(AddressOf amsGridBeforeSort)
-        AddHandler grd.BeforeSort, New SortColEventHandler(AddressOf amsGridBeforeSort)
+        RemoveHandler grd.BeforeSort, New SortColEventHandler(AddressOf draderexGridBeforeSort)
+        AddHandler grd.BeforeSort, New SortColEventHandler(AddressOf draderexGridBeforeSort)
 
-        RemoveHandler grd.Enter, AddressOf amsGridEnter
-        AddHandler grd.Enter, AddressOf amsGridEnter
+        RemoveHandler grd.Enter, AddressOf draderexGridEnter
+        AddHandler grd.Enter, AddressOf draderexGridEnter
 
         RemoveHandler grd.ProcessControl, AddressOf ProcessBuffControl
         AddHandler grd.ProcessControl, AddressOf ProcessBuffControl
@@ -50,7 +50,7 @@ Partial Public NotInheritable Class ClientForServerProcess
         '' buffer controls as the position of these fields can change
         Dim pnl As Panel
         Dim C1Ctl As Control
-        Dim BuffCtl As iAmsBufferControl
+        Dim BuffCtl As iDraderexBufferControl
         Dim currTop As Integer
         Dim fieldCnt As Integer '' Current field count
         Dim intI As Integer
@@ -68,9 +68,9 @@ Partial Public NotInheritable Class ClientForServerProcess
             '' How many are buffer controls
             '' and save them as a referece in the BuffCtls array
             For Each C1Ctl In pnl.Controls
-                If TypeOf C1Ctl Is iAmsBufferControl Then
-                    BuffCtl = CType(C1Ctl, iAmsBufferControl)
-                    If BuffCtl.amsInBuffer Then
+                If TypeOf C1Ctl Is iDraderexBufferControl Then
+                    BuffCtl = CType(C1Ctl, iDraderexBufferControl)
+                    If BuffCtl.draderexInBuffer Then
                         ' Both arrays hold the same control references, so an amsFieldPosition set
                         ' through BuffCtlsLefts is also seen through BuffCtlsTops.
                         mAmsFormPropertyExtention.BuffCtlsLefts(fieldCnt) = BuffCtl '' Creates a reference
@@ -92,20 +92,20 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' get positions in no fixed order.
             For intI = 0 To arrLeft.Length - 1
                 BuffCtl = mAmsFormPropertyExtention.BuffCtlsLefts(intI)
-                arrLeft(intI) = BuffCtl.amsOriginalDimensions.Left
+                arrLeft(intI) = BuffCtl.draderexOriginalDimensions.Left
             Next
             '' Step 2: Sort the Keys and Objects together
-            Array.Sort(Of Integer, iAmsBufferControl)(arrLeft, mAmsFormPropertyExtention.BuffCtlsLefts)
+            Array.Sort(Of Integer, iDraderexBufferControl)(arrLeft, mAmsFormPropertyExtention.BuffCtlsLefts)
 
             '' Sort the positions based on the Top of the Control
             '' Step 1: Create an array for the key
             ReDim arrTop(UBound(mAmsFormPropertyExtention.BuffCtlsTops))
             For intI = 0 To arrTop.Length - 1
                 BuffCtl = mAmsFormPropertyExtention.BuffCtlsTops(intI)
-                arrTop(intI) = BuffCtl.amsOriginalDimensions.Top
+                arrTop(intI) = BuffCtl.draderexOriginalDimensions.Top
             Next
             '' Step 2: Sort the Keys and Objects together
-            Array.Sort(Of Integer, iAmsBufferControl)(arrTop, mAmsFormPropertyExtention.BuffCtlsTops)
+            Array.Sort(Of Integer, iDraderexBufferControl)(arrTop, mAmsFormPropertyExtention.BuffCtlsTops)
 
             '' Now, sort the control's field position based on controls top, then left
             fieldCnt = 0     '' The field position
@@ -115,13 +115,13 @@ Partial Public NotInheritable Class ClientForServerProcess
                 ' Tops are sorted ascending, so this is true once per distinct top. Later controls
                 ' with the same top are skipped here because the inner pass has already numbered
                 ' them.
-                If BuffCtl.amsOriginalDimensions.Top > currTop Then
-                    currTop = BuffCtl.amsOriginalDimensions.Top
+                If BuffCtl.draderexOriginalDimensions.Top > currTop Then
+                    currTop = BuffCtl.draderexOriginalDimensions.Top
                     '' Assign field positions for controls sharing the same top
                     For intJ = 0 To mAmsFormPropertyExtention.BuffCtlsLefts.Length - 1
                         BuffCtl = mAmsFormPropertyExtention.BuffCtlsLefts(intJ)
-                        If BuffCtl.amsOriginalDimensions.Top = currTop Then
-                            BuffCtl.amsFieldPosition = fieldCnt
+                        If BuffCtl.draderexOriginalDimensions.Top = currTop Then
+                            BuffCtl.draderexFieldPosition = fieldCnt
                             fieldCnt += 1
                         End If
                     Next
@@ -148,21 +148,21 @@ Partial Public NotInheritable Class ClientForServerProcess
             End If
 
             '' reference panel
-            Dim pnl As amsPanel = CType(CType(AmsFormPropertyExtention.Form, TelvaRenMDIChildForm).PanelCtl, amsPanel)
+            Dim pnl As draderexPanel = CType(CType(DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).PanelCtl, draderexPanel)
             Dim c1Ctl As Control
             Dim intFieldCount As Integer = 0
 
             For Each c1Ctl In pnl.Controls
                 ' This counts every buffer control, including those with amsInBuffer False, so the
                 ' total can exceed the number of fields given positions.
-                If TypeOf c1Ctl Is iAmsBufferControl Then
+                If TypeOf c1Ctl Is iDraderexBufferControl Then
                     intFieldCount += 1
                 End If
             Next
             Return intFieldCount
         Catch ex As Exception
-            If Not AmsFormPropertyExtention Is Nothing Then
-                GarreFenDlg.ShowError("Error getting field count", ex, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If Not DraderexFormPropertyExtention Is Nothing Then
+                GarreFenDlg.ShowError("Error getting field count", ex, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error getting field count", ex)
             End If
@@ -180,35 +180,35 @@ Partial Public NotInheritable Class ClientForServerProcess
         Try
             ' Legacy screens use position order and ignore visibility. Other screens use tab order
             ' and require the field to be visible.
-            If CType(Me.AmsFormPropertyExtention.Form, TelvaRenMDIChildForm).amsLegacy = True Then
+            If CType(Me.DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).draderexLegacy = True Then
                 ' If no field is keyable, FirstKeyableField and LastKeyableField keep their
                 ' previous values.
-                For fldCnt = 0 To Me.AmsFormPropertyExtention.FieldAndGridsByPosition.Count - 1
-                    If Me.AmsFormPropertyExtention.FieldAndGridsByPosition(fldCnt).amsReadonly = False Then
+                For fldCnt = 0 To Me.DraderexFormPropertyExtention.FieldAndGridsByPosition.Count - 1
+                    If ReadonlyOf(Me.DraderexFormPropertyExtention.FieldAndGridsByPosition(fldCnt)) = False Then
                         If firstKeyableFieldFound = False Then
-                            Me.AmsFormPropertyExtention.FirstKeyableField = fldCnt
+                            Me.DraderexFormPropertyExtention.FirstKeyableField = fldCnt
                             firstKeyableFieldFound = True
                         End If
-                        Me.AmsFormPropertyExtention.LastKeyableField = fldCnt
+                        Me.DraderexFormPropertyExtention.LastKeyableField = fldCnt
                     End If
                 Next
             Else
-                For fldCnt = 0 To Me.AmsFormPropertyExtention.FieldsAndGridsByTabIndex.Count - 1
+                For fldCnt = 0 To Me.DraderexFormPropertyExtention.FieldsAndGridsByTabIndex.Count - 1
                     '' A keyable field is one that is not read only and is visible
-                    If CBool(Not Me.AmsFormPropertyExtention.FieldsAndGridsByTabIndex.Item(fldCnt).amsReadonly) _
-                    AndAlso CBool((Me.AmsFormPropertyExtention.FieldsAndGridsByTabIndex.Item(fldCnt).Visible)) Then
+                    If CBool(Not ReadonlyOf(Me.DraderexFormPropertyExtention.FieldsAndGridsByTabIndex.Item(fldCnt))) _
+                    AndAlso CBool((Me.DraderexFormPropertyExtention.FieldsAndGridsByTabIndex.Item(fldCnt).Visible)) Then
                         If firstKeyableFieldFound = False Then
-                            Me.AmsFormPropertyExtention.FirstKeyableField = fldCnt
+                            Me.DraderexFormPropertyExtention.FirstKeyableField = fldCnt
                             firstKeyableFieldFound = True
                         End If
-                        Me.AmsFormPropertyExtention.LastKeyableField = fldCnt
+                        Me.DraderexFormPropertyExtention.LastKeyableField = fldCnt
                     End If
                 Next
             End If
 
         Catch ex As Exception
-            If Not Me.AmsFormPropertyExtention Is Nothing Then
-                GarreFenDlg.ShowError("Error updating first/last keyable fields", ex, Me.MenuOption, AmsFormPropertyExtention.ScreenName)
+            If Not Me.DraderexFormPropertyExtention Is Nothing Then
+                GarreFenDlg.ShowError("Error updating first/last keyable fields", ex, Me.MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error updating first/last keyable fields", ex)
             End If
@@ -234,8 +234,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             End If
 
         Catch ex As Exception
-            If Not Me.AmsFormPropertyExtention Is Nothing Then
-                GarreFenDlg.ShowError("Error check for drive and path", ex, Me.MenuOption, AmsFormPropertyExtention.ScreenName)
+            If Not Me.DraderexFormPropertyExtention Is Nothing Then
+                GarreFenDlg.ShowError("Error check for drive and path", ex, Me.MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error check for drive and path", ex)
             End If
@@ -252,9 +252,9 @@ Partial Public NotInheritable Class ClientForServerProcess
     Friend Sub SetErrorFieldFocus()
         Try
             Dim rowColumn As C1.Win.C1FlexGrid.Column
-            Dim amsCol As AmsGridColumn
-            Dim col As iAmsBufferControl
-            Dim grid As amsGrid
+            Dim amsCol As DraderexGridColumn
+            Dim col As iDraderexBufferControl
+            Dim grid As draderexGrid
             Dim intI As Integer                 '' Loop index
 
             If TraceEnabled Then
@@ -264,16 +264,16 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' This is logged even when tracing is off.
             Draderex.Utils.GarreFenDlg.LogMessage("SetErrorFieldFocus")
 
-            For intI = 0 To Me.AmsFormPropertyExtention.FieldAndGridsByPosition.Count - 1
-                col = Me.AmsFormPropertyExtention.FieldAndGridsByPosition.Item(intI)
-                If Not col Is Nothing AndAlso TypeOf col Is amsGrid Then
-                    grid = CType(col, amsGrid)
+            For intI = 0 To Me.DraderexFormPropertyExtention.FieldAndGridsByPosition.Count - 1
+                col = Me.DraderexFormPropertyExtention.FieldAndGridsByPosition.Item(intI)
+                If Not col Is Nothing AndAlso TypeOf col Is draderexGrid Then
+                    grid = CType(col, draderexGrid)
                     ' Grids with no rows or no columns are skipped.
                     If grid.TotalRows > 0 AndAlso grid.Cols.Count > 0 Then
                         For Each rowColumn In grid.Cols
                             If Not rowColumn.UserData Is Nothing Then
-                                amsCol = CType(rowColumn.UserData, AmsGridColumn)
-                                If amsCol.amsHasError Then
+                                amsCol = CType(rowColumn.UserData, DraderexGridColumn)
+                                If amsCol.draderexHasError Then
                                     Dim gridRow As Integer
                                     ' gotoRow is used only when it is a data row below the fixed
                                     ' rows and gotoMakeActiveRow is set. Otherwise the row the
@@ -306,8 +306,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             Next
 
             '' Set the focus if available
-            If TypeOf Me.AmsFormPropertyExtention.FirstErrorField Is AmsGridColumn Then
-                amsCol = CType(Me.AmsFormPropertyExtention.FirstErrorField, AmsGridColumn)
+            If TypeOf Me.DraderexFormPropertyExtention.FirstErrorField Is DraderexGridColumn Then
+                amsCol = CType(Me.DraderexFormPropertyExtention.FirstErrorField, DraderexGridColumn)
                 grid = amsCol.Grid
                 grid.Col = amsCol.C1GridCol.Index
                 Dim gridRow As Integer
@@ -323,8 +323,8 @@ Partial Public NotInheritable Class ClientForServerProcess
                 grid.mRowNeedingServersApproval = grid.Row
                 ' Checkbox columns are not opened for editing. Both the column type and the field
                 ' type must differ from CheckBox.
-                If amsCol.ColType <> AmsGridColumn.ColumnType.CheckBox Then
-                    If amsCol.amsFieldType <> amsFieldTypes.CheckBox Then
+                If amsCol.ColType <> DraderexGridColumn.ColumnType.CheckBoxControl Then
+                    If amsCol.ColType <> DraderexGridColumn.ColumnType.CheckBoxControl Then
                         grid.StartEditing(grid.Row, grid.Col)
                     End If
                 End If
@@ -333,13 +333,13 @@ Partial Public NotInheritable Class ClientForServerProcess
                 Dim ctlFocus As Control
                 ' Anything other than a grid column is treated as a header control and given focus
                 ' directly.
-                ctlFocus = AmsFormPropertyExtention.FirstErrorField
+                ctlFocus = DraderexFormPropertyExtention.FirstErrorField
                 ctlFocus.Focus()
                 ctlFocus.Select()
             End If
         Catch ex As Exception
-            If Not Me.AmsFormPropertyExtention Is Nothing Then
-                GarreFenDlg.ShowError("Error setting error field focus", ex, Me.MenuOption, AmsFormPropertyExtention.ScreenName)
+            If Not Me.DraderexFormPropertyExtention Is Nothing Then
+                GarreFenDlg.ShowError("Error setting error field focus", ex, Me.MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error setting error field focus", ex)
             End If

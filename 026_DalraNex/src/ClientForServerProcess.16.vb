@@ -40,9 +40,9 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' loops below test for it to record the first match.
             With DraderexFormPropertyExtention
                 .FieldAndGridsByPosition.Clear()
-                .FieldsAndGridsByDraderexFieldNumber.Clear()
+                .FieldsAndGridsByAmsFieldNumber.Clear()
                 .FieldsAndGridsByTabIndex.Clear()
-                .FieldsAndGridColsByDraderexName.Clear()
+                .FieldsAndGridColsByAmsName.Clear()
                 .Grids.Clear()
                 .FirstAttributeIdx = -1
                 .LastAttributeIdx = -1
@@ -72,7 +72,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                         ' goes on. That control is then absent from
                         ' FieldsAndGridColsByDraderexName, so LockOrUnlockFormsControls never locks
                         ' or unlocks it.
-                        DraderexFormPropertyExtention.FieldsAndGridColsByDraderexName.Add(keyableFields(i))
+                        DraderexFormPropertyExtention.FieldsAndGridColsByAmsName.Add(keyableFields(i))
                     Catch ex As Exception
                         ' Falls back to the WinForms control Name when draderexName is Nothing, so
                         ' the message still identifies the control.
@@ -164,7 +164,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             For i As Integer = 0 To newStyleKeyableFieldNumbers.Length - 1
                 Try
                     ' Save in a way we can get to by the field number -- as the server needs to send updates.
-                    DraderexFormPropertyExtention.FieldsAndGridsByDraderexFieldNumber.Add(newStyleKeyable(i))
+                    DraderexFormPropertyExtention.FieldsAndGridsByAmsFieldNumber.Add(newStyleKeyable(i))
                 Catch ex As Exception
                     DevExpress.XtraEditors.XtraMessageBox.Show("Control '" & newStyleKeyable(i).draderexName & "' could not be added to the collection. " & _
                                                                "This is usually caused by two or more controls with the same draderexNumber." & vbNewLine & _
@@ -211,7 +211,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                             ' draderexReadonly are both set and it leaves the tab order.
                             If ShouldFieldBeEnabled_PerKeyableScreens(txt) Then
                                 CType(txt, TextBox).ReadOnly = False
-                                iField.draderexReadonly = False
+                                ReadonlyOf(iField) = False
                                 CType(txt, Control).TabStop = True
                                 If DraderexFormPropertyExtention.FirstKeyableField = -1 Then
                                     DraderexFormPropertyExtention.FirstKeyableField = iField.draderexFieldPosition
@@ -221,7 +221,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                                 End If
                             Else
                                 CType(txt, TextBox).ReadOnly = True
-                                iField.draderexReadonly = True
+                                ReadonlyOf(iField) = True
                                 CType(txt, Control).TabStop = False
                             End If
                             ' Every in-buffer field extends the attribute range whether or not it
@@ -233,7 +233,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                             DraderexFormPropertyExtention.LastAttributeIdx = iField.draderexFieldPosition
                         ElseIf TypeOf newStyleKeyable(i) Is draderexGrid Then
                             ' set the att commonly used fields
-                            iField.draderexReadonly = True
+                            ReadonlyOf(iField) = True
                             ' A grid is always made read-only and skipped by Tab, yet it still
                             ' counts toward the keyable range.
                             CType(iField, Control).TabStop = False
@@ -255,7 +255,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                             ' in the DraderexScreenDesign where the user wants a very wide amstextbox.
 
                             If ShouldFieldBeEnabled_PerKeyableScreens(iField) Then
-                                iField.draderexReadonly = False
+                                ReadonlyOf(iField) = False
                                 CType(iField, Control).TabStop = True
                                 If DraderexFormPropertyExtention.FirstKeyableField = -1 Then
                                     DraderexFormPropertyExtention.FirstKeyableField = iField.draderexFieldPosition
@@ -264,7 +264,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                                     DraderexFormPropertyExtention.LastKeyableField = iField.draderexFieldPosition
                                 End If
                             Else
-                                iField.draderexReadonly = True
+                                ReadonlyOf(iField) = True
                                 CType(iField, Control).TabStop = False
 
                             End If
@@ -289,7 +289,7 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                             If ShouldFieldBeEnabled_PerKeyableScreens(txt) Then
                                 CType(txt, TextBox).ReadOnly = False
-                                iField1.draderexReadonly = False
+                                ReadonlyOf(iField1) = False
                                 CType(txt, Control).TabStop = True
                                 If DraderexFormPropertyExtention.FirstKeyableField = -1 Then
                                     DraderexFormPropertyExtention.FirstKeyableField = i
@@ -300,7 +300,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                                 keyableIndex += 1
                             Else
                                 CType(txt, TextBox).ReadOnly = True
-                                iField1.draderexReadonly = True
+                                ReadonlyOf(iField1) = True
                                 CType(txt, Control).TabStop = False
                             End If
                             If DraderexFormPropertyExtention.FirstAttributeIdx = -1 Then
@@ -309,7 +309,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                             DraderexFormPropertyExtention.LastAttributeIdx = i
                         ElseIf TypeOf newStyleKeyableTabIndexSortedArray(i) Is SoltaVel.draderexGrid Then
                             ' set the att commonly used fields
-                            iField1.draderexReadonly = True
+                            ReadonlyOf(iField1) = True
                             CType(iField1, Control).TabStop = False
                             If DraderexFormPropertyExtention.FirstKeyableField = -1 Then
                                 DraderexFormPropertyExtention.FirstKeyableField = i
@@ -325,7 +325,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                         Else
                             If ShouldFieldBeEnabled_PerKeyableScreens(iField1) Then
                                 ' Is not an draderexTextbox, so set the AttributeIndexs assuming it is and draderexComboBox.
-                                iField1.draderexReadonly = False
+                                ReadonlyOf(iField1) = False
                                 CType(iField1, Control).TabStop = True
                                 If DraderexFormPropertyExtention.FirstKeyableField = -1 Then
                                     DraderexFormPropertyExtention.FirstKeyableField = i
@@ -335,7 +335,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                                 End If
                                 keyableIndex += 1
                             Else
-                                iField1.draderexReadonly = True
+                                ReadonlyOf(iField1) = True
                                 CType(iField1, Control).TabStop = False
                             End If
                             If DraderexFormPropertyExtention.FirstAttributeIdx = -1 Then
@@ -423,7 +423,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                 ' The control that had focus at lock time is handed to the type-ahead hook.
                 ' Unlocking does not change it.
                 mTypeAhead.ActiveControl = CType(ActiveForm, ContainerControl).ActiveControl
-                mDraderexFormPropertyExtention.ScreenIsLocked = True
+                mAmsFormPropertyExtention.ScreenIsLocked = True
                 ' UpdateWriteLock is raised only when this form is the current active MDI child,
                 ' so a form in the background raises nothing.
                 If ActiveForm Is TelvaRenMDIChildForm.CurrentActiveForm Then
@@ -435,7 +435,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                 [readonly] = False
                 ' Now see if the form is lokced.
                 mTypeAhead.ScreenLocked = False
-                mDraderexFormPropertyExtention.ScreenIsLocked = False
+                mAmsFormPropertyExtention.ScreenIsLocked = False
                 If ActiveForm Is TelvaRenMDIChildForm.CurrentActiveForm Then
                     RaiseEvent UpdateWriteLock(False)
                 End If
@@ -443,14 +443,14 @@ Partial Public NotInheritable Class ClientForServerProcess
             End If
             DraderexFormPropertyExtention.Form.LockingFormControls = True
             ' Lock/unlock the contols on the form
-            For Each kvp As DictionaryEntry In DraderexFormPropertyExtention.FieldsAndGridColsByDraderexName
+            For Each kvp As DictionaryEntry In DraderexFormPropertyExtention.FieldsAndGridColsByAmsName
                 Dim iField As iDraderexBufferControl = CType(kvp.Value, iDraderexBufferControl)
                 Dim ctrlToBeLockedOrUnlocked = CType(kvp.Value, Control)
 
                 If TypeOf iField Is draderexGrid Then
                     ' If the grid is empty, do not unlock it. This should have been
                     ' set by the server. So this is just another check.
-                    If DirectCast(iField, draderexGrid).mServerHasEnabledGrid() Then
+                    If DirectCast(iField, draderexGrid).mServerHasEnabledGrid Then
                         ctrlToBeLockedOrUnlocked.Enabled = Not [readonly]
                     Else
                         ctrlToBeLockedOrUnlocked.Enabled = False
@@ -460,7 +460,7 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                     ' A button whose draderexControlState is form stays disabled whether the screen
                     ' is locked or unlocked.
-                    If DirectCast(iField, draderexButton).draderexControlState = iDraderexBufferControl.buffCtlState.form Then
+                    If DirectCast(iField, draderexButton).draderexControlState = iDraderexBufferControl.buffCtlState.N Then
                         ctrlToBeLockedOrUnlocked.Enabled = False
                     Else
                         ctrlToBeLockedOrUnlocked.Enabled = Not [readonly]
@@ -475,16 +475,16 @@ Partial Public NotInheritable Class ClientForServerProcess
                         ctrlToBeLockedOrUnlocked.Enabled = True
                     End If
                 ElseIf TypeOf iField Is draderexMessageLabel Then
-                ElseIf TypeOf iField Is draderexCheckbox OrElse TypeOf iField Is DRADEREXChoice Then
+                ElseIf TypeOf iField Is amsCheckbox OrElse TypeOf iField Is DRADEREXChoice Then
                     ' draderexReadonly keeps a check box or choice disabled even when the screen is
                     ' unlocked.
-                    If CType(ctrlToBeLockedOrUnlocked, SoltaVel.iDraderexBufferControl).draderexReadonly Then
+                    If ReadonlyOf(CType(ctrlToBeLockedOrUnlocked, SoltaVel.iDraderexBufferControl)) Then
                         ctrlToBeLockedOrUnlocked.Enabled = False
                     Else
                         ctrlToBeLockedOrUnlocked.Enabled = Not [readonly]
                     End If
                 ElseIf TypeOf iField Is draderexTabEx Then
-                    If CType(ctrlToBeLockedOrUnlocked, SoltaVel.iDraderexBufferControl).draderexReadonly Then
+                    If ReadonlyOf(CType(ctrlToBeLockedOrUnlocked, SoltaVel.iDraderexBufferControl)) Then
                         ctrlToBeLockedOrUnlocked.Enabled = False
                     Else
                         ctrlToBeLockedOrUnlocked.Enabled = Not [readonly]
@@ -511,7 +511,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                         If DraderexFormPropertyExtention.ParentScreen.Length Then
                             ctrlToBeLockedOrUnlocked.Enabled = Not [readonly]
                         Else
-                            If DirectCast(iField, iDraderexBufferControl).draderexReadonly Then
+                            If ReadonlyOf(DirectCast(iField, iDraderexBufferControl)) Then
                                 ctrlToBeLockedOrUnlocked.Enabled = False
                             Else
                                 ctrlToBeLockedOrUnlocked.Enabled = Not [readonly]
@@ -519,7 +519,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                         End If
                         ' If the Assistor button is in the list to be tabbed to.
                         If TypeOf iField Is draderexLookupTextBox Then
-                            If DirectCast(iField, iDraderexBufferControl).draderexReadonly Then
+                            If ReadonlyOf(DirectCast(iField, iDraderexBufferControl)) Then
                                 DirectCast(ctrlToBeLockedOrUnlocked, AssistorTextBox).Assistor.Enabled = False
                             Else
                                 DirectCast(ctrlToBeLockedOrUnlocked, AssistorTextBox).Assistor.Enabled = Not [readonly]
@@ -527,7 +527,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                         End If
                     End If
                     If TypeOf iField Is draderexLookupTextBox Then
-                        If DirectCast(iField, iDraderexBufferControl).draderexReadonly Then
+                        If ReadonlyOf(DirectCast(iField, iDraderexBufferControl)) Then
                             DirectCast(ctrlToBeLockedOrUnlocked, AssistorTextBox).Assistor.BackColor = System.Drawing.SystemColors.Control
                         Else
                             ' The Assistor colour is derived from the text box BackColor with the
@@ -542,7 +542,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                     ' draderexReadonly is set. Only the Assistor button honours draderexReadonly,
                     ' and its colour is set only when the field is editable.
                     ctrlToBeLockedOrUnlocked.Enabled = Not [readonly]
-                    If CType(ctrlToBeLockedOrUnlocked, SoltaVel.iDraderexBufferControl).draderexReadonly Then
+                    If ReadonlyOf(CType(ctrlToBeLockedOrUnlocked, SoltaVel.iDraderexBufferControl)) Then
                         DirectCast(ctrlToBeLockedOrUnlocked, AssistorTextBox).Assistor.Enabled = False
                     Else
                         DirectCast(ctrlToBeLockedOrUnlocked, AssistorTextBox).Assistor.Enabled = Not [readonly]
@@ -572,20 +572,20 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' Presses that arrive once closing has begun are dropped without reaching the server.
             If mClosing Then Exit Sub
             If sender IsNot Nothing Then
-                Me.BecauseOfUserAction_BuildMessageAndSendToServer(sender, iDraderexBufferControl.UserAction.Press)
+                Me.BecauseOfUserAction_BuildMessageAndSendToServer(sender, iDraderexBufferControl.UserAction.SnglClick)
             Else
                 ' With no sender, the button is looked up by name, so key 5 looks up "FKEY5". If
                 ' that yields Nothing, the panel's buttons are scanned for an draderexFkeyMap equal
                 ' to the key number. Only the first match is sent, and if none matches nothing is
                 ' sent.
-                Dim btn As draderexButton = DirectCast(mDraderexFormPropertyExtention.FieldsAndGridColsByDraderexName.Item("FKEY" & cmdKeyPressed), draderexButton)
+                Dim btn As draderexButton = DirectCast(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName.Item("FKEY" & cmdKeyPressed), draderexButton)
                 If btn IsNot Nothing Then
-                    Me.BecauseOfUserAction_BuildMessageAndSendToServer(btn, iDraderexBufferControl.UserAction.Press)
-                ElseIf CType(mDraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).PanelCtl IsNot Nothing Then
-                    For Each ctl As Control In (CType(mDraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).PanelCtl).Controls
+                    Me.BecauseOfUserAction_BuildMessageAndSendToServer(btn, iDraderexBufferControl.UserAction.SnglClick)
+                ElseIf CType(mAmsFormPropertyExtention.Form, TelvaRenMDIChildForm).PanelCtl IsNot Nothing Then
+                    For Each ctl As Control In (CType(mAmsFormPropertyExtention.Form, TelvaRenMDIChildForm).PanelCtl).Controls
                         If TypeOf (ctl) Is draderexButton Then
                             If Convert.ToInt32(CType(ctl, draderexButton).draderexFkeyMap) = cmdKeyPressed Then
-                                Me.BecauseOfUserAction_BuildMessageAndSendToServer(ctl, iDraderexBufferControl.UserAction.Press)
+                                Me.BecauseOfUserAction_BuildMessageAndSendToServer(ctl, iDraderexBufferControl.UserAction.SnglClick)
                                 Exit For
                             End If
                         End If
@@ -593,8 +593,8 @@ Partial Public NotInheritable Class ClientForServerProcess
                 End If
             End If
         Catch ex As Exception
-            If mDraderexFormPropertyExtention IsNot Nothing Then
-                Draderex.Utils.GarreFenDlg.ShowError("An error occurred in FKeyClicked", ex, MenuOption, mDraderexFormPropertyExtention.ScreenName)
+            If mAmsFormPropertyExtention IsNot Nothing Then
+                Draderex.Utils.GarreFenDlg.ShowError("An error occurred in FKeyClicked", ex, MenuOption, mAmsFormPropertyExtention.ScreenName)
             Else
                 Draderex.Utils.GarreFenDlg.ShowError("An error occurred in FKeyClicked", ex, MenuOption)
             End If

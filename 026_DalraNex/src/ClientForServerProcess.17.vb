@@ -132,7 +132,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                 BufferCtlAyHgt = -1
             End If
 
-            If mAmsFormPropertyExtention.Form.amsLegacy Then
+            If mAmsFormPropertyExtention.Form.draderexLegacy Then
                 ScreenUtils.ScreenResizeLegacyFormPnl(Frm, BufferCtlAyHgt)
             Else
                 ScreenUtils.ScrnResizeNonLegacyFormPnl(Frm, BufferCtlAyHgt)
@@ -153,7 +153,7 @@ Partial Public NotInheritable Class ClientForServerProcess
 
     Private Sub SetCloseWindowButtonState()
         Dim EnableClose As Boolean
-        Dim CloseKeyBtn As SoltaVel.amsButton
+        Dim CloseKeyBtn As SoltaVel.draderexButton
         Dim FKeyBtn As System.Windows.Forms.Control
 
         Try
@@ -168,21 +168,21 @@ Partial Public NotInheritable Class ClientForServerProcess
             EnableClose = False
             ' When the screen defines FKEY8, closing is allowed only if its text starts with EXIT
             ' in any case and its state is not 2.
-            If Not Me.AmsFormPropertyExtention.FieldsAndGridColsByAmsName _
+            If Not Me.DraderexFormPropertyExtention.FieldsAndGridColsByAmsName _
                                             ("FKEY8") Is Nothing Then
-                CloseKeyBtn = Me.AmsFormPropertyExtention.FieldsAndGridColsByAmsName _
+                CloseKeyBtn = Me.DraderexFormPropertyExtention.FieldsAndGridColsByAmsName _
                                                             ("FKEY8")
-                If CloseKeyBtn.amsTextBuffer Is Nothing OrElse
-                        CloseKeyBtn.amsTextBuffer.Length <= 3 OrElse
-                        Not CloseKeyBtn.amsTextBuffer.ToUpper.Substring(0, 4) Like "*EXIT*" OrElse
-                        CloseKeyBtn.amsControlState = 2 Then
+                If CloseKeyBtn.draderexTextBuffer Is Nothing OrElse
+                        CloseKeyBtn.draderexTextBuffer.Length <= 3 OrElse
+                        Not CloseKeyBtn.draderexTextBuffer.ToUpper.Substring(0, 4) Like "*EXIT*" OrElse
+                        CloseKeyBtn.draderexControlState = 2 Then
                 Else
                     EnableClose = True
                 End If
             ElseIf Not Me.MainForm.PanelCtl Is Nothing Then
                 For Each FKeyBtn In Me.MainForm.PanelCtl.Controls
-                    If TypeOf FKeyBtn Is amsButton Then
-                        If (CType(FKeyBtn, amsButton).amsFkeyMap = amsButton.FKey.Key8) Then
+                    If TypeOf FKeyBtn Is draderexButton Then
+                        If (CType(FKeyBtn, draderexButton).draderexFkeyMap = draderexButton.FKey.F8) Then
                             EnableClose = FKeyBtn.Enabled And FKeyBtn.Visible
                             Exit For
                         End If
@@ -193,9 +193,9 @@ Partial Public NotInheritable Class ClientForServerProcess
             Me.MainForm.AllowSystemMenuClose = EnableClose
             RaiseEvent onFormCanCloseStateChanged(Me.MainForm)
         Catch ex As Exception
-            If Not Me.AmsFormPropertyExtention Is Nothing Then
+            If Not Me.DraderexFormPropertyExtention Is Nothing Then
                 ShowError("Error setting close window button state", ex,
-                    MenuOption, Me.AmsFormPropertyExtention.ScreenName)
+                    MenuOption, Me.DraderexFormPropertyExtention.ScreenName)
             Else
                 ShowError("Error setting close window button state", ex)
             End If
@@ -205,22 +205,22 @@ Partial Public NotInheritable Class ClientForServerProcess
     End Sub
 
     Private Sub amsFormClick(sender As Object, e As EventArgs)
-        Dim frm As IMainInterface.amsFormBase
+        Dim frm As IMainInterface.draderexFormBase
 
         'The buffer X was clicked so we're active
         Try
             cUtils.UpdateLastUserActiveDateAndTime()
             HideKeyboard()
             CheckAutoFullScreenState()
-            frm = CType(sender, IMainInterface.amsFormBase)
+            frm = CType(sender, IMainInterface.draderexFormBase)
             ' Focus the panel first, then return focus to the last active control or the first
             ' keyable field, unless a buffer control already has it.
             frm.PanelCtl.Focus()
-            If Not TypeOf frm.ActiveControl Is SoltaVel.iAmsBufferControl Then
+            If Not TypeOf frm.ActiveControl Is SoltaVel.iDraderexBufferControl Then
                 If mAmsFormPropertyExtention.Form.CrntActiveControl Is Nothing Then
                     ScrnGotoFirstKeyableField()
                 Else
-                    mAmsFormPropertyExtention.Form.CrntActiveControl.Select()
+                    DirectCast(mAmsFormPropertyExtention.Form.CrntActiveControl, Control).Select()
                 End If
             End If
         Catch ex As Exception

@@ -42,8 +42,8 @@ Partial Public NotInheritable Class ClientForServerProcess
 
         Dim fctl As Control
         Dim fKeyName As String
-        Dim fKeyButton As amsButton
-        Dim bufferTextControl As amsTextBox
+        Dim fKeyButton As draderexButton
+        Dim bufferTextControl As draderexTextBox
         Dim ex As InvalidCastException
         Dim generalEx As Exception
         Dim ActiveControlName As String
@@ -90,7 +90,7 @@ Partial Public NotInheritable Class ClientForServerProcess
 
             ' When a grid has focus, only Enter, F1 to F11 and Escape are handled at form level.
             ' All other keys, including F12, return unhandled so the grid processes them.
-            If Not fctl Is Nothing AndAlso TypeOf fctl Is amsGrid Then
+            If Not fctl Is Nothing AndAlso TypeOf fctl Is draderexGrid Then
                 ' CHANGING TO FORM EVENT - LEAVE AMSKEY AND AMSGRID EVENTS UNTOUCHED
                 Select Case eArgs.KeyCode
                     Case Keys.Enter, Keys.Return, Keys.F1 To Keys.F11, Keys.Escape
@@ -108,28 +108,28 @@ Partial Public NotInheritable Class ClientForServerProcess
                     fKeyButton = mAmsFormPropertyExtention.Form.GetFKeyButton(0)
                     If fKeyButton Is Nothing Then
                         fKeyName = "FKEY0"
-                        fKeyButton = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName(fKeyName), amsButton)
+                        fKeyButton = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName(fKeyName), draderexButton)
                         If fKeyButton Is Nothing Then
-                            fKeyButton = New amsButton
+                            fKeyButton = New draderexButton
                             With fKeyButton
-                                .amsButtonType = amsButton.amsButtonTypeEnum.FKey
-                                .amsFKeyIndex = 0
-                                .amsInBuffer = False
-                                .amsName = fKeyName
-                                .amsControlState = SoltaVel.iAmsBufferControl.buffCtlState.kInitialization
+                                .draderexButtonType = draderexButton.draderexButtonTypeEnum.FunctionKey
+                                .draderexFKeyIndex = 0
+                                .draderexInBuffer = False
+                                .draderexName = fKeyName
+                                .draderexControlState = SoltaVel.iDraderexBufferControl.buffCtlState.Y
                             End With
                         End If
                     End If
 
                     ' A button built above is in kInitialization state, so it always passes this
                     ' check. Only a real FKEY0 can be refused here.
-                    If fKeyButton.amsControlState = iAmsBufferControl.buffCtlState.kDisableNonInputControl Then
+                    If fKeyButton.draderexControlState = iDraderexBufferControl.buffCtlState.N Then
                         eArgs.Handled = True
                         ScrnWriteMessage("Key pressed is not valid now.  Valid Keys:  " & GetValidFunctionKeys())
                         Exit Sub
                     End If
 
-                    BecauseOfUserAction_BuildMessageAndSendToServer(fKeyButton, SoltaVel.iAmsBufferControl.UserAction.kUAClickButton)
+                    BecauseOfUserAction_BuildMessageAndSendToServer(fKeyButton, SoltaVel.iDraderexBufferControl.UserAction.SnglClick)
 
                     eArgs.Handled = True
                     Exit Sub
@@ -138,26 +138,26 @@ Partial Public NotInheritable Class ClientForServerProcess
                     If eArgs.Shift Then Exit Sub
                     ' KeyCode.ToString gives the key name, so F10 yields "F10" and Substring(1)
                     ' yields "10", which converts to the FKey value 10.
-                    fKeyButton = mAmsFormPropertyExtention.Form.GetFKeyButton(CType(eArgs.KeyCode.ToString.Substring(1), amsButton.FKey))
+                    fKeyButton = mAmsFormPropertyExtention.Form.GetFKeyButton(CType(eArgs.KeyCode.ToString.Substring(1), draderexButton.FKey))
                     If fKeyButton Is Nothing Then
                         ' Same digits as above, so F10 looks up the field named "FKEY10" when the
                         ' form has no button registered for the key.
                         fKeyName = "FKEY" & eArgs.KeyCode.ToString.Substring(1, eArgs.KeyCode.ToString.Length - 1)
-                        fKeyButton = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName(fKeyName), amsButton)
+                        fKeyButton = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName(fKeyName), draderexButton)
                     End If
 
                     ' F12 with no button is left unhandled and shows no message, so the key passes
                     ' on to the control.
                     If fKeyButton Is Nothing AndAlso eArgs.KeyCode = Keys.F12 Then Exit Sub
 
-                    If fKeyButton Is Nothing OrElse fKeyButton.amsControlState = iAmsBufferControl.buffCtlState.kDisableNonInputControl OrElse Not fKeyButton.Enabled Then
+                    If fKeyButton Is Nothing OrElse fKeyButton.draderexControlState = iDraderexBufferControl.buffCtlState.N OrElse Not fKeyButton.Enabled Then
                         eArgs.Handled = True
                         ScrnWriteMessage("Key pressed is not valid now.  Valid Keys:  " & GetValidFunctionKeys())
                         ' Setting TempMessage lets the next keystroke clear this message.
                         TempMessage = True
                         Exit Sub
                     End If
-                    BecauseOfUserAction_BuildMessageAndSendToServer(fKeyButton, SoltaVel.iAmsBufferControl.UserAction.kUAClickButton)
+                    BecauseOfUserAction_BuildMessageAndSendToServer(fKeyButton, SoltaVel.iDraderexBufferControl.UserAction.SnglClick)
 
                     eArgs.Handled = True
                     Exit Sub
@@ -168,13 +168,13 @@ Partial Public NotInheritable Class ClientForServerProcess
                     ' INSERT/OVERSTRIKE KEY
                     Environ.InsertMode = Not Environ.InsertMode
                     ' Note static global class name since created outside this form.
-                    amsTextBox.mTextBoxOptions.blnInsertMode = Environ.InsertMode
+                    draderexTextBox.mTextBoxOptions.blnInsertMode = Environ.InsertMode
 
                     RaiseEvent UpdateStatusBarInsertMode(Environ.InsertMode)
                     ' The shared text box option is updated above. The focused text box also
                     ' redraws its caret so the new mode shows at once.
-                    If TypeOf DirectCast(ActiveForm, ContainerControl).ActiveControl Is amsTextBox Then
-                        bufferTextControl = DirectCast(DirectCast(ActiveForm, ContainerControl).ActiveControl, amsTextBox)
+                    If TypeOf DirectCast(ActiveForm, ContainerControl).ActiveControl Is draderexTextBox Then
+                        bufferTextControl = DirectCast(DirectCast(ActiveForm, ContainerControl).ActiveControl, draderexTextBox)
                         bufferTextControl.UpdateCaret()
                     End If
                     eArgs.Handled = True
@@ -185,9 +185,9 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                     ' An open drop-down list is closed and the key is consumed, so Escape never
                     ' cancels the screen while a list is showing.
-                    If fctl IsNot Nothing AndAlso TypeOf fctl Is amsDropDown Then
-                        If (TryCast(fctl, amsDropDown)).DroppedDown Then
-                            TryCast(fctl, amsDropDown).DroppedDown = False
+                    If fctl IsNot Nothing AndAlso TypeOf fctl Is draderexDropDown Then
+                        If (TryCast(fctl, draderexDropDown)).DroppedDown Then
+                            TryCast(fctl, draderexDropDown).DroppedDown = False
                             eArgs.Handled = True
                             Return
                         End If
@@ -195,40 +195,40 @@ Partial Public NotInheritable Class ClientForServerProcess
                     ' On JOBSCREEN, Escape processes the panel F8 button if one exists, then also
                     ' clicks an FKEY8 field if one exists.
                     If mAmsFormPropertyExtention.ScreenName = "JOBSCREEN" Then
-                        If FKey3DExists(amsButton.FKey.F8) Then
-                            CheckAndProcess3DFKey(amsButton.FKey.F8)
+                        If FKey3DExists(draderexButton.FKey.F8) Then
+                            CheckAndProcess3DFKey(draderexButton.FKey.F8)
                         End If
-                        fKeyButton = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName("FKEY8"), amsButton)
+                        fKeyButton = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName("FKEY8"), draderexButton)
                         If Not fKeyButton Is Nothing Then
-                            BecauseOfUserAction_BuildMessageAndSendToServer(fKeyButton, SoltaVel.iAmsBufferControl.UserAction.kUAClickButton)
+                            BecauseOfUserAction_BuildMessageAndSendToServer(fKeyButton, SoltaVel.iDraderexBufferControl.UserAction.SnglClick)
                         End If
                         Exit Sub
-                    ElseIf FKey3DExists(amsButton.FKey.F7) Then
-                        CheckAndProcess3DFKey(amsButton.FKey.F7)
+                    ElseIf FKey3DExists(draderexButton.FKey.F7) Then
+                        CheckAndProcess3DFKey(draderexButton.FKey.F7)
                         Exit Sub
-                    ElseIf FKey3DExists(amsButton.FKey.F8) Then
-                        CheckAndProcess3DFKey(amsButton.FKey.F8)
+                    ElseIf FKey3DExists(draderexButton.FKey.F8) Then
+                        CheckAndProcess3DFKey(draderexButton.FKey.F8)
                         Exit Sub
                     Else
                         ' FKEY7 is clicked unless it is disabled. If it is disabled, FKEY8 is
                         ' tried under the same rule.
-                        fKeyButton = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName("FKEY7"), amsButton)
+                        fKeyButton = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName("FKEY7"), draderexButton)
                         If Not fKeyButton Is Nothing Then
-                            If fKeyButton.amsControlState <> iAmsBufferControl.buffCtlState.kDisableNonInputControl Then
-                                BecauseOfUserAction_BuildMessageAndSendToServer(fKeyButton, SoltaVel.iAmsBufferControl.UserAction.kUAClickButton)
+                            If fKeyButton.draderexControlState <> iDraderexBufferControl.buffCtlState.N Then
+                                BecauseOfUserAction_BuildMessageAndSendToServer(fKeyButton, SoltaVel.iDraderexBufferControl.UserAction.SnglClick)
                             Else
-                                fKeyButton = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName("FKEY8"), amsButton)
+                                fKeyButton = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName("FKEY8"), draderexButton)
                                 If Not fKeyButton Is Nothing Then
-                                    If fKeyButton.amsControlState <> iAmsBufferControl.buffCtlState.kDisableNonInputControl Then
-                                        BecauseOfUserAction_BuildMessageAndSendToServer(fKeyButton, SoltaVel.iAmsBufferControl.UserAction.kUAClickButton)
+                                    If fKeyButton.draderexControlState <> iDraderexBufferControl.buffCtlState.N Then
+                                        BecauseOfUserAction_BuildMessageAndSendToServer(fKeyButton, SoltaVel.iDraderexBufferControl.UserAction.SnglClick)
                                     End If
                                 End If
                             End If
                         Else
-                            fKeyButton = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName("FKEY8"), amsButton)
+                            fKeyButton = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName("FKEY8"), draderexButton)
                             If Not fKeyButton Is Nothing Then
-                                If fKeyButton.amsControlState <> iAmsBufferControl.buffCtlState.kDisableNonInputControl Then
-                                    BecauseOfUserAction_BuildMessageAndSendToServer(fKeyButton, SoltaVel.iAmsBufferControl.UserAction.kUAClickButton)
+                                If fKeyButton.draderexControlState <> iDraderexBufferControl.buffCtlState.N Then
+                                    BecauseOfUserAction_BuildMessageAndSendToServer(fKeyButton, SoltaVel.iDraderexBufferControl.UserAction.SnglClick)
                                 End If
                             End If
                         End If
@@ -250,13 +250,13 @@ Partial Public NotInheritable Class ClientForServerProcess
                     ' Combo, Textbox, Iambufferctl Grid, & checkbox all go through this logic.
                     ' Control keys don't.
                     ' This logic is NOT used when the TILDA key goes to textbox.
-                    If fctl Is Nothing OrElse TypeOf fctl Is amsTextBox Then
+                    If fctl Is Nothing OrElse TypeOf fctl Is draderexTextBox Then
                         Exit Sub
                     End If
                     ' A closed list navigates up. An open list at index 0 is closed and the key
                     ' consumed. Otherwise the key is returned unhandled so Windows moves the
                     ' highlighted item.
-                    If TypeOf fctl Is amsDropDown Then
+                    If TypeOf fctl Is draderexDropDown Then
                         ' This routine takes a major exclusionary role.  It looks at an UPARROW key press.
                         ' 1. It lets any iambufferctl (generally descendants from amstextbox minus drop down lists) 
                         '     come through on UPARROW (it component will process it)
@@ -265,18 +265,18 @@ Partial Public NotInheritable Class ClientForServerProcess
                         '    intact to move the highlighted bar.
 
 
-                        If Not (TryCast(fctl, amsDropDown)).DroppedDown Then
+                        If Not (TryCast(fctl, draderexDropDown)).DroppedDown Then
                             ' Let iambufferctl handle up-press.
-                            ScrnNavigateUpbecauseOfUpArrowKey(DirectCast(fctl, iAmsBufferControl))
+                            ScrnNavigateUpbecauseOfUpArrowKey(DirectCast(fctl, iDraderexBufferControl))
                             eArgs.Handled = True
-                        ElseIf (TryCast(fctl, amsDropDown)).SelectedIndex = 0 Then
+                        ElseIf (TryCast(fctl, draderexDropDown)).SelectedIndex = 0 Then
                             ' If at top of list, hide list and let process work.
-                            TryCast(fctl, amsDropDown).DroppedDown = False
+                            TryCast(fctl, draderexDropDown).DroppedDown = False
                             eArgs.Handled = True
                         End If
                         Return
-                    ElseIf TypeOf fctl Is iAmsBufferControl Then
-                        ScrnNavigateUpbecauseOfUpArrowKey(DirectCast(fctl, iAmsBufferControl))
+                    ElseIf TypeOf fctl Is iDraderexBufferControl Then
+                        ScrnNavigateUpbecauseOfUpArrowKey(DirectCast(fctl, iDraderexBufferControl))
                         eArgs.Handled = True
                     End If
 
@@ -290,18 +290,18 @@ Partial Public NotInheritable Class ClientForServerProcess
                     ' Control keys don't.
                     ' This logic is NOT used when the TILDA key goes to textbox.
 
-                    If fctl Is Nothing OrElse TypeOf fctl Is amsTextBox Then
+                    If fctl Is Nothing OrElse TypeOf fctl Is draderexTextBox Then
                         Exit Sub
                     End If
-                    If TypeOf fctl Is amsDropDown Then
+                    If TypeOf fctl Is draderexDropDown Then
                         ' An open list returns unhandled so Windows moves the highlight. Only a
                         ' closed list navigates to the next field.
-                        If Not (TryCast(fctl, amsDropDown)).DroppedDown Then
-                            ScrnNavigateDownBecauseOfDownArrowKey(DirectCast(fctl, iAmsBufferControl))
+                        If Not (TryCast(fctl, draderexDropDown)).DroppedDown Then
+                            ScrnNavigateDownBecauseOfDownArrowKey(DirectCast(fctl, iDraderexBufferControl))
                             eArgs.Handled = True
                         End If
-                    ElseIf TypeOf fctl Is iAmsBufferControl Then
-                        ScrnNavigateDownBecauseOfDownArrowKey(DirectCast(fctl, iAmsBufferControl))
+                    ElseIf TypeOf fctl Is iDraderexBufferControl Then
+                        ScrnNavigateDownBecauseOfDownArrowKey(DirectCast(fctl, iDraderexBufferControl))
                         eArgs.Handled = True
                     End If
 
@@ -309,11 +309,11 @@ Partial Public NotInheritable Class ClientForServerProcess
                     If eArgs.Alt Then Exit Sub
                     If eArgs.Shift Then Exit Sub
 
-                    If fctl Is Nothing OrElse TypeOf fctl Is amsTextBox Then Exit Sub
+                    If fctl Is Nothing OrElse TypeOf fctl Is draderexTextBox Then Exit Sub
                     ' The saved field is reset before every form-level Right, Left, Home, End or
                     ' plus navigation.
                     mSavedField = Nothing
-                    If TypeOf fctl Is iAmsBufferControl Then
+                    If TypeOf fctl Is iDraderexBufferControl Then
                         eArgs.Handled = True
                         ' Unlike Up and Down, Control is allowed here. Ctrl+Right jumps to the
                         ' last keyable field on the row.
@@ -321,22 +321,22 @@ Partial Public NotInheritable Class ClientForServerProcess
                             ScrnGotoLastKeyableFieldOnRow(fctl)
                             Exit Sub
                         End If
-                        ScrnNavigateRightBecauseOfRightArrowKey(DirectCast(fctl, iAmsBufferControl))
+                        ScrnNavigateRightBecauseOfRightArrowKey(DirectCast(fctl, iDraderexBufferControl))
                     End If
 
                 Case Keys.Left
                     If eArgs.Alt Then Exit Sub
                     If eArgs.Shift Then Exit Sub
-                    If fctl Is Nothing OrElse TypeOf fctl Is amsTextBox Then Exit Sub
+                    If fctl Is Nothing OrElse TypeOf fctl Is draderexTextBox Then Exit Sub
                     mSavedField = Nothing
-                    If TypeOf fctl Is iAmsBufferControl Then
+                    If TypeOf fctl Is iDraderexBufferControl Then
                         eArgs.Handled = True
                         ' Ctrl+Left jumps to the first keyable field on the row.
                         If eArgs.Control Then
                             ScrnGotoFirstKeyableFieldOnRow(fctl)
                             Exit Sub
                         End If
-                        ScrnNavigateLeftBecauseOfLeftArrowKey(DirectCast(fctl, iAmsBufferControl))
+                        ScrnNavigateLeftBecauseOfLeftArrowKey(DirectCast(fctl, iDraderexBufferControl))
                     End If
                 Case Keys.Home
                     ' Plain Home is left to the control. Only Ctrl+Home moves to the first field
@@ -350,9 +350,9 @@ Partial Public NotInheritable Class ClientForServerProcess
                     ' ***    ITS USEFULNESS.  A NEW SPATIAL NAVIGATION MODEL IS BEING DEVELOPED AND MAY REPLACE THIS ENTIRE ROUTINE.
                     ' ***    We currently believe this routine could be eliminated.
 
-                    If fctl Is Nothing OrElse TypeOf fctl Is amsTextBox Then Exit Sub
+                    If fctl Is Nothing OrElse TypeOf fctl Is draderexTextBox Then Exit Sub
                     mSavedField = Nothing
-                    If TypeOf fctl Is iAmsBufferControl Then
+                    If TypeOf fctl Is iDraderexBufferControl Then
                         eArgs.Handled = True
                         ScrnGotoFirstKeyableField()
                     End If
@@ -370,9 +370,9 @@ Partial Public NotInheritable Class ClientForServerProcess
                     ' ***    ITS USEFULNESS.  A NEW SPATIAL NAVIGATION MODEL IS BEING DEVELOPED AND MAY REPLACE THIS ENTIRE ROUTINE.
                     ' ***    We currently believe this routine could be eliminated.
 
-                    If fctl Is Nothing OrElse TypeOf fctl Is amsTextBox Then Exit Sub
+                    If fctl Is Nothing OrElse TypeOf fctl Is draderexTextBox Then Exit Sub
                     mSavedField = Nothing
-                    If TypeOf fctl Is iAmsBufferControl Then
+                    If TypeOf fctl Is iDraderexBufferControl Then
                         eArgs.Handled = True
                         ScrnGotoLastKeyableField()
                     End If
@@ -382,11 +382,11 @@ Partial Public NotInheritable Class ClientForServerProcess
                     If eArgs.Alt Then Exit Sub
 
                     'textbox hantera själv
-                    If TypeOf fctl Is amsTextBox OrElse fctl Is Nothing Then Exit Sub
+                    If TypeOf fctl Is draderexTextBox OrElse fctl Is Nothing Then Exit Sub
                     ' TEMPORARY USE OF ADD for SHIFT-TAB BECAUSE OF NUMERIC PAD NAVIGATION MODEL ***
                     If Environ.MapPlusKeyToTabKey Then
                         mSavedField = Nothing
-                        If TypeOf fctl Is iAmsBufferControl Then
+                        If TypeOf fctl Is iDraderexBufferControl Then
                             eArgs.Handled = True
                             If eArgs.Shift Then
                                 ScrnTabToPriorByTabIndex(fctl)
@@ -433,17 +433,17 @@ Partial Public NotInheritable Class ClientForServerProcess
     ''' <summary>
     ''' Returns true if an F key exists on carriage 3D.
     ''' </summary>
-    Private Function FKey3DExists(ByVal fKeyNumber As amsButton.FKey) As Boolean
+    Private Function FKey3DExists(ByVal fKeyNumber As draderexButton.FKey) As Boolean
         Try
             ' The form must be an TelvaRenMDIChildForm. Otherwise the cast throws, the error is
             ' shown, and the function returns False by default.
-            If Not (CType(AmsFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm).PanelCtl Is Nothing) Then
-                For Each con_loopVariable As Control In CType(AmsFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm).PanelCtl.Controls
+            If Not (CType(DraderexFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm).PanelCtl Is Nothing) Then
+                For Each con_loopVariable As Control In CType(DraderexFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm).PanelCtl.Controls
                     Dim con = con_loopVariable
-                    If TypeOf con Is amsButton Then
-                        Dim fkb As amsButton = TryCast(con, amsButton)
+                    If TypeOf con Is draderexButton Then
+                        Dim fkb As draderexButton = TryCast(con, draderexButton)
                         ' A panel button matches either by its mapped key or by its F key index.
-                        If ((fkb.amsFkeyMap = fKeyNumber) OrElse (fkb.amsFKeyIndex = fKeyNumber)) Then
+                        If ((fkb.draderexFkeyMap = fKeyNumber) OrElse (fkb.draderexFKeyIndex = fKeyNumber)) Then
                             ' Only a visible and enabled button counts.
                             If (con.Enabled And con.Visible) Then
                                 Return True
@@ -462,16 +462,16 @@ Partial Public NotInheritable Class ClientForServerProcess
     ''' Sends a click for the first panel button matching the given F key, but only if that button
     ''' is visible and enabled.
     ''' </summary>
-    Public Sub CheckAndProcess3DFKey(ByVal fKeyNumber As amsButton.FKey)
+    Public Sub CheckAndProcess3DFKey(ByVal fKeyNumber As draderexButton.FKey)
         Try
-            If Not (CType(AmsFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm).PanelCtl Is Nothing) Then
-                For Each con_loopVariable As Control In CType(AmsFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm).PanelCtl.Controls
+            If Not (CType(DraderexFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm).PanelCtl Is Nothing) Then
+                For Each con_loopVariable As Control In CType(DraderexFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm).PanelCtl.Controls
                     Dim con = con_loopVariable
-                    If TypeOf con Is amsButton Then
-                        Dim fkb As amsButton = CType(con, amsButton)
-                        If ((fkb.amsFkeyMap = fKeyNumber) OrElse (fkb.amsFKeyIndex = fKeyNumber)) Then
+                    If TypeOf con Is draderexButton Then
+                        Dim fkb As draderexButton = CType(con, draderexButton)
+                        If ((fkb.draderexFkeyMap = fKeyNumber) OrElse (fkb.draderexFKeyIndex = fKeyNumber)) Then
                             If (con.Enabled And con.Visible) Then
-                                BecauseOfUserAction_BuildMessageAndSendToServer(CType(con, iAmsBufferControl), iAmsBufferControl.UserAction.kUAClickButton)
+                                BecauseOfUserAction_BuildMessageAndSendToServer(CType(con, iDraderexBufferControl), iDraderexBufferControl.UserAction.SnglClick)
                             End If
                             ' The loop stops at the first matching button even when it is hidden
                             ' or disabled. In that case nothing is sent and later matches are
@@ -496,7 +496,7 @@ Partial Public NotInheritable Class ClientForServerProcess
     Private Function GetValidFunctionKeys() As String
         Try
             Dim singleDictionaryEntry As DictionaryEntry
-            Dim bgt As amsButton
+            Dim bgt As draderexButton
             Dim amsName As String
             ' There are 100 slots. More than 100 qualifying buttons overflows the array, the error
             ' is shown, and the function returns Nothing.
@@ -506,20 +506,20 @@ Partial Public NotInheritable Class ClientForServerProcess
             Dim validFKeys As New StringBuilder
             Dim fKeyWasFoundThatNeedsEsc As Boolean
 
-            For Each singleDictionaryEntry In AmsFormPropertyExtention.FieldsAndGridColsByAmsName
-                If TypeOf singleDictionaryEntry.Value Is amsButton Then
-                    bgt = CType(singleDictionaryEntry.Value, amsButton)
-                    If bgt.Enabled AndAlso bgt.Visible AndAlso bgt.amsControlState <> iAmsBufferControl.buffCtlState.kDisableNonInputControl Then
+            For Each singleDictionaryEntry In DraderexFormPropertyExtention.FieldsAndGridColsByAmsName
+                If TypeOf singleDictionaryEntry.Value Is draderexButton Then
+                    bgt = CType(singleDictionaryEntry.Value, draderexButton)
+                    If bgt.Enabled AndAlso bgt.Visible AndAlso bgt.draderexControlState <> iDraderexBufferControl.buffCtlState.N Then
                         ' An FKey button with an index other than -1 is listed by that index.
                         ' Other buttons are listed only when their mapped key is an F key or
                         ' Enter.
-                        If (bgt.amsButtonType = amsButton.amsButtonTypeEnum.FKey) AndAlso (bgt.amsFKeyIndex <> -1) Then
+                        If (bgt.draderexButtonType = draderexButton.draderexButtonTypeEnum.FunctionKey) AndAlso (bgt.draderexFKeyIndex <> -1) Then
                             ' First take care of F keys since AMS allows the caption on an F key to be changed.
-                            fKeysSorted(fKeysCounter) = bgt.amsFKeyIndex.ToString
+                            fKeysSorted(fKeysCounter) = bgt.draderexFKeyIndex.ToString
                             fKeysCounter += 1
                         Else
                             ' Then determine mapped keys.
-                            amsName = bgt.amsFkeyMap.ToString
+                            amsName = bgt.draderexFkeyMap.ToString
                             ' A mapped key such as "F5" is stored as "5", and Enter is stored as
                             ' "0" so it shows as ENTER.
                             If amsName.StartsWith("F") Then
@@ -568,8 +568,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             Return validFKeys.ToString
 
         Catch ex As Exception
-            If Not AmsFormPropertyExtention Is Nothing Then
-                GarreFenDlg.ShowError("Error getting valid function keys", ex, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If Not DraderexFormPropertyExtention Is Nothing Then
+                GarreFenDlg.ShowError("Error getting valid function keys", ex, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error getting valid function keys", ex)
             End If
@@ -581,7 +581,7 @@ Partial Public NotInheritable Class ClientForServerProcess
     ''' Triggered by key select as well as inital load and some of the Set sub(old Set value dance that had to be cleaned up).
     ''' </summary>
     ''' <remarks>This is called from the AmsSet methods on the individual controls.</remarks>
-    Private Sub ProcessBuffControl(ByVal bufferCtl As iAmsBufferControl, ByVal ua As iAmsBufferControl.UserAction)
+    Private Sub ProcessBuffControl(ByVal bufferCtl As iDraderexBufferControl, ByVal ua As iDraderexBufferControl.UserAction)
         ' Set value dance when called by AmsSet.
         BecauseOfUserAction_BuildMessageAndSendToServer(bufferCtl, ua)
     End Sub
@@ -595,7 +595,7 @@ Partial Public NotInheritable Class ClientForServerProcess
     ''' Tracks the field that received focus for the form and highlights its background.
     ''' </summary>
     Private Sub AMSFieldEnter(ByVal sender As Object, ByVal e As EventArgs)
-        Dim bcEnter As iAmsBufferControl
+        Dim bcEnter As iDraderexBufferControl
 
         Try
 
@@ -609,7 +609,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             End If
             Utils.cUtils.UpdateLastUserActiveDateAndTime()
 
-            bcEnter = DirectCast(sender, iAmsBufferControl)
+            bcEnter = DirectCast(sender, iDraderexBufferControl)
 
             ' Always turn on so we know what grid we are on in an ADFGrid.
             If Not mAmsFormPropertyExtention.Form.LockingFormControls AndAlso Not mDoingRoundTrip Then
@@ -618,7 +618,7 @@ Partial Public NotInheritable Class ClientForServerProcess
 
 
             'Check flag whether to show which field is fokused or not
-            If bcEnter.amsReadonly OrElse Utils.cUtils.mShowFocusedControls Then
+            If ReadonlyOf(bcEnter) OrElse Utils.cUtils.mShowFocusedControls Then
                 Exit Sub
             End If
             SetFocusedFieldsBackColor(bcEnter)
@@ -639,11 +639,11 @@ Partial Public NotInheritable Class ClientForServerProcess
     ''' Highlights the field that received focus, using the error or keyable background from the
     ''' scheme.
     ''' </summary>
-    Private Sub SetFocusedFieldsBackColor(ByVal bc As iAmsBufferControl)
+    Private Sub SetFocusedFieldsBackColor(ByVal bc As iDraderexBufferControl)
         Dim clr As Color
         ' A field in error keeps its error color family. Both colors come from the current scheme
         ' through GetColorPercentage with factor 1.15.
-        If bc.amsHasError Then
+        If bc.draderexHasError Then
             clr = Utils.Colors.GetColorPercentage(CType(Environ, cSchemeDetail).ColorBgError, 1.15)
         Else
             clr = Utils.Colors.GetColorPercentage(CType(Environ, cSchemeDetail).ColorBgKeyable, 1.15)

@@ -30,15 +30,15 @@ Partial Public NotInheritable Class ClientForServerProcess
             End If
             ' Nothing is recoloured while the screen loads or closes.
             If mLoadingScreen = True OrElse Me.Closing = True Then Exit Sub
-            Dim crntField As iAmsBufferControl = DirectCast(sender, iAmsBufferControl)
-            If crntField.amsReadonly = False Then
+            Dim crntField As iDraderexBufferControl = DirectCast(sender, iDraderexBufferControl)
+            If ReadonlyOf(crntField) = False Then
                 Dim crntControl As Control
                 crntControl = CType(crntField, Control)
 
-                If crntField.amsHasError Then
+                If crntField.draderexHasError Then
                     crntControl.BackColor = Me.Environ.ColorBgError
                     crntControl.ForeColor = Me.Environ.ColorFgError
-                ElseIf crntField.amsEnhancement = "NONE" And crntField.amsFieldType = Main.amsFieldTypes.TypeTextBox Then
+                ElseIf crntField.draderexEnhancement = "NONE" And crntField.draderexFieldType = Main.draderexFieldTypes.ftDisplay Then
                     crntControl.BackColor = Me.Environ.ColorBgPanel
                     crntControl.ForeColor = Me.Environ.ColorFgNonKeyable
                 Else
@@ -61,7 +61,7 @@ Partial Public NotInheritable Class ClientForServerProcess
 
     Private Sub AMSFieldKeyDown(ByVal crntField As Object, ByVal e As KeyEventArgs)
         Dim txtLen As Integer
-        Dim crntTextBox As amsTextBox
+        Dim crntTextBox As draderexTextBox
 
         Try
             ' Store if we have shift down
@@ -76,7 +76,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                 e.Handled = True
                 Exit Sub
             End If
-            crntTextBox = DirectCast(crntField, amsTextBox)
+            crntTextBox = DirectCast(crntField, draderexTextBox)
             ' Only Alt+J and Alt+K are acted on. Every Alt combination exits here, and the
             ' others are not marked handled, so default handling still sees them.
             If e.Alt = True Then
@@ -265,7 +265,7 @@ Partial Public NotInheritable Class ClientForServerProcess
 
     End Sub
 
-    Private Sub ProcessAltJandK(ByVal crntField As amsTextBox, ByVal keyPressed As String)
+    Private Sub ProcessAltJandK(ByVal crntField As draderexTextBox, ByVal keyPressed As String)
         Dim startPos As Integer
         Dim fullText As String
 
@@ -279,8 +279,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             End If
             ' Disabled fields, read-only fields and fields not in the buffer are left as they
             ' are, and their caret does not move.
-            If crntField.Enabled = False OrElse crntField.amsReadonly = True _
-                OrElse crntField.amsInBuffer = False Then
+            If crntField.Enabled = False OrElse crntField.draderexReadonly = True _
+                OrElse crntField.draderexInBuffer = False Then
                 Exit Sub
             End If
 
@@ -300,8 +300,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             crntField.SelectionStart = crntField.Text.Length
 
         Catch ex As Exception
-            If Not Me.AmsFormPropertyExtention Is Nothing Then
-                GarreFenDlg.ShowError("Error alt key pressed", ex, MenuOption, Me.AmsFormPropertyExtention.ScreenName)
+            If Not Me.DraderexFormPropertyExtention Is Nothing Then
+                GarreFenDlg.ShowError("Error alt key pressed", ex, MenuOption, Me.DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error alt key pressed", ex)
             End If
@@ -355,7 +355,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' While the form is locking its controls, entering a control does not change
             ' CrntActiveControl.
             If mAmsFormPropertyExtention.Form.LockingFormControls = False Then
-                Dim crntControl As iAmsBufferControl = DirectCast(sender, iAmsBufferControl)
+                Dim crntControl As iDraderexBufferControl = DirectCast(sender, iDraderexBufferControl)
                 mAmsFormPropertyExtention.Form.CrntActiveControl = crntControl
             End If
         Catch ex As Exception
@@ -393,9 +393,9 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' the typed key. Focus moves to the next field by tab index, and the same
             ' character is re-sent so it lands in that field. Nothing is re-sent when no next
             ' field is returned.
-            If TypeOf crntField Is amsTextBox AndAlso _
-                    crntField.amsReadonly = True AndAlso _
-                    DirectCast(crntField, amsTextBox).CutCopyPasteUndo = False Then
+            If TypeOf crntField Is draderexTextBox AndAlso _
+                    crntField.draderexReadonly = True AndAlso _
+                    DirectCast(crntField, draderexTextBox).CutCopyPasteUndo = False Then
                 If Not ScrnTabToNextByTabIndex(DirectCast(crntField, Control)) Is Nothing Then
 
                     ' Per Ticket 0000887
@@ -468,15 +468,15 @@ Partial Public NotInheritable Class ClientForServerProcess
     ''' ShowKeyboardOnThisClickEvent is set, hidden for read-only fields and shown for the rest.
     ''' </summary>
     Private Sub amsFieldClick(ByVal Sender As Object, ByVal e As EventArgs)
-        Dim crntField As iAmsBufferControl
+        Dim crntField As iDraderexBufferControl
 
         If cUtils.ShowKeyboardOnThisClickEvent Then
 
             CheckAutoFullScreenState()
 
-            crntField = DirectCast(Sender, iAmsBufferControl)
+            crntField = DirectCast(Sender, iDraderexBufferControl)
 
-            If crntField.amsReadonly Then
+            If ReadonlyOf(crntField) Then
                 Me.HideKeyboard()
             Else
                 Me.ShowKeyboard()
@@ -492,18 +492,18 @@ Partial Public NotInheritable Class ClientForServerProcess
         ' crntField is typed Object, so amsAutoEnterField is resolved at run time.
         crntField = DirectCast(sender, AMSImage)
         If crntField.amsAutoEnterField Then
-            BecauseOfUserAction_BuildMessageAndSendToServer(DirectCast(sender, iAmsBufferControl), _
-                iAmsBufferControl.UserAction.ActUponAutoEnterField)
+            BecauseOfUserAction_BuildMessageAndSendToServer(DirectCast(sender, iDraderexBufferControl), _
+                iDraderexBufferControl.UserAction.AutoEnter)
         End If
     End Sub
 
     Private Sub amsLabelClick(ByVal sender As Object, ByVal e As EventArgs)
         Dim crntField As Object
 
-        crntField = DirectCast(sender, amsLabel)
-        If crntField.amsAutoEnterField Then
-            BecauseOfUserAction_BuildMessageAndSendToServer(DirectCast(sender, iAmsBufferControl), _
-                iAmsBufferControl.UserAction.ActUponAutoEnterField)
+        crntField = DirectCast(sender, draderexLabel)
+        If crntField.draderexAutoEnterField Then
+            BecauseOfUserAction_BuildMessageAndSendToServer(DirectCast(sender, iDraderexBufferControl), _
+                iDraderexBufferControl.UserAction.AutoEnter)
         End If
     End Sub
 
@@ -576,8 +576,8 @@ Partial Public NotInheritable Class ClientForServerProcess
     ''' button, a buffer control named FKEY0, and finally a new button.
     ''' </summary>
     Private Sub AmsFieldAutoEnter(ByVal e As amsAutoEventArgs)
-        Dim fkField As iAmsBufferControl
-        Dim fkButton As amsButton
+        Dim fkField As iDraderexBufferControl
+        Dim fkButton As draderexButton
 
         Try
             If TraceEnabled = True Then
@@ -586,37 +586,37 @@ Partial Public NotInheritable Class ClientForServerProcess
 
             If Not e.TextBox Is Nothing Then
                 BecauseOfUserAction_BuildMessageAndSendToServer(e.TextBox, _
-                      iAmsBufferControl.UserAction.ActUponAutoEnterField)
+                      iDraderexBufferControl.UserAction.AutoEnter)
                 Exit Sub
             End If
 
             fkField = mAmsFormPropertyExtention.FieldsAndGridColsByAmsName("FKEY0")
             If Not fkField Is Nothing Then
                 BecauseOfUserAction_BuildMessageAndSendToServer(fkField, _
-                      iAmsBufferControl.UserAction.ActUponAutoEnterField)
+                      iDraderexBufferControl.UserAction.AutoEnter)
                 Exit Sub
             End If
 
-            fkButton = mAmsFormPropertyExtention.Form.GetFKeyButton(amsButton.FKey.FKey0)
+            fkButton = mAmsFormPropertyExtention.Form.GetFKeyButton(draderexButton.FKey.Enter)
             If fkButton Is Nothing Then
                 Dim btnName As String = "FKEY0"
-                fkButton = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName(btnName), amsButton)
+                fkButton = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName(btnName), draderexButton)
                 If fkButton Is Nothing Then
                     ' The new button has function-key index 0 and is not in the buffer, so the
                     ' server still gets an FKEY0 action when the screen defines none.
-                    fkButton = New amsButton
+                    fkButton = New draderexButton
                     With fkButton
-                        .amsButtonType = amsButton.amsButtonTypeEnum.amsFunctionKeyButton
-                        .amsFKeyIndex = 0
-                        .amsInBuffer = False
-                        .amsName = btnName
-                        .amsControlState = iAmsBufferControl.buffCtlState.BuffCtlStateUnknown
+                        .draderexButtonType = draderexButton.draderexButtonTypeEnum.FunctionKey
+                        .draderexFKeyIndex = 0
+                        .draderexInBuffer = False
+                        .draderexName = btnName
+                        .draderexControlState = iDraderexBufferControl.buffCtlState.Y
                     End With
                 End If
             End If
 
             BecauseOfUserAction_BuildMessageAndSendToServer(fkButton, _
-                  iAmsBufferControl.UserAction.ActUponAutoEnterField)
+                  iDraderexBufferControl.UserAction.AutoEnter)
 
         Catch ex As Exception
             If Not mAmsFormPropertyExtention Is Nothing Then

@@ -21,9 +21,8 @@ Partial Public NotInheritable Class ClientForServerProcess
 
     '2165
 
-    Private mAmsFormPropertyExtention As AmsFormPropertyExtention
 
-    Private Sub RemoveFormControlEventHandlers(ByVal amsForm As amsFormBase)
+    Private Sub RemoveFormControlEventHandlers(ByVal amsForm As draderexFormBase)
         '=============================================================================================
         'Remove the control handlers for the screen at the top of the stack so we don't get events when things change.
         '==============================================================================================
@@ -35,8 +34,8 @@ Partial Public NotInheritable Class ClientForServerProcess
                 If CType(amsForm, TelvaRen.TelvaRenMDIChildForm).PanelCtl IsNot Nothing Then
                     For Each AmsCtl As Control In CType(CType(amsForm, TelvaRen.TelvaRenMDIChildForm).PanelCtl, Control).Controls
                         Select Case True
-                            Case TypeOf AmsCtl Is SoltaVel.amsTextBox
-                                With CType(AmsCtl, SoltaVel.amsTextBox)
+                            Case TypeOf AmsCtl Is SoltaVel.draderexTextBox
+                                With CType(AmsCtl, SoltaVel.draderexTextBox)
                                     RemoveHandler .KeyPress, AddressOf AMSFieldKeyPress
                                     RemoveHandler .Enter, AddressOf AMSFieldEnter
                                     RemoveHandler .Leave, AddressOf AmsFieldLeave
@@ -49,25 +48,25 @@ Partial Public NotInheritable Class ClientForServerProcess
                                     RemoveHandler .AutoTab, AddressOf AmsFieldAutoTab
                                     RemoveHandler .ClearFieldsFromThisField, AddressOf ClearAllFieldsFromCurrent
                                 End With
-                            Case TypeOf AmsCtl Is SoltaVel.amsGrid
-                                With CType(AmsCtl, SoltaVel.amsGrid)
-                                    RemoveHandler .BeforeSort, AddressOf amsGridBeforeSort
+                            Case TypeOf AmsCtl Is SoltaVel.draderexGrid
+                                With CType(AmsCtl, SoltaVel.draderexGrid)
+                                    RemoveHandler .BeforeSort, AddressOf draderexGridBeforeSort
                                     RemoveHandler .GetRows, AddressOf RequestGridRowsFromServer
-                                    RemoveHandler .Enter, AddressOf amsGridEnter
+                                    RemoveHandler .Enter, AddressOf draderexGridEnter
                                     RemoveHandler .OpenTextViewer, AddressOf OpenLanviLio
                                     RemoveHandler .Click, AddressOf HideKeyboardBecauseOfClick
                                 End With
-                            Case TypeOf AmsCtl Is SoltaVel.AMSChoice, _
+                            Case TypeOf AmsCtl Is SoltaVel.DRADEREXChoice, _
                                  TypeOf AmsCtl Is SoltaVel.amsCheckbox, _
-                                 TypeOf AmsCtl Is SoltaVel.amsDropDown, _
-                                 TypeOf AmsCtl Is SoltaVel.amsTabEx
+                                 TypeOf AmsCtl Is SoltaVel.draderexDropDown, _
+                                 TypeOf AmsCtl Is SoltaVel.draderexTabEx
                                 With CType(AmsCtl, Control)
                                     RemoveHandler .KeyDown, AddressOf AmsControlKeyDown
                                     RemoveHandler .Enter, AddressOf AmsControlEnter
                                     RemoveHandler .Leave, AddressOf AmsControlLeave
                                 End With
-                            Case TypeOf AmsCtl Is SoltaVel.amsDropDown
-                                With CType(AmsCtl, SoltaVel.amsDropDown)
+                            Case TypeOf AmsCtl Is SoltaVel.draderexDropDown
+                                With CType(AmsCtl, SoltaVel.draderexDropDown)
                                     RemoveHandler .Enter, AddressOf AMSFieldEnter
                                     RemoveHandler .Leave, AddressOf AmsFieldLeave
                                 End With
@@ -75,12 +74,12 @@ Partial Public NotInheritable Class ClientForServerProcess
                                 With CType(AmsCtl, Control)
                                     RemoveHandler .Click, AddressOf HideKeyboardBecauseOfClick
                                 End With
-                            Case TypeOf AmsCtl Is SoltaVel.amsLabel
+                            Case TypeOf AmsCtl Is SoltaVel.draderexLabel
                                 With CType(AmsCtl, Control)
                                     RemoveHandler .Click, AddressOf HideKeyboardBecauseOfClick
                                 End With
-                            Case TypeOf AmsCtl Is SoltaVel.amsMessageLabel
-                                With CType(AmsCtl, SoltaVel.amsMessageLabel)
+                            Case TypeOf AmsCtl Is SoltaVel.draderexMessageLabel
+                                With CType(AmsCtl, SoltaVel.draderexMessageLabel)
                                     RemoveHandler .LeftEndIconClicked, AddressOf ToggleFullScreenMode
                                     RemoveHandler .KeyBordClicked, AddressOf ToggleKeyboardVisibility
                                     RemoveHandler .MessageAreaClicked, AddressOf HideKeyboardBecauseOfClick
@@ -89,16 +88,16 @@ Partial Public NotInheritable Class ClientForServerProcess
                                 With CType(AmsCtl, SoltaVel.AMSImage)
                                     RemoveHandler .Click, AddressOf amsImageClick
                                 End With
-                            Case TypeOf AmsCtl Is SoltaVel.amsLabel
-                                With CType(AmsCtl, SoltaVel.amsLabel)
+                            Case TypeOf AmsCtl Is SoltaVel.draderexLabel
+                                With CType(AmsCtl, SoltaVel.draderexLabel)
                                     RemoveHandler .Click, AddressOf amsLabelClick
                                 End With
                         End Select
                         ' This sits outside the Select so that every buffer control loses both
                         ' ProcessControl handlers, whatever Case it matched.
-                        If TypeOf AmsCtl Is SoltaVel.iAmsBufferControl Then
+                        If TypeOf AmsCtl Is SoltaVel.iDraderexBufferControl Then
                             '1962 
-                            With CType(AmsCtl, SoltaVel.iAmsBufferControl)
+                            With CType(AmsCtl, SoltaVel.iDraderexBufferControl)
                                 RemoveHandler .ProcessControl, AddressOf BecauseOfUserAction_BuildMessageAndSendToServer
                                 RemoveHandler .ProcessControl, AddressOf ProcessBuffControl
                             End With
@@ -111,13 +110,13 @@ Partial Public NotInheritable Class ClientForServerProcess
         End Try
     End Sub
 
-    Public Sub CheckAndProcessFKey(ByVal fKey As amsButton)
+    Public Sub CheckAndProcessFKey(ByVal fKey As draderexButton)
         Try
             If fKey IsNot Nothing Then
                 ' Not binds tighter than And, so this reads (not in Error state) And Visible. A
                 ' hidden button, a button in error, or no button at all only beeps.
-                If Not fKey.amsControlState = SoltaVel.iAmsBufferControl.buffCtlState.Error And fKey.Visible Then
-                    Me.BecauseOfUserAction_BuildMessageAndSendToServer(fKey, SoltaVel.iAmsBufferControl.UserAction.None)
+                If Not fKey.draderexControlState = SoltaVel.iDraderexBufferControl.buffCtlState.N And fKey.Visible Then
+                    Me.BecauseOfUserAction_BuildMessageAndSendToServer(fKey, SoltaVel.iDraderexBufferControl.UserAction.None)
                 Else
                     Beep()
                 End If
@@ -207,8 +206,8 @@ Partial Public NotInheritable Class ClientForServerProcess
 
             End If
         Catch ex As Exception
-            If Me.AmsFormPropertyExtention IsNot Nothing Then
-                GarreFenDlg.ShowError("Error Enabling/Disabling Forms", ex, MenuOption, Me.AmsFormPropertyExtention.ScreenName)
+            If Me.DraderexFormPropertyExtention IsNot Nothing Then
+                GarreFenDlg.ShowError("Error Enabling/Disabling Forms", ex, MenuOption, Me.DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error Enabling/Disabling Forms", ex)
             End If
@@ -220,52 +219,52 @@ Partial Public NotInheritable Class ClientForServerProcess
         '============================================================================
         'Set the text of the current AMS Field to "".
         '==============================================================================
-        Dim UpdField As iAmsBufferControl = Nothing
+        Dim UpdField As iDraderexBufferControl = Nothing
 
         ' The active control of the current screen form is preferred. The main menu form is only
         ' used when the screen has no active buffer field.
-        If Me.AmsFormPropertyExtention IsNot Nothing AndAlso Me.AmsFormPropertyExtention.Form IsNot Nothing AndAlso DirectCast(Me.AmsFormPropertyExtention.Form, ContainerControl).ActiveControl IsNot Nothing Then
-            If TypeOf DirectCast(Me.AmsFormPropertyExtention.Form, ContainerControl).ActiveControl Is iAmsBufferControl Then
+        If Me.DraderexFormPropertyExtention IsNot Nothing AndAlso Me.DraderexFormPropertyExtention.Form IsNot Nothing AndAlso DirectCast(Me.DraderexFormPropertyExtention.Form, ContainerControl).ActiveControl IsNot Nothing Then
+            If TypeOf DirectCast(Me.DraderexFormPropertyExtention.Form, ContainerControl).ActiveControl Is iDraderexBufferControl Then
                 '==========================================================================================
                 'Get the field that is currently active in the Form
                 '============================================================================================
-                UpdField = CType(DirectCast(Me.AmsFormPropertyExtention.Form, ContainerControl).ActiveControl, iAmsBufferControl)
+                UpdField = CType(DirectCast(Me.DraderexFormPropertyExtention.Form, ContainerControl).ActiveControl, iDraderexBufferControl)
             End If
         End If
 
         If UpdField Is Nothing Then
             If Me.MainForm IsNot Nothing AndAlso CType(Me.MainForm, ContainerControl).ActiveControl IsNot Nothing Then
-                If TypeOf DirectCast(Me.MainForm, ContainerControl).ActiveControl Is iAmsBufferControl Then
+                If TypeOf DirectCast(Me.MainForm, ContainerControl).ActiveControl Is iDraderexBufferControl Then
                     '==========================================================================================
                     'Get the field that is currently active in the Main Menu Form
                     '=============================================================================================
-                    UpdField = CType(CType(Me.MainForm, ContainerControl).ActiveControl, iAmsBufferControl)
+                    UpdField = CType(CType(Me.MainForm, ContainerControl).ActiveControl, iDraderexBufferControl)
                 End If
             End If
         End If
 
         ' Read-only fields are left alone. amsFieldChanged marks the cleared field as changed.
-        If UpdField IsNot Nothing AndAlso Not UpdField.amsReadonly Then
-            UpdField.amsTextBuffer = ""
-            UpdField.amsFieldChanged = True
+        If UpdField IsNot Nothing AndAlso Not ReadonlyOf(UpdField) Then
+            UpdField.draderexTextBuffer = ""
+            UpdField.draderexFieldChanged = True
         End If
     End Sub
 
     Public Sub ClearAllFields()
 
         Try
-            Dim updField As iAmsBufferControl
+            Dim updField As iDraderexBufferControl
 
 
             ' Only amsTextBox entries that are in the buffer and not read-only are cleared. If
             ' AmsFormPropertyExtention is Nothing, the exception is caught below and shown.
-            For I As Integer = 0 To Me.AmsFormPropertyExtention.FieldAndGridsByPosition.Count - 1
-                If TypeOf Me.AmsFormPropertyExtention.FieldAndGridsByPosition(I) Is amsTextBox Then
-                    updField = CType(Me.AmsFormPropertyExtention.FieldAndGridsByPosition(I), iAmsBufferControl)
+            For I As Integer = 0 To Me.DraderexFormPropertyExtention.FieldAndGridsByPosition.Count - 1
+                If TypeOf Me.DraderexFormPropertyExtention.FieldAndGridsByPosition(I) Is draderexTextBox Then
+                    updField = CType(Me.DraderexFormPropertyExtention.FieldAndGridsByPosition(I), iDraderexBufferControl)
                     If updField IsNot Nothing Then
-                        If updField.amsInBuffer And Not updField.amsReadonly Then
-                            updField.amsTextBuffer = ""
-                            updField.amsFieldChanged = True
+                        If updField.draderexInBuffer And Not ReadonlyOf(updField) Then
+                            updField.draderexTextBuffer = ""
+                            updField.draderexFieldChanged = True
                         End If
                     End If
                 End If
@@ -541,5 +540,39 @@ Partial Public NotInheritable Class ClientForServerProcess
         '==========================================================================================
         Me.WinFormSyncContext.Post(Sub() Me.ProcessChannelState(NewChannelState), Nothing)
     End Sub
+
+    ''' <summary>
+    ''' Runs on the UI thread. Connected marks the channel usable, so Dispose disconnects it and the
+    ''' host sends ExitRet over it. Disconnected clears the mark; when the server drops a channel
+    ''' that was connected while the session is still open, the session ends as on EXIT.
+    ''' </summary>
+    Private Sub ProcessChannelState(ByVal NewChannelState As SolvoVia.SolvoVia.ClientChannelManager.ConnectionState)
+        Try
+            GarreFenDlg.LogMessage("Channel state " & NewChannelState.ToString & ", Port " & CStr(PortNumber))
+            Select Case NewChannelState
+                Case SolvoVia.SolvoVia.ClientChannelManager.ConnectionState.Connected
+                    ChannelConnected = True
+                Case SolvoVia.SolvoVia.ClientChannelManager.ConnectionState.Disconnected
+                    Dim wasConnected As Boolean = ChannelConnected
+                    ChannelConnected = False
+                    If wasConnected AndAlso Not mClosing AndAlso Not disposedValue AndAlso mShutDown IsNot Nothing Then
+                        TerminateThisClientForServerProcess()
+                    End If
+            End Select
+        Catch ex As Exception
+            GarreFenDlg.ShowError("An error occurred in ProcessChannelState.", ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Runs the given access to the screen's controls on the thread that owns them and returns its
+    ''' result: directly when the caller is on that thread, else through the MDI parent's Invoke.
+    ''' </summary>
+    Private Function SetControlForThreadAccess(ByVal accessControls As Func(Of Object)) As Object
+        If mMdiParentForm IsNot Nothing AndAlso Not mMdiParentForm.IsDisposed AndAlso mMdiParentForm.InvokeRequired Then
+            Return mMdiParentForm.Invoke(accessControls)
+        End If
+        Return accessControls()
+    End Function
 
 End Class

@@ -58,7 +58,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                     If cFld IsNot Nothing Then
                         ' Only editable text boxes in the buffer are emptied and flagged as
                         ' changed. Read-only and non-buffer fields keep their values.
-                        If cFld.draderexInBuffer = True And cFld.draderexReadonly = False Then
+                        If cFld.draderexInBuffer = True And ReadonlyOf(cFld) = False Then
                             If cFld.draderexFieldPosition > crntField.draderexFieldPosition Then
                                 cFld.draderexTextBuffer = ""
                                 cFld.draderexFieldChanged = True
@@ -111,7 +111,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             Dim ctl As draderexGrid = DirectCast(sender, draderexGrid)
             ' A sort is requested only when the grid has rows, the screen is not locked and no
             ' control is already waiting on a server send.
-            If ctl.TotalRows >= 1 AndAlso mDraderexFormPropertyExtention.ScreenIsLocked = False Then
+            If ctl.TotalRows >= 1 AndAlso mAmsFormPropertyExtention.ScreenIsLocked = False Then
                 If mControlThatCausedSendToServer Is Nothing Then
                 Else
                     Exit Sub
@@ -150,21 +150,21 @@ Partial Public NotInheritable Class ClientForServerProcess
             Else
                 iSt = ctl.TotalRows
             End If
-            Utils.GarreFenDlg.LogMessage("NeedRowsRet " + ctl.draderexName + " (GridBeforeSort) - Rows to get: " + CStr(iSt) + ", sort flag: " + mysOrder + ", Screen: " + mDraderexFormPropertyExtention.ScreenName.ToUpper)
+            Utils.GarreFenDlg.LogMessage("NeedRowsRet " + ctl.draderexName + " (GridBeforeSort) - Rows to get: " + CStr(iSt) + ", sort flag: " + mysOrder + ", Screen: " + mAmsFormPropertyExtention.ScreenName.ToUpper)
             Dim CmdStr As String
             ' After the Chr(255) marker, the fields are separated by Chr(0): grid name, start row,
             ' end row, column number, sort flag and screen name.
             CmdStr = "NeedRowsRet" + CStr(Chr(255))
-            CmdStr = CmdStr + ctl.draderexName.ToUpper + Chr(0) + "1" + Chr(0) + CStr(iSt) + Chr(0) + CStr(gc.draderexNumber) + Chr(0) + mysOrder + Chr(0) + mDraderexFormPropertyExtention.ScreenName.ToUpper
-            mDraderexFormPropertyExtention.Form.CrntActiveControl = ctl
+            CmdStr = CmdStr + ctl.draderexName.ToUpper + Chr(0) + "1" + Chr(0) + CStr(iSt) + Chr(0) + CStr(gc.draderexNumber) + Chr(0) + mysOrder + Chr(0) + mAmsFormPropertyExtention.ScreenName.ToUpper
+            mAmsFormPropertyExtention.Form.CrntActiveControl = ctl
             ConvertCmdStringToBytesThenSendBytesToChannel(CmdStr, "N")
             ' Recorded only after the send, so an exception before this point leaves the previous
             ' sort state.
             ctl.draderexSortOrder = e.Order
             ctl.draderexPrimarySortCol = e.Col
         Catch ex As Exception
-            If mDraderexFormPropertyExtention IsNot Nothing Then
-                Utils.GarreFenDlg.ShowError("An error occurred in GridBeforeSort", ex, MenuOption, mDraderexFormPropertyExtention.ScreenName)
+            If mAmsFormPropertyExtention IsNot Nothing Then
+                Utils.GarreFenDlg.ShowError("An error occurred in GridBeforeSort", ex, MenuOption, mAmsFormPropertyExtention.ScreenName)
             Else
                 Utils.GarreFenDlg.ShowError("An error occurred in GridBeforeSort", ex, MenuOption)
             End If
@@ -185,7 +185,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             Dim ctl As draderexGrid = DirectCast(sender, draderexGrid)
             Dim CmdStr As String
             CmdStr = "NeedRowsRet" + CStr(Chr(255))
-            Utils.GarreFenDlg.LogMessage("NeedRowsRet " + ctl.draderexName + " (GridGetRows) - Start row: " + CStr(startRow) + ", End row: " + CStr(endrow) + ", TotalRows: " + CStr(ctl.TotalRows) + ", Screen: " + mDraderexFormPropertyExtention.ScreenName.ToUpper)
+            Utils.GarreFenDlg.LogMessage("NeedRowsRet " + ctl.draderexName + " (GridGetRows) - Start row: " + CStr(startRow) + ", End row: " + CStr(endrow) + ", TotalRows: " + CStr(ctl.TotalRows) + ", Screen: " + mAmsFormPropertyExtention.ScreenName.ToUpper)
             If startRow < 1 OrElse endrow < startRow OrElse endrow > ctl.TotalRows Then
                 Dim msg As String = "Problem retrieving grid rows for Grid: " & ctl.draderexName & ". StartRow or EndRow is out of sync. StartRow: " & CStr(startRow) & ", EndRow: " & CStr(endrow)
                 Throw New Exception(msg)
@@ -193,11 +193,11 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' Same six-field layout as the sort request, with column number and sort flag left
             ' empty. Example: rows 51 to 100 of GRID1 send GRID1, 51, 100, empty, empty, screen
             ' name.
-            CmdStr = CmdStr + ctl.draderexName.ToUpper + Chr(0) + CStr(startRow) + Chr(0) + CStr(endrow) + Chr(0) + Chr(0) + Chr(0) + mDraderexFormPropertyExtention.ScreenName.ToUpper
+            CmdStr = CmdStr + ctl.draderexName.ToUpper + Chr(0) + CStr(startRow) + Chr(0) + CStr(endrow) + Chr(0) + Chr(0) + Chr(0) + mAmsFormPropertyExtention.ScreenName.ToUpper
             ConvertCmdStringToBytesThenSendBytesToChannel(CmdStr, "N")
         Catch ex As Exception
-            If mDraderexFormPropertyExtention IsNot Nothing Then
-                Utils.GarreFenDlg.ShowError("An error occurred in GridGetRows", ex, MenuOption, mDraderexFormPropertyExtention.ScreenName)
+            If mAmsFormPropertyExtention IsNot Nothing Then
+                Utils.GarreFenDlg.ShowError("An error occurred in GridGetRows", ex, MenuOption, mAmsFormPropertyExtention.ScreenName)
             Else
                 Utils.GarreFenDlg.ShowError("An error occurred in GridGetRows", ex, MenuOption)
             End If
@@ -210,10 +210,10 @@ Partial Public NotInheritable Class ClientForServerProcess
         Try
             ' While controls are being locked or a round trip is running, focus changes are
             ' ignored so they do not replace the recorded active control.
-            If mDraderexFormPropertyExtention.Form.LockingFormControls OrElse mDoingRoundTrip Then
+            If mAmsFormPropertyExtention.Form.LockingFormControls OrElse mDoingRoundTrip Then
             Else
                 Dim ctl As draderexGrid = DirectCast(CType(sender, iDraderexBufferControl), draderexGrid)
-                mDraderexFormPropertyExtention.Form.CrntActiveControl = ctl
+                mAmsFormPropertyExtention.Form.CrntActiveControl = ctl
             End If
         Catch ex As Exception
             Utils.GarreFenDlg.ShowError("An error occurred in ClientForServerProcess.draderexGridEnter.", ex)
@@ -251,7 +251,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                     Exit For
                 End If
                 If DraderexFormPropertyExtention.FieldsAndGridsByTabIndex(i).TabIndex > crntfield.TabIndex Then
-                    If Not bc.draderexReadonly Then
+                    If Not ReadonlyOf(bc) Then
                         BC1 = bc
                         If BC1.Enabled AndAlso BC1.Visible Then
                             BC1.Focus()
@@ -265,7 +265,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             Dim jjj As Integer = khh + 1
             For i = jjj To DraderexFormPropertyExtention.FieldsAndGridsByTabIndex.Count - 1
                 bc = DirectCast(DraderexFormPropertyExtention.FieldsAndGridsByTabIndex.Item(i), iDraderexBufferControl)
-                If Not bc.draderexReadonly Then
+                If Not ReadonlyOf(bc) Then
                     BC1 = bc
                     If BC1.Enabled AndAlso BC1.Visible Then
                         BC1.Focus()
@@ -276,7 +276,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' Wrap around from the start of the list. This may return the current control itself.
             For i = 0 To DraderexFormPropertyExtention.FieldsAndGridsByTabIndex.Count - 1
                 bc = DirectCast(DraderexFormPropertyExtention.FieldsAndGridsByTabIndex.Item(i), iDraderexBufferControl)
-                If Not bc.draderexReadonly Then
+                If Not ReadonlyOf(bc) Then
                     BC1 = bc
                     If BC1.Enabled = True AndAlso BC1.Visible Then
                         BC1.Focus()
@@ -316,7 +316,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                 ' Mirror of the forward search: before the current control is reached, any usable
                 ' control with a lower TabIndex wins.
                 If DraderexFormPropertyExtention.FieldsAndGridsByTabIndex(i).TabIndex < crntfield.TabIndex Then
-                    If Not bc.draderexReadonly Then
+                    If Not ReadonlyOf(bc) Then
                         Dim fld = DirectCast(bc, Control)
                         If fld.Enabled AndAlso fld.Visible Then
                             fld.Focus()
@@ -329,7 +329,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' If the current control was not found, khh is -1 and this loop does not run.
             For i As Integer = khh - 1 To 0 Step -1
                 bc = DirectCast(DraderexFormPropertyExtention.FieldsAndGridsByTabIndex.Item(i), iDraderexBufferControl)
-                If Not bc.draderexReadonly Then
+                If Not ReadonlyOf(bc) Then
                     Dim fld = DirectCast(bc, Control)
                     If fld.Enabled AndAlso fld.Visible Then
                         fld.Focus()
@@ -340,7 +340,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' Wrap around from the end of the list. This may return the current control itself.
             For i As Integer = DraderexFormPropertyExtention.FieldsAndGridsByTabIndex.Count - 1 To 0 Step -1
                 bc = DirectCast(DraderexFormPropertyExtention.FieldsAndGridsByTabIndex.Item(i), iDraderexBufferControl)
-                If Not bc.draderexReadonly Then
+                If Not ReadonlyOf(bc) Then
                     Dim fld = DirectCast(bc, Control)
                     If fld.Enabled AndAlso fld.Visible Then
                         fld.Focus()
@@ -397,7 +397,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                 For i = crntfield.draderexFieldPosition To 0 Step -1
                     If TypeOf DraderexFormPropertyExtention.FieldAndGridsByPosition(i) Is iDraderexBufferControl Then
                         controLToTransferTo = DraderexFormPropertyExtention.FieldAndGridsByPosition(i)
-                        If Not controLToTransferTo.draderexReadonly AndAlso DirectCast(controLToTransferTo, System.Windows.Forms.Control).Visible Then
+                        If Not ReadonlyOf(controLToTransferTo) AndAlso DirectCast(controLToTransferTo, System.Windows.Forms.Control).Visible Then
                             Dim minTop As Integer
                             ' minTop is declared inside the loop without an initializer, so Visual
                             ' Basic keeps its value from one pass to the next. It is set once, to

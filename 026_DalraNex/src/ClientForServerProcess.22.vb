@@ -16,28 +16,28 @@ Partial Public NotInheritable Class ClientForServerProcess
     ''' none is found, it wraps to positions 0 through field's own position. If neither pass finds a
     ''' control, focus stays where it was.
     ''' </summary>
-    Private Sub SetNextAccessibleFieldFocus(ByVal field As SoltaVel.iAmsBufferControl)
+    Private Sub SetNextAccessibleFieldFocus(ByVal field As SoltaVel.iDraderexBufferControl)
         Try
             If TraceEnabled Then GarreFenDlg.LogMessage("In ClientForServerProcess:SetNextAccessibleFieldFocus")
             'Set focus to the next field position that is not readonly and is not invisible.
             'If we cant find a position greater than the exiting position then look from position 0 to the current position.
-            Dim pnlCtl As SoltaVel.amsPanel
+            Dim pnlCtl As SoltaVel.draderexPanel
             ' pnlCtl is only used as a gate. When it is Nothing, the forward pass is skipped and
             ' only the wrap-around pass runs.
-            pnlCtl = DirectCast(AmsFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm).PanelCtl
+            pnlCtl = DirectCast(DraderexFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm).PanelCtl
             If Not pnlCtl Is Nothing Then
                 Dim cnt As Integer
-                Dim grid As SoltaVel.amsGrid
-                For cnt = field.amsFieldPosition + 1 To AmsFormPropertyExtention.FieldAndGridsByPosition.Count - 1
+                Dim grid As SoltaVel.draderexGrid
+                For cnt = field.draderexFieldPosition + 1 To DraderexFormPropertyExtention.FieldAndGridsByPosition.Count - 1
                     ' The list index alone is not relied on. The control's own amsFieldPosition
                     ' must also be greater than the current field's.
-                    If IsBufferControlValid(AmsFormPropertyExtention.FieldAndGridsByPosition(cnt)) And AmsFormPropertyExtention.FieldAndGridsByPosition(cnt).amsFieldPosition > field.amsFieldPosition Then
-                        If (Not TypeOf AmsFormPropertyExtention.FieldAndGridsByPosition(cnt) Is SoltaVel.amsGrid) Then
-                            DirectCast(AmsFormPropertyExtention.FieldAndGridsByPosition(cnt), System.Windows.Forms.Control).Focus()
+                    If IsBufferControlValid(DraderexFormPropertyExtention.FieldAndGridsByPosition(cnt)) And DraderexFormPropertyExtention.FieldAndGridsByPosition(cnt).draderexFieldPosition > field.draderexFieldPosition Then
+                        If (Not TypeOf DraderexFormPropertyExtention.FieldAndGridsByPosition(cnt) Is SoltaVel.draderexGrid) Then
+                            DirectCast(DraderexFormPropertyExtention.FieldAndGridsByPosition(cnt), System.Windows.Forms.Control).Focus()
                             Exit Sub
                         Else
-                            If TypeOf AmsFormPropertyExtention.FieldAndGridsByPosition(cnt) Is SoltaVel.amsGrid Then
-                                grid = DirectCast(AmsFormPropertyExtention.FieldAndGridsByPosition(cnt), SoltaVel.amsGrid)
+                            If TypeOf DraderexFormPropertyExtention.FieldAndGridsByPosition(cnt) Is SoltaVel.draderexGrid Then
+                                grid = DirectCast(DraderexFormPropertyExtention.FieldAndGridsByPosition(cnt), SoltaVel.draderexGrid)
                                 grid.Focus()
                                 ' A grid with a valid selection below row 0 keeps that row.
                                 ' Otherwise it goes to the first data row and first data column. A
@@ -60,14 +60,14 @@ Partial Public NotInheritable Class ClientForServerProcess
             End If
             ' The wrap-around pass includes the current field itself. It checks only amsReadonly,
             ' not Enabled, Visible or keyable screens as IsBufferControlValid does.
-            For cnt As Integer = 0 To field.amsFieldPosition
-                If Not AmsFormPropertyExtention.FieldAndGridsByPosition(cnt).amsReadonly Then
-                    If Not TypeOf AmsFormPropertyExtention.FieldAndGridsByPosition(cnt) Is SoltaVel.amsGrid Then
-                        DirectCast(AmsFormPropertyExtention.FieldAndGridsByPosition(cnt), System.Windows.Forms.Control).Focus()
+            For cnt As Integer = 0 To field.draderexFieldPosition
+                If Not ReadonlyOf(DraderexFormPropertyExtention.FieldAndGridsByPosition(cnt)) Then
+                    If Not TypeOf DraderexFormPropertyExtention.FieldAndGridsByPosition(cnt) Is SoltaVel.draderexGrid Then
+                        DirectCast(DraderexFormPropertyExtention.FieldAndGridsByPosition(cnt), System.Windows.Forms.Control).Focus()
                         Exit For
                     Else
-                        If TypeOf AmsFormPropertyExtention.FieldAndGridsByPosition(cnt) Is SoltaVel.amsGrid Then
-                            Dim Agrid As SoltaVel.amsGrid = DirectCast(AmsFormPropertyExtention.FieldAndGridsByPosition(cnt), SoltaVel.amsGrid)
+                        If TypeOf DraderexFormPropertyExtention.FieldAndGridsByPosition(cnt) Is SoltaVel.draderexGrid Then
+                            Dim Agrid As SoltaVel.draderexGrid = DirectCast(DraderexFormPropertyExtention.FieldAndGridsByPosition(cnt), SoltaVel.draderexGrid)
                             Agrid.Focus()
                             ' Unlike the forward pass, this does not require r1 to be greater than
                             ' 0, and it leaves the column unchanged.
@@ -85,8 +85,8 @@ Partial Public NotInheritable Class ClientForServerProcess
                 End If
             Next
         Catch ex As Exception
-            If Not AmsFormPropertyExtention Is Nothing Then
-                GarreFenDlg.ShowError("Error setting next accessible field focus", ex, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If Not DraderexFormPropertyExtention Is Nothing Then
+                GarreFenDlg.ShowError("Error setting next accessible field focus", ex, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error setting next accessible field focus", ex)
             End If
@@ -99,32 +99,32 @@ Partial Public NotInheritable Class ClientForServerProcess
     ''' Returns the focused control. Returns Nothing when FirstKeyableField is -1, when no legacy
     ''' panel control matches, or when an exception is shown.
     ''' </summary>
-    Private Function ScrnGotoFirstKeyableField() As SoltaVel.iAmsBufferControl
+    Private Function ScrnGotoFirstKeyableField() As SoltaVel.iDraderexBufferControl
 
         Try
             If TraceEnabled Then GarreFenDlg.LogMessage("In ClientForServerProcess:ScrnGotoFirstKeyableField")
             'Gets the lowest tab position that is keyable on this screen and moves the focus to it.
 
-            If AmsFormPropertyExtention.FirstKeyableField = -1 Then
+            If DraderexFormPropertyExtention.FirstKeyableField = -1 Then
                 Return Nothing
             End If
 
-            Dim Form As IMainInterface.amsFormBase = AmsFormPropertyExtention.Form
+            Dim Form As IMainInterface.draderexFormBase = DraderexFormPropertyExtention.Form
             ' Legacy forms match FirstKeyableField against amsFieldPosition of in-buffer panel
             ' controls. Other forms use it as the key into FieldsAndGridsByTabIndex.
-            If DirectCast(Form, TelvaRen.TelvaRenMDIChildForm).amsLegacy Then
+            If DirectCast(Form, TelvaRen.TelvaRenMDIChildForm).draderexLegacy Then
 
-                Dim pnlCtl As SoltaVel.amsPanel
+                Dim pnlCtl As SoltaVel.draderexPanel
                 pnlCtl = DirectCast(Form, TelvaRen.TelvaRenMDIChildForm).PanelCtl
                 For Each e As System.Windows.Forms.Control In pnlCtl.Controls
-                    If TypeOf e Is SoltaVel.iAmsBufferControl Then
-                        Dim ctl As SoltaVel.iAmsBufferControl = DirectCast(e, SoltaVel.iAmsBufferControl)
-                        If ctl.amsInBuffer Then
-                            If ctl.amsFieldPosition = AmsFormPropertyExtention.FirstKeyableField Then
+                    If TypeOf e Is SoltaVel.iDraderexBufferControl Then
+                        Dim ctl As SoltaVel.iDraderexBufferControl = DirectCast(e, SoltaVel.iDraderexBufferControl)
+                        If ctl.draderexInBuffer Then
+                            If ctl.draderexFieldPosition = DraderexFormPropertyExtention.FirstKeyableField Then
                                 e.Focus()
                                 ' Puts the caret at the start of the text.
-                                If TypeOf ctl Is SoltaVel.amsTextBox Then
-                                    DirectCast(ctl, SoltaVel.amsTextBox).SelectionStart = 0
+                                If TypeOf ctl Is SoltaVel.draderexTextBox Then
+                                    DirectCast(ctl, SoltaVel.draderexTextBox).SelectionStart = 0
                                 End If
                                 Return ctl
                             End If
@@ -132,21 +132,21 @@ Partial Public NotInheritable Class ClientForServerProcess
                     End If
                 Next
             Else
-                Dim acntrl As SoltaVel.iAmsBufferControl = DirectCast(AmsFormPropertyExtention.FieldsAndGridsByTabIndex(AmsFormPropertyExtention.FirstKeyableField), SoltaVel.iAmsBufferControl)
+                Dim acntrl As SoltaVel.iDraderexBufferControl = DirectCast(DraderexFormPropertyExtention.FieldsAndGridsByTabIndex(DraderexFormPropertyExtention.FirstKeyableField), SoltaVel.iDraderexBufferControl)
                 Dim ctrl As System.Windows.Forms.Control = DirectCast(acntrl, System.Windows.Forms.Control)
 
                 ctrl.Focus()
-                If TypeOf acntrl Is SoltaVel.amsTextBox Then
-                    DirectCast(acntrl, SoltaVel.amsTextBox).SelectionStart = 0
-                ElseIf TypeOf acntrl Is SoltaVel.AMSChoice Then
-                    DirectCast(acntrl, SoltaVel.AMSChoice).SetFocusToSelected()
+                If TypeOf acntrl Is SoltaVel.draderexTextBox Then
+                    DirectCast(acntrl, SoltaVel.draderexTextBox).SelectionStart = 0
+                ElseIf TypeOf acntrl Is SoltaVel.DRADEREXChoice Then
+                    DirectCast(acntrl, SoltaVel.DRADEREXChoice).SetFocusToSelected()
                 End If
                 Return acntrl
             End If
 
         Catch ex As Exception
-            If Not AmsFormPropertyExtention Is Nothing Then
-                GarreFenDlg.ShowError("Error goto first keyable field", ex, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If Not DraderexFormPropertyExtention Is Nothing Then
+                GarreFenDlg.ShowError("Error goto first keyable field", ex, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error goto first keyable field", ex)
             End If
@@ -160,18 +160,18 @@ Partial Public NotInheritable Class ClientForServerProcess
     ''' Same lookup as ScrnGotoFirstKeyableField, but for LastKeyableField. The -1 check is made
     ''' only in the non-legacy branch.
     ''' </summary>
-    Private Function ScrnGotoLastKeyableField() As SoltaVel.iAmsBufferControl
+    Private Function ScrnGotoLastKeyableField() As SoltaVel.iDraderexBufferControl
 
         Try
             If TraceEnabled Then GarreFenDlg.LogMessage("In ClientForServerProcess:ScrnGotoLastKeyableField")
 
-            If DirectCast(AmsFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm).amsLegacy Then
-                Dim pnlCtl As SoltaVel.amsPanel = DirectCast(AmsFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm).PanelCtl
+            If DirectCast(DraderexFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm).draderexLegacy Then
+                Dim pnlCtl As SoltaVel.draderexPanel = DirectCast(DraderexFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm).PanelCtl
                 For Each e As System.Windows.Forms.Control In pnlCtl.Controls
-                    If TypeOf e Is SoltaVel.iAmsBufferControl Then
-                        Dim ctl As SoltaVel.iAmsBufferControl = DirectCast(e, SoltaVel.iAmsBufferControl)
-                        If ctl.amsInBuffer Then
-                            If ctl.amsFieldPosition = AmsFormPropertyExtention.LastKeyableField Then
+                    If TypeOf e Is SoltaVel.iDraderexBufferControl Then
+                        Dim ctl As SoltaVel.iDraderexBufferControl = DirectCast(e, SoltaVel.iDraderexBufferControl)
+                        If ctl.draderexInBuffer Then
+                            If ctl.draderexFieldPosition = DraderexFormPropertyExtention.LastKeyableField Then
                                 e.Focus()
                                 Return ctl
                             End If
@@ -179,16 +179,16 @@ Partial Public NotInheritable Class ClientForServerProcess
                     End If
                 Next
             Else
-                If AmsFormPropertyExtention.LastKeyableField = -1 Then
+                If DraderexFormPropertyExtention.LastKeyableField = -1 Then
                     Return Nothing
                 End If
-                Dim acntrl As SoltaVel.iAmsBufferControl = DirectCast(AmsFormPropertyExtention.FieldsAndGridsByTabIndex(AmsFormPropertyExtention.LastKeyableField), SoltaVel.iAmsBufferControl)
+                Dim acntrl As SoltaVel.iDraderexBufferControl = DirectCast(DraderexFormPropertyExtention.FieldsAndGridsByTabIndex(DraderexFormPropertyExtention.LastKeyableField), SoltaVel.iDraderexBufferControl)
 
                 ' Focus must come before SetFocusToSelected so the selected choice item receives
                 ' focus within a focused control.
-                If TypeOf acntrl Is SoltaVel.AMSChoice Then
+                If TypeOf acntrl Is SoltaVel.DRADEREXChoice Then
                     DirectCast(acntrl, System.Windows.Forms.Control).Focus()
-                    DirectCast(acntrl, SoltaVel.AMSChoice).SetFocusToSelected()
+                    DirectCast(acntrl, SoltaVel.DRADEREXChoice).SetFocusToSelected()
                 Else
                     DirectCast(acntrl, System.Windows.Forms.Control).Focus()
                 End If
@@ -196,8 +196,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             End If
 
         Catch ex As Exception
-            If Not AmsFormPropertyExtention Is Nothing Then
-                GarreFenDlg.ShowError("Error goto last keyable field", ex, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If Not DraderexFormPropertyExtention Is Nothing Then
+                GarreFenDlg.ShowError("Error goto last keyable field", ex, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error goto last keyable field", ex)
             End If
@@ -212,25 +212,25 @@ Partial Public NotInheritable Class ClientForServerProcess
     ''' not be read-only and must list this screen in amsKeyableScreens. Nothing, any failed check,
     ''' or an exception returns False.
     ''' </summary>
-    Private Function IsBufferControlValid(buffCtl As SoltaVel.iAmsBufferControl) As Boolean
+    Private Function IsBufferControlValid(buffCtl As SoltaVel.iDraderexBufferControl) As Boolean
         Try
-            Dim myGrid As SoltaVel.amsGrid
+            Dim myGrid As SoltaVel.draderexGrid
             If buffCtl Is Nothing Then
                 Return False
             End If
             If DirectCast(buffCtl, System.Windows.Forms.Control).Enabled AndAlso DirectCast(buffCtl, System.Windows.Forms.Control).Visible Then
-                If TypeOf buffCtl Is SoltaVel.amsGrid Then
-                    myGrid = DirectCast(buffCtl, SoltaVel.amsGrid)
-                    If myGrid.mServerHasEnabledGrid And Not myGrid.amsReadonly Then
+                If TypeOf buffCtl Is SoltaVel.draderexGrid Then
+                    myGrid = DirectCast(buffCtl, SoltaVel.draderexGrid)
+                    If myGrid.mServerHasEnabledGrid And Not myGrid.draderexReadonly Then
                         If myGrid.Rows.Count > myGrid.Rows.Fixed Then
                             Return True
                         End If
                     End If
                 Else
-                    If Not buffCtl.amsKeyableScreens Is Nothing Then
+                    If Not buffCtl.draderexKeyableScreens Is Nothing Then
                         ' This is a case-insensitive substring test. For example, screen "AB"
                         ' matches an amsKeyableScreens value of "XABY".
-                        If (Not buffCtl.amsReadonly) And buffCtl.amsKeyableScreens.ToUpper().Contains(AmsFormPropertyExtention.ScreenName.ToUpper()) Then
+                        If (Not ReadonlyOf(buffCtl)) And buffCtl.draderexKeyableScreens.ToUpper().Contains(DraderexFormPropertyExtention.ScreenName.ToUpper()) Then
                             Return True
                         End If
                     End If
@@ -242,10 +242,10 @@ Partial Public NotInheritable Class ClientForServerProcess
     End Function
 
     'Point of entry for user action
-    Private Sub BecauseOfUserAction_BuildMessageAndSendToServer(ByVal bufferCtl As SoltaVel.iAmsBufferControl, ByVal ua As SoltaVel.iAmsBufferControl.UserAction)
+    Private Sub BecauseOfUserAction_BuildMessageAndSendToServer(ByVal bufferCtl As SoltaVel.iDraderexBufferControl, ByVal ua As SoltaVel.iDraderexBufferControl.UserAction)
 
         Try
-            Dim ctlState As SoltaVel.iAmsBufferControl.buffCtlState, ctlName As String
+            Dim ctlState As SoltaVel.iDraderexBufferControl.buffCtlState, ctlName As String
             Dim msgOrigin As String, ctrl As System.Windows.Forms.Control
             Dim gridsEn As GridsEnabled
             Dim curActiveButtonNum As Integer
@@ -279,7 +279,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' This is the re-entrancy gate. A send already in progress blocks every control except
             ' a progress bar.
             If Not mControlThatCausedSendToServer Is Nothing Then
-                If Not TypeOf bufferCtl Is SoltaVel.amsProgressBar Then
+                If Not TypeOf bufferCtl Is SoltaVel.draderexProgressBar Then
                     Exit Sub
                 End If
             End If
@@ -287,7 +287,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             If bufferCtl Is Nothing Then
                 msgOrigin = "Control is nothing"
             Else
-                msgOrigin = "Ctl Name=" & bufferCtl.amsName & "; " & bufferCtl.ToString()
+                msgOrigin = "Ctl Name=" & bufferCtl.draderexName & "; " & bufferCtl.ToString()
             End If
 
             GarreFenDlg.LogMessage("In ClientForServerProcess:BecauseOfUserActionBuildMessageAndSendToServer. " & msgOrigin & "; " & source)
@@ -309,8 +309,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             'If the progress bar was canceled just send a cancel message to the server and exit the sub. Since we have already gotten
             'a cancel message from the user we now do not want to process any text changes on the bufferCtl becuase this will reset
             'its text value and the user may select to continue processing the job when prompted.
-            If TypeOf bufferCtl Is SoltaVel.amsProgressBar Then
-                Dim prg As SoltaVel.amsProgressBar = DirectCast(bufferCtl, SoltaVel.amsProgressBar)
+            If TypeOf bufferCtl Is SoltaVel.draderexProgressBar Then
+                Dim prg As SoltaVel.draderexProgressBar = DirectCast(bufferCtl, SoltaVel.draderexProgressBar)
                 If Not prg.Visible Then Exit Sub
                 If prg.Cancelled Then
                     mProgressBarCancelled = True
@@ -324,19 +324,19 @@ Partial Public NotInheritable Class ClientForServerProcess
             End If
 
             'If the sort on a grid is in progress we can ignore any other control changes
-            If TypeOf bufferCtl Is SoltaVel.amsGrid Then
-                Dim abc As SoltaVel.amsGrid = DirectCast(bufferCtl, SoltaVel.amsGrid)
+            If TypeOf bufferCtl Is SoltaVel.draderexGrid Then
+                Dim abc As SoltaVel.draderexGrid = DirectCast(bufferCtl, SoltaVel.draderexGrid)
                 If abc.RowSel < abc.Rows.Fixed Then Exit Sub
             End If
 
             ' This and the Populating check exit before mControlThatCausedSendToServer is set, so
             ' they do not block later actions.
-            If AmsFormPropertyExtention.ScreenIsLocked Then
+            If DraderexFormPropertyExtention.ScreenIsLocked Then
                 Exit Sub
             End If
 
             'If bufferCtl is in the process of being populated by the programmer then don't send this change to the server.
-            If bufferCtl.amsControlState = SoltaVel.iAmsBufferControl.buffCtlState.Populating Then Exit Sub
+            If bufferCtl.draderexControlState = BufferControlStates.Populating Then Exit Sub
 
             'If we are doing a number of controls on a go then return after each control is doing. DoingRoundTrip
             'allows the app to stop while a round trip is in process. This will prevent users from hitting keys before the current
@@ -357,56 +357,56 @@ Partial Public NotInheritable Class ClientForServerProcess
 
             ' A button with amsFKeyIndex 0 or amsFkeyMap 0 counts as Regular, so it goes through
             ' client-side field validation below.
-            If TypeOf bufferCtl Is SoltaVel.amsButton Then
-                If DirectCast(bufferCtl, SoltaVel.amsButton).amsFKeyIndex = 0 OrElse DirectCast(bufferCtl, SoltaVel.amsButton).amsFkeyMap = 0 Then
-                    ctlState = SoltaVel.iAmsBufferControl.buffCtlState.Regular
+            If TypeOf bufferCtl Is SoltaVel.draderexButton Then
+                If DirectCast(bufferCtl, SoltaVel.draderexButton).draderexFKeyIndex = 0 OrElse DirectCast(bufferCtl, SoltaVel.draderexButton).draderexFkeyMap = 0 Then
+                    ctlState = SoltaVel.iDraderexBufferControl.buffCtlState.G
                 Else
-                    ctlState = bufferCtl.amsControlState
+                    ctlState = bufferCtl.draderexControlState
                 End If
             ElseIf TypeOf bufferCtl Is SoltaVel.amsServerLookup Then
-                ctlState = SoltaVel.iAmsBufferControl.buffCtlState.ServerLookup
+                ctlState = SoltaVel.iDraderexBufferControl.buffCtlState.Y
             Else
-                ctlState = bufferCtl.amsControlState
+                ctlState = bufferCtl.draderexControlState
             End If
 
             'Get the active control on the screen and the screen number so we can keep track of it.
-            ctlName = Me.AmsFormPropertyExtention.ScreenName
+            ctlName = Me.DraderexFormPropertyExtention.ScreenName
             ctrl = DirectCast(ActiveForm, System.Windows.Forms.ContainerControl).ActiveControl
             If Not MainForm Is Nothing AndAlso Not ctrl Is Nothing Then
-                If TypeOf ctrl Is SoltaVel.iAmsBufferControl Then
-                    If TypeOf ctrl Is SoltaVel.amsGrid Then
-                        Dim agrid As SoltaVel.amsGrid = CType(ctrl, SoltaVel.amsGrid)
+                If TypeOf ctrl Is SoltaVel.iDraderexBufferControl Then
+                    If TypeOf ctrl Is SoltaVel.draderexGrid Then
+                        Dim agrid As SoltaVel.draderexGrid = CType(ctrl, SoltaVel.draderexGrid)
                         If agrid.Col <> -1 Then
-                            If TypeOf DirectCast(agrid.Cols(agrid.Col), C1.Win.C1FlexGrid.RowCol).UserData Is SoltaVel.AmsGridColumn Then
-                                curActiveButtonNum = DirectCast(DirectCast(agrid.Cols(agrid.Col), C1.Win.C1FlexGrid.RowCol).UserData, SoltaVel.AmsGridColumn).amsNumber
+                            If TypeOf DirectCast(agrid.Cols(agrid.Col), C1.Win.C1FlexGrid.RowCol).UserData Is SoltaVel.DraderexGridColumn Then
+                                curActiveButtonNum = DirectCast(DirectCast(agrid.Cols(agrid.Col), C1.Win.C1FlexGrid.RowCol).UserData, SoltaVel.DraderexGridColumn).draderexNumber
                             End If
                         End If
                     Else
-                        If Not AmsFormPropertyExtention.Form.CrntActiveControl Is Nothing Then
-                            curActiveButtonNum = DirectCast(AmsFormPropertyExtention.Form.CrntActiveControl, SoltaVel.iAmsControl).amsNumber
+                        If Not DraderexFormPropertyExtention.Form.CrntActiveControl Is Nothing Then
+                            curActiveButtonNum = DirectCast(DraderexFormPropertyExtention.Form.CrntActiveControl, SoltaVel.iDraderexControl).draderexNumber
                         Else
-                            curActiveButtonNum = DirectCast(ctrl, SoltaVel.iAmsBufferControl).amsNumber
+                            curActiveButtonNum = DirectCast(ctrl, SoltaVel.iDraderexBufferControl).draderexNumber
                         End If
                     End If
                     ' CrntActiveControl remembers the focused field only when this is not a job,
                     ' the name is not FKEY0 (any case) and the control is not a button. A focused
                     ' button leaves it unchanged. The other cases clear it.
-                    If Not IsJob AndAlso Not bufferCtl.amsName Is Nothing AndAlso bufferCtl.amsName.ToUpper() <> "FKEY0" Then
-                        If Not TypeOf ctrl Is SoltaVel.amsButton Then
-                            AmsFormPropertyExtention.Form.CrntActiveControl = DirectCast(ctrl, SoltaVel.iAmsBufferControl)
+                    If Not IsJob AndAlso Not bufferCtl.draderexName Is Nothing AndAlso bufferCtl.draderexName.ToUpper() <> "FKEY0" Then
+                        If Not TypeOf ctrl Is SoltaVel.draderexButton Then
+                            DraderexFormPropertyExtention.Form.CrntActiveControl = DirectCast(ctrl, SoltaVel.iDraderexBufferControl)
                         End If
                     Else
-                        AmsFormPropertyExtention.Form.CrntActiveControl = Nothing
+                        DraderexFormPropertyExtention.Form.CrntActiveControl = Nothing
                     End If
                 Else
-                    If Not TypeOf ctrl.Parent Is SoltaVel.iAmsBufferControl Then
+                    If Not TypeOf ctrl.Parent Is SoltaVel.iDraderexBufferControl Then
                         ' The Tag of mbtnDefaultAssistor holds the buffer control it stands for,
                         ' and the number and name are taken from that control.
                         If Not ctrl Is Nothing AndAlso ctrl.Name = "mbtnDefaultAssistor" Then
-                            curActiveButtonNum = DirectCast(ctrl.Tag, SoltaVel.iAmsBufferControl).amsNumber
-                            ctlName = DirectCast(ctrl.Tag, SoltaVel.iAmsBufferControl).amsName
+                            curActiveButtonNum = DirectCast(ctrl.Tag, SoltaVel.iDraderexBufferControl).draderexNumber
+                            ctlName = DirectCast(ctrl.Tag, SoltaVel.iDraderexBufferControl).draderexName
                         Else
-                            AmsFormPropertyExtention.Form.CrntActiveControl = Nothing
+                            DraderexFormPropertyExtention.Form.CrntActiveControl = Nothing
                             curActiveButtonNum = 0
                             ctlName = ""
                         End If
@@ -414,22 +414,22 @@ Partial Public NotInheritable Class ClientForServerProcess
                         ' The focused control is a child of a buffer control, so the parent's
                         ' number and name are reported. For a grid, these come from the current
                         ' column's AmsGridColumn.
-                        If TypeOf ctrl.Parent Is SoltaVel.amsGrid Then
-                            Dim agrid As SoltaVel.amsGrid = CType(ctrl.Parent, SoltaVel.amsGrid)
+                        If TypeOf ctrl.Parent Is SoltaVel.draderexGrid Then
+                            Dim agrid As SoltaVel.draderexGrid = CType(ctrl.Parent, SoltaVel.draderexGrid)
                             If agrid.Col <> -1 Then
-                                If TypeOf DirectCast(agrid.Cols(agrid.Col), C1.Win.C1FlexGrid.RowCol).UserData Is SoltaVel.AmsGridColumn Then
-                                    curActiveButtonNum = DirectCast(DirectCast(agrid.Cols(agrid.Col), C1.Win.C1FlexGrid.RowCol).UserData, SoltaVel.AmsGridColumn).amsNumber
-                                    ctlName = agrid.amsName
+                                If TypeOf DirectCast(agrid.Cols(agrid.Col), C1.Win.C1FlexGrid.RowCol).UserData Is SoltaVel.DraderexGridColumn Then
+                                    curActiveButtonNum = DirectCast(DirectCast(agrid.Cols(agrid.Col), C1.Win.C1FlexGrid.RowCol).UserData, SoltaVel.DraderexGridColumn).draderexNumber
+                                    ctlName = agrid.draderexName
                                 End If
                             End If
                         Else
-                            curActiveButtonNum = DirectCast(ctrl.Parent, SoltaVel.iAmsBufferControl).amsNumber
-                            ctlName = DirectCast(ctrl.Parent, SoltaVel.iAmsBufferControl).amsName
+                            curActiveButtonNum = DirectCast(ctrl.Parent, SoltaVel.iDraderexBufferControl).draderexNumber
+                            ctlName = DirectCast(ctrl.Parent, SoltaVel.iDraderexBufferControl).draderexName
                         End If
                     End If
                 End If
             Else
-                AmsFormPropertyExtention.Form.CrntActiveControl = Nothing
+                DraderexFormPropertyExtention.Form.CrntActiveControl = Nothing
                 curActiveButtonNum = 0
                 ctlName = ""
             End If
@@ -438,7 +438,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             Me.ClearErrors()
 
             'If the control needing to be processed is not a function button then we first check it for invalid entries client side.
-            If ctlState = SoltaVel.iAmsBufferControl.buffCtlState.Regular Then
+            If ctlState = SoltaVel.iDraderexBufferControl.buffCtlState.G Then
                 ' A validation failure releases the re-entrancy gate so the user can correct the
                 ' field and retry. mDoingRoundTrip has not been set yet.
                 FieldEditRulesHandler.ValidateFields()
@@ -483,46 +483,46 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' Control types not listed append no action code, which leaves that field empty
             ' between two NULs.
             Select Case True
-                Case TypeOf bufferCtl Is SoltaVel.amsButton
-                    Dim btn As SoltaVel.amsButton = DirectCast(bufferCtl, SoltaVel.amsButton)
+                Case TypeOf bufferCtl Is SoltaVel.draderexButton
+                    Dim btn As SoltaVel.draderexButton = DirectCast(bufferCtl, SoltaVel.draderexButton)
                     ' A non-F13 button sends the numeric value of its FKey. F13 sends amsFKeyIndex
                     ' instead, with -1 sent as "0".
-                    If Not btn.amsFkeyMap = SoltaVel.amsButton.FKey.F13 Then   'F13 on any button means process buffer.
-                        retAndRetEx.Append(CInt(btn.amsFkeyMap))
+                    If Not btn.draderexFkeyMap = SoltaVel.draderexButton.FKey.None Then   'F13 on any button means process buffer.
+                        retAndRetEx.Append(CInt(btn.draderexFkeyMap))
                     Else
-                        If btn.amsFKeyIndex = -1 Then
+                        If btn.draderexFKeyIndex = -1 Then
                             retAndRetEx.Append("0")
                         Else
-                            retAndRetEx.Append(btn.amsFKeyIndex)
+                            retAndRetEx.Append(btn.draderexFKeyIndex)
                         End If
                     End If
-                Case TypeOf bufferCtl Is SoltaVel.amsGrid
-                    Dim grd As SoltaVel.amsGrid = DirectCast(bufferCtl, SoltaVel.amsGrid)
+                Case TypeOf bufferCtl Is SoltaVel.draderexGrid
+                    Dim grd As SoltaVel.draderexGrid = DirectCast(bufferCtl, SoltaVel.draderexGrid)
                     ' For a grid, this overrides the active number found above. A fixed column, or
                     ' a column without AmsGridColumn UserData, sends 0. The action code "0" is
                     ' added only in the Regular state.
-                    If grd.Col < grd.Cols.Fixed OrElse DirectCast(CType(grd.Cols(grd.Col), C1.Win.C1FlexGrid.RowCol).UserData, SoltaVel.AmsGridColumn) Is Nothing Then
+                    If grd.Col < grd.Cols.Fixed OrElse DirectCast(CType(grd.Cols(grd.Col), C1.Win.C1FlexGrid.RowCol).UserData, SoltaVel.DraderexGridColumn) Is Nothing Then
                         curActiveButtonNum = 0
                     Else
-                        curActiveButtonNum = DirectCast(CType(grd.Cols(grd.Col), C1.Win.C1FlexGrid.RowCol).UserData, SoltaVel.AmsGridColumn).amsNumber
+                        curActiveButtonNum = DirectCast(CType(grd.Cols(grd.Col), C1.Win.C1FlexGrid.RowCol).UserData, SoltaVel.DraderexGridColumn).draderexNumber
                     End If
-                    If ctlState = SoltaVel.iAmsBufferControl.buffCtlState.Regular Then
+                    If ctlState = SoltaVel.iDraderexBufferControl.buffCtlState.G Then
                         retAndRetEx.Append("0")
                     End If
                 Case TypeOf bufferCtl Is SoltaVel.amsServerLookup
                     ' A pointing-device click sends action code 0, and every other action sends
                     ' 12.
-                    If ua = SoltaVel.iAmsBufferControl.UserAction.GotThePointingDeviceClick Then
+                    If ua = SoltaVel.iDraderexBufferControl.UserAction.SnglClick Then
                         retAndRetEx.Append("0")
                     Else
                         retAndRetEx.Append("12")    'Represents normal processing of buffer.
                     End If
-                Case TypeOf bufferCtl Is SoltaVel.amsTextBox, _
-                     TypeOf bufferCtl Is SoltaVel.amsDropDown, _
-                     TypeOf bufferCtl Is SoltaVel.amsProgressBar, _
-                     TypeOf bufferCtl Is SoltaVel.AMSChoice, _
+                Case TypeOf bufferCtl Is SoltaVel.draderexTextBox, _
+                     TypeOf bufferCtl Is SoltaVel.draderexDropDown, _
+                     TypeOf bufferCtl Is SoltaVel.draderexProgressBar, _
+                     TypeOf bufferCtl Is SoltaVel.DRADEREXChoice, _
                      TypeOf bufferCtl Is SoltaVel.amsCheckbox, _
-                     TypeOf bufferCtl Is SoltaVel.amsTabEx
+                     TypeOf bufferCtl Is SoltaVel.draderexTabEx
                     retAndRetEx.Append("0")
                     'All other buffer controls use the active control to tell bsi processing to give local majic, btn change, or keyable
                     'etc. some cases require that we set the active button, some cases not so in the above cases only we set the active
@@ -534,7 +534,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             retAndRetEx.Append(ChrW(0) & _
                                CStr(curActiveButtonNum) & _
                                ChrW(0) & _
-                               DirectCast(bufferCtl, SoltaVel.iAmsControl).amsName & _
+                               DirectCast(bufferCtl, SoltaVel.iDraderexControl).draderexName & _
                                ChrW(0) & _
                                CStr(gridsEn.Count) & _
                                ChrW(0) & _
@@ -545,7 +545,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             ConvertCmdStringToBytesThenAccumulateBytesToSendLater(retAndRetEx.ToString(), "N")
 
             'Indicate that we are processing the screen.
-            AmsFormPropertyExtention.ScreenProcessed = True
+            DraderexFormPropertyExtention.ScreenProcessed = True
 
             'Clear the content changed flags in all the controls
             Me.ClearFieldChangedFlags()
@@ -573,8 +573,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             mDoingRoundTrip = False
             mControlThatCausedSendToServer = Nothing
             Me.TypeAhead.StopQueue(False, cUtils.MdiMainForm.Handle, Nothing)
-            If Not AmsFormPropertyExtention Is Nothing Then
-                GarreFenDlg.ShowError("Error processing buffer control", ex, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If Not DraderexFormPropertyExtention Is Nothing Then
+                GarreFenDlg.ShowError("Error processing buffer control", ex, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error processing buffer control", ex, MenuOption)
             End If

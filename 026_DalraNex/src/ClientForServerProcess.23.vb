@@ -15,25 +15,25 @@ Partial Public NotInheritable Class ClientForServerProcess
             sScreenRet.Append("ScreenRet" & Chr(255))
 
             Dim lastChangedFieldIdx As Integer
-            For fieldIdx As Integer = 0 To Me.AmsFormPropertyExtention.LastFieldIdx - 1
-                If Me.AmsFormPropertyExtention.FieldAndGridsByPosition(fieldIdx) Is Nothing Then Continue For
-                If Me.AmsFormPropertyExtention.FieldAndGridsByPosition(fieldIdx).amsFieldChanged Then
+            For fieldIdx As Integer = 0 To Me.DraderexFormPropertyExtention.LastFieldIdx - 1
+                If Me.DraderexFormPropertyExtention.FieldAndGridsByPosition(fieldIdx) Is Nothing Then Continue For
+                If Me.DraderexFormPropertyExtention.FieldAndGridsByPosition(fieldIdx).draderexFieldChanged Then
                     lastChangedFieldIdx = fieldIdx + 1
                 End If
             Next
 
-            Dim fld As SoltaVel.iAmsBufferControl
+            Dim fld As SoltaVel.iDraderexBufferControl
             For fieldIdx As Integer = 0 To lastChangedFieldIdx
-                fld = Me.AmsFormPropertyExtention.FieldAndGridsByPosition(fieldIdx)
+                fld = Me.DraderexFormPropertyExtention.FieldAndGridsByPosition(fieldIdx)
 
                 If fld Is Nothing Then Continue For
-                If Not fld.amsInBuffer OrElse TypeOf (fld) Is SoltaVel.amsGrid Then Continue For
+                If Not fld.draderexInBuffer OrElse TypeOf (fld) Is SoltaVel.draderexGrid Then Continue For
 
-                If Not fld.amsTextBuffer Is Nothing AndAlso fld.amsFieldChanged Then
-                    If fld.amsTextBuffer.Trim.Length = 0 Then
+                If Not fld.draderexTextBuffer Is Nothing AndAlso fld.draderexFieldChanged Then
+                    If fld.draderexTextBuffer.Trim.Length = 0 Then
                         sScreenRet.Append(" " & Chr(28))
                     Else
-                        sScreenRet.Append(fld.amsTextBuffer.TrimEnd & Chr(28))
+                        sScreenRet.Append(fld.draderexTextBuffer.TrimEnd & Chr(28))
                     End If
                 Else
                     sScreenRet.Append(Chr(28))
@@ -56,12 +56,12 @@ Partial Public NotInheritable Class ClientForServerProcess
     Private Sub CollectInfoOnEnabledGridsThatHaveARowSelected(ByVal colGrids As GridsEnabled)
 
         Try
-            If Not Me.AmsFormPropertyExtention Is Nothing Then
-                For fieldIdx As Integer = 0 To Me.AmsFormPropertyExtention.FieldAndGridsByPosition.Count - 1
-                    If TypeOf (Me.AmsFormPropertyExtention.FieldAndGridsByPosition(fieldIdx)) Is SoltaVel.amsGrid Then
-                        Dim grd As SoltaVel.amsGrid = CType(Me.AmsFormPropertyExtention.FieldAndGridsByPosition(fieldIdx), SoltaVel.amsGrid)
+            If Not Me.DraderexFormPropertyExtention Is Nothing Then
+                For fieldIdx As Integer = 0 To Me.DraderexFormPropertyExtention.FieldAndGridsByPosition.Count - 1
+                    If TypeOf (Me.DraderexFormPropertyExtention.FieldAndGridsByPosition(fieldIdx)) Is SoltaVel.draderexGrid Then
+                        Dim grd As SoltaVel.draderexGrid = CType(Me.DraderexFormPropertyExtention.FieldAndGridsByPosition(fieldIdx), SoltaVel.draderexGrid)
                         grd.mDoingRoundTrip = True
-                        If grd.Visible AndAlso Not grd.mGridRowSelectionOption = SoltaVel.amsGrid.GridRowSelectionOptions.NoOption Then
+                        If grd.Visible AndAlso Not grd.mGridRowSelectionOption = SoltaVel.draderexGrid.GridRowSelectionOptions.NoRowSelect Then
                             Dim currentRow As Integer
                             Try
                                 currentRow = grd.RowSel
@@ -69,7 +69,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                                 currentRow = -1
                             End Try
                             If currentRow >= grd.Rows.Fixed Then
-                                If grd.mAmsAllowAddNewRows Then
+                                If grd.mDraderexAllowAddNewRows Then
                                     grd.RemoveAnyAbandonAddRow()
                                     grd.MoveUserOffStarAddRow()
                                     If currentRow = grd.Rows.Fixed AndAlso grd.Rows.Count = grd.Rows.Fixed + 1 Then
@@ -83,10 +83,10 @@ Partial Public NotInheritable Class ClientForServerProcess
                                         If Not grd.mActiveCellEditor Is Nothing Then
                                             .EditMode = True
                                         End If
-                                        .GridName = grd.amsName
-                                        .FieldPosition = grd.amsFieldPosition
-                                        .GridNumber = grd.amsNumber
-                                        .MultiSelectMode = grd.mGridRowSelectionOption = SoltaVel.amsGrid.GridRowSelectionOptions.MultiSelect
+                                        .GridName = grd.draderexName
+                                        .FieldPosition = grd.draderexFieldPosition
+                                        .GridNumber = grd.draderexNumber
+                                        .MultiSelectMode = grd.mGridRowSelectionOption = SoltaVel.draderexGrid.GridRowSelectionOptions.MultiRowSelectViaCheckBox
                                         colGrids.Add(gridRowSelectionInfo)
 
                                     End With
@@ -98,8 +98,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             End If
 
         Catch ex As Exception
-            If Not Me.AmsFormPropertyExtention Is Nothing Then
-                GarreFenDlg.ShowError("Error getting number of grids with a valid selection", ex, MenuOption, Me.AmsFormPropertyExtention.ScreenName)
+            If Not Me.DraderexFormPropertyExtention Is Nothing Then
+                GarreFenDlg.ShowError("Error getting number of grids with a valid selection", ex, MenuOption, Me.DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error getting number of grids with a valid selection", ex)
             End If
@@ -121,11 +121,11 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                 Select Case gridRowSelectionInfo.Grid.mGridRowSelectionOption
 
-                    Case SoltaVel.amsGrid.GridRowSelectionOptions.SingleSelect
+                    Case SoltaVel.draderexGrid.GridRowSelectionOptions.SingleRowSelect
 
                         BuildGrdRet(gridRowSelectionInfo)
 
-                    Case SoltaVel.amsGrid.GridRowSelectionOptions.MultiSelect
+                    Case SoltaVel.draderexGrid.GridRowSelectionOptions.MultiRowSelectViaCheckBox
 
                         BuildAndSendGridRetEx(gridRowSelectionInfo.Grid)
 
@@ -152,8 +152,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             End If
 
         Catch ex As Exception
-            If Not Me.AmsFormPropertyExtention Is Nothing Then
-                GarreFenDlg.ShowError("Error in SendGridRetAndGridRetEx", ex, MenuOption, Me.AmsFormPropertyExtention.ScreenName)
+            If Not Me.DraderexFormPropertyExtention Is Nothing Then
+                GarreFenDlg.ShowError("Error in SendGridRetAndGridRetEx", ex, MenuOption, Me.DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error in SendGridRetAndGridRetEx", ex)
             End If
@@ -166,9 +166,9 @@ Partial Public NotInheritable Class ClientForServerProcess
     End Sub
     Private Sub BuildGrdRet(ByVal grdInfo As GridEnabledInfo)
 
-        Dim grd As SoltaVel.amsGrid = grdInfo.Grid
+        Dim grd As SoltaVel.draderexGrid = grdInfo.Grid
 
-        Dim fld As SoltaVel.AmsGridColumn
+        Dim fld As SoltaVel.DraderexGridColumn
 
         Dim sGridRet As StringBuilder
         Dim sGridFieldData As StringBuilder
@@ -183,7 +183,7 @@ Partial Public NotInheritable Class ClientForServerProcess
         Dim flagGridContainsAtLeastOneChange As Boolean
 
         Dim servCurrentRow As Integer
-        Dim editModeAtRoundTrip As SoltaVel.amsGrid.amsGridEditMode
+        Dim editModeAtRoundTrip As SoltaVel.draderexGrid.draderexGridEditMode
 
         Try
 
@@ -200,8 +200,8 @@ Partial Public NotInheritable Class ClientForServerProcess
                     grd.SetFocusToFirstOpenColumn()
                 End If
 
-                If TypeOf CType(.Cols(.Col), C1.Win.C1FlexGrid.RowCol).UserData Is SoltaVel.AmsGridColumn Then
-                    intFieldNum = CType((CType(.Cols(.Col), C1.Win.C1FlexGrid.RowCol).UserData), SoltaVel.AmsGridColumn).amsNumber
+                If TypeOf CType(.Cols(.Col), C1.Win.C1FlexGrid.RowCol).UserData Is SoltaVel.DraderexGridColumn Then
+                    intFieldNum = CType((CType(.Cols(.Col), C1.Win.C1FlexGrid.RowCol).UserData), SoltaVel.DraderexGridColumn).draderexNumber
                 Else
                     Dim st As New System.Diagnostics.StackTrace(True)
                     GarreFenDlg.ShowError("The Field Number could not be found for the current grid's column. Col#=" & .Col & _
@@ -209,7 +209,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                 End If
                 sGridRet = New StringBuilder(4096)
                 sGridRet.Append("GridRet" & Chr(255))
-                sGridRet.Append(CInt(grd.amsGridNumber) & Chr(0))
+                sGridRet.Append(CInt(grd.draderexGridNumber) & Chr(0))
 
                 sGridFieldData = New StringBuilder(2048)
                 sGridRowChanges = New StringBuilder(2048)
@@ -217,14 +217,14 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                 'Compute Edit Mode for GridRet
                 If .mAllowsDataChanges Then
-                    If grd.AmsEditMode = SoltaVel.amsGrid.amsGridEditMode.amsDefaultEditMode Then
+                    If grd.DraderexEditMode = SoltaVel.draderexGrid.draderexGridEditMode.N Then
                         'the user intervened with the server to stop
                         'the add row proc just for a view row
-                        editModeAtRoundTrip = grd.AmsEditMode
+                        editModeAtRoundTrip = grd.DraderexEditMode
                     Else
                         .UserChangedRowData(.mRowNumberOfUserFocus)
-                        editModeAtRoundTrip = grd.AmsEditMode
-                        If Not (editModeAtRoundTrip = SoltaVel.amsGrid.amsGridEditMode.amsViewCurrentRowMode) Then
+                        editModeAtRoundTrip = grd.DraderexEditMode
+                        If Not (editModeAtRoundTrip = SoltaVel.draderexGrid.draderexGridEditMode.E) Then
 
                             For Col As Integer = .Cols.Fixed To .Cols.Count - 1
                                 If Not (CType(.Cols(Col), C1.Win.C1FlexGrid.RowCol).UserData Is Nothing) Then
@@ -234,7 +234,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                                         fld = grd.GetGridColumnByColServerSequence(Col)
                                     End If
 
-                                    If Not fld Is Nothing AndAlso fld.amsFieldChanged Then
+                                    If Not fld Is Nothing AndAlso fld.draderexFieldChanged Then
                                         intColServerSeqThatHadChange = Col
                                         flagGridContainsAtLeastOneChange = True
                                     End If
@@ -244,7 +244,7 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                     End If
                 Else
-                    editModeAtRoundTrip = SoltaVel.amsGrid.amsGridEditMode.amsViewCurrentRowMode
+                    editModeAtRoundTrip = SoltaVel.draderexGrid.draderexGridEditMode.E
                     If .mRowNumberOfUserFocus < .Rows.Fixed Or .mRowNumberOfUserFocus > .TotalRows + 1 Then
                         '                if current row is out of range then just grab the current row from the row selection in the grid
                         .mRowNumberOfUserFocus = .Row
@@ -275,20 +275,20 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                             End If
 
-                            fld = CType(CType(grd.Cols(colIdx), C1.Win.C1FlexGrid.RowCol).UserData, SoltaVel.AmsGridColumn)
+                            fld = CType(CType(grd.Cols(colIdx), C1.Win.C1FlexGrid.RowCol).UserData, SoltaVel.DraderexGridColumn)
 
-                            If fld.amsReadonly OrElse Not fld.amsFieldChanged Then
+                            If fld.draderexReadonly OrElse Not fld.draderexFieldChanged Then
                                 sGridFieldData.Append(Chr(28))
                             Else
                                 Select Case fld.ColType
 
-                                    Case SoltaVel.AmsGridColumn.ColumnType.amsGridDateField
+                                    Case SoltaVel.DraderexGridColumn.ColumnType.DateControl
                                         If IsDate(grd.Item(servCurrentRow, colIdx)) Then
                                             sGridFieldData.Append(cdt.ConvertDateToServer(CType(grd.Item(servCurrentRow, colIdx), Date)) & Chr(28))
                                         Else
                                             sGridFieldData.Append(Chr(28))
                                         End If
-                                    Case SoltaVel.AmsGridColumn.ColumnType.amsGridNumericField
+                                    Case SoltaVel.DraderexGridColumn.ColumnType.NumericControl
 
                                         If grd.Item(servCurrentRow, colIdx) Is Nothing OrElse grd.Item(servCurrentRow, colIdx).trim.length = 0 Then
                                             sGridFieldData.Append(" " & Chr(28))
@@ -296,15 +296,15 @@ Partial Public NotInheritable Class ClientForServerProcess
                                             sGridFieldData.Append(grd.Item(servCurrentRow, colIdx).replace("$", "").Replace(",", "").Replace("%", "").TrimEnd & Chr(28))
                                         End If
 
-                                    Case SoltaVel.AmsGridColumn.ColumnType.amsGridComboField
+                                    Case SoltaVel.DraderexGridColumn.ColumnType.LookupControl
                                         sGridFieldData.Append(grd.Item(servCurrentRow, colIdx) & Chr(28))
                                         sGridFieldData.Append(Chr(28))
 
-                                    Case SoltaVel.AmsGridColumn.ColumnType.amsGridCheckboxField
+                                    Case SoltaVel.DraderexGridColumn.ColumnType.CheckBoxControl
                                         sGridFieldData.Append(grd.Item(servCurrentRow, colIdx) & Chr(28))
                                         sGridFieldData.Append(Chr(28))
 
-                                    Case SoltaVel.AmsGridColumn.ColumnType.amsGridPictureBox
+                                    Case SoltaVel.DraderexGridColumn.ColumnType.CheckBoxControl
                                         If grd.Item(servCurrentRow, colIdx) = True Then
                                             sGridFieldData.Append("Y" & Chr(28))
                                         Else
@@ -335,18 +335,18 @@ Partial Public NotInheritable Class ClientForServerProcess
             If grd.mAllowsDataChanges Then
                 Select Case editModeAtRoundTrip
 
-                    Case SoltaVel.amsGrid.amsGridEditMode.amsDefaultEditMode, _
-                         SoltaVel.amsGrid.amsGridEditMode.amsDeletionMode
+                    Case SoltaVel.draderexGrid.draderexGridEditMode.N, _
+                         SoltaVel.draderexGrid.draderexGridEditMode.D
                         sGridRet.Append(sGridRowChanges.ToString & Chr(0) & editModeAtRoundTrip.ToString)
 
-                    Case SoltaVel.amsGrid.amsGridEditMode.amsAddMode
+                    Case SoltaVel.draderexGrid.draderexGridEditMode.A
                         If flagGridContainsAtLeastOneChange Then
                             sGridRet.Append("0" & Chr(28) & Chr(30) & Chr(0) & editModeAtRoundTrip.ToString & Chr(0) & sGridFieldData.ToString)
                         Else
                             sGridRet.Append("0" & Chr(28) & Chr(30) & Chr(0) & editModeAtRoundTrip.ToString)
                         End If
 
-                    Case SoltaVel.amsGrid.amsGridEditMode.amsUpdateMode
+                    Case SoltaVel.draderexGrid.draderexGridEditMode.C
                         If flagGridContainsAtLeastOneChange Then
                             sGridRet.Append(sGridRowChanges.ToString & Chr(0) & editModeAtRoundTrip.ToString & Chr(0) & sGridFieldData.ToString)
                         Else
@@ -367,8 +367,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             sGridRowChanges = Nothing
 
         Catch ex As Exception
-            If Not Me.AmsFormPropertyExtention Is Nothing Then
-                GarreFenDlg.ShowError("Error in BuildGrdRet", ex, MenuOption, Me.AmsFormPropertyExtention.ScreenName)
+            If Not Me.DraderexFormPropertyExtention Is Nothing Then
+                GarreFenDlg.ShowError("Error in BuildGrdRet", ex, MenuOption, Me.DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error in BuildGrdRet", ex)
             End If
@@ -377,7 +377,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             If grdInfo.GridRetCommand Is Nothing Then
                 sGridRet = New StringBuilder(4096)
                 sGridRet.Append("GridRet" & Chr(255))
-                sGridRet.Append(CInt(grd.amsGridNumber) & Chr(0))
+                sGridRet.Append(CInt(grd.draderexGridNumber) & Chr(0))
                 sGridRet.Append("")
                 grdInfo.GridRetCommand = sGridRet.ToString
             End If

@@ -18,7 +18,7 @@ Partial Public NotInheritable Class ClientForServerProcess
         ExitFullScreen
     End Enum
 
-    Public Delegate Sub DelegateBecauseOfUserAction_BuildMessageAndSendToServer(bufferCtl As SoltaVel.iAmsBufferControl, ua As SoltaVel.iAmsBufferControl.UserAction)
+    Public Delegate Sub DelegateBecauseOfUserAction_BuildMessageAndSendToServer(bufferCtl As SoltaVel.iDraderexBufferControl, ua As SoltaVel.iDraderexBufferControl.UserAction)
     Public Delegate Sub MenuOptionFinishedLoadingDelegate(ClientForServerProcess As ClientForServerProcess)
     Public Delegate Sub OpenTextViewerEventHandler(FileName As String)
     Public Delegate Sub PasswordDelegate(commandParams() As String)
@@ -28,7 +28,7 @@ Partial Public NotInheritable Class ClientForServerProcess
     Public Delegate Sub UpdateWriteLockEventHandler(lockOn As Boolean)
     Public Delegate Sub onFormCanCloseStateChangedEventHandler(Form As TelvaRen.TelvaRenMDIChildForm)
 
-    Private Sub BuildAndSendGridRetEx(grd As SoltaVel.amsGrid)
+    Private Sub BuildAndSendGridRetEx(grd As SoltaVel.draderexGrid)
         Dim amsUtils As New Utils.cUtils
         Dim AmsIOSendEnd As String = "N"
         Dim TotalRowsProcessed As Integer
@@ -65,13 +65,13 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' first server row, last server row, TotalRows, entry list, end flag, starting row.
             ' Each entry is "Y" or "N", then Chr(28), then Chr(30).
             RowsStringClientSection.Append("GridRetEx" + Chr(255))
-            RowsStringClientSection.Append(CStr(grd.amsGridNumber) + vbNullChar)
+            RowsStringClientSection.Append(CStr(grd.draderexGridNumber) + vbNullChar)
 
             'Starter instantiation, do not remove this!
             mAccumulatedStringOfColsAndTrueFalseValuesToSend = New System.Text.StringBuilder(8192)
 
             ' The grid is disabled here and this method never enables it again.
-            Me.AmsFormPropertyExtention.Form.DisabledGrid = True
+            Me.DraderexFormPropertyExtention.Form.DisabledGrid = True
 
             grd.mServerHasEnabledGrid = False
             grd.Enabled = False
@@ -175,7 +175,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                         RowsStringClientSection.Clear()
 
                         RowsStringClientSection.Append("GridRetEx" + Chr(255))
-                        RowsStringClientSection.Append(CStr(grd.amsGridNumber) + vbNullChar)
+                        RowsStringClientSection.Append(CStr(grd.draderexGridNumber) + vbNullChar)
 
                         mAccumulatedStringOfColsAndTrueFalseValuesToSend.Clear()
 
@@ -260,17 +260,17 @@ Partial Public NotInheritable Class ClientForServerProcess
 
             If TraceEnabled Then Utils.GarreFenDlg.LogMessage("In ClientForServerProcess:ClearFieldChangedFlags")
 
-            For rr = 0 To AmsFormPropertyExtention.FieldAndGridsByPosition.Count - 1
-                Dim amsBufferCtl As iAmsBufferControl = AmsFormPropertyExtention.FieldAndGridsByPosition(rr)
+            For rr = 0 To DraderexFormPropertyExtention.FieldAndGridsByPosition.Count - 1
+                Dim amsBufferCtl As iDraderexBufferControl = DraderexFormPropertyExtention.FieldAndGridsByPosition(rr)
                 ' Empty positions in the list are skipped.
                 If amsBufferCtl IsNot Nothing Then
-                    amsBufferCtl.amsFieldChanged = False
+                    amsBufferCtl.draderexFieldChanged = False
                 End If
             Next
 
         Catch ex As Exception
-            If AmsFormPropertyExtention IsNot Nothing Then
-                Utils.GarreFenDlg.ShowError("Error clearing field changed flags", ex, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If DraderexFormPropertyExtention IsNot Nothing Then
+                Utils.GarreFenDlg.ShowError("Error clearing field changed flags", ex, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 Utils.GarreFenDlg.ShowError("Error clearing field changed flags", ex)
             End If
@@ -287,14 +287,14 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' path too.
             If Closing Then Exit Sub
 
-            AmsFormPropertyExtention.FirstErrorField = Nothing
-            For rr = 0 To AmsFormPropertyExtention.FieldAndGridsByPosition.Count - 1
-                Dim amsBufferCtl As iAmsBufferControl = AmsFormPropertyExtention.FieldAndGridsByPosition(rr)
+            DraderexFormPropertyExtention.FirstErrorField = Nothing
+            For rr = 0 To DraderexFormPropertyExtention.FieldAndGridsByPosition.Count - 1
+                Dim amsBufferCtl As iDraderexBufferControl = DraderexFormPropertyExtention.FieldAndGridsByPosition(rr)
                 If amsBufferCtl IsNot Nothing Then
-                    amsBufferCtl.amsHasError = False
+                    amsBufferCtl.draderexHasError = False
                     amsBufferCtl.garreFenString = ""
-                    If TypeOf amsBufferCtl Is SoltaVel.amsGrid Then
-                        Dim agrd1 As SoltaVel.amsGrid = amsBufferCtl
+                    If TypeOf amsBufferCtl Is SoltaVel.draderexGrid Then
+                        Dim agrd1 As SoltaVel.draderexGrid = amsBufferCtl
                         If agrd1 IsNot Nothing Then
                             ' Cell errors are cleared only for grids that allow data changes; the
                             ' grid's own flag and string are cleared above in every case.
@@ -306,17 +306,17 @@ Partial Public NotInheritable Class ClientForServerProcess
                 End If
             Next
             ' Entries here only get amsHasError cleared; their error strings are left as they are.
-            Dim myEnumerator = AmsFormPropertyExtention.FieldsAndGridColsDictionary.GetEnumerator()
+            Dim myEnumerator = DraderexFormPropertyExtention.FieldsAndGridColsDictionary.GetEnumerator()
 
             While myEnumerator.MoveNext()
                 Dim myEnumeratorCurrent As DictionaryEntry = myEnumerator.Current
-                Dim amsBufferCtl As iAmsBufferControl = myEnumeratorCurrent.Value
-                amsBufferCtl.amsHasError = False
+                Dim amsBufferCtl As iDraderexBufferControl = myEnumeratorCurrent.Value
+                amsBufferCtl.draderexHasError = False
             End While
 
         Catch ex As Exception
-            If AmsFormPropertyExtention IsNot Nothing Then
-                Utils.GarreFenDlg.ShowError("Error clearing errors", ex, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If DraderexFormPropertyExtention IsNot Nothing Then
+                Utils.GarreFenDlg.ShowError("Error clearing errors", ex, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 Utils.GarreFenDlg.ShowError("Error clearing errors", ex)
             End If
@@ -333,17 +333,17 @@ Partial Public NotInheritable Class ClientForServerProcess
 
             ' Nothing means no such field, while "" means the field exists with no buffer, so
             ' callers can tell the two apart. After an error the function also returns Nothing.
-            If AmsFormPropertyExtention.FieldsAndGridColsByAmsName(fldName) Is Nothing Then
+            If DraderexFormPropertyExtention.FieldsAndGridColsByAmsName(fldName) Is Nothing Then
                 Return Nothing
             End If
-            If AmsFormPropertyExtention.FieldsAndGridColsByAmsName(fldName).amsTextBuffer Is Nothing Then
+            If DraderexFormPropertyExtention.FieldsAndGridColsByAmsName(fldName).draderexTextBuffer Is Nothing Then
                 Return ""
             Else
-                Return AmsFormPropertyExtention.FieldsAndGridColsByAmsName(fldName).amsTextBuffer
+                Return DraderexFormPropertyExtention.FieldsAndGridColsByAmsName(fldName).draderexTextBuffer
             End If
         Catch ex As Exception
-            If AmsFormPropertyExtention IsNot Nothing Then
-                Utils.GarreFenDlg.ShowError("Error getting field value", ex, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If DraderexFormPropertyExtention IsNot Nothing Then
+                Utils.GarreFenDlg.ShowError("Error getting field value", ex, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 Utils.GarreFenDlg.ShowError("Error getting field value", ex)
             End If
@@ -353,25 +353,25 @@ Partial Public NotInheritable Class ClientForServerProcess
     End Function
 
     'Screen code klutz. Visual Basic 6.0 can't firgure out which .DataType proprety to grab if multiple connections try to do it at the same time.
-    Friend Function ScrnGetFieldDataType(fldName As String) As amsDataTypes
+    Friend Function ScrnGetFieldDataType(fldName As String) As draderexDataTypes
         Try
 
             If TraceEnabled Then Utils.GarreFenDlg.LogMessage("In ClientForServerProcess:ScrnGetFieldDataType")
 
-            Dim txtbox = AmsFormPropertyExtention.FieldsAndGridColsByAmsName(fldName)
+            Dim txtbox = DraderexFormPropertyExtention.FieldsAndGridColsByAmsName(fldName)
             ' An unknown name or anything that is not an amsTextBox gives 0; an error also returns
             ' 0.
-            If txtbox Is Nothing OrElse TypeOf txtbox IsNot amsTextBox Then
+            If txtbox Is Nothing OrElse TypeOf txtbox IsNot draderexTextBox Then
                 Return 0
-            ElseIf TypeOf txtbox Is amsDateBox Then
-                Return amsDataTypes.Date1
+            ElseIf TypeOf txtbox Is draderexDateBox Then
+                Return draderexDataTypes.dtMDY
             Else
-                Dim amsTxtBox = CType(txtbox, amsTextBox)
-                Return amsTxtBox.amsDataType
+                Dim amsTxtBox = CType(txtbox, draderexTextBox)
+                Return amsTxtBox.draderexDataType
             End If
         Catch ex As Exception
-            If AmsFormPropertyExtention IsNot Nothing Then
-                Utils.GarreFenDlg.ShowError("Error getting field data type", ex, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If DraderexFormPropertyExtention IsNot Nothing Then
+                Utils.GarreFenDlg.ShowError("Error getting field data type", ex, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 Utils.GarreFenDlg.ShowError("Error getting field data type", ex)
             End If
@@ -396,8 +396,8 @@ Partial Public NotInheritable Class ClientForServerProcess
                     Return Nothing
                 End If
             Catch ex As Exception
-                If AmsFormPropertyExtention IsNot Nothing Then
-                    Utils.GarreFenDlg.ShowError("Error getting save field value", ex, MenuOption, AmsFormPropertyExtention.ScreenName)
+                If DraderexFormPropertyExtention IsNot Nothing Then
+                    Utils.GarreFenDlg.ShowError("Error getting save field value", ex, MenuOption, DraderexFormPropertyExtention.ScreenName)
                 Else
                     Utils.GarreFenDlg.ShowError("Error getting save field value", ex)
                 End If

@@ -287,9 +287,9 @@ Partial Public NotInheritable Class ClientForServerProcess
                     newFormFileInfo.ModName = FormFileName
 
 
-                    amsTextBox.mTextBoxOptions.blnAutoTab = Environ.AutoTab
-                    amsTextBox.mTextBoxOptions.blnInsertMode = Environ.InsertMode
-                    amsTextBox.mTextBoxOptions.blnSelectOn = Environ.SelectOn
+                    draderexTextBox.mTextBoxOptions.blnAutoTab = Environ.AutoTab
+                    draderexTextBox.mTextBoxOptions.blnInsertMode = Environ.InsertMode
+                    draderexTextBox.mTextBoxOptions.blnSelectOn = Environ.SelectOn
 
                     If colFormFileInfos(FormFileName) Is Nothing Then colFormFileInfos.Create(FormFileName, newFormFileInfo)
                     oCrntFormFileInfo = newFormFileInfo

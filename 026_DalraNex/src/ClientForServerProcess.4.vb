@@ -125,9 +125,9 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
                 mAmsFormPropertyExtention.Form.AutoScaleMode = AutoScaleMode.None
                 ' This path can only switch a reused form to Modal, never back to Standard.
                 If mStackModalOnModalFlag Then
-                    mAmsFormPropertyExtention.Form.amsFormMode = MdiChildModalForm.FormMode.Modal
+                    mAmsFormPropertyExtention.Form.draderexFormMode = MdiChildModalForm.FormMode.Modal
                 End If
-                If mAmsFormPropertyExtention.Form.amsFormMode = MdiChildModalForm.FormMode.Standard Then
+                If mAmsFormPropertyExtention.Form.draderexFormMode = MdiChildModalForm.FormMode.Standard Then
                     ActiveForm = MainForm
                 Else
                     ActiveForm = mAmsFormPropertyExtention.Form
@@ -147,7 +147,7 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
                 If mClosing OrElse mHasFatalError Then Exit Sub
 
             Else
-                Dim pnl As amsPanel
+                Dim pnl As draderexPanel
                 Dim ctl As Control
                 Try
                     GarreFenDlg.LogMessage("SelectForm " & crntFormName & " screen is being loaded for first time, Port " & PortNumber)
@@ -171,8 +171,8 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
                     ' inspects.
                     AmsFormProperty = Nothing
 
-                    If mStackModalOnModalFlag Then mAmsFormPropertyExtention.Form.amsFormMode = MdiChildModalForm.FormMode.Modal
-                    If mAmsFormPropertyExtention.Form.amsFormMode = MdiChildModalForm.FormMode.Standard Then
+                    If mStackModalOnModalFlag Then mAmsFormPropertyExtention.Form.draderexFormMode = MdiChildModalForm.FormMode.Modal
+                    If mAmsFormPropertyExtention.Form.draderexFormMode = MdiChildModalForm.FormMode.Standard Then
                         ActiveForm = MainForm
                     Else
                         ActiveForm = mAmsFormPropertyExtention.Form
@@ -184,8 +184,8 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
                     For Each ctl In mAmsFormPropertyExtention.Form.Controls
                         ' Only the first amsPanel becomes PanelCtl. Other panels are left as
                         ' designed.
-                        If TypeOf (ctl) Is amsPanel Then
-                            pnl = CType(ctl, amsPanel)
+                        If TypeOf (ctl) Is draderexPanel Then
+                            pnl = CType(ctl, draderexPanel)
                             mAmsFormPropertyExtention.Form.PanelCtl = pnl
                             pnl.AutoScroll = False
                             pnl.HorizontalScroll.Maximum = 0
@@ -218,7 +218,7 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
                     End If
 
                     ' Standard forms get no form-level handlers.
-                    If mAmsFormPropertyExtention.Form.amsFormMode <> MdiChildModalForm.FormMode.Standard Then
+                    If mAmsFormPropertyExtention.Form.draderexFormMode <> MdiChildModalForm.FormMode.Standard Then
                         AddFormEventHandlers(mAmsFormPropertyExtention.Form)
                     End If
 
@@ -232,9 +232,9 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
                             ' The first matching Case wins, so the order of the cases decides the
                             ' wiring for controls that match more than one type.
                             Select Case True
-                                Case TypeOf c Is amsTextBox
-                                    Dim tb As amsTextBox
-                                    tb = CType(c, amsTextBox)
+                                Case TypeOf c Is draderexTextBox
+                                    Dim tb As draderexTextBox
+                                    tb = CType(c, draderexTextBox)
                                     AddHandler tb.KeyPress, AddressOf AMSFieldKeyPress
                                     AddHandler tb.Enter, AddressOf AMSFieldEnter
                                     AddHandler tb.Leave, AddressOf AmsFieldLeave
@@ -256,50 +256,50 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
                                     End If
                                     ' An amsDateBox gets the form tooltip only when it is also an
                                     ' amsTextBox, since it is tested inside this case.
-                                    If TypeOf c Is amsDateBox Then
-                                        Dim db As amsDateBox = CType(c, amsDateBox)
+                                    If TypeOf c Is draderexDateBox Then
+                                        Dim db As draderexDateBox = CType(c, draderexDateBox)
                                         db.ToolTip = mAmsFormPropertyExtention.Form.FormToolTip
                                     End If
 
-                                Case TypeOf c Is amsGrid
-                                    Dim gridCtl As amsGrid
-                                    gridCtl = CType(c, amsGrid)
+                                Case TypeOf c Is draderexGrid
+                                    Dim gridCtl As draderexGrid
+                                    gridCtl = CType(c, draderexGrid)
                                     WireUpGridEventHandlers(gridCtl)
                                     gridCtl.TabStop = True
                                     gridCtl.ToolTip = mAmsFormPropertyExtention.Form.FormToolTip
-                                    gridCtl.amsInBuffer = True
+                                    gridCtl.draderexInBuffer = True
 
-                                Case TypeOf c Is amsLabel
-                                    Dim labelCtl As amsLabel
-                                    labelCtl = CType(c, amsLabel)
+                                Case TypeOf c Is draderexLabel
+                                    Dim labelCtl As draderexLabel
+                                    labelCtl = CType(c, draderexLabel)
                                     mAmsFormPropertyExtention.Form.ArrLabels.Add(labelCtl)
                                     AddHandler c.Click, AddressOf HideKeyboardBecauseOfClick
-                                Case TypeOf c Is amsLine
-                                    Dim lineCtl As amsLine
-                                    lineCtl = CType(c, amsLine)
+                                Case TypeOf c Is draderexLine
+                                    Dim lineCtl As draderexLine
+                                    lineCtl = CType(c, draderexLine)
                                     mAmsFormPropertyExtention.Form.Lines.Add(lineCtl)
 
-                                Case TypeOf c Is amsButton
-                                    Dim buttonCtl As amsButton
-                                    buttonCtl = CType(c, amsButton)
+                                Case TypeOf c Is draderexButton
+                                    Dim buttonCtl As draderexButton
+                                    buttonCtl = CType(c, draderexButton)
                                     buttonCtl.TabStop = False
 
                                 Case TypeOf c Is amsBox
                                     c.TabStop = False
                                     AddHandler c.Click, AddressOf HideKeyboardBecauseOfClick
 
-                                Case TypeOf c Is amsCheckbox, TypeOf c Is AMSChoice, TypeOf c Is amsTabEx
+                                Case TypeOf c Is amsCheckbox, TypeOf c Is DRADEREXChoice, TypeOf c Is draderexTabEx
                                     AddHandler c.KeyDown, AddressOf AmsControlKeyDown
                                     AddHandler c.Enter, AddressOf AmsControlEnter
                                     AddHandler c.Leave, AddressOf AmsControlLeave
 
-                                Case TypeOf c Is amsDropDown
-                                    Dim dd As amsDropDown = CType(c, amsDropDown)
+                                Case TypeOf c Is draderexDropDown
+                                    Dim dd As draderexDropDown = CType(c, draderexDropDown)
                                     AddHandler dd.Enter, AddressOf AMSFieldEnter
                                     AddHandler dd.Leave, AddressOf AmsFieldLeave
 
-                                Case TypeOf c Is amsMessageLabel
-                                    Dim m As amsMessageLabel = CType(c, amsMessageLabel)
+                                Case TypeOf c Is draderexMessageLabel
+                                    Dim m As draderexMessageLabel = CType(c, draderexMessageLabel)
                                     ' pnl is the panel chosen in the loop above.
                                     If Not pnl Is Nothing Then
                                         pnl.MessageLabel = m
@@ -312,8 +312,8 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
 
                             ' Grids are wired only through WireUpGridEventHandlers, not through
                             ' ProcessControl.
-                            If TypeOf c Is iAmsBufferControl AndAlso Not TypeOf c Is amsGrid Then
-                                AddHandler CType(c, iAmsBufferControl).ProcessControl, AddressOf ProcessBuffControl
+                            If TypeOf c Is iDraderexBufferControl AndAlso Not TypeOf c Is draderexGrid Then
+                                AddHandler CType(c, iDraderexBufferControl).ProcessControl, AddressOf ProcessBuffControl
                             End If
                         Next
 
@@ -400,7 +400,7 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
     ''' Reuse in ProcessServersSelectFormCommand does not call this, so these handlers are attached
     ''' once per loaded form.
     ''' </summary>
-    Private Sub AddFormEventHandlers(ByVal Form As amsFormBase)
+    Private Sub AddFormEventHandlers(ByVal Form As draderexFormBase)
         With Form
             AddHandler .ProcessAmsBufferControl, AddressOf ProcessBuffControl
             AddHandler .cmdFKeyClick, AddressOf FKeyClicked
@@ -420,22 +420,22 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
     ''' callers check only mClosing and mHasFatalError afterwards.
     ''' </summary>
     Private Sub InitializeForm()
-        Dim pnl As amsPanel
+        Dim pnl As draderexPanel
         Try
             If TraceEnabled Then GarreFenDlg.LogMessage("In ClientForServerProcess:InitializeForm")
 
             ' The edit rules must point at the screen being selected before fields are counted or
             ' locked.
-            Me.FieldEditRulesHandler.AmsFormPropertyExtention = Me.AmsFormPropertyExtention
+            Me.FieldEditRulesHandler.AmsFormPropertyExtention = Me.DraderexFormPropertyExtention
 
-            pnl = Me.AmsFormPropertyExtention.Form.PanelCtl
+            pnl = Me.DraderexFormPropertyExtention.Form.PanelCtl
 
             ' A form without a panel cannot be prepared. The exception goes to the Catch below and
             ' is shown there.
-            If pnl Is Nothing Then Throw New PanelNotFound("ClientForServerProcess:InitializeForm, pnl is nothing. Screen: " & Me.AmsFormPropertyExtention.ScreenName)
+            If pnl Is Nothing Then Throw New PanelNotFound("ClientForServerProcess:InitializeForm, pnl is nothing. Screen: " & Me.DraderexFormPropertyExtention.ScreenName)
             pnl.SuspendLayout()
 
-            Me.AmsFormPropertyExtention.LastFieldIdx = GetFieldCount()
+            Me.DraderexFormPropertyExtention.LastFieldIdx = GetFieldCount()
             GetKeyableFields()
 
             ' Building the keyable fields can start the shutdown, and then the form must be left
@@ -443,17 +443,17 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
             If Closing OrElse HasFatalError Then
                 Exit Sub
             End If
-            Me.AmsFormPropertyExtention.Form.CrntActiveControl = Nothing
+            Me.DraderexFormPropertyExtention.Form.CrntActiveControl = Nothing
             ClearErrors()
             ScrnSetOriginalFieldAttributes()
             ' Fields start locked each time a screen is selected.
             LockOrUnlockFormsControls(LockScreen.LockTheFields)
-            cUtils.CrntAmsForm = Me.AmsFormPropertyExtention.Form
+            cUtils.CrntAmsForm = Me.DraderexFormPropertyExtention.Form
             pnl.ResumeLayout(True)
 
         Catch ex As Exception
-            If Not Me.AmsFormPropertyExtention Is Nothing Then
-                GarreFenDlg.ShowError("Error initializing form", ex, MenuOption, Me.AmsFormPropertyExtention.ScreenName)
+            If Not Me.DraderexFormPropertyExtention Is Nothing Then
+                GarreFenDlg.ShowError("Error initializing form", ex, MenuOption, Me.DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error initializing form", ex)
             End If

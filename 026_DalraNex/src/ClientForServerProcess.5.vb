@@ -28,7 +28,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                     Dim dtpGuiControl As iDraderexBufferControl = Me.DraderexFormPropertyExtention.FieldAndGridsByPosition(popv)
 
                     dtpGuiControl.draderexOriginalEnhancement = Me.DraderexFormPropertyExtention.FieldAndGridsByPosition(popv).draderexEnhancement
-                    dtpGuiControl.draderexOriginalReadOnlyState = Me.DraderexFormPropertyExtention.FieldAndGridsByPosition(popv).draderexReadonly
+                    dtpGuiControl.draderexOriginalReadOnlyState = ReadonlyOf(Me.DraderexFormPropertyExtention.FieldAndGridsByPosition(popv))
                     If TypeOf dtpGuiControl Is draderexTextBox Then
                         If Not CType(dtpGuiControl, draderexTextBox).draderexEditRules Is Nothing AndAlso _
                             CType(dtpGuiControl, draderexTextBox).draderexEditRules.ToString.Length > 0 Then

@@ -32,19 +32,19 @@ Partial NotInheritable Class ClientForServerProcess
         Dim eh As New ReplaceControls
         Try
             If mDataDictionaryAvailable Then
-                If mAmsFormPropertyExtention.Form.amsLegacy Then
+                If mAmsFormPropertyExtention.Form.draderexLegacy Then
                     'if we are a legacy screen, we currently do not have sel fields marked in a managed way in our
                     'custom DD file, so for now we will loop over all the fields on the legacy screen, to setup the select wizard 
                     'fields. We will only replace the fields named SELECT1, SELECT2, SEL1 or SEL2 with a max length of 76,
                     'or the fields whose name contains IRW.
                     For Each ctl As Control In mAmsFormPropertyExtention.Form.PanelCtl.Controls
-                        If TypeOf ctl Is amsTextBox Then
-                            Dim fld As amsTextBox = CType(ctl, amsTextBox)
+                        If TypeOf ctl Is draderexTextBox Then
+                            Dim fld As draderexTextBox = CType(ctl, draderexTextBox)
                             ' Name tests are case-insensitive. The four exact names must also have
                             ' amsMaxLength 76, while any name containing IRW matches at any
                             ' length. The eh check skips a field already added as the second half
                             ' of an earlier pair, so it is not wrapped twice.
-                            If ((fld.amsName.ToUpper = "SELECT1" And fld.amsMaxLength = 76) Or (fld.amsName.ToUpper = "SELECT2" And fld.amsMaxLength = 76) Or (fld.amsName.ToUpper = "SEL1" And fld.amsMaxLength = 76) Or (fld.amsName.ToUpper = "SEL2" And fld.amsMaxLength = 76) Or (fld.amsName.ToUpper.Contains("IRW"))) And eh(fld.amsName) Is Nothing Then
+                            If ((fld.draderexName.ToUpper = "SELECT1" And fld.draderexMaxLength = 76) Or (fld.draderexName.ToUpper = "SELECT2" And fld.draderexMaxLength = 76) Or (fld.draderexName.ToUpper = "SEL1" And fld.draderexMaxLength = 76) Or (fld.draderexName.ToUpper = "SEL2" And fld.draderexMaxLength = 76) Or (fld.draderexName.ToUpper.Contains("IRW"))) And eh(fld.draderexName) Is Nothing Then
                                 ctlReplacedWithSelWiz += 1
                                 Dim selectWizTextBox As New amsSelectWizardTextBox
                                 selectWizTextBox.Location = fld.Location
@@ -56,30 +56,30 @@ Partial NotInheritable Class ClientForServerProcess
                                 selectWizTextBox.Assistor.Height = fld.Height
 
                                 selectWizTextBox.Name = fld.Name
-                                selectWizTextBox.amsAllowNonPrintableChars = fld.amsAllowNonPrintableChars
-                                selectWizTextBox.amsAutoEnterField = fld.amsAutoEnterField
-                                selectWizTextBox.amsControlState = fld.amsControlState
-                                selectWizTextBox.amsDataType = fld.amsDataType
-                                selectWizTextBox.amsEditRules = fld.amsEditRules
-                                selectWizTextBox.amsEnhancement = fld.amsEnhancement
-                                selectWizTextBox.amsFieldPosition = fld.amsFieldPosition
-                                selectWizTextBox.amsFieldType = fld.amsFieldType
-                                selectWizTextBox.amsInBuffer = fld.amsInBuffer
-                                selectWizTextBox.amsKeyableScreens = fld.amsKeyableScreens
-                                selectWizTextBox.amsLargerFont = fld.amsLargerFont
-                                selectWizTextBox.amsLength = fld.amsLength
-                                selectWizTextBox.amsMaxLength = fld.amsMaxLength
+                                selectWizTextBox.draderexAllowNonPrintableChars = fld.draderexAllowNonPrintableChars
+                                selectWizTextBox.draderexAutoEnterField = fld.draderexAutoEnterField
+                                selectWizTextBox.draderexControlState = fld.draderexControlState
+                                selectWizTextBox.draderexDataType = fld.draderexDataType
+                                selectWizTextBox.draderexEditRules = fld.draderexEditRules
+                                selectWizTextBox.draderexEnhancement = fld.draderexEnhancement
+                                selectWizTextBox.draderexFieldPosition = fld.draderexFieldPosition
+                                selectWizTextBox.draderexFieldType = fld.draderexFieldType
+                                selectWizTextBox.draderexInBuffer = fld.draderexInBuffer
+                                selectWizTextBox.draderexKeyableScreens = fld.draderexKeyableScreens
+                                selectWizTextBox.draderexLargerFont = fld.draderexLargerFont
+                                selectWizTextBox.draderexLength = fld.draderexLength
+                                selectWizTextBox.draderexMaxLength = fld.draderexMaxLength
                                 selectWizTextBox.MaxLength = fld.MaxLength
                                 ' OriginalAmsMaxLength keeps the source field's amsMaxLength as
                                 ' well as the copy set above.
-                                selectWizTextBox.OriginalAmsMaxLength = fld.amsMaxLength
-                                selectWizTextBox.amsName = fld.amsName
-                                selectWizTextBox.amsNumber = fld.amsNumber
-                                selectWizTextBox.amsOriginalDimensions = fld.amsOriginalDimensions
-                                selectWizTextBox.amsOriginalEnhancement = fld.amsOriginalEnhancement
-                                selectWizTextBox.amsOriginalReadOnlyState = fld.amsOriginalReadOnlyState
+                                selectWizTextBox.OriginalAmsMaxLength = fld.draderexMaxLength
+                                selectWizTextBox.draderexName = fld.draderexName
+                                selectWizTextBox.draderexNumber = fld.draderexNumber
+                                selectWizTextBox.draderexOriginalDimensions = fld.draderexOriginalDimensions
+                                selectWizTextBox.draderexOriginalEnhancement = fld.draderexOriginalEnhancement
+                                selectWizTextBox.draderexOriginalReadOnlyState = fld.draderexOriginalReadOnlyState
 
-                                selectWizTextBox.amsReadonly = fld.amsReadonly
+                                selectWizTextBox.draderexReadonly = fld.draderexReadonly
 
                                 selectWizTextBox.Multiline = False
                                 selectWizTextBox.AcceptsReturn = True
@@ -88,34 +88,34 @@ Partial NotInheritable Class ClientForServerProcess
                                 selectWizTextBox.StatementNo = CStr(ctlReplacedWithSelWiz)
                                 ' Only recorded here. The panel itself is changed in the loop
                                 ' after all scanning ends.
-                                eh.Add(fld.amsName, selectWizTextBox, fld)
+                                eh.Add(fld.draderexName, selectWizTextBox, fld)
 
                                 ' Splits the name at its first non-zero digit. For example,
                                 ' "SELECT1" gives nm "SELECT" and num 1, so "SELECT2" is looked
                                 ' for. "IRW01" gives nm "IRW0" and num 1, so "IRW02" is looked
                                 ' for. A name with no non-zero digit leaves num at -1 and no
                                 ' partner is searched.
-                                Dim nm As String = fld.amsName
+                                Dim nm As String = fld.draderexName
                                 Dim num As Integer = -1
-                                For i As Integer = 0 To fld.amsName.Length - 1
+                                For i As Integer = 0 To fld.draderexName.Length - 1
                                     ' Zeros are passed over by the > 0 test, so a leading 0 stays
                                     ' part of nm.
-                                    If IsNumeric(fld.amsName.Substring(i, 1)) AndAlso CDbl(fld.amsName.Substring(i, 1)) > 0 Then
-                                        nm = fld.amsName.Substring(0, i)
+                                    If IsNumeric(fld.draderexName.Substring(i, 1)) AndAlso CDbl(fld.draderexName.Substring(i, 1)) > 0 Then
+                                        nm = fld.draderexName.Substring(0, i)
                                         ' Everything from that digit to the end must convert to an
                                         ' integer. A name like "SEL1A" makes CInt throw, which
                                         ' jumps to the Catch before any control has been swapped.
-                                        num = CInt(fld.amsName.Substring(i))
+                                        num = CInt(fld.draderexName.Substring(i))
                                         Exit For
                                     End If
                                 Next
                                 If num > -1 Then
                                     For Each ctl2 As Control In mAmsFormPropertyExtention.Form.PanelCtl.Controls
-                                        If TypeOf ctl2 Is amsTextBox Then
-                                            Dim fld2 As amsTextBox = CType(ctl2, amsTextBox)
+                                        If TypeOf ctl2 Is draderexTextBox Then
+                                            Dim fld2 As draderexTextBox = CType(ctl2, draderexTextBox)
                                             ' This match is case-sensitive and has no length test,
                                             ' unlike the test on the first field.
-                                            If fld2.amsName = nm + CStr(num + 1) Then
+                                            If fld2.draderexName = nm + CStr(num + 1) Then
 
                                                 'found the other side of the select split into two fields
                                                 Dim selectWizTextBox2 As New amsSelectWizardTextBox
@@ -127,28 +127,28 @@ Partial NotInheritable Class ClientForServerProcess
                                                 selectWizTextBox2.Assistor.Height = fld2.Height
 
                                                 selectWizTextBox2.Name = fld2.Name
-                                                selectWizTextBox2.amsAllowNonPrintableChars = fld2.amsAllowNonPrintableChars
-                                                selectWizTextBox2.amsAutoEnterField = fld2.amsAutoEnterField
-                                                selectWizTextBox2.amsControlState = fld2.amsControlState
-                                                selectWizTextBox2.amsDataType = fld2.amsDataType
-                                                selectWizTextBox2.amsEditRules = fld2.amsEditRules
-                                                selectWizTextBox2.amsEnhancement = fld2.amsEnhancement
-                                                selectWizTextBox2.amsFieldPosition = fld2.amsFieldPosition
-                                                selectWizTextBox2.amsFieldType = fld2.amsFieldType
-                                                selectWizTextBox2.amsInBuffer = fld2.amsInBuffer
-                                                selectWizTextBox2.amsKeyableScreens = fld2.amsKeyableScreens
-                                                selectWizTextBox2.amsLargerFont = fld2.amsLargerFont
-                                                selectWizTextBox2.amsLength = fld2.amsLength
-                                                selectWizTextBox2.amsMaxLength = fld2.amsMaxLength
+                                                selectWizTextBox2.draderexAllowNonPrintableChars = fld2.draderexAllowNonPrintableChars
+                                                selectWizTextBox2.draderexAutoEnterField = fld2.draderexAutoEnterField
+                                                selectWizTextBox2.draderexControlState = fld2.draderexControlState
+                                                selectWizTextBox2.draderexDataType = fld2.draderexDataType
+                                                selectWizTextBox2.draderexEditRules = fld2.draderexEditRules
+                                                selectWizTextBox2.draderexEnhancement = fld2.draderexEnhancement
+                                                selectWizTextBox2.draderexFieldPosition = fld2.draderexFieldPosition
+                                                selectWizTextBox2.draderexFieldType = fld2.draderexFieldType
+                                                selectWizTextBox2.draderexInBuffer = fld2.draderexInBuffer
+                                                selectWizTextBox2.draderexKeyableScreens = fld2.draderexKeyableScreens
+                                                selectWizTextBox2.draderexLargerFont = fld2.draderexLargerFont
+                                                selectWizTextBox2.draderexLength = fld2.draderexLength
+                                                selectWizTextBox2.draderexMaxLength = fld2.draderexMaxLength
                                                 selectWizTextBox2.MaxLength = fld2.MaxLength
-                                                selectWizTextBox2.OriginalAmsMaxLength = fld2.amsMaxLength
-                                                selectWizTextBox2.amsName = fld2.amsName
-                                                selectWizTextBox2.amsNumber = fld2.amsNumber
-                                                selectWizTextBox2.amsOriginalDimensions = fld2.amsOriginalDimensions
-                                                selectWizTextBox2.amsOriginalEnhancement = fld2.amsOriginalEnhancement
-                                                selectWizTextBox2.amsOriginalReadOnlyState = fld2.amsOriginalReadOnlyState
+                                                selectWizTextBox2.OriginalAmsMaxLength = fld2.draderexMaxLength
+                                                selectWizTextBox2.draderexName = fld2.draderexName
+                                                selectWizTextBox2.draderexNumber = fld2.draderexNumber
+                                                selectWizTextBox2.draderexOriginalDimensions = fld2.draderexOriginalDimensions
+                                                selectWizTextBox2.draderexOriginalEnhancement = fld2.draderexOriginalEnhancement
+                                                selectWizTextBox2.draderexOriginalReadOnlyState = fld2.draderexOriginalReadOnlyState
 
-                                                selectWizTextBox2.amsReadonly = fld2.amsReadonly
+                                                selectWizTextBox2.draderexReadonly = fld2.draderexReadonly
 
                                                 selectWizTextBox2.Multiline = False
                                                 selectWizTextBox2.AcceptsReturn = True
@@ -164,7 +164,7 @@ Partial NotInheritable Class ClientForServerProcess
                                                 selectWizTextBox2.Sel1 = selectWizTextBox
                                                 ' Adding the partner now is what makes the eh check
                                                 ' skip it when the outer loop reaches it.
-                                                eh.Add(fld2.amsName, selectWizTextBox2, fld2)
+                                                eh.Add(fld2.draderexName, selectWizTextBox2, fld2)
                                                 Exit For
                                             End If
                                         End If
@@ -178,9 +178,9 @@ Partial NotInheritable Class ClientForServerProcess
                     ' order becomes Sel1.
                     For i As Integer = 0 To mAmsFormPropertyExtention.FieldsAndGridsByTabIndex.Count - 1
                         Dim ctl As Control = CType(mAmsFormPropertyExtention.FieldsAndGridsByTabIndex(i), Control)
-                        If TypeOf ctl Is amsTextBox Then
-                            Dim fld As amsTextBox = CType(ctl, amsTextBox)
-                            If ((fld.amsName.ToUpper = "SELECT1" And fld.amsMaxLength = 76) Or (fld.amsName.ToUpper = "SELECT2" And fld.amsMaxLength = 76) Or (fld.amsName.ToUpper = "SEL1" And fld.amsMaxLength = 76) Or (fld.amsName.ToUpper = "SEL2" And fld.amsMaxLength = 76) Or (fld.amsName.ToUpper.Contains("IRW"))) And eh(fld.amsName) Is Nothing Then
+                        If TypeOf ctl Is draderexTextBox Then
+                            Dim fld As draderexTextBox = CType(ctl, draderexTextBox)
+                            If ((fld.draderexName.ToUpper = "SELECT1" And fld.draderexMaxLength = 76) Or (fld.draderexName.ToUpper = "SELECT2" And fld.draderexMaxLength = 76) Or (fld.draderexName.ToUpper = "SEL1" And fld.draderexMaxLength = 76) Or (fld.draderexName.ToUpper = "SEL2" And fld.draderexMaxLength = 76) Or (fld.draderexName.ToUpper.Contains("IRW"))) And eh(fld.draderexName) Is Nothing Then
                                 ctlReplacedWithSelWiz += 1
                                 Dim selectWizTextBox As New amsSelectWizardTextBox
                                 selectWizTextBox.Location = fld.Location
@@ -191,40 +191,40 @@ Partial NotInheritable Class ClientForServerProcess
                                 selectWizTextBox.Assistor.Height = fld.Height
 
                                 selectWizTextBox.Name = fld.Name
-                                selectWizTextBox.amsAllowNonPrintableChars = fld.amsAllowNonPrintableChars
-                                selectWizTextBox.amsAutoEnterField = fld.amsAutoEnterField
-                                selectWizTextBox.amsControlState = fld.amsControlState
-                                selectWizTextBox.amsDataType = fld.amsDataType
-                                selectWizTextBox.amsEditRules = fld.amsEditRules
-                                selectWizTextBox.amsEnhancement = fld.amsEnhancement
-                                selectWizTextBox.amsFieldPosition = fld.amsFieldPosition
-                                selectWizTextBox.amsFieldType = fld.amsFieldType
-                                selectWizTextBox.amsInBuffer = fld.amsInBuffer
-                                selectWizTextBox.amsKeyableScreens = fld.amsKeyableScreens
-                                selectWizTextBox.amsLargerFont = fld.amsLargerFont
-                                selectWizTextBox.amsLength = fld.amsLength
-                                selectWizTextBox.amsMaxLength = fld.amsMaxLength
+                                selectWizTextBox.draderexAllowNonPrintableChars = fld.draderexAllowNonPrintableChars
+                                selectWizTextBox.draderexAutoEnterField = fld.draderexAutoEnterField
+                                selectWizTextBox.draderexControlState = fld.draderexControlState
+                                selectWizTextBox.draderexDataType = fld.draderexDataType
+                                selectWizTextBox.draderexEditRules = fld.draderexEditRules
+                                selectWizTextBox.draderexEnhancement = fld.draderexEnhancement
+                                selectWizTextBox.draderexFieldPosition = fld.draderexFieldPosition
+                                selectWizTextBox.draderexFieldType = fld.draderexFieldType
+                                selectWizTextBox.draderexInBuffer = fld.draderexInBuffer
+                                selectWizTextBox.draderexKeyableScreens = fld.draderexKeyableScreens
+                                selectWizTextBox.draderexLargerFont = fld.draderexLargerFont
+                                selectWizTextBox.draderexLength = fld.draderexLength
+                                selectWizTextBox.draderexMaxLength = fld.draderexMaxLength
                                 selectWizTextBox.MaxLength = fld.MaxLength
-                                selectWizTextBox.OriginalAmsMaxLength = fld.amsMaxLength
-                                selectWizTextBox.amsName = fld.amsName
-                                selectWizTextBox.amsNumber = fld.amsNumber
-                                selectWizTextBox.amsOriginalDimensions = fld.amsOriginalDimensions
-                                selectWizTextBox.amsOriginalEnhancement = fld.amsOriginalEnhancement
-                                selectWizTextBox.amsOriginalReadOnlyState = fld.amsOriginalReadOnlyState
+                                selectWizTextBox.OriginalAmsMaxLength = fld.draderexMaxLength
+                                selectWizTextBox.draderexName = fld.draderexName
+                                selectWizTextBox.draderexNumber = fld.draderexNumber
+                                selectWizTextBox.draderexOriginalDimensions = fld.draderexOriginalDimensions
+                                selectWizTextBox.draderexOriginalEnhancement = fld.draderexOriginalEnhancement
+                                selectWizTextBox.draderexOriginalReadOnlyState = fld.draderexOriginalReadOnlyState
 
-                                selectWizTextBox.amsReadonly = fld.amsReadonly
+                                selectWizTextBox.draderexReadonly = fld.draderexReadonly
 
                                 selectWizTextBox.Multiline = False
                                 selectWizTextBox.AcceptsReturn = True
                                 selectWizTextBox.StatementNo = CStr(ctlReplacedWithSelWiz)
-                                eh.Add(fld.amsName, selectWizTextBox, fld)
+                                eh.Add(fld.draderexName, selectWizTextBox, fld)
 
-                                Dim nm As String = fld.amsName
+                                Dim nm As String = fld.draderexName
                                 Dim num As Integer = -1
-                                For ii As Integer = 0 To fld.amsName.Length - 1
-                                    If IsNumeric(fld.amsName.Substring(ii, 1)) AndAlso CDbl(fld.amsName.Substring(ii, 1)) > 0 Then
-                                        nm = fld.amsName.Substring(0, ii)
-                                        num = CInt(fld.amsName.Substring(ii))
+                                For ii As Integer = 0 To fld.draderexName.Length - 1
+                                    If IsNumeric(fld.draderexName.Substring(ii, 1)) AndAlso CDbl(fld.draderexName.Substring(ii, 1)) > 0 Then
+                                        nm = fld.draderexName.Substring(0, ii)
+                                        num = CInt(fld.draderexName.Substring(ii))
                                         Exit For
                                     End If
                                 Next
@@ -232,9 +232,9 @@ Partial NotInheritable Class ClientForServerProcess
                                     ' The partner is always searched on the panel, not in the
                                     ' tab-order list.
                                     For Each ctl2 As Control In mAmsFormPropertyExtention.Form.PanelCtl.Controls
-                                        If TypeOf ctl2 Is amsTextBox Then
-                                            Dim fld2 As amsTextBox = CType(ctl2, amsTextBox)
-                                            If fld2.amsName = nm + CStr(num + 1) Then
+                                        If TypeOf ctl2 Is draderexTextBox Then
+                                            Dim fld2 As draderexTextBox = CType(ctl2, draderexTextBox)
+                                            If fld2.draderexName = nm + CStr(num + 1) Then
 
                                                 'found the other side of the select split into two fields
                                                 Dim selectWizTextBox2 As New amsSelectWizardTextBox
@@ -246,28 +246,28 @@ Partial NotInheritable Class ClientForServerProcess
                                                 selectWizTextBox2.Assistor.Height = fld2.Height
 
                                                 selectWizTextBox2.Name = fld2.Name
-                                                selectWizTextBox2.amsAllowNonPrintableChars = fld2.amsAllowNonPrintableChars
-                                                selectWizTextBox2.amsAutoEnterField = fld2.amsAutoEnterField
-                                                selectWizTextBox2.amsControlState = fld2.amsControlState
-                                                selectWizTextBox2.amsDataType = fld2.amsDataType
-                                                selectWizTextBox2.amsEditRules = fld2.amsEditRules
-                                                selectWizTextBox2.amsEnhancement = fld2.amsEnhancement
-                                                selectWizTextBox2.amsFieldPosition = fld2.amsFieldPosition
-                                                selectWizTextBox2.amsFieldType = fld2.amsFieldType
-                                                selectWizTextBox2.amsInBuffer = fld2.amsInBuffer
-                                                selectWizTextBox2.amsKeyableScreens = fld2.amsKeyableScreens
-                                                selectWizTextBox2.amsLargerFont = fld2.amsLargerFont
-                                                selectWizTextBox2.amsLength = fld2.amsLength
-                                                selectWizTextBox2.amsMaxLength = fld2.amsMaxLength
+                                                selectWizTextBox2.draderexAllowNonPrintableChars = fld2.draderexAllowNonPrintableChars
+                                                selectWizTextBox2.draderexAutoEnterField = fld2.draderexAutoEnterField
+                                                selectWizTextBox2.draderexControlState = fld2.draderexControlState
+                                                selectWizTextBox2.draderexDataType = fld2.draderexDataType
+                                                selectWizTextBox2.draderexEditRules = fld2.draderexEditRules
+                                                selectWizTextBox2.draderexEnhancement = fld2.draderexEnhancement
+                                                selectWizTextBox2.draderexFieldPosition = fld2.draderexFieldPosition
+                                                selectWizTextBox2.draderexFieldType = fld2.draderexFieldType
+                                                selectWizTextBox2.draderexInBuffer = fld2.draderexInBuffer
+                                                selectWizTextBox2.draderexKeyableScreens = fld2.draderexKeyableScreens
+                                                selectWizTextBox2.draderexLargerFont = fld2.draderexLargerFont
+                                                selectWizTextBox2.draderexLength = fld2.draderexLength
+                                                selectWizTextBox2.draderexMaxLength = fld2.draderexMaxLength
                                                 selectWizTextBox2.MaxLength = fld2.MaxLength
-                                                selectWizTextBox2.OriginalAmsMaxLength = fld2.amsMaxLength
-                                                selectWizTextBox2.amsName = fld2.amsName
-                                                selectWizTextBox2.amsNumber = fld2.amsNumber
-                                                selectWizTextBox2.amsOriginalDimensions = fld2.amsOriginalDimensions
-                                                selectWizTextBox2.amsOriginalEnhancement = fld2.amsOriginalEnhancement
-                                                selectWizTextBox2.amsOriginalReadOnlyState = fld2.amsOriginalReadOnlyState
+                                                selectWizTextBox2.OriginalAmsMaxLength = fld2.draderexMaxLength
+                                                selectWizTextBox2.draderexName = fld2.draderexName
+                                                selectWizTextBox2.draderexNumber = fld2.draderexNumber
+                                                selectWizTextBox2.draderexOriginalDimensions = fld2.draderexOriginalDimensions
+                                                selectWizTextBox2.draderexOriginalEnhancement = fld2.draderexOriginalEnhancement
+                                                selectWizTextBox2.draderexOriginalReadOnlyState = fld2.draderexOriginalReadOnlyState
 
-                                                selectWizTextBox2.amsReadonly = fld2.amsReadonly
+                                                selectWizTextBox2.draderexReadonly = fld2.draderexReadonly
 
                                                 selectWizTextBox2.Multiline = False
                                                 selectWizTextBox2.AcceptsReturn = True
@@ -276,7 +276,7 @@ Partial NotInheritable Class ClientForServerProcess
 
                                                 selectWizTextBox.Sel2 = selectWizTextBox2
                                                 selectWizTextBox2.Sel1 = selectWizTextBox
-                                                eh.Add(fld2.amsName, selectWizTextBox2, fld2)
+                                                eh.Add(fld2.draderexName, selectWizTextBox2, fld2)
                                                 Exit For
                                             End If
                                         End If
@@ -311,13 +311,13 @@ Partial NotInheritable Class ClientForServerProcess
                     AddHandler rc.NewControl.AutoTab, AddressOf AmsFieldAutoTab
                     AddHandler rc.NewControl.ClearFieldsFromThisField, AddressOf ClearAllFieldsFromCurrent
                     ' Lookups by amsName must return the new box from now on.
-                    mAmsFormPropertyExtention.FieldsAndGridColsByAmsName(rc.OldControl.amsName) = rc.NewControl
+                    mAmsFormPropertyExtention.FieldsAndGridColsByAmsName(rc.OldControl.draderexName) = rc.NewControl
 
                     ' In each list below, only the first entry with the old name is replaced.
                     ' Nothing entries are skipped, and a list with no match is left as it was.
                     For ix As Integer = 0 To mAmsFormPropertyExtention.BuffCtlsLefts.Length - 1
                         If mAmsFormPropertyExtention.BuffCtlsLefts(ix) IsNot Nothing Then
-                            If CType(mAmsFormPropertyExtention.BuffCtlsLefts(ix), iAmsControl).amsName = rc.OldControl.amsName Then
+                            If CType(mAmsFormPropertyExtention.BuffCtlsLefts(ix), iDraderexControl).draderexName = rc.OldControl.draderexName Then
                                 mAmsFormPropertyExtention.BuffCtlsLefts(ix) = rc.NewControl
                                 Exit For
                             End If
@@ -325,7 +325,7 @@ Partial NotInheritable Class ClientForServerProcess
                     Next
                     For ix As Integer = 0 To mAmsFormPropertyExtention.BuffCtlsTops.Length - 1
                         If mAmsFormPropertyExtention.BuffCtlsTops(ix) IsNot Nothing Then
-                            If CType(mAmsFormPropertyExtention.BuffCtlsTops(ix), iAmsControl).amsName = rc.OldControl.amsName Then
+                            If CType(mAmsFormPropertyExtention.BuffCtlsTops(ix), iDraderexControl).draderexName = rc.OldControl.draderexName Then
                                 mAmsFormPropertyExtention.BuffCtlsTops(ix) = rc.NewControl
                                 Exit For
                             End If
@@ -333,7 +333,7 @@ Partial NotInheritable Class ClientForServerProcess
                     Next
                     For ix As Integer = 0 To mAmsFormPropertyExtention.FieldAndGridsByPosition.Count - 1
                         If mAmsFormPropertyExtention.FieldAndGridsByPosition(ix) IsNot Nothing Then
-                            If CType(mAmsFormPropertyExtention.FieldAndGridsByPosition(ix), iAmsControl).amsName = rc.OldControl.amsName Then
+                            If CType(mAmsFormPropertyExtention.FieldAndGridsByPosition(ix), iDraderexControl).draderexName = rc.OldControl.draderexName Then
                                 mAmsFormPropertyExtention.FieldAndGridsByPosition(ix) = rc.NewControl
                                 Exit For
                             End If
@@ -342,7 +342,7 @@ Partial NotInheritable Class ClientForServerProcess
 
                     For ix As Integer = 0 To mAmsFormPropertyExtention.FieldsAndGridsByAmsFieldNumber.Count - 1
                         If mAmsFormPropertyExtention.FieldsAndGridsByAmsFieldNumber(ix) IsNot Nothing Then
-                            If mAmsFormPropertyExtention.FieldsAndGridsByAmsFieldNumber(ix).amsName = rc.OldControl.amsName Then
+                            If mAmsFormPropertyExtention.FieldsAndGridsByAmsFieldNumber(ix).draderexName = rc.OldControl.draderexName Then
                                 mAmsFormPropertyExtention.FieldsAndGridsByAmsFieldNumber(ix) = rc.NewControl
                                 Exit For
                             End If
@@ -354,7 +354,7 @@ Partial NotInheritable Class ClientForServerProcess
                     ' makes CType throw.
                     For ix As Integer = 0 To mAmsFormPropertyExtention.FieldsAndGridsByTabIndex.Count - 1
                         If mAmsFormPropertyExtention.FieldsAndGridsByTabIndex(ix) IsNot Nothing Then
-                            If CType(mAmsFormPropertyExtention.FieldsAndGridsByTabIndex(ix), iAmsBufferControl).amsName = rc.OldControl.amsName Then
+                            If CType(mAmsFormPropertyExtention.FieldsAndGridsByTabIndex(ix), iDraderexBufferControl).draderexName = rc.OldControl.draderexName Then
                                 mAmsFormPropertyExtention.FieldsAndGridsByTabIndex(ix) = rc.NewControl
                                 Exit For
                             End If

@@ -54,41 +54,41 @@ Partial Public NotInheritable Class ClientForServerProcess
             If Not mbSelectFormFailed Then
                 Dim sob As New ByteConvOut
                 Dim rsp As New StringBuilder(4096)
-                Dim colList As amsPanel
-                Dim iAmsCtrl As iAmsBufferControl
+                Dim colList As draderexPanel
+                Dim iAmsCtrl As iDraderexBufferControl
                 Dim wizCtrl As amsSelectWizardTextBox
                 rsp.Append("FieldInfoRet" & Chr(255))
-                colList = CType(Me.AmsFormPropertyExtention.Form, TelvaRenMDIChildForm).PanelCtl
-                For I As Integer = 0 To AmsFormPropertyExtention.FieldAndGridsByPosition.Count - 1
-                    iAmsCtrl = AmsFormPropertyExtention.FieldAndGridsByPosition(I)
-                    If Not iAmsCtrl Is Nothing AndAlso Not TypeOf (iAmsCtrl) Is amsGrid Then
+                colList = CType(Me.DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).PanelCtl
+                For I As Integer = 0 To DraderexFormPropertyExtention.FieldAndGridsByPosition.Count - 1
+                    iAmsCtrl = DraderexFormPropertyExtention.FieldAndGridsByPosition(I)
+                    If Not iAmsCtrl Is Nothing AndAlso Not TypeOf (iAmsCtrl) Is draderexGrid Then
                         ' A select wizard box reports OriginalAmsMaxLength rather than
                         ' amsMaxLength.
                         wizCtrl = TryCast(iAmsCtrl, amsSelectWizardTextBox)
                         If wizCtrl IsNot Nothing Then
-                            rsp.Append(Convert.ToString(iAmsCtrl.amsNumber) & Chr(28) & _
+                            rsp.Append(Convert.ToString(iAmsCtrl.draderexNumber) & Chr(28) & _
                             Convert.ToString(wizCtrl.OriginalAmsMaxLength) & Chr(28) & _
-                            Convert.ToString(iAmsCtrl.amsName) & Chr(28) & _
-                            Convert.ToString(iAmsCtrl.amsEnhancement) & Chr(28))
+                            Convert.ToString(iAmsCtrl.draderexName) & Chr(28) & _
+                            Convert.ToString(iAmsCtrl.draderexEnhancement) & Chr(28))
                         Else
-                            rsp.Append(Convert.ToString(iAmsCtrl.amsNumber) & Chr(28) & _
-                            Convert.ToString(iAmsCtrl.amsMaxLength) & Chr(28) & _
-                            Convert.ToString(iAmsCtrl.amsName) & Chr(28) & _
-                            Convert.ToString(iAmsCtrl.amsEnhancement) & Chr(28))
+                            rsp.Append(Convert.ToString(iAmsCtrl.draderexNumber) & Chr(28) & _
+                            Convert.ToString(iAmsCtrl.draderexMaxLength) & Chr(28) & _
+                            Convert.ToString(iAmsCtrl.draderexName) & Chr(28) & _
+                            Convert.ToString(iAmsCtrl.draderexEnhancement) & Chr(28))
                         End If
                         ' Only these four types add a code and the Chr(30) record terminator. For
                         ' any other type the record has just its first four values and joins onto
                         ' the next record.
-                        Select Case iAmsCtrl.amsFieldType
-                            Case amsFieldTypes.amsOrdinary : rsp.Append("O" & Chr(28) & Chr(30))
-                            Case amsFieldTypes.amsSelectWizard : rsp.Append("D" & Chr(28) & Chr(30))
-                            Case amsFieldTypes.amsPrevSummarised : rsp.Append("P" & Chr(28) & Chr(30))
-                            Case amsFieldTypes.amsRecoverable : rsp.Append("R" & Chr(28) & Chr(30))
+                        Select Case iAmsCtrl.draderexFieldType
+                            Case draderexFieldTypes.ftOptional : rsp.Append("O" & Chr(28) & Chr(30))
+                            Case draderexFieldTypes.ftDisplay : rsp.Append("D" & Chr(28) & Chr(30))
+                            Case draderexFieldTypes.ftProcess : rsp.Append("P" & Chr(28) & Chr(30))
+                            Case draderexFieldTypes.ftRequired : rsp.Append("R" & Chr(28) & Chr(30))
                         End Select
                     End If
                 Next
-                If Not Me.AmsFormPropertyExtention Is Nothing Then
-                    rsp.Append(Chr(255) & Me.AmsFormPropertyExtention.ParentScreen)
+                If Not Me.DraderexFormPropertyExtention Is Nothing Then
+                    rsp.Append(Chr(255) & Me.DraderexFormPropertyExtention.ParentScreen)
                 Else
                     rsp.Append(Chr(255) & "ParentScreen not known!")
                 End If
@@ -101,13 +101,13 @@ Partial Public NotInheritable Class ClientForServerProcess
 
         Catch ex As Exception
             ' An exception here is only shown locally, and no reply is sent to the server.
-            If Me.AmsFormPropertyExtention IsNot Nothing Then
-                Draderex.Utils.GarreFenDlg.ShowError("An error occurred in ClientForServerProcess:FieldInfoRet.", ex, MenuOption, Me.AmsFormPropertyExtention.ScreenName)
+            If Me.DraderexFormPropertyExtention IsNot Nothing Then
+                Draderex.Utils.GarreFenDlg.ShowError("An error occurred in ClientForServerProcess:FieldInfoRet.", ex, MenuOption, Me.DraderexFormPropertyExtention.ScreenName)
             Else
                 Draderex.Utils.GarreFenDlg.ShowError("An error occurred in ClientForServerProcess:FieldInfoRet.", ex)
             End If
         Finally
-            If Me.AmsFormPropertyExtention IsNot Nothing Then
+            If Me.DraderexFormPropertyExtention IsNot Nothing Then
                 GarreFenDlg.LogMessage("FieldInfoRet (Exit), Port " & PortNumber)
             Else
                 GarreFenDlg.LogMessage("FieldInfoRet (Exit)")
@@ -140,14 +140,14 @@ Partial Public NotInheritable Class ClientForServerProcess
 
 
             Dim lControl As Control
-            Dim lButton As amsButton
+            Dim lButton As draderexButton
             Dim lCheckbox As amsCheckbox
-            Dim lDropDown As amsDropDown
-            Dim lGrid As amsGrid
-            Dim lTextBox As amsTextBox
+            Dim lDropDown As draderexDropDown
+            Dim lGrid As draderexGrid
+            Dim lTextBox As draderexTextBox
             Dim lUpDown As amsUpDown
             Dim lImage As AMSImage
-            Dim lLabel As amsLabel
+            Dim lLabel As draderexLabel
             Dim lProperty As System.Reflection.PropertyInfo
             Dim pos As Integer
 
@@ -202,9 +202,9 @@ Partial Public NotInheritable Class ClientForServerProcess
                         Case "NOMODCOLORS"
                             ' No modification of colors (default "fore", "back", "alt" colors by calling the modify colours etc.
                             If aProp(1).ToUpper = "ON" Then
-                                Me.AmsFormPropertyExtention.bChangeForeAndBackColors = False
+                                Me.DraderexFormPropertyExtention.bChangeForeAndBackColors = False
                             Else
-                                Me.AmsFormPropertyExtention.bChangeForeAndBackColors = True
+                                Me.DraderexFormPropertyExtention.bChangeForeAndBackColors = True
                             End If
                         Case Else
                     End Select
@@ -212,11 +212,11 @@ Partial Public NotInheritable Class ClientForServerProcess
                 Else
                     ' The name stays the same for every record, so a missing control is reported
                     ' once per property record.
-                    lControl = CType(Me.AmsFormPropertyExtention.FieldsAndGridColsByAmsName(lControlName), System.Windows.Forms.Control)
+                    lControl = CType(Me.DraderexFormPropertyExtention.FieldsAndGridColsByAmsName(lControlName), System.Windows.Forms.Control)
                     If lControl Is Nothing Then
                         SendErrorToServer("Control", "SetProperty - " & lControlName & " Not Found!", MenuOption & Chr(28) & Token & Chr(28) & PortNumber)
-                    ElseIf TypeOf (lControl) Is amsLookupTextBox Then
-                        lTextBox = CType(lControl, amsLookupTextBox)
+                    ElseIf TypeOf (lControl) Is draderexLookupTextBox Then
+                        lTextBox = CType(lControl, draderexLookupTextBox)
                         ' The lookup is case-insensitive and includes non-public properties. Any
                         ' name the server sends that matches a member can therefore be set.
                         lProperty = lTextBox.GetType.GetProperty(aProp(0), BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.IgnoreCase)
@@ -230,46 +230,46 @@ Partial Public NotInheritable Class ClientForServerProcess
                             ElseIf aProp(0).ToUpper = "AMSTEXTBUFFER" Then
                                 ' MapTextBuffer is True only for the time this one assignment
                                 ' runs.
-                                CType(lControl, amsLookupTextBox).MapTextBuffer = True
+                                CType(lControl, draderexLookupTextBox).MapTextBuffer = True
                                 SetStandardProperties(lTextBox, lProperty, aProp)
-                                CType(lControl, amsLookupTextBox).MapTextBuffer = False
+                                CType(lControl, draderexLookupTextBox).MapTextBuffer = False
                             Else
                                 SetStandardProperties(lTextBox, lProperty, aProp)
                             End If
                         End If
-                    ElseIf TypeOf (lControl) Is amsGrid Then
-                        lGrid = CType(lControl, amsGrid)
+                    ElseIf TypeOf (lControl) Is draderexGrid Then
+                        lGrid = CType(lControl, draderexGrid)
 
                         ' Only CAPTION, VISIBLE, AMSDATASOURCE and AMSCHOICES are handled for a
                         ' grid field. Other property names are ignored without any error sent to
                         ' the server.
                         If lGridFld > -1 Then
 
-                            If lGrid.GetFieldByAmsNumber(lGridFld) Is Nothing Then
+                            If lGrid.GetFieldByDraderexNumber(lGridFld) Is Nothing Then
                                 ' This is shown locally through the Catch and not reported to the
                                 ' server.
                                 Throw New System.Exception("Field Number '" & lGridFld & "' not found for Grid '" & lControlName & "'")
                             Else
                                 Select Case aProp(0).ToUpper
                                     Case "CAPTION"
-                                        lGrid.GetFieldByAmsNumber(lGridFld).Caption = aProp(1)
+                                        lGrid.GetFieldByDraderexNumber(lGridFld).Caption = aProp(1)
 
                                     Case "VISIBLE"
                                         ' Only an exact uppercase "Y" shows the column. Any other
                                         ' value, "y" included, hides it.
-                                        lGrid.GetFieldByAmsNumber(lGridFld).Visible = (aProp(1) = "Y")
+                                        lGrid.GetFieldByDraderexNumber(lGridFld).Visible = (aProp(1) = "Y")
                                     Case "AMSDATASOURCE"
                                         ' For combo columns the data source belongs to the
                                         ' column's lookup textbox. Other columns take it directly.
                                         ' AMSCHOICES has an effect only on combo columns.
-                                        If CType(lGrid.GetFieldByAmsNumber(lGridFld).UserData, AmsGridColumn).ColType = AmsGridColumn.ColumnType.amsComboColumn Then
-                                            CType(CType(lGrid.GetFieldByAmsNumber(lGridFld).UserData, AmsGridColumn).amsLookUpControl, amsLookupTextBox).amsDataSource = CheckForDriveAndPath(aProp(1))
+                                        If CType(lGrid.GetFieldByDraderexNumber(lGridFld).UserData, DraderexGridColumn).ColType = DraderexGridColumn.ColumnType.LookupControl Then
+                                            CType(CType(lGrid.GetFieldByDraderexNumber(lGridFld).UserData, DraderexGridColumn).draderexLookUpControl, draderexLookupTextBox).draderexDataSource = CheckForDriveAndPath(aProp(1))
                                         Else
-                                            CType(lGrid.GetFieldByAmsNumber(lGridFld).UserData, AmsGridColumn).amsDataSource = CheckForDriveAndPath(aProp(1))
+                                            CType(lGrid.GetFieldByDraderexNumber(lGridFld).UserData, DraderexGridColumn).draderexDataSource = CheckForDriveAndPath(aProp(1))
                                         End If
                                     Case "AMSCHOICES"
-                                        If CType(lGrid.GetFieldByAmsNumber(lGridFld).UserData, AmsGridColumn).ColType = AmsGridColumn.ColumnType.amsComboColumn Then
-                                            CType(CType(lGrid.GetFieldByAmsNumber(lGridFld).UserData, AmsGridColumn).amsLookUpControl, amsLookupTextBox).amsChoices = aProp(1)
+                                        If CType(lGrid.GetFieldByDraderexNumber(lGridFld).UserData, DraderexGridColumn).ColType = DraderexGridColumn.ColumnType.LookupControl Then
+                                            CType(CType(lGrid.GetFieldByDraderexNumber(lGridFld).UserData, DraderexGridColumn).draderexLookUpControl, draderexLookupTextBox).draderexChoices = aProp(1)
                                         End If
                                 End Select
 
@@ -304,8 +304,8 @@ Partial Public NotInheritable Class ClientForServerProcess
                             End If
                         End If
 
-                    ElseIf TypeOf (lControl) Is amsButton Then
-                        lButton = CType(lControl, amsButton)
+                    ElseIf TypeOf (lControl) Is draderexButton Then
+                        lButton = CType(lControl, draderexButton)
                         lProperty = lButton.GetType.GetProperty(aProp(0), BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.IgnoreCase)
                         If lProperty Is Nothing Then
                             SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & aProp(0), MenuOption & Chr(28) & Token & Chr(28) & PortNumber)
@@ -320,8 +320,8 @@ Partial Public NotInheritable Class ClientForServerProcess
                         Else
                             SetStandardProperties(lCheckbox, lProperty, aProp)
                         End If
-                    ElseIf TypeOf (lControl) Is amsDropDown Then
-                        lDropDown = CType(lControl, amsDropDown)
+                    ElseIf TypeOf (lControl) Is draderexDropDown Then
+                        lDropDown = CType(lControl, draderexDropDown)
                         lProperty = lDropDown.GetType.GetProperty(aProp(0), BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.IgnoreCase)
                         If lProperty Is Nothing Then
                             SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & aProp(0), MenuOption & Chr(28) & Token & Chr(28) & PortNumber)
@@ -348,13 +348,13 @@ Partial Public NotInheritable Class ClientForServerProcess
                         Else
                             lImage.amsAutoEnterField = False
                         End If
-                    ElseIf TypeOf (lControl) Is amsLabel And aProp(0).ToUpper = "AMSAUTOENTER" Then
-                        lLabel = CType(lControl, amsLabel)
+                    ElseIf TypeOf (lControl) Is draderexLabel And aProp(0).ToUpper = "AMSAUTOENTER" Then
+                        lLabel = CType(lControl, draderexLabel)
                         If aProp(1).ToUpper = "Y" Then
-                            lLabel.amsAutoEnterField = True
+                            lLabel.draderexAutoEnterField = True
                             AddHandler lLabel.Click, AddressOf amsLabelClick
                         Else
-                            lLabel.amsAutoEnterField = False
+                            lLabel.draderexAutoEnterField = False
                         End If
 
                     Else
@@ -362,7 +362,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                         If lProperty Is Nothing Then
                             SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & aProp(0), MenuOption & Chr(28) & Token & Chr(28) & PortNumber)
                         Else
-                            SetStandardProperties(CType(lControl, iAmsControl), lProperty, aProp)
+                            SetStandardProperties(CType(lControl, iDraderexControl), lProperty, aProp)
                         End If
 
                     End If
@@ -382,9 +382,9 @@ Partial Public NotInheritable Class ClientForServerProcess
             End If
 
         Catch ex6 As Exception
-            If aProp IsNot Nothing AndAlso aProp(0) IsNot Nothing AndAlso Me.AmsFormPropertyExtention IsNot Nothing Then
+            If aProp IsNot Nothing AndAlso aProp(0) IsNot Nothing AndAlso Me.DraderexFormPropertyExtention IsNot Nothing Then
                 GarreFenDlg.ShowError("Error setting property" & vbCrLf &
-                                "Control " & lControlName & ", Property " & aProp(0), ex6, MenuOption, Me.AmsFormPropertyExtention.ScreenName)
+                                "Control " & lControlName & ", Property " & aProp(0), ex6, MenuOption, Me.DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error setting property" & vbCrLf &
                                 "Control " & lControlName & ", Property Unknown", ex6)

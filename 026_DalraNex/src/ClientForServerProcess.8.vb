@@ -12,7 +12,7 @@ Partial Public NotInheritable Class ClientForServerProcess
     ''' Properties(0) holds the property name and Properties(1) its value as text. The switch is on
     ''' the property's type name, so two properties of the same type are handled the same way.
     ''' </summary>
-    Private Sub SetStandardProperties(ByVal Ctl As iAmsControl, ByVal Pi As PropertyInfo, ByVal Properties() As String)
+    Private Sub SetStandardProperties(ByVal Ctl As iDraderexControl, ByVal Pi As PropertyInfo, ByVal Properties() As String)
         Try
             Dim myColor As Color
             Select Case Pi.PropertyType.Name.ToUpper
@@ -45,31 +45,31 @@ Partial Public NotInheritable Class ClientForServerProcess
                     Pi.SetValue(Ctl, myColor, Nothing)
                 Case "FKEY"
                     ' The server sends the key as its numeric enum value.
-                    Pi.SetValue(Ctl, CType(CInt(Properties(1)), amsButton.FKey), Nothing)
+                    Pi.SetValue(Ctl, CType(CInt(Properties(1)), draderexButton.FKey), Nothing)
                 Case "BUFFCTLSTATE"
                     ' Codes other than N, Y and G leave the state unchanged.
                     Select Case Properties(1)
                         Case "N"
-                            Pi.SetValue(Ctl, iAmsBufferControl.buffCtlState.BufferControl_CannotBeUsed, Nothing)
+                            Pi.SetValue(Ctl, iDraderexBufferControl.buffCtlState.N, Nothing)
                         Case "Y"
-                            Pi.SetValue(Ctl, iAmsBufferControl.buffCtlState.BufferControl_InUseNoAMS, Nothing)
+                            Pi.SetValue(Ctl, iDraderexBufferControl.buffCtlState.Y, Nothing)
                         Case "G"
-                            Pi.SetValue(Ctl, iAmsBufferControl.buffCtlState.BufferControl_InUse, Nothing)
+                            Pi.SetValue(Ctl, iDraderexBufferControl.buffCtlState.G, Nothing)
                     End Select
                 Case "AMSFIELDTYPES"
                     ' Codes other than O, R, D and P leave the field mode unchanged.
                     Select Case Properties(1)
                         Case "O"
-                            Pi.SetValue(CType(Ctl, iAmsControl), Main.amsFieldTypes.Optional, Nothing)
+                            Pi.SetValue(CType(Ctl, iDraderexControl), Main.draderexFieldTypes.ftOptional, Nothing)
                         Case "R"
-                            Pi.SetValue(CType(Ctl, iAmsControl), Main.amsFieldTypes.Required, Nothing)
+                            Pi.SetValue(CType(Ctl, iDraderexControl), Main.draderexFieldTypes.ftRequired, Nothing)
                         Case "D"
-                            Pi.SetValue(CType(Ctl, iAmsControl), Main.amsFieldTypes.DisplayOnly, Nothing)
+                            Pi.SetValue(CType(Ctl, iDraderexControl), Main.draderexFieldTypes.ftDisplay, Nothing)
                         Case "P"
-                            Pi.SetValue(CType(Ctl, iAmsControl), Main.amsFieldTypes.Protected, Nothing)
+                            Pi.SetValue(CType(Ctl, iDraderexControl), Main.draderexFieldTypes.ftProcess, Nothing)
                     End Select
                 Case "AMSMINIMUM", "AMSMAXIMUM", "AMSINCREMENT"
-                    Pi.SetValue(CType(Ctl, iAmsControl), Convert.ToSingle(Properties(1)), Nothing)
+                    Pi.SetValue(CType(Ctl, iDraderexControl), Convert.ToSingle(Properties(1)), Nothing)
                 Case "CHAR"
                     ' Blank or whitespace-only text clears the character. Longer text keeps only
                     ' its first character, so "YES" sets 'Y'.
@@ -96,7 +96,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             End Select
         Catch ex As Exception
             If Ctl IsNot Nothing AndAlso Pi IsNot Nothing Then
-                GarreFenDlg.ShowError("An error occurred in SetStandardProperties." & ControlChars.CrLf & "Control " & Ctl.amsName & ", Property " & Pi.Name, ex)
+                GarreFenDlg.ShowError("An error occurred in SetStandardProperties." & ControlChars.CrLf & "Control " & Ctl.draderexName & ", Property " & Pi.Name, ex)
             Else
                 GarreFenDlg.ShowError("An error occurred in SetStandardProperties." & ControlChars.CrLf & "Control Unknown, Property Unknown", ex)
             End If
@@ -111,19 +111,19 @@ Partial Public NotInheritable Class ClientForServerProcess
             Dim ControlProperties As New System.Text.StringBuilder(1000)
             Dim PropertiesColl() As String = pCommandParams(2).Split(CType(Chr(30), Char))
             Dim Ctl As Control
-            Dim TB As amsTextBox
-            Dim G As amsGrid
+            Dim TB As draderexTextBox
+            Dim G As draderexGrid
             ' The last split element is never read, so the list must end with a Chr(30), as the
             ' reply does. "A<30>B<30>" reads A and B.
             For i As Integer = 0 To PropertiesColl.Length - 2
                 Dim Properties() As String = PropertiesColl(i).Split(CType(Chr(28), Char))
-                Ctl = CType(AmsFormPropertyExtention.FieldsAndGridColsByAmsName(CtlName), Control)
+                Ctl = CType(DraderexFormPropertyExtention.FieldsAndGridColsByAmsName(CtlName), Control)
                 ' The lookup repeats for every property, so a missing control reports one error
                 ' per property and still sends a reply.
                 If Ctl Is Nothing Then
                     SendErrorToServer("GetProperty", "GetProperty - Control not found: " & CtlName, MenuOption & Chr(28) & Token & Chr(28) & PortNumber)
-                ElseIf TypeOf Ctl Is amsTextBox Then
-                    TB = CType(Ctl, amsTextBox)
+                ElseIf TypeOf Ctl Is draderexTextBox Then
+                    TB = CType(Ctl, draderexTextBox)
                     If Properties(0).ToUpper = "AMSCURSORPOSITION" Then
                         ControlProperties.Append(Properties(0) & Chr(28) & CStr(TB.SelectionStart) & Chr(30))
                     Else
@@ -131,8 +131,8 @@ Partial Public NotInheritable Class ClientForServerProcess
                         ' command.
                         ControlProperties.Append(Properties(0) & Chr(28) & CStr(CInt(TB.GetType.GetProperty(Properties(0), BindingFlags.IgnoreCase Or BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).Attributes)) & Chr(30))
                     End If
-                ElseIf TypeOf Ctl Is amsGrid Then
-                    G = CType(Ctl, amsGrid)
+                ElseIf TypeOf Ctl Is draderexGrid Then
+                    G = CType(Ctl, draderexGrid)
                     ControlProperties.Append(Properties(0) & Chr(28) & CStr(CInt(G.GetType.GetProperty(Properties(0), BindingFlags.IgnoreCase Or BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).Attributes)) & Chr(30))
                 End If
             Next
@@ -141,8 +141,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             SendBytesToChannel(Bytes)
             ControlProperties = Nothing
         Catch ex As Exception
-            If AmsFormPropertyExtention IsNot Nothing Then
-                GarreFenDlg.ShowError("Error getting property", ex, MenuOption, AmsFormPropertyExtention.ScreenName)
+            If DraderexFormPropertyExtention IsNot Nothing Then
+                GarreFenDlg.ShowError("Error getting property", ex, MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error getting property", ex)
             End If

@@ -23,10 +23,10 @@ Partial Public NotInheritable Class ClientForServerProcess
         Dim graphicsGrid As System.Drawing.Graphics
 
         Try
-            Dim lGridInstance As SoltaVel.amsGrid
+            Dim lGridInstance As SoltaVel.draderexGrid
 
             Dim lGridNumber As Short = Convert.ToInt16(pCommandParams(1))
-            lGridInstance = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName("GRID_" & CStr(lGridNumber)), SoltaVel.amsGrid)
+            lGridInstance = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName("GRID_" & CStr(lGridNumber)), SoltaVel.draderexGrid)
             Dim lSourceParms() As String
             Dim lGridColumnParms() As String 'Passed in value as an array of values.
 
@@ -42,25 +42,25 @@ Partial Public NotInheritable Class ClientForServerProcess
             If lGridInstance Is Nothing And lSourceParms.Length > 9 Then
                 lBaseNewGridNumber = CInt(IIf(IsNumeric(lSourceParms(9)), lSourceParms(9), -1))
                 If lBaseNewGridNumber > -1 Then
-                    Dim lBaseGrid As SoltaVel.amsGrid = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName("GRID_" & CStr(lBaseNewGridNumber)), SoltaVel.amsGrid)
+                    Dim lBaseGrid As SoltaVel.draderexGrid = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName("GRID_" & CStr(lBaseNewGridNumber)), SoltaVel.draderexGrid)
 
                     With lBaseGrid
 
-                        lGridInstance = New SoltaVel.amsGrid
+                        lGridInstance = New SoltaVel.draderexGrid
                         lGridInstance.Name = "Grid" & CStr(lGridNumber)
                         lGridInstance.SetBounds(.Left, .Top, .Width, .Height)
 
                         ' One above the highest existing number keeps the new grid's amsNumber
                         ' unique on the form.
-                        lGridInstance.amsNumber = GetHighestGridNumber() + 1
-                        lGridInstance.amsGridNumber = lGridNumber
-                        lGridInstance.amsName = "GRID_" & CStr(lGridNumber)
+                        lGridInstance.draderexNumber = GetHighestGridNumber() + 1
+                        lGridInstance.draderexGridNumber = lGridNumber
+                        lGridInstance.draderexName = "GRID_" & CStr(lGridNumber)
 
                         lGridInstance.BackColor = .BackColor
                         lGridInstance.ForeColor = .ForeColor
-                        lGridInstance.amsOriginalDimensions = New Rectangle(.amsOriginalDimensions.Left, .amsOriginalDimensions.Top, .amsOriginalDimensions.Width, .amsOriginalDimensions.Height)
-                        lGridInstance.amsOriginalEnhancement = .amsOriginalEnhancement
-                        lGridInstance.amsOriginalReadOnlyState = .amsOriginalReadOnlyState
+                        lGridInstance.draderexOriginalDimensions = New Rectangle(.draderexOriginalDimensions.Left, .draderexOriginalDimensions.Top, .draderexOriginalDimensions.Width, .draderexOriginalDimensions.Height)
+                        lGridInstance.draderexOriginalEnhancement = .draderexOriginalEnhancement
+                        lGridInstance.draderexOriginalReadOnlyState = .draderexOriginalReadOnlyState
 
                         lGridInstance.BorderStyle = .BorderStyle
                         lGridInstance.AutoClipboard = True
@@ -70,7 +70,7 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                         lGridInstance.ToolTip = .ToolTip
 
-                        lGridInstance.amsKeyableScreens = lBaseGrid.amsKeyableScreens
+                        lGridInstance.draderexKeyableScreens = lBaseGrid.draderexKeyableScreens
 
                         WireUpGridEventHandlers(lGridInstance)
 
@@ -82,13 +82,13 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                 Else
 
-                    lGridInstance = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName("GRID_" & CStr(lGridNumber)), SoltaVel.amsGrid)
+                    lGridInstance = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName("GRID_" & CStr(lGridNumber)), SoltaVel.draderexGrid)
 
                 End If
 
             Else
 
-                lGridInstance = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName("GRID_" & CStr(lGridNumber)), SoltaVel.amsGrid)
+                lGridInstance = CType(mAmsFormPropertyExtention.FieldsAndGridColsByAmsName("GRID_" & CStr(lGridNumber)), SoltaVel.draderexGrid)
             End If
 
             If lGridInstance Is Nothing Then
@@ -107,7 +107,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                     .mPriorDefineGridString = pCommandParams(2) + pCommandParams(3)
                 End If
 
-                .SetBeginUpdate(SoltaVel.amsGrid.UpdaterListEnum.ClientDefine)
+                .SetBeginUpdate(SoltaVel.draderexGrid.UpdaterListEnum.DefineGrid)
 
                 .SuspendLayout()
 
@@ -117,8 +117,8 @@ Partial Public NotInheritable Class ClientForServerProcess
                 ' reset. New AmsGridColumn objects are added for every column below, and stale
                 ' ones would otherwise remain registered.
                 For Each lCol As C1.Win.C1FlexGrid.Column In lGridInstance.Cols
-                    If Not lCol.UserData Is Nothing AndAlso TypeOf lCol.UserData Is SoltaVel.AmsGridColumn Then
-                        Dim lAmsColumn As SoltaVel.AmsGridColumn = CType(lCol.UserData, SoltaVel.AmsGridColumn)
+                    If Not lCol.UserData Is Nothing AndAlso TypeOf lCol.UserData Is SoltaVel.DraderexGridColumn Then
+                        Dim lAmsColumn As SoltaVel.DraderexGridColumn = CType(lCol.UserData, SoltaVel.DraderexGridColumn)
                         mAmsFormPropertyExtention.FieldsAndGridColsDictionary.Remove(lAmsColumn)
                     End If
                 Next
@@ -133,16 +133,16 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                 .mMapPlusKeyToTabKey = Environ.MapPlusKeyToTabKey
 
-                .amsGridNumber = lGridNumber
+                .draderexGridNumber = lGridNumber
                 lGridInstance.Styles.EmptyArea.BackColor = Environ.ColorBgPanel
 
                 ' Field 0 holds three Y/N flags (add rows, edit, delete) and needs at least three
                 ' characters.
                 Dim lTemporaryValue As String = lSourceParms(0).Substring(0, 1)
                 If lTemporaryValue = "Y" Then
-                    .mAmsAllowAddNewRows = True
+                    .mDraderexAllowAddNewRows = True
                 Else
-                    .mAmsAllowAddNewRows = False
+                    .mDraderexAllowAddNewRows = False
                 End If
                 lTemporaryValue = lSourceParms(0).Substring(1, 1)
                 If lTemporaryValue = "Y" Then
@@ -163,11 +163,11 @@ Partial Public NotInheritable Class ClientForServerProcess
                     lGridSelectionType = lSourceParms(1)
                     Select Case lGridSelectionType
                         Case "0"
-                            .mGridRowSelectionOption = SoltaVel.amsGrid.GridRowSelectionOptions.SingleClickOnlySelection
+                            .mGridRowSelectionOption = SoltaVel.draderexGrid.GridRowSelectionOptions.NoRowSelect
                         Case "1"
-                            .mGridRowSelectionOption = SoltaVel.amsGrid.GridRowSelectionOptions.DoubleClickCanSelectRowAndOrAllowUpdates
+                            .mGridRowSelectionOption = SoltaVel.draderexGrid.GridRowSelectionOptions.SingleRowSelect
                         Case "2"
-                            .mGridRowSelectionOption = SoltaVel.amsGrid.GridRowSelectionOptions.MultiSelect
+                            .mGridRowSelectionOption = SoltaVel.draderexGrid.GridRowSelectionOptions.MultiRowSelectViaCheckBox
                         Case Else
                             GarreFenDlg.ShowError("Unknown MaxSelectionRows value of '" + lSourceParms(1) & "'")
                     End Select
@@ -175,20 +175,20 @@ Partial Public NotInheritable Class ClientForServerProcess
                 ' When field 1 is empty or unknown, the selection option already held by the grid
                 ' decides the mode below.
                 Select Case .mGridRowSelectionOption
-                    Case SoltaVel.amsGrid.GridRowSelectionOptions.SingleClickOnlySelection
+                    Case SoltaVel.draderexGrid.GridRowSelectionOptions.NoRowSelect
                         lGridInstance.SelectionMode = C1.Win.C1FlexGrid.SelectionModeEnum.Row
                         lGridInstance.HighLight = C1.Win.C1FlexGrid.HighLightEnum.Never
                         ' A no-select grid never keeps add, change or delete rights.
-                        If (.mAmsAllowAddNewRows OrElse lGridInstance.AllowDelete OrElse lGridInstance.AllowEditing) Then
+                        If (.mDraderexAllowAddNewRows OrElse lGridInstance.AllowDelete OrElse lGridInstance.AllowEditing) Then
                             GarreFenDlg.ShowError("A no-select grid must not allow row Add/Change/Delete.")
-                            .mAmsAllowAddNewRows = False
+                            .mDraderexAllowAddNewRows = False
                             lGridInstance.AllowDelete = False
                             lGridInstance.AllowEditing = False
                         End If
-                    Case SoltaVel.amsGrid.GridRowSelectionOptions.DoubleClickCanSelectRowAndOrAllowUpdates
+                    Case SoltaVel.draderexGrid.GridRowSelectionOptions.SingleRowSelect
                         lGridInstance.SelectionMode = C1.Win.C1FlexGrid.SelectionModeEnum.Row
                         lGridInstance.HighLight = C1.Win.C1FlexGrid.HighLightEnum.Always
-                    Case SoltaVel.amsGrid.GridRowSelectionOptions.MultiSelect
+                    Case SoltaVel.draderexGrid.GridRowSelectionOptions.MultiRowSelectViaCheckBox
                         lGridInstance.HighLight = C1.Win.C1FlexGrid.HighLightEnum.Always
 
                         ' grid must have col[o] set as a bool for the checkbox col
@@ -196,9 +196,9 @@ Partial Public NotInheritable Class ClientForServerProcess
                         ' lGridInstance.SetRowSelectionOption, here we only capture the reference string and set the 
                         ' the base selection mode property
 
-                        If (.mAmsAllowAddNewRows OrElse lGridInstance.AllowDelete) Then
+                        If (.mDraderexAllowAddNewRows OrElse lGridInstance.AllowDelete) Then
                             GarreFenDlg.ShowError("A multi-select grid must not allow row Add/Delete.")
-                            .mAmsAllowAddNewRows = False
+                            .mDraderexAllowAddNewRows = False
                             lGridInstance.AllowDelete = False
                         End If
 
@@ -207,13 +207,13 @@ Partial Public NotInheritable Class ClientForServerProcess
                         lGridInstance.AllowEditing = True
                     Case Else
                         GarreFenDlg.ShowError("Unknown GridRowSelectionOption value of '" & CStr(.mGridRowSelectionOption) & "'")
-                        .mGridRowSelectionOption = SoltaVel.amsGrid.GridRowSelectionOptions.SingleClickOnlySelection
+                        .mGridRowSelectionOption = SoltaVel.draderexGrid.GridRowSelectionOptions.NoRowSelect
                 End Select
 
                 ' Only double-click grids with add, delete or edit enabled count as data-change
                 ' grids. The entry controls for each column type are configured only when this is
                 ' set.
-                If .mGridRowSelectionOption = SoltaVel.amsGrid.GridRowSelectionOptions.DoubleClickCanSelectRowAndOrAllowUpdates AndAlso (lGridInstance.AllowDelete OrElse lGridInstance.mAmsAllowAddNewRows OrElse lGridInstance.AllowEditing) Then
+                If .mGridRowSelectionOption = SoltaVel.draderexGrid.GridRowSelectionOptions.SingleRowSelect AndAlso (lGridInstance.AllowDelete OrElse lGridInstance.mDraderexAllowAddNewRows OrElse lGridInstance.AllowEditing) Then
                     lGridInstance.mAllowsDataChanges = True
                 Else
                     lGridInstance.mAllowsDataChanges = False
@@ -227,13 +227,13 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                     lTemporaryValue = lSourceParms(2).Substring(0, 1)
                     lPropertiesAndValues = GetPropertyNamesVals(lGridInstance, lTemporaryValue, 4)
-                    SetProperty(.amsName, lPropertiesAndValues)
+                    SetProperty(.draderexName, lPropertiesAndValues)
 
                 End If
                 If lSourceParms(2).Length >= 3 Then
                     lTemporaryValue = lSourceParms(2).Substring(1, 2).TrimEnd
                     lPropertiesAndValues = GetPropertyNamesVals(lGridInstance, lTemporaryValue, 5)
-                    SetProperty(.amsName, lPropertiesAndValues)
+                    SetProperty(.draderexName, lPropertiesAndValues)
                 End If
 
                 Dim lGridAlignment As Integer
@@ -257,23 +257,23 @@ Partial Public NotInheritable Class ClientForServerProcess
                 .AllowFreezing = C1.Win.C1FlexGrid.AllowFreezingEnum.Both
 
                 If lSourceParms.Length > 5 Then
-                    lGridInstance.amsFreezeCols = CInt(IIf(IsNumeric(lSourceParms(5)), lSourceParms(5), 0))
+                    lGridInstance.draderexFreezeCols = CInt(IIf(IsNumeric(lSourceParms(5)), lSourceParms(5), 0))
                 End If
                 If lSourceParms.Length > 6 Then
-                    lGridInstance.amsSystemFreezeCols = CInt(IIf(IsNumeric(lSourceParms(6)), lSourceParms(6), 0))
+                    lGridInstance.draderexSystemFreezeCols = CInt(IIf(IsNumeric(lSourceParms(6)), lSourceParms(6), 0))
                 End If
                 ' The user freeze counts are never allowed below the system freeze counts.
-                If lGridInstance.amsFreezeCols < lGridInstance.amsSystemFreezeCols Then
-                    lGridInstance.amsFreezeCols = lGridInstance.amsSystemFreezeCols
+                If lGridInstance.draderexFreezeCols < lGridInstance.draderexSystemFreezeCols Then
+                    lGridInstance.draderexFreezeCols = lGridInstance.draderexSystemFreezeCols
                 End If
                 If lSourceParms.Length > 7 Then
-                    lGridInstance.amsFreezeRows = CInt(IIf(IsNumeric(lSourceParms(7)), lSourceParms(7), 0))
+                    lGridInstance.draderexFreezeRows = CInt(IIf(IsNumeric(lSourceParms(7)), lSourceParms(7), 0))
                 End If
                 If lSourceParms.Length > 8 Then
-                    lGridInstance.amsSystemFreezeRows = CInt(IIf(IsNumeric(lSourceParms(8)), lSourceParms(8), 0))
+                    lGridInstance.draderexSystemFreezeRows = CInt(IIf(IsNumeric(lSourceParms(8)), lSourceParms(8), 0))
                 End If
-                If lGridInstance.amsFreezeRows < lGridInstance.amsSystemFreezeRows Then
-                    lGridInstance.amsFreezeRows = lGridInstance.amsSystemFreezeRows
+                If lGridInstance.draderexFreezeRows < lGridInstance.draderexSystemFreezeRows Then
+                    lGridInstance.draderexFreezeRows = lGridInstance.draderexSystemFreezeRows
                 End If
                 ' Field 10 must be a known color name, for example "LightBlue"; anything else
                 ' gives white.
@@ -363,7 +363,7 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                         lGridInstance.Cols.Count = 1
                         lGridInstance.Cols.Fixed = 1
-                        .amsRowNumbers = False
+                        .draderexRowNumbers = False
                         lGridInstance.SetMinimumWidthForNumberCol(99) 'Set column width for the row number column
                         lGridInstance.Cols(0).AllowEditing = False
 
@@ -372,13 +372,13 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                         lGridInstance.Cols.Count = 0
                         lGridInstance.Cols.Fixed = 0
-                        .amsRowNumbers = False
+                        .draderexRowNumbers = False
 
                     Case Else
 
                         lGridInstance.Cols.Count = 1
                         lGridInstance.Cols.Fixed = 1
-                        .amsRowNumbers = True
+                        .draderexRowNumbers = True
 
                         lGridInstance.SetMinimumWidthForNumberCol(99) 'Set column width for the row number column
                         lGridInstance.Cols(0).AllowEditing = False
@@ -387,9 +387,9 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                 If lSourceParms.Length > 16 Then
                     If lSourceParms(16) = "R" Then
-                        .amsGridAlignmentHoriz = SoltaVel.amsGrid.GridAlignmentHoriz.Right
+                        .draderexGridAlignmentHoriz = SoltaVel.draderexGrid.GridAlignmentHoriz.Right
                     ElseIf lSourceParms(16) = "L" Then
-                        .amsGridAlignmentHoriz = SoltaVel.amsGrid.GridAlignmentHoriz.Left
+                        .draderexGridAlignmentHoriz = SoltaVel.draderexGrid.GridAlignmentHoriz.Left
 
                     End If
                 End If
@@ -403,26 +403,26 @@ Partial Public NotInheritable Class ClientForServerProcess
                     End If
                 End If
 
-                .amsOneClick = False
-                .amsDoubleClick = False
+                .draderexOneClick = False
+                .draderexDoubleClick = False
                 ' Single-click-only grids keep both click flags off. Otherwise Y enables one- and
                 ' double-click, N double-click only, O one-click only, and S neither.
-                If Not (.mGridRowSelectionOption = SoltaVel.amsGrid.GridRowSelectionOptions.SingleClickOnlySelection) Then
+                If Not (.mGridRowSelectionOption = SoltaVel.draderexGrid.GridRowSelectionOptions.NoRowSelect) Then
                     If lSourceParms.Length > 18 Then
                         Dim lOneClick As String = lSourceParms(18)
                         Select Case lOneClick
                             Case "Y"
-                                .amsOneClick = True
-                                .amsDoubleClick = True
+                                .draderexOneClick = True
+                                .draderexDoubleClick = True
                             Case "N"
-                                .amsOneClick = False
-                                .amsDoubleClick = True
+                                .draderexOneClick = False
+                                .draderexDoubleClick = True
                             Case "O"
-                                .amsOneClick = True
-                                .amsDoubleClick = False
+                                .draderexOneClick = True
+                                .draderexDoubleClick = False
                             Case "S"
-                                .amsOneClick = False
-                                .amsDoubleClick = False
+                                .draderexOneClick = False
+                                .draderexDoubleClick = False
                         End Select
                     End If
                 End If
@@ -595,96 +595,96 @@ Partial Public NotInheritable Class ClientForServerProcess
                 ' A server column number of 0 aborts the whole definition; the outer handler
                 ' reports the exception.
                 If lServerColNum = 0 Then
-                    Throw New SoltaVel.amsGrid.GridException.ColumnSequenceException
+                    Throw New SoltaVel.draderexGrid.GridException.ColumnSequenceException
                 End If
-                Dim lAmsColumn As SoltaVel.AmsGridColumn
+                Dim lAmsColumn As SoltaVel.DraderexGridColumn
 
                 Dim lEntryType As String = lFieldType
                 Select Case lEntryType
                     Case "T"
-                        lAmsColumn = New SoltaVel.AmsGridColumn(SoltaVel.AmsGridColumn.ColumnType.TextBox, lGridInstance, lCol)
+                        lAmsColumn = New SoltaVel.DraderexGridColumn(SoltaVel.DraderexGridColumn.ColumnType.Text, lGridInstance, lCol)
                         If lGridInstance.mAllowsDataChanges Then
-                            CType(lAmsColumn.amsTextBoxControl, SoltaVel.amsTextBox).amsMaxLength = lMaxLength
-                            CType(lAmsColumn.amsTextBoxControl, SoltaVel.amsTextBox).amsInBuffer = False
-                            CType(lAmsColumn.amsTextBoxControl, SoltaVel.amsTextBox).amsReadonly = False  'set to true if the control is programtically only
+                            CType(lAmsColumn.draderexTextBoxControl, SoltaVel.draderexTextBox).draderexMaxLength = lMaxLength
+                            CType(lAmsColumn.draderexTextBoxControl, SoltaVel.draderexTextBox).draderexInBuffer = False
+                            CType(lAmsColumn.draderexTextBoxControl, SoltaVel.draderexTextBox).draderexReadonly = False  'set to true if the control is programtically only
                         End If
                     Case "N"
-                        lAmsColumn = New SoltaVel.AmsGridColumn(SoltaVel.AmsGridColumn.ColumnType.Number, lGridInstance, lCol)
+                        lAmsColumn = New SoltaVel.DraderexGridColumn(SoltaVel.DraderexGridColumn.ColumnType.NumericControl, lGridInstance, lCol)
                         If lGridInstance.mAllowsDataChanges Then
 
-                            CType(lAmsColumn.amsNumericControl, SoltaVel.amsTextBox).amsInBuffer = False
-                            CType(lAmsColumn.amsNumericControl, SoltaVel.amsTextBox).amsReadonly = False
+                            CType(lAmsColumn.draderexNumericControl, SoltaVel.draderexTextBox).draderexInBuffer = False
+                            CType(lAmsColumn.draderexNumericControl, SoltaVel.draderexTextBox).draderexReadonly = False
                             Select Case lNumberDecimals
                                 Case 0
-                                    CType(lAmsColumn.amsNumericControl, SoltaVel.amsTextBox).amsDataType = SoltaVelMain.amsDataTypes.General
+                                    CType(lAmsColumn.draderexNumericControl, SoltaVel.draderexTextBox).draderexDataType = SoltaVelMain.draderexDataTypes.dtNum0
                                 Case 1
-                                    CType(lAmsColumn.amsNumericControl, SoltaVel.amsTextBox).amsDataType = SoltaVelMain.amsDataTypes.Numeric
+                                    CType(lAmsColumn.draderexNumericControl, SoltaVel.draderexTextBox).draderexDataType = SoltaVelMain.draderexDataTypes.dtNum1
                                 Case 2
-                                    CType(lAmsColumn.amsNumericControl, SoltaVel.amsTextBox).amsDataType = SoltaVelMain.amsDataTypes.Numeric2
+                                    CType(lAmsColumn.draderexNumericControl, SoltaVel.draderexTextBox).draderexDataType = SoltaVelMain.draderexDataTypes.dtNum2
                                 Case 3
-                                    CType(lAmsColumn.amsNumericControl, SoltaVel.amsTextBox).amsDataType = SoltaVelMain.amsDataTypes.Numeric3
+                                    CType(lAmsColumn.draderexNumericControl, SoltaVel.draderexTextBox).draderexDataType = SoltaVelMain.draderexDataTypes.dtNum3
                                 Case 4
-                                    CType(lAmsColumn.amsNumericControl, SoltaVel.amsTextBox).amsDataType = SoltaVelMain.amsDataTypes.Numeric4
+                                    CType(lAmsColumn.draderexNumericControl, SoltaVel.draderexTextBox).draderexDataType = SoltaVelMain.draderexDataTypes.dtNum4
                                 Case 5
-                                    CType(lAmsColumn.amsNumericControl, SoltaVel.amsTextBox).amsDataType = SoltaVelMain.amsDataTypes.Numeric5
+                                    CType(lAmsColumn.draderexNumericControl, SoltaVel.draderexTextBox).draderexDataType = SoltaVelMain.draderexDataTypes.dtNum5
                                 Case 6
-                                    CType(lAmsColumn.amsNumericControl, SoltaVel.amsTextBox).amsDataType = SoltaVelMain.amsDataTypes.Numeric6
+                                    CType(lAmsColumn.draderexNumericControl, SoltaVel.draderexTextBox).draderexDataType = SoltaVelMain.draderexDataTypes.dtNum6
                                 Case 7
-                                    CType(lAmsColumn.amsNumericControl, SoltaVel.amsTextBox).amsDataType = SoltaVelMain.amsDataTypes.Numeric7
+                                    CType(lAmsColumn.draderexNumericControl, SoltaVel.draderexTextBox).draderexDataType = SoltaVelMain.draderexDataTypes.dtNum7
 
                                 Case 8
-                                    CType(lAmsColumn.amsNumericControl, SoltaVel.amsTextBox).amsDataType = SoltaVelMain.amsDataTypes.Numeric8
+                                    CType(lAmsColumn.draderexNumericControl, SoltaVel.draderexTextBox).draderexDataType = SoltaVelMain.draderexDataTypes.dtNum8
                                 Case 9
-                                    CType(lAmsColumn.amsNumericControl, SoltaVel.amsTextBox).amsDataType = SoltaVelMain.amsDataTypes.Numeric9
+                                    CType(lAmsColumn.draderexNumericControl, SoltaVel.draderexTextBox).draderexDataType = SoltaVelMain.draderexDataTypes.dtNum9
 
                             End Select
-                            CType(lAmsColumn.amsNumericControl, SoltaVel.amsTextBox).amsMaxLength = lMaxLength
-                            CType(lAmsColumn.amsNumericControl, SoltaVel.AMSNumeric).DecimalDigits = lNumberDecimals
+                            CType(lAmsColumn.draderexNumericControl, SoltaVel.draderexTextBox).draderexMaxLength = lMaxLength
+                            CType(lAmsColumn.draderexNumericControl, SoltaVel.DRADEREXNumeric).DecimalDigits = lNumberDecimals
                             ' For example, max length 7 with 2 decimals allows 5 digits to the
                             ' left of the decimal point.
-                            CType(lAmsColumn.amsNumericControl, SoltaVel.AMSNumeric).DigitsToLeftOfDecimal = lMaxLength - lNumberDecimals
+                            CType(lAmsColumn.draderexNumericControl, SoltaVel.DRADEREXNumeric).DigitsToLeftOfDecimal = lMaxLength - lNumberDecimals
 
                         End If
 
                     Case "D"
-                        lAmsColumn = New SoltaVel.AmsGridColumn(SoltaVel.AmsGridColumn.ColumnType.Date, lGridInstance, lCol)
+                        lAmsColumn = New SoltaVel.DraderexGridColumn(SoltaVel.DraderexGridColumn.ColumnType.DateControl, lGridInstance, lCol)
                         If lGridInstance.mAllowsDataChanges Then
 
-                            CType(lAmsColumn.amsDateControl, SoltaVel.amsTextBox).amsInBuffer = False
-                            CType(lAmsColumn.amsDateControl, SoltaVel.amsTextBox).amsReadonly = False
-                            CType(lAmsColumn.amsDateControl, SoltaVel.amsTextBox).amsMaxLength = 6
-                            CType(lAmsColumn.amsDateControl, SoltaVel.amsDateBox).ToolTip = mAmsFormPropertyExtention.Form.FormToolTip 'for calendar pop-up widow
+                            CType(lAmsColumn.draderexDateControl, SoltaVel.draderexTextBox).draderexInBuffer = False
+                            CType(lAmsColumn.draderexDateControl, SoltaVel.draderexTextBox).draderexReadonly = False
+                            CType(lAmsColumn.draderexDateControl, SoltaVel.draderexTextBox).draderexMaxLength = 6
+                            CType(lAmsColumn.draderexDateControl, SoltaVel.draderexDateBox).ToolTip = mAmsFormPropertyExtention.Form.FormToolTip 'for calendar pop-up widow
                         End If
                     Case "L"
-                        lAmsColumn = New SoltaVel.AmsGridColumn(SoltaVel.AmsGridColumn.ColumnType.LookupCombo, lGridInstance, lCol)
+                        lAmsColumn = New SoltaVel.DraderexGridColumn(SoltaVel.DraderexGridColumn.ColumnType.LookupControl, lGridInstance, lCol)
                         If lGridInstance.mAllowsDataChanges Then
-                            CType(lAmsColumn.amsLookUpControl, SoltaVel.amsTextBox).amsMaxLength = lMaxLength
+                            CType(lAmsColumn.draderexLookUpControl, SoltaVel.draderexTextBox).draderexMaxLength = lMaxLength
                         End If
                     Case "E"
-                        lAmsColumn = New SoltaVel.AmsGridColumn(SoltaVel.AmsGridColumn.ColumnType.ExpandableText, lGridInstance, lCol)
+                        lAmsColumn = New SoltaVel.DraderexGridColumn(SoltaVel.DraderexGridColumn.ColumnType.Text, lGridInstance, lCol)
                     Case "P"
-                        lAmsColumn = New SoltaVel.AmsGridColumn(SoltaVel.AmsGridColumn.ColumnType.PopupDisplay, lGridInstance, lCol)
+                        lAmsColumn = New SoltaVel.DraderexGridColumn(SoltaVel.DraderexGridColumn.ColumnType.Text, lGridInstance, lCol)
                     Case "B"
-                        lAmsColumn = New SoltaVel.AmsGridColumn(SoltaVel.AmsGridColumn.ColumnType.Boolean, lGridInstance, lCol)
+                        lAmsColumn = New SoltaVel.DraderexGridColumn(SoltaVel.DraderexGridColumn.ColumnType.CheckBoxControl, lGridInstance, lCol)
                     Case "H"
-                        lAmsColumn = New SoltaVel.AmsGridColumn(SoltaVel.AmsGridColumn.ColumnType.Hyperlink, lGridInstance, lCol)
+                        lAmsColumn = New SoltaVel.DraderexGridColumn(SoltaVel.DraderexGridColumn.ColumnType.Hyperlink, lGridInstance, lCol)
                         lGridInstance.mHasHyperlink = True
                         lGridInstance.DrawMode = C1.Win.C1FlexGrid.DrawModeEnum.OwnerDraw
                 End Select
 
                 With lAmsColumn
                     .ColServerSequence = lColNumber + 1
-                    .amsMaxLength = lMaxLength
-                    .amsName = lDefineColName.TrimEnd
+                    .draderexMaxLength = lMaxLength
+                    .draderexName = lDefineColName.TrimEnd
                     ' A name ending in "rowctl", in any case, marks the row-control column.
                     If Not lDefineColName Is Nothing AndAlso lDefineColName.ToLower.EndsWith("rowctl") Then
-                        .amsRowControlColumn = True
+                        .draderexRowControlColumn = True
                     End If
 
-                    .amsNumber = lAmsNumber
+                    .draderexNumber = lAmsNumber
 
                     If Not .BufferControl Is Nothing Then
-                        CType(.BufferControl, SoltaVel.iAmsControl).amsNumber = lAmsNumber
+                        CType(.BufferControl, SoltaVel.iDraderexControl).draderexNumber = lAmsNumber
                     End If
 
                     ' Entry types R, O and P count as enterable; an unknown letter leaves the
@@ -692,24 +692,24 @@ Partial Public NotInheritable Class ClientForServerProcess
                     ' data-change permissions after all columns are read.
                     Select Case lDataEntryFieldType
                         Case "D"
-                            .amsFieldType = SoltaVelMain.amsFieldTypes.Display
-                            .amsReadonly = True
+                            .draderexFieldType = SoltaVelMain.draderexFieldTypes.ftDisplay
+                            .draderexReadonly = True
                         Case "R"
-                            .amsFieldType = SoltaVelMain.amsFieldTypes.Input
-                            .amsReadonly = False
+                            .draderexFieldType = SoltaVelMain.draderexFieldTypes.ftRequired
+                            .draderexReadonly = False
                             lEnterableFieldCount += 1
                         Case "O"
-                            .amsFieldType = SoltaVelMain.amsFieldTypes.Output
-                            .amsReadonly = False
+                            .draderexFieldType = SoltaVelMain.draderexFieldTypes.ftOptional
+                            .draderexReadonly = False
                             lEnterableFieldCount += 1
                         Case "P"
-                            .amsFieldType = SoltaVelMain.amsFieldTypes.Protected
-                            .amsReadonly = False
+                            .draderexFieldType = SoltaVelMain.draderexFieldTypes.ftProcess
+                            .draderexReadonly = False
                             lEnterableFieldCount += 1
                     End Select
                     If Not .BufferControl Is Nothing Then
-                        .BufferControl.amsFieldType = .amsFieldType
-                        .BufferControl.amsReadonly = .amsReadonly
+                        .BufferControl.draderexFieldType = .draderexFieldType
+                        ReadonlyOf(.BufferControl) = .draderexReadonly
                     End If
                 End With
                 mAmsFormPropertyExtention.FieldsAndGridColsDictionary.Add(lAmsColumn)
@@ -762,8 +762,8 @@ Partial Public NotInheritable Class ClientForServerProcess
                             .TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.CenterCenter
                             .TextAlignFixed = C1.Win.C1FlexGrid.TextAlignEnum.CenterCenter
                             If lGridInstance.mAllowsDataChanges Then
-                                CType(lAmsColumn.amsDateControl, SoltaVel.amsTextBox).amsDataType = SoltaVelMain.amsDataTypes.GridDate
-                                CType(lAmsColumn.amsDateControl, SoltaVel.amsTextBox).amsMaxLength = 6
+                                CType(lAmsColumn.draderexDateControl, SoltaVel.draderexTextBox).draderexDataType = SoltaVelMain.draderexDataTypes.dtMDY
+                                CType(lAmsColumn.draderexDateControl, SoltaVel.draderexTextBox).draderexMaxLength = 6
                             End If
                         Case "T"
                             .DataType = Type.GetType("System.String")
@@ -825,7 +825,7 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                             .Format = lRoundedMinimumWidthString
                             If lGridInstance.mAllowsDataChanges Then
-                                Dim lDataEntryGridElement As SoltaVel.AMSNumeric = CType(lAmsColumn.amsNumericControl, SoltaVel.AMSNumeric)
+                                Dim lDataEntryGridElement As SoltaVel.DRADEREXNumeric = CType(lAmsColumn.draderexNumericControl, SoltaVel.DRADEREXNumeric)
                                 If lFullAlignment.Trim.Length > 0 Then
                                     lDataEntryGridElement.AllowZero = False
                                     lDataEntryGridElement.AllowLessThanZero = False
@@ -839,7 +839,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                                         ElseIf lText = "Z" Then
                                             lDataEntryGridElement.AllowZero = True
                                         ElseIf lText = "R" Then
-                                            lDataEntryGridElement.amsFieldType = SoltaVelMain.amsFieldTypes.Input
+                                            lDataEntryGridElement.draderexFieldType = SoltaVelMain.draderexFieldTypes.ftRequired
                                         End If
                                     Next
                                 End If
@@ -918,7 +918,7 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                     ' Keyable colors mark editable columns, except in multi-select grids, where
                     ' the editable check column is not data entry.
-                    If .AllowEditing AndAlso Not lGridInstance.mGridRowSelectionOption = SoltaVel.amsGrid.GridRowSelectionOptions.MultiSelect Then
+                    If .AllowEditing AndAlso Not lGridInstance.mGridRowSelectionOption = SoltaVel.draderexGrid.GridRowSelectionOptions.MultiRowSelectViaCheckBox Then
                         .Style.BackColor = Environ.ColorBgKeyable
                         .Style.ForeColor = Environ.ColorFgKeyable
                     End If
@@ -953,18 +953,18 @@ Partial Public NotInheritable Class ClientForServerProcess
                 ' list-box selection; a hidden one gives cell selection with double dark-blue
                 ' highlight and focus borders instead.
                 If lColNumber = 0 Then
-                    If lGridInstance.mGridRowSelectionOption = SoltaVel.amsGrid.GridRowSelectionOptions.MultiSelect Then
+                    If lGridInstance.mGridRowSelectionOption = SoltaVel.draderexGrid.GridRowSelectionOptions.MultiRowSelectViaCheckBox Then
                         If Not lFieldType = "B" Then
-                            GarreFenDlg.ShowError("The Grid '" & lGridInstance.amsName & "' is set as a MultiSelect Grid but the first column is not set as a boolean!")
+                            GarreFenDlg.ShowError("The Grid '" & lGridInstance.draderexName & "' is set as a MultiSelect Grid but the first column is not set as a boolean!")
                             lGridInstance.amsMaxSelectionRows = 0
                         Else
                             lGridInstance.mRowSelCtlColNum = lCol.Index
                             lCol.AllowDragging = False
                             If (CType(lCol, C1.Win.C1FlexGrid.Column).Visible) Then
-                                lGridInstance.mMutiSelectMode = SoltaVel.amsGrid.MutiSelectModes.Checks
+                                lGridInstance.mMutiSelectMode = SoltaVel.draderexGrid.MutiSelectModes.MutliSelectVisableCheck
                                 lGridInstance.SelectionMode = C1.Win.C1FlexGrid.SelectionModeEnum.ListBox
                             Else
-                                lGridInstance.mMutiSelectMode = SoltaVel.amsGrid.MutiSelectModes.HiddenChecks
+                                lGridInstance.mMutiSelectMode = SoltaVel.draderexGrid.MutiSelectModes.MultiSelectHidenCheck
                                 lGridInstance.SelectionMode = C1.Win.C1FlexGrid.SelectionModeEnum.Cell
                                 lGridInstance.Styles.Highlight.BackColor = lClr
                                 lGridInstance.Styles.Highlight.Border.Style = C1.Win.C1FlexGrid.BorderStyleEnum.[Double]
@@ -979,32 +979,32 @@ Partial Public NotInheritable Class ClientForServerProcess
                 Else
                     ' An editable non-first column in a multi-select grid is warned about, using
                     ' the same counter as the bad amsNumber warnings.
-                    If lGridInstance.mGridRowSelectionOption = SoltaVel.amsGrid.GridRowSelectionOptions.MultiSelect Then
+                    If lGridInstance.mGridRowSelectionOption = SoltaVel.draderexGrid.GridRowSelectionOptions.MultiRowSelectViaCheckBox Then
                         If lCol.AllowEditing Then
                             If lTotalFromToFieldsThrowAway <= 3 Then                    'allow up to 3 transitions from enterable to protected columns
-                                GarreFenDlg.ShowError("The Grid '" & lGridInstance.amsName & "' is set as a MultiSelect Grid but has one or more field that allow editing!")
+                                GarreFenDlg.ShowError("The Grid '" & lGridInstance.draderexName & "' is set as a MultiSelect Grid but has one or more field that allow editing!")
                             End If
                             lTotalFromToFieldsThrowAway += 1
                         End If
                     End If
                 End If
             Next
-            lGridInstance.Cols.Frozen = lGridInstance.amsFreezeCols
-            lGridInstance.RowsFrozenSave = lGridInstance.amsFreezeRows
+            lGridInstance.Cols.Frozen = lGridInstance.draderexFreezeCols
+            lGridInstance.RowsFrozenSave = lGridInstance.draderexFreezeRows
 
             ' Data-entry double-click grids cannot fire on one click. If no column is enterable,
             ' all add, edit, delete and data-change permissions are dropped.
-            If lGridInstance.mGridRowSelectionOption = SoltaVel.amsGrid.GridRowSelectionOptions.DoubleClickCanSelectRowAndOrAllowUpdates Then
-                If lGridInstance.AllowDelete OrElse lGridInstance.mAmsAllowAddNewRows OrElse lGridInstance.AllowEditing Then
-                    If lGridInstance.amsOneClick Then
-                        GarreFenDlg.ShowError("The Grid '" & lGridInstance.amsName & "' is set as a data entry grid but the OneClick option is not No/NoSend. Changed to double-click only grid.")
-                        lGridInstance.amsOneClick = False
-                        lGridInstance.amsDoubleClick = True
+            If lGridInstance.mGridRowSelectionOption = SoltaVel.draderexGrid.GridRowSelectionOptions.SingleRowSelect Then
+                If lGridInstance.AllowDelete OrElse lGridInstance.mDraderexAllowAddNewRows OrElse lGridInstance.AllowEditing Then
+                    If lGridInstance.draderexOneClick Then
+                        GarreFenDlg.ShowError("The Grid '" & lGridInstance.draderexName & "' is set as a data entry grid but the OneClick option is not No/NoSend. Changed to double-click only grid.")
+                        lGridInstance.draderexOneClick = False
+                        lGridInstance.draderexDoubleClick = True
                     End If
                     If lEnterableFieldCount < 1 Then
                         lGridInstance.AllowDelete = False
                         lGridInstance.AllowEditing = False
-                        lGridInstance.mAmsAllowAddNewRows = False
+                        lGridInstance.mDraderexAllowAddNewRows = False
                         lGridInstance.mAllowsDataChanges = False
                     End If
                 End If
@@ -1014,17 +1014,17 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' Sorting is turned off for data-entry grids; any value other than None counts as
             ' sorting allowed.
             If lGridInstance.mAllowsDataChanges = True AndAlso CInt(lGridInstance.AllowSorting) <> 0 Then
-                GarreFenDlg.ShowError("The Grid '" & lGridInstance.amsName & "' is set as a data entry grid but AllowSort is also a Y. Not supported. Sorting disabled.")
+                GarreFenDlg.ShowError("The Grid '" & lGridInstance.draderexName & "' is set as a data entry grid but AllowSort is also a Y. Not supported. Sorting disabled.")
                 lGridInstance.AllowSorting = C1.Win.C1FlexGrid.AllowSortingEnum.None
             End If
-            If Not lGridInstance.mGridRowSelectionOption = SoltaVel.amsGrid.GridRowSelectionOptions.SingleClickOnlySelection Then lGridInstance.amsReadonly = False 'new interface to set grid readonly state
+            If Not lGridInstance.mGridRowSelectionOption = SoltaVel.draderexGrid.GridRowSelectionOptions.NoRowSelect Then lGridInstance.draderexReadonly = False 'new interface to set grid readonly state
 
             ' Hidden-check multi-select grids are forced to single-click only.
-            If lGridInstance.mMutiSelectMode = SoltaVel.amsGrid.MutiSelectModes.HiddenChecks Then
-                If lGridInstance.amsDoubleClick OrElse Not lGridInstance.amsOneClick Then
-                    GarreFenDlg.ShowError("The Grid '" & lGridInstance.amsName & "' is a multi-select, hidden check grid. Should be Single-click ONLY (Option O).")
-                    lGridInstance.amsOneClick = True
-                    lGridInstance.amsDoubleClick = False
+            If lGridInstance.mMutiSelectMode = SoltaVel.draderexGrid.MutiSelectModes.MultiSelectHidenCheck Then
+                If lGridInstance.draderexDoubleClick OrElse Not lGridInstance.draderexOneClick Then
+                    GarreFenDlg.ShowError("The Grid '" & lGridInstance.draderexName & "' is a multi-select, hidden check grid. Should be Single-click ONLY (Option O).")
+                    lGridInstance.draderexOneClick = True
+                    lGridInstance.draderexDoubleClick = False
                 End If
             End If
             With lGridInstance
@@ -1041,16 +1041,16 @@ Partial Public NotInheritable Class ClientForServerProcess
                 ' Row-change notification is only for grids other than single-click-only, with
                 ' one-click on and without hidden checks.
                 .mNotifyOfRowChange = False
-                If Not .mGridRowSelectionOption = SoltaVel.amsGrid.GridRowSelectionOptions.SingleClickOnlySelection Then
+                If Not .mGridRowSelectionOption = SoltaVel.draderexGrid.GridRowSelectionOptions.NoRowSelect Then
 
-                    If .amsOneClick AndAlso Not .mMutiSelectMode = SoltaVel.amsGrid.MutiSelectModes.HiddenChecks Then
+                    If .draderexOneClick AndAlso Not .mMutiSelectMode = SoltaVel.draderexGrid.MutiSelectModes.MultiSelectHidenCheck Then
                         .mNotifyOfRowChange = True
                     End If
                 End If
 
 
                 ' The blank add row is appended only after layout resumes and all columns exist.
-                If .mAmsAllowAddNewRows Then
+                If .mDraderexAllowAddNewRows Then
                     .AppendAddRow()
 
                 End If
@@ -1077,11 +1077,11 @@ Partial Public NotInheritable Class ClientForServerProcess
                 Dim UseSmallFontOnly As Boolean = True
                 Select Case UseSmallFontOnly
                     Case lGridWidthInPixels < lScaled * 1.25
-                        lGridInstance.mAutoAdjustOption = SoltaVel.amsGrid.AutoAjustOptionEnum.UseOnlySmallFont
+                        lGridInstance.mAutoAdjustOption = SoltaVel.draderexGrid.AutoAjustOptionEnum.Required
                     Case lGridWidthInPixels < lScaled * 1.35
-                        lGridInstance.mAutoAdjustOption = SoltaVel.amsGrid.AutoAjustOptionEnum.UseMediumFont
+                        lGridInstance.mAutoAdjustOption = SoltaVel.draderexGrid.AutoAjustOptionEnum.Recomended
                     Case Else
-                        lGridInstance.mAutoAdjustOption = SoltaVel.amsGrid.AutoAjustOptionEnum.UseNeitherLargeNorSmall
+                        lGridInstance.mAutoAdjustOption = SoltaVel.draderexGrid.AutoAjustOptionEnum.NotRecomended
                 End Select
             Else
 
@@ -1089,14 +1089,14 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                 Select Case UseNotUseSmallFont
                     Case lGridWidthInPixels < lScaled * 1.35
-                        lGridInstance.mAutoAdjustOption = SoltaVel.amsGrid.AutoAjustOptionEnum.UseMediumFont
+                        lGridInstance.mAutoAdjustOption = SoltaVel.draderexGrid.AutoAjustOptionEnum.Recomended
                     Case Else
-                        lGridInstance.mAutoAdjustOption = SoltaVel.amsGrid.AutoAjustOptionEnum.UseNeitherLargeNorSmall
+                        lGridInstance.mAutoAdjustOption = SoltaVel.draderexGrid.AutoAjustOptionEnum.NotRecomended
 
                 End Select
             End If
 
-            If lGridInstance.mAutoAdjustOption = SoltaVel.amsGrid.AutoAjustOptionEnum.UseNeitherLargeNorSmall Then
+            If lGridInstance.mAutoAdjustOption = SoltaVel.draderexGrid.AutoAjustOptionEnum.NotRecomended Then
                 lGridInstance.mAutoAdjustGrid = False
             Else
                 lGridInstance.mAutoAdjustGrid = True
@@ -1112,7 +1112,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             End If
 
             ' Closes the update opened with the same ClientDefine key at the start.
-            lGridInstance.SetEndUpdate(SoltaVel.amsGrid.UpdaterListEnum.ClientDefine)
+            lGridInstance.SetEndUpdate(SoltaVel.draderexGrid.UpdaterListEnum.DefineGrid)
 
 
         Catch ex As Exception

@@ -144,14 +144,14 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
     Public mFormToPositionOver As draderexFormBase
     Private mLastVisibleForm As draderexFormBase
     Private mFinishedLoading As Boolean
-    Private mColFormFileInfos As DraderexMods
+    Private mColFormFileInfos As AmsMods
     Private oCrntFormFileInfo As IMainInterface.clsModBase
-    Private mDraderexFormPropertyExtention As New DraderexFormPropertyExtention
+    Private mAmsFormPropertyExtention As New AmsFormPropertyExtention
     Private mParent As Object
     Private mMdiParentForm As DalreLix.DalreLix
     Private mIsJob As Boolean
     Private mTraceEnabled As Boolean
-    Private WithEvents mKeyboard As draderexKeyboardControl
+    Private WithEvents mKeyboard As amsKeyboardControl
     Private mFormFileName As String = ""
     Private mMenuOption As String = ""
     Private mPortNumber As Integer
@@ -246,11 +246,11 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
         End Set
     End Property
 
-    Public Property colFormFileInfos() As DraderexMods
+    Public Property colFormFileInfos() As AmsMods
         Get
             Return mColFormFileInfos
         End Get
-        Set(ByVal Value As DraderexMods)
+        Set(ByVal Value As AmsMods)
             mColFormFileInfos = Value
         End Set
     End Property
@@ -261,9 +261,9 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
         End Get
     End Property
 
-    Public ReadOnly Property DraderexFormPropertyExtention() As DraderexFormPropertyExtention
+    Public ReadOnly Property DraderexFormPropertyExtention() As AmsFormPropertyExtention
         Get
-            Return mDraderexFormPropertyExtention
+            Return mAmsFormPropertyExtention
         End Get
     End Property
 
@@ -369,7 +369,7 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
             ' keeps a reference to this instance.
             AddHandler oByteConv.ProcessCommands, AddressOf ProcessServersCommand
 
-            mColFormFileInfos = New DraderexMods
+            mColFormFileInfos = New AmsMods
 
 
             ' ChannelConnected is left False here, and Dispose only disconnects the channel when
@@ -412,9 +412,9 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
             ' Errors are shown and not rethrown, so the caller still gets an instance. Fields
             ' after the failing step stay at their defaults, for example MainForm stays Nothing if
             ' the channel fails.
-            If mDraderexFormPropertyExtention IsNot Nothing Then
+            If mAmsFormPropertyExtention IsNot Nothing Then
                 ' MenuOption is still empty at this point, because the constructor never sets it.
-                GarreFenDlg.ShowError("An error occurred creating a new Screen Process", e, MenuOption, mDraderexFormPropertyExtention.ScreenName)
+                GarreFenDlg.ShowError("An error occurred creating a new Screen Process", e, MenuOption, mAmsFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("An error occurred creating a new Screen Process", e, MenuOption)
             End If
@@ -449,8 +449,8 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
             propertyTblLookupTB(0, 1) = "String"
 
         Catch e As Exception
-            If mDraderexFormPropertyExtention IsNot Nothing Then
-                GarreFenDlg.ShowError("An error occurred creating property tables", e, MenuOption, mDraderexFormPropertyExtention.ScreenName)
+            If mAmsFormPropertyExtention IsNot Nothing Then
+                GarreFenDlg.ShowError("An error occurred creating property tables", e, MenuOption, mAmsFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("An error occurred creating property tables", e, MenuOption)
             End If
@@ -479,8 +479,8 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
             End If
             mShutDown.Invoke(MenuOption, False, PortNumber)
         Catch e As Exception
-            If mDraderexFormPropertyExtention IsNot Nothing Then
-                GarreFenDlg.ShowError("An error occurred in TerminateThisClientForServerProcess", e, MenuOption, mDraderexFormPropertyExtention.ScreenName)
+            If mAmsFormPropertyExtention IsNot Nothing Then
+                GarreFenDlg.ShowError("An error occurred in TerminateThisClientForServerProcess", e, MenuOption, mAmsFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("An error occurred in TerminateThisClientForServerProcess", e, MenuOption)
             End If
@@ -541,7 +541,7 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
 
                 CloseAndDisposeForms()
 
-                mDraderexFormPropertyExtention = Nothing
+                mAmsFormPropertyExtention = Nothing
                 If Not oCrntFormFileInfo Is Nothing Then
                     oCrntFormFileInfo.Dispose()
                     oCrntFormFileInfo = Nothing
@@ -577,10 +577,10 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
 
 
     Private Sub CloseAndDisposeForms()
-        Dim oModFileInfo As DraderexFormPropertyExtention
+        Dim oModFileInfo As AmsFormPropertyExtention
         Dim kvp1 As DictionaryEntry
         Dim kvp As DictionaryEntry
-        Dim oAPI As DraderexFormFileDllInfo
+        Dim oAPI As AmsFormFileDllInfo
         Try
             Try
                 ' A form disposes its child controls, so the panel is taken out first to keep it
@@ -597,7 +597,7 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
                     For Each kvp1 In colFormFileInfos
                         oAPI = kvp1.Value
                         If Not oAPI Is Nothing Then
-                            For Each kvp In oAPI.DraderexFormInformation
+                            For Each kvp In oAPI.AmsFormInformation
                                 oModFileInfo = kvp.Value
                                 If Not oModFileInfo Is Nothing Then
                                     ' Forms that are already disposed are not closed again, but
@@ -616,7 +616,7 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
                             Next
                             ' Cleared after the loop, not inside it, because changing a collection
                             ' during For Each throws.
-                            oAPI.DraderexFormInformation.Clear()
+                            oAPI.AmsFormInformation.Clear()
                             oAPI.Dispose()
                         End If
                     Next
@@ -682,13 +682,13 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
             With draderexForm
                 RemoveFormControlEventHandlers(draderexForm)
 
-                RemoveHandler .ProcessDraderexBufferControl, AddressOf ProcessBuffControl
+                RemoveHandler .ProcessAmsBufferControl, AddressOf ProcessBuffControl
                 RemoveHandler .cmdFKeyClick, AddressOf FKeyClicked
-                RemoveHandler .KeyDown, AddressOf DRADEREXFormKeyDown
-                RemoveHandler .Enter, AddressOf DraderexFormEnter
-                RemoveHandler .Activated, AddressOf DraderexFormActivate
-                RemoveHandler .Resize, AddressOf DraderexFormResize
-                RemoveHandler .Click, AddressOf draderexFormClick
+                RemoveHandler .KeyDown, AddressOf AMSFormKeyDown
+                RemoveHandler .Enter, AddressOf AmsFormEnter
+                RemoveHandler .Activated, AddressOf AmsFormActivate
+                RemoveHandler .Resize, AddressOf AmsFormResize
+                RemoveHandler .Click, AddressOf amsFormClick
                 ' Enter has two handlers attached, and both must be removed.
                 RemoveHandler .Enter, AddressOf SetCloseButtonState
             End With

@@ -80,7 +80,7 @@ Public Class FocusedControls
                     ' Only buffer controls with a parent recapture their colour here. Other
                     ' controls keep the colour saved when they were registered.
                     CType(Me.Dictionary.Item(ctl), ControlStuff).BackColor = ctl.BackColor
-                    Dim placeString As String = "TabIndex: " & ctl.TabIndex & ", draderexFieldPosition: " & CType(ctl, SoltaVel.iDraderexBufferControl).draderexFieldPosition & ", draderexReadonly: " & CType(ctl, SoltaVel.iDraderexBufferControl).draderexReadonly
+                    Dim placeString As String = "TabIndex: " & ctl.TabIndex & ", draderexFieldPosition: " & CType(ctl, SoltaVel.iDraderexBufferControl).draderexFieldPosition & ", draderexReadonly: " & ReadonlyOf(CType(ctl, SoltaVel.iDraderexBufferControl))
                     mLabel.Text = placeString
                     ' Converts to the grandparent's coordinates by adding the parent's offset. A
                     ' field at Left 30 in a panel at Left 100 puts the label at 130.

@@ -186,7 +186,7 @@ Public Class ScreenUtils
                                 ' The first matching Case wins, so grids keep their font and
                                 ' never reach the next Case.
                                 Case TypeOf c Is draderexGrid
-                                Case TypeOf c Is draderexLine OrElse TypeOf c Is draderexBox OrElse TypeOf c Is DRADEREXImage OrElse TypeOf c Is DRADEREXImageAcquisition OrElse TypeOf c Is draderexProgressBar OrElse TypeOf c Is DRADEREXChart OrElse TypeOf c Is lanviLio OrElse TypeOf c Is DRADEREXChoice OrElse TypeOf c Is draderexGrid
+                                Case TypeOf c Is draderexLine OrElse TypeOf c Is amsBox OrElse TypeOf c Is AMSImage OrElse TypeOf c Is AMSImageAcquisition OrElse TypeOf c Is draderexProgressBar OrElse TypeOf c Is DRADEREXChart OrElse TypeOf c Is lanviLio OrElse TypeOf c Is DRADEREXChoice OrElse TypeOf c Is draderexGrid
                                 Case Else
                                     SetNonLegacyFont(c, BestFontInfo)
                             End Select
@@ -400,10 +400,10 @@ Public Class ScreenUtils
                     Case TypeOf ctl Is draderexButton
                         ctl.Font = FKeyFont
                         NewCtlSize = CalcNewRoundedSize(ctl, WdthPct, HghtPct)
-                    Case TypeOf ctl Is draderexCheckbox Or TypeOf ctl Is draderexDropDown Or TypeOf ctl Is draderexTabEx
+                    Case TypeOf ctl Is amsCheckbox Or TypeOf ctl Is draderexDropDown Or TypeOf ctl Is draderexTabEx
                         ctl.Font = RegFont
                         NewCtlSize = CalcNewRoundedSize(ctl, WdthPct, HghtPct)
-                    Case TypeOf ctl Is draderexLine Or TypeOf ctl Is draderexBox Or TypeOf ctl Is DRADEREXImage Or TypeOf ctl Is DRADEREXImageAcquisition Or TypeOf ctl Is draderexProgressBar Or TypeOf ctl Is DRADEREXChart Or TypeOf ctl Is draderexWebBrowser Or TypeOf ctl Is lanviLio
+                    Case TypeOf ctl Is draderexLine Or TypeOf ctl Is amsBox Or TypeOf ctl Is AMSImage Or TypeOf ctl Is AMSImageAcquisition Or TypeOf ctl Is draderexProgressBar Or TypeOf ctl Is DRADEREXChart Or TypeOf ctl Is draderexWebBrowser Or TypeOf ctl Is lanviLio
                         NewCtlSize = CalcNewRoundedSize(ctl, WdthPct, HghtPct)
                     Case TypeOf ctl Is draderexGrid
                         NewCtlSize = CalcNewRoundedSize(ctl, WdthPct, HghtPct)

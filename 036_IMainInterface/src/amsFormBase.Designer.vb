@@ -3,7 +3,7 @@ Imports SoltaVel
 Imports TelvaRen
 Imports DevExpress.XtraEditors
 
-Partial Class amsFormBase
+Partial Class draderexFormBase
     Inherits TelvaRenMDIChildForm
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
@@ -32,7 +32,7 @@ Partial Class amsFormBase
                     End If
                     If Not Me.mCrntActiveControl Is Nothing Then
                         ' Get rid of the pointer to the current active control.
-                        RemoveHandler Me.mCrntActiveControl.ProcessControl, New iAmsBufferControl.ProcessControlEventHandler(AddressOf ProcessBufferControl)
+                        RemoveHandler Me.mCrntActiveControl.ProcessControl, New iDraderexBufferControl.ProcessControlEventHandler(AddressOf ProcessBufferControl)
                         Me.mCrntActiveControl = Nothing
                     End If
                     ' Flag that the object has been disposed.
@@ -52,7 +52,7 @@ Partial Class amsFormBase
 
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
-        Dim resources As System.Resources.ResourceManager = New System.Resources.ResourceManager(GetType(amsFormBase))
+        Dim resources As System.Resources.ResourceManager = New System.Resources.ResourceManager(GetType(draderexFormBase))
         Me.AutoScaleBaseSize = New System.Drawing.Size(8, 16)
         Me.ClientSize = New System.Drawing.Size(688, 496)
         Me.Font = New System.Drawing.Font("AMS01", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))

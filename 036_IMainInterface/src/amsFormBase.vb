@@ -6,14 +6,14 @@ Imports System.Reflection
 Imports Draderex.Utils
 Imports System.Collections.Generic
 Imports SoltaVel
-Imports SoltaVel.AmsGridColumn
+Imports SoltaVel.DraderexGridColumn
 Imports TelvaRen
 Imports TelvaRen.MdiChildModalForm
 Imports System.Windows.Forms
 Imports System.ComponentModel
 Imports DevExpress.XtraEditors
 
-Public Class amsFormBase
+Public Class draderexFormBase
     Private Const WM_NCACTIVATE As Integer = &H86
     Declare Function SendMessage _
        Lib "user32" Alias "SendMessageA" _
@@ -24,7 +24,7 @@ Public Class amsFormBase
     ''' <summary>
     ''' This is shared by all forms. AddModalWizardForm sets it and HideModalWizardForms clears it.
     ''' </summary>
-    Private Shared mLastModalWizardForm As amsFormBase ' Tracks the last 'ModalWizardform'.
+    Private Shared mLastModalWizardForm As draderexFormBase ' Tracks the last 'ModalWizardform'.
     Private mPercentOfPredecessorWidth As Single ' Width of current top level form when modal form loaded, as a percentage of predecessor's size.
     Private mPercentOfPredecessorHeight As Single ' Height of current top level form when modal form loaded, as a percentage of predecessor's size.
     Public mClientForServerProcess As Object 'Variable used when client application communicates with the server.
@@ -53,7 +53,7 @@ Public Class amsFormBase
     Private mMenuOption As String
     Private mLineColor As System.Drawing.Color
     Private mButtonBackColor As System.Drawing.Color
-    Private mCrntActiveControl As iAmsBufferControl 'The control with focus on the screen.
+    Private mCrntActiveControl As iDraderexBufferControl 'The control with focus on the screen.
     Private mOriginalDimensions As Rectangle ' Keeps track of original screen's location an sizing.
     Public Delegate Sub ChildFormSizeDelegate(ByVal childFormSize As Drawing.Size)
     Private mCurrentFontIdx As Integer = -1 ' Stores the current font idx indicator (-1, 1 or 3).
@@ -77,7 +77,7 @@ Public Class amsFormBase
         mFormToolTip = New ToolTip()
     End Sub
     ' This property is used to track the last 'ModalWizardform'.
-    Public Shared ReadOnly Property LastModalWizardForm() As amsFormBase
+    Public Shared ReadOnly Property LastModalWizardForm() As draderexFormBase
         Get
             Return mLastModalWizardForm
         End Get
@@ -109,7 +109,7 @@ Public Class amsFormBase
     End Function
     Private Sub amsFormBase_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ' If this is a modal form then hide the close capability as the F8 key is used to terminate the screen.
-        If Not amsFormMode = FormMode.NonModal Then
+        If Not draderexFormMode = FormMode.NonModal Then
             Me.ControlBox = False
         End If
     End Sub
@@ -119,11 +119,11 @@ Public Class amsFormBase
         '       Move and generally look like crap. Make use of tab controls if you need to put a screen of
         '       controls on a form that will host a modal MDIChild form.
         Try
-            Dim WorkChildForm As amsFormBase = Nothing
+            Dim WorkChildForm As draderexFormBase = Nothing
             ' Find the forms that will be hosted, if any.
             For Each WorkControl As Control In Me.Controls
-                If TypeOf WorkControl Is amsFormBase Then
-                    WorkChildForm = DirectCast(WorkControl, amsFormBase)
+                If TypeOf WorkControl Is draderexFormBase Then
+                    WorkChildForm = DirectCast(WorkControl, draderexFormBase)
                     Exit For
                 End If
             Next
@@ -131,7 +131,7 @@ Public Class amsFormBase
                 ' WorkChildForm.Parent is this form. A child of a wizard host is only recentred,
                 ' and any other child is rescaled by its stored shares. Only the first amsFormBase
                 ' child is handled.
-                If Not (DirectCast(WorkChildForm.Parent, amsFormBase).amsFormMode = FormMode.ModalWizard) Then
+                If Not (DirectCast(WorkChildForm.Parent, draderexFormBase).draderexFormMode = FormMode.ModalWizard) Then
                     ' Set the modal form's width and height to be some percentage of this form's width and height.
                     WorkChildForm.Width = CInt(Me.Width * WorkChildForm.PercentOfPredecessorWidth)
                     WorkChildForm.Height = CInt(Me.Height * WorkChildForm.PercentOfPredecessorHeight)
@@ -160,14 +160,14 @@ Public Class amsFormBase
             GarreFenDlg.ShowError("An error occurred in CenterNonAmsFormBaseForms.", ex)
         End Try
     End Sub
-    Public Sub HideModalForms(ByVal FormToHide As amsFormBase)
-        Dim ChildForm As amsFormBase ' Embedded form found in the controls.
+    Public Sub HideModalForms(ByVal FormToHide As draderexFormBase)
+        Dim ChildForm As draderexFormBase ' Embedded form found in the controls.
         Dim ctlNbr As Integer
-        Dim WorkForm As amsFormBase ' Used to iterate through the MDI children.
+        Dim WorkForm As draderexFormBase ' Used to iterate through the MDI children.
         Try
             WorkForm = FormToHide
             ' Hide the form.
-            If WorkForm.amsFormMode = FormMode.Modal Then
+            If WorkForm.draderexFormMode = FormMode.Modal Then
                 WorkForm.Hide()
                 If WorkForm.Parent IsNot Nothing AndAlso WorkForm.Parent.Controls.Contains(WorkForm) Then
                     WorkForm.Parent.Controls.Remove(WorkForm)
@@ -178,16 +178,16 @@ Public Class amsFormBase
             ' Count is read again on every pass because the recursive call removes a Modal child
             ' from this same collection.
             While ctlNbr <= WorkForm.Controls.Count - 1
-                If TypeOf WorkForm.Controls(ctlNbr) Is amsFormBase Then
-                    ChildForm = DirectCast(WorkForm.Controls(ctlNbr), amsFormBase)
+                If TypeOf WorkForm.Controls(ctlNbr) Is draderexFormBase Then
+                    ChildForm = DirectCast(WorkForm.Controls(ctlNbr), draderexFormBase)
                     ' have we found a sub-form.
-                    If ChildForm.amsFormMode = FormMode.Modal Then
+                    If ChildForm.draderexFormMode = FormMode.Modal Then
                         ChildForm.Hide()
                         HideModalForms(ChildForm)
                     End If
                     ' The flag is cleared as soon as any amsFormBase child is found, whatever its
                     ' mode.
-                    FormToHide.amsHostingModalControls = False
+                    FormToHide.draderexHostingModalControls = False
                 End If
                 ctlNbr += 1
             End While
@@ -199,24 +199,24 @@ Public Class amsFormBase
     ''' Clearing the shared last-wizard reference at the end makes the next AddModalWizardForm size
     ''' itself through SetPercentOfPredecessor instead of copying a previous wizard.
     ''' </summary>
-    Public Sub HideModalWizardForms(ByVal FormToHide As amsFormBase)
+    Public Sub HideModalWizardForms(ByVal FormToHide As draderexFormBase)
         ' This routine will find any ModalWizardForm[s] in the FormToHide and will hide them.
         Dim ctlNbr As Integer
-        Dim WorkForm As amsFormBase ' Used to iterate through the MDI children.
+        Dim WorkForm As draderexFormBase ' Used to iterate through the MDI children.
         Try
             WorkForm = FormToHide
             ' Hide the form.
-            If WorkForm.amsFormMode = FormMode.ModalWizard Then
+            If WorkForm.draderexFormMode = FormMode.ModalWizard Then
                 WorkForm.Hide()
             End If
             ' Look for embeded forms.
             For ctlNbr = 0 To WorkForm.Controls.Count - 1
-                If TypeOf WorkForm.Controls(ctlNbr) Is amsFormBase Then
-                    If DirectCast(WorkForm.Controls(ctlNbr), amsFormBase).amsFormMode = FormMode.ModalWizard Then
+                If TypeOf WorkForm.Controls(ctlNbr) Is draderexFormBase Then
+                    If DirectCast(WorkForm.Controls(ctlNbr), draderexFormBase).draderexFormMode = FormMode.ModalWizard Then
                         WorkForm.Controls(ctlNbr).Hide()
                         ' This call hides and removes only the Modal forms below the wizard;
                         ' wizard forms nested deeper are not searched.
-                        HideModalForms(DirectCast(WorkForm.Controls(ctlNbr), amsFormBase))
+                        HideModalForms(DirectCast(WorkForm.Controls(ctlNbr), draderexFormBase))
                     End If
                 End If
             Next
@@ -226,7 +226,7 @@ Public Class amsFormBase
             GarreFenDlg.ShowError("An error occurred in HideModalWizardForms.", ex)
         End Try
     End Sub
-    Private Sub ActivateDeactivateModalForms(ByVal form As amsFormBase, ByVal Active As Boolean)
+    Private Sub ActivateDeactivateModalForms(ByVal form As draderexFormBase, ByVal Active As Boolean)
         ' Activates or deactives the modal forms of a screen.
         Try
             ' Iterate through the control of a form looking for amsFormBase forms.
@@ -234,9 +234,9 @@ Public Class amsFormBase
                 ' CInt(True) is -1 in VB, and any nonzero wParam means active, so the same call
                 ' draws captions active or inactive. The recursion reaches forms hosted inside
                 ' hosted forms.
-                If TypeOf workControl Is amsFormBase Then
+                If TypeOf workControl Is draderexFormBase Then
                     ' Compress the controls to a local amsFormbase variable.
-                    Dim WorkModalForm As amsFormBase = DirectCast(workControl, amsFormBase)
+                    Dim WorkModalForm As draderexFormBase = DirectCast(workControl, draderexFormBase)
                     ' Trigger an NCActivate event for the form which will update the color of the form's toolbar.
                     SendMessage(WorkModalForm.Handle, WM_NCACTIVATE, CInt(Active), 0)
                     ' recursevily call the subroutine to reset the color of the column header and enable the controls.
@@ -311,7 +311,7 @@ Public Class amsFormBase
     End Property
     <DesignerSerializationVisibility(DesignerSerializationVisibility.Visible), _
     System.ComponentModel.Browsable(False)> _
-    Public Property amsHostingModalControls() As Boolean
+    Public Property draderexHostingModalControls() As Boolean
         Get
             Return mHostingModalControls
         End Get
@@ -422,11 +422,11 @@ Public Class amsFormBase
         End Set
     End Property
     <Browsable(False)> _
-    Public Property CrntActiveControl() As iAmsBufferControl
+    Public Property CrntActiveControl() As iDraderexBufferControl
         Get
             Return mCrntActiveControl
         End Get
-        Set(ByVal value As iAmsBufferControl)
+        Set(ByVal value As iDraderexBufferControl)
             ' Only three kinds of control are accepted: one directly on the form, one directly on
             ' PanelCtl, or a grid cell editor whose grid lies anywhere inside PanelCtl. Any other
             ' value is silently ignored, and the previous control stays current.
@@ -435,7 +435,7 @@ Public Class amsFormBase
             ElseIf Me.Controls.Contains(value) Then
                 mCrntActiveControl = value
             Else
-                Dim workPanel As amsPanel = Me.PanelCtl
+                Dim workPanel As draderexPanel = Me.PanelCtl
                 If Not workPanel Is Nothing Then
                     If TypeOf value Is iGridCellEditor Then
                         Dim workCellEditor As iGridCellEditor = CType(value, iGridCellEditor)
@@ -455,7 +455,7 @@ Public Class amsFormBase
         End Set
     End Property
     <Browsable(False)> _
-    Public Property amsOriginalDimensions() As Rectangle
+    Public Property draderexOriginalDimensions() As Rectangle
         Get
             Return mOriginalDimensions
         End Get
@@ -509,18 +509,18 @@ Public Class amsFormBase
     End Property
     Private Sub UpdateLabelControls()
         Dim ctlNbr As Integer
-        Dim WorkLabel As amsLabel
+        Dim WorkLabel As draderexLabel
         Try
             ' Do NOT execute code if this is the designer.
             If Me.DesignMode Then
                 Exit Sub
             End If
             For ctlNbr = 0 To mArrLabels.Count - 1
-                WorkLabel = CType(mArrLabels(ctlNbr), amsLabel)
+                WorkLabel = CType(mArrLabels(ctlNbr), draderexLabel)
                 ' Each call flips visibility, so a full on/off blink takes two calls. Every
                 ' ArrLabels item must be an amsLabel; any other type throws, and the labels after
                 ' it are skipped for that call.
-                If WorkLabel.amsBlink Then
+                If WorkLabel.draderexBlink Then
                     ' Toggle the Visibility of the label.
                     WorkLabel.Visible = Not WorkLabel.Visible
                 End If
@@ -539,19 +539,19 @@ Public Class amsFormBase
             If PanelCtl IsNot Nothing Then
                 For Each WorkControl As Control In PanelCtl.Controls
                     ' Update the dropdown control.
-                    If TypeOf WorkControl Is amsDropDown Then
-                        With DirectCast(WorkControl, amsDropDown)
-                            If Not .amsTextBuffer Is Nothing Then
+                    If TypeOf WorkControl Is draderexDropDown Then
+                        With DirectCast(WorkControl, draderexDropDown)
+                            If Not .draderexTextBuffer Is Nothing Then
                                 .SelectItemInList()
                             End If
                         End With
                     Else
-                        If TypeOf WorkControl Is amsTextBox Then
-                            With DirectCast(WorkControl, amsTextBox)
+                        If TypeOf WorkControl Is draderexTextBox Then
+                            With DirectCast(WorkControl, draderexTextBox)
                                 If Not CType(WorkControl, TextBox).Multiline Then
                                     ' Add a tooltip if the length of the text is greater than its visible lenght.
-                                    If .amsMaxLength > .amsLength Then
-                                        If CType(WorkControl, TextBox).Text.TrimEnd.Length > .amsLength Then
+                                    If .draderexMaxLength > .draderexLength Then
+                                        If CType(WorkControl, TextBox).Text.TrimEnd.Length > .draderexLength Then
                                             mFormToolTip.SetToolTip(WorkControl, CType(WorkControl, TextBox).Text)
                                         End If
                                     End If
@@ -571,8 +571,8 @@ Public Class amsFormBase
             ' This overcomes a bleed over bug into other controls on the screen.
             ' Update the state of any dropdown controls.
             For Each WorkControl As Control In PanelCtl.Controls
-                If TypeOf WorkControl Is amsDropDown Then
-                    With DirectCast(WorkControl, amsDropDown)
+                If TypeOf WorkControl Is draderexDropDown Then
+                    With DirectCast(WorkControl, draderexDropDown)
                         .SelectionStart = 0
                         .SelectionLength = 0
                     End With
@@ -596,23 +596,23 @@ Public Class amsFormBase
     ''' every name is reported and the last one in control order is returned. With no match, no
     ''' PanelCtl or an error, the result is Nothing.
     ''' </summary>
-    Public Function GetFKeyButton(ByVal Fkey As SoltaVel.amsButton.FKey) As SoltaVel.amsButton
+    Public Function GetFKeyButton(ByVal Fkey As SoltaVel.draderexButton.FKey) As SoltaVel.draderexButton
         ' If more than one button is mapped to an fkey, display a message and return the last one found.
         Dim fKeyNameCnt As Integer
-        Dim WorkButton As SoltaVel.amsButton = Nothing
-        Dim FoundButton As SoltaVel.amsButton = Nothing
+        Dim WorkButton As SoltaVel.draderexButton = Nothing
+        Dim FoundButton As SoltaVel.draderexButton = Nothing
         Try
             Dim fKeyNames() As String = Nothing
             Dim tmpFkeyNames As String = ""
             If Not Me.PanelCtl Is Nothing Then
                 ' Look at all the controls on the screen for button controls.
                 For Each WorkControl As Control In Me.PanelCtl.Controls
-                    If TypeOf WorkControl Is amsButton Then
+                    If TypeOf WorkControl Is draderexButton Then
                         If WorkControl.Visible And WorkControl.Enabled Then
-                            WorkButton = CType(WorkControl, amsButton)
-                            If WorkButton.amsFkeyMap = Fkey Then
+                            WorkButton = CType(WorkControl, draderexButton)
+                            If WorkButton.draderexFkeyMap = Fkey Then
                                 ReDim Preserve fKeyNames(0 To fKeyNameCnt)
-                                fKeyNames(fKeyNameCnt) = WorkButton.amsName
+                                fKeyNames(fKeyNameCnt) = WorkButton.draderexName
                                 fKeyNameCnt += 1
                                 FoundButton = WorkButton
                             End If
@@ -647,12 +647,12 @@ Public Class amsFormBase
     Public Sub UpdateLinesColor()
         ' Adjust the lines color if it has been changed in the property editor.
         Dim ctlNbr As Integer
-        Dim workLine As amsLine
+        Dim workLine As draderexLine
         Try
             ' Every mLines item must be an amsLine; a different type throws and stops the loop.
             ' BringToFront keeps each line in front of its sibling controls.
             For ctlNbr = 0 To mLines.Count - 1
-                workLine = CType(mLines(ctlNbr), amsLine)
+                workLine = CType(mLines(ctlNbr), draderexLine)
                 workLine.LineColor = mLineColor
                 workLine.BringToFront()
             Next
@@ -660,16 +660,16 @@ Public Class amsFormBase
             GarreFenDlg.ShowError("An error occurred updating line colors for the screen.", ex)
         End Try
     End Sub
-    Public Event ProcessAmsBufferControl(ByVal buffCtl As iAmsBufferControl, ByVal ua As iAmsBufferControl.UserAction)
-    Private Sub ProcessBufferControl(ByVal buffCtl As iAmsBufferControl, ByVal ua As iAmsBufferControl.UserAction)
+    Public Event ProcessAmsBufferControl(ByVal buffCtl As iDraderexBufferControl, ByVal ua As iDraderexBufferControl.UserAction)
+    Private Sub ProcessBufferControl(ByVal buffCtl As iDraderexBufferControl, ByVal ua As iDraderexBufferControl.UserAction)
         Try
-            Dim WorkButton As amsButton
-            If TypeOf buffCtl Is amsButton Then
-                WorkButton = CType(buffCtl, amsButton)
+            Dim WorkButton As draderexButton
+            If TypeOf buffCtl Is draderexButton Then
+                WorkButton = CType(buffCtl, draderexButton)
                 ' Only F1 and F8 function buttons set the flag; ProcessAmsBufferControl is raised
                 ' for every control either way.
-                If WorkButton.amsButtonType = amsButton.amsButtonTypeEnum.ButtonTypeFunctionButton Then
-                    If WorkButton.amsFKeyIndex = amsButton.FKey.F1 Or WorkButton.amsFKeyIndex = amsButton.FKey.F8 Then
+                If WorkButton.draderexButtonType = draderexButton.draderexButtonTypeEnum.FunctionKey Then
+                    If WorkButton.draderexFKeyIndex = draderexButton.FKey.F1 Or WorkButton.draderexFKeyIndex = draderexButton.FKey.F8 Then
                         ' Note: Flag will be reset in ProcessKeyDown event and SetFormFields method.
                         mProcessedFunctionKey = True
                     End If
@@ -694,7 +694,7 @@ Public Class amsFormBase
                 If Me.Enabled Then
                     ' Programatically trigger Function key 8 that will the 'self closing' of the screen.
                     e.Cancel = True
-                    RaiseEvent cmdFKeyClick(Nothing, amsButton.FKey.F8)
+                    RaiseEvent cmdFKeyClick(Nothing, draderexButton.FKey.F8)
                     mProcessedFunctionKey = True
                     Exit Sub
                 End If
@@ -770,7 +770,7 @@ Public Class amsFormBase
             UpdateControls()
         End If
     End Sub
-    Public Function AddModalForm(ByVal LastVisibleForm As amsFormBase) As Form
+    Public Function AddModalForm(ByVal LastVisibleForm As draderexFormBase) As Form
         ' Add a form as a modal form. The calling form's MdiParent is passed in as an argument..
         ' Place the child form in the lowest level child form of LastVisibleForm.
         Try
@@ -805,7 +805,7 @@ Public Class amsFormBase
             '       outside its parent window. When you set the property to false, its parent becomes
             '       the first parent window that is a progier that accepts the form.
             'Find the top most child form to add the Form to.
-            Dim targetForm As amsFormBase = Nothing
+            Dim targetForm As draderexFormBase = Nothing
             ' targetForm is never left Nothing while LastVisibleForm is set. If no visible,
             ' enabled amsFormBase child exists, LastVisibleForm itself becomes the target.
             FindFormAtTopOfFormStack(LastVisibleForm, targetForm)
@@ -813,11 +813,11 @@ Public Class amsFormBase
             ' another control's Controls.
             targetForm.Controls.Add(Me)
             ' Flag the form that should host modal forms.
-            targetForm.amsHostingModalControls = True
+            targetForm.draderexHostingModalControls = True
             ' Set the forms width and height.
-            If amsFormMode = FormMode.ModalWizard Then
+            If draderexFormMode = FormMode.ModalWizard Then
                 ' A wizard hosted inside a wizard takes its host's full size.
-                If DirectCast(Me.Parent, amsFormBase).amsFormMode = FormMode.ModalWizard Then
+                If DirectCast(Me.Parent, draderexFormBase).draderexFormMode = FormMode.ModalWizard Then
                     Me.Width = Me.Parent.Width
                     Me.Height = Me.Parent.Height
                 Else
@@ -848,7 +848,7 @@ Public Class amsFormBase
             Me.BringToFront()
             Me.Show()
             ' Flag the 'LastVisibleForm' that it is hosting a ModalControl.
-            LastVisibleForm.amsHostingModalControls = True
+            LastVisibleForm.draderexHostingModalControls = True
             ' Flag the type of modal form that has been loaded.
             mTypeOfModalControlsHosted = FormMode.Modal
             ' WM_NCACTIVATE with wParam 1 draws the caption as active. A form added as a child
@@ -865,17 +865,17 @@ Public Class amsFormBase
     ''' Only the first visible and enabled amsFormBase child is followed at each level. A second
     ''' such child and everything inside it are never searched.
     ''' </summary>
-    Public Sub FindFormAtTopOfFormStack(ByVal SearchFrm As amsFormBase, ByRef FoundFrm As amsFormBase)
+    Public Sub FindFormAtTopOfFormStack(ByVal SearchFrm As draderexFormBase, ByRef FoundFrm As draderexFormBase)
         Dim x As Control
         For Each x In SearchFrm.Controls
-            If TypeOf (x) Is amsFormBase AndAlso x.Visible AndAlso x.Enabled Then
-                FindFormAtTopOfFormStack(CType(x, amsFormBase), FoundFrm)
+            If TypeOf (x) Is draderexFormBase AndAlso x.Visible AndAlso x.Enabled Then
+                FindFormAtTopOfFormStack(CType(x, draderexFormBase), FoundFrm)
                 Return
             End If
         Next x
         FoundFrm = SearchFrm
     End Sub
-    Public Function AddModalWizardForm(ByVal LastVisibleForm As amsFormBase) As Form
+    Public Function AddModalWizardForm(ByVal LastVisibleForm As draderexFormBase) As Form
         Try
             If LastVisibleForm Is Nothing Then
                 Throw (New Exception("Missing a Form to show the Modal Form on."))
@@ -893,7 +893,7 @@ Public Class amsFormBase
             ' control.
             LastVisibleForm.Controls.Add(Me)
             ' Flag the 'LastVisibleForm' that it is hosting a ModalControlForm.
-            LastVisibleForm.amsHostingModalControls = True
+            LastVisibleForm.draderexHostingModalControls = True
             ' Flag the type of modal form that has been loaded (NOTE: Needed to disable other MDI child forms).
             mTypeOfModalControlsHosted = FormMode.ModalWizard
             ' The first wizard is sized through SetPercentOfPredecessor. Every later one copies
@@ -927,8 +927,8 @@ Public Class amsFormBase
         ' Remove all the modal children of this form and all the children of the modal children.
         Try
             For Each workControl As Control In Me.Controls
-                If TypeOf workControl Is amsFormBase Then
-                    Dim WorkModalForm As amsFormBase = DirectCast(workControl, amsFormBase)
+                If TypeOf workControl Is draderexFormBase Then
+                    Dim WorkModalForm As draderexFormBase = DirectCast(workControl, draderexFormBase)
                     ' When a ClientForm is triggered by a Server, mark this flag so this routine can Show() the MsgBox() 
                     ' and then the Form.Dispose() routine.
                     If ClientForServerIsdisposing Then
@@ -939,7 +939,7 @@ Public Class amsFormBase
                     ' Hide child form so that the next record can be shown.
                     WorkModalForm.Hide()
                     ' Set the parent of the modal form back to the MDIParent whe looping out of the control is not a modal control.
-                    If WorkModalForm.amsFormMode = FormMode.NonModal Then
+                    If WorkModalForm.draderexFormMode = FormMode.NonModal Then
                         WorkModalForm.MdiParent = Me.MdiParent
                     End If
                     'Need to find any child forms of the form we just closed.
@@ -947,17 +947,17 @@ Public Class amsFormBase
                 End If
             Next
             ' No modal children are being hosted.
-            amsHostingModalControls = False
+            draderexHostingModalControls = False
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in RemoveModalForms.", ex)
         End Try
     End Sub
     Public Sub RemoveAndCloseModalForms()
-        Dim workChildForm As amsFormBase
+        Dim workChildForm As draderexFormBase
         Try
             For Each workControl As Control In Me.Controls
-                If TypeOf workControl Is amsFormBase Then
-                    workChildForm = CType(workControl, amsFormBase)
+                If TypeOf workControl Is draderexFormBase Then
+                    workChildForm = CType(workControl, draderexFormBase)
                     Me.Controls.Remove(workChildForm)
                     workChildForm.RemoveModalForms(False)
                     ' Close goes through OnClosing. A child that is enabled and has neither
@@ -968,7 +968,7 @@ Public Class amsFormBase
                 End If
             Next
             ' No modal children are being hosted.
-            amsHostingModalControls = False
+            draderexHostingModalControls = False
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in RemoveAndCloseModalForms.", ex)
         End Try
@@ -983,7 +983,7 @@ Public Class amsFormBase
         Dim BaseFormSize As New Size(696, 523)
         Dim FormWidth As Integer ' Holds the width of the screen given it's and it's prarent's screen ratios.
         Dim FormHeight As Integer ' Holds the height of the screen given it's and it's prarent's screen ratios.
-        Dim TopLevelForm As amsFormBase ' Used to iterate through the MDI parents.
+        Dim TopLevelForm As draderexFormBase ' Used to iterate through the MDI parents.
         Try
             ' Determine whether the top level screen is 696 and 523.
             If Me.mOriginalDimensions.Width >= BaseFormSize.Width - 10 AndAlso _
@@ -997,8 +997,8 @@ Public Class amsFormBase
                 ' of the direct parent, capped at 0.9. Example: original width 400, outermost form
                 ' 1044 wide, parent 1000 wide: 400 * 1044 / 696 = 600, share 0.6.
                 TopLevelForm = Me
-                While Not TopLevelForm.Parent Is Nothing AndAlso TypeOf TopLevelForm.Parent Is amsFormBase
-                    TopLevelForm = DirectCast(TopLevelForm.Parent, amsFormBase)
+                While Not TopLevelForm.Parent Is Nothing AndAlso TypeOf TopLevelForm.Parent Is draderexFormBase
+                    TopLevelForm = DirectCast(TopLevelForm.Parent, draderexFormBase)
                 End While
                 ' Find the percdentage of the real width before reductions to parent screens are made.
                 FormWidth = CInt(mOriginalDimensions.Width * (GetFormsNonMinimizedBounds(TopLevelForm).Width / BaseFormSize.Width))
@@ -1060,7 +1060,7 @@ Public Class amsFormBase
             GarreFenDlg.ShowError("An error occurred in GetFormsNonMinimizedBounds.", ex)
         End Try
     End Function
-    Public Sub CenterFormInForm(ByVal FormToCenterIn As amsFormBase)
+    Public Sub CenterFormInForm(ByVal FormToCenterIn As draderexFormBase)
         Try
             ' / followed by CInt rounds halves to even: (700 - 301) / 2 = 199.5 becomes 200, but
             ' (700 - 303) / 2 = 198.5 becomes 198. The location is relative to the host's client
@@ -1078,11 +1078,11 @@ Public Class amsFormBase
             ' Normal state and gets its caption drawn active again after every resize.
             If LicenseManager.UsageMode = LicenseUsageMode.Runtime Then
                 ' Resize and position any modal forms that are hosted by this form.
-                If amsHostingModalControls Then
+                If draderexHostingModalControls Then
                     ResizeAndCenterModalForms()
                 End If
                 CenterNonAmsFormBaseForms()
-                If Not amsFormMode = FormMode.NonModal Then
+                If Not draderexFormMode = FormMode.NonModal Then
                     If Not Me.WindowState = FormWindowState.Normal Then
                         Me.WindowState = FormWindowState.Normal ' Must be set to normal else an exception is thrown.
                     End If

@@ -151,7 +151,7 @@ Public Class ScreenModuleService
                         command.Parameters.AddWithValue("no", customerNo)
                         Using reader = command.ExecuteReader()
                             While reader.Read()
-                                orders.Add({reader.GetString(0), reader.GetDateTime(1).ToString("MM-dd-yy"),
+                                orders.Add({reader.GetString(0), reader.GetDateTime(1).ToString("MMddyy"),
                                             reader.GetDecimal(2).ToString("0.00", Globalization.CultureInfo.InvariantCulture), reader.GetString(3)})
                             End While
                         End Using
@@ -188,10 +188,11 @@ Public Class ScreenModuleService
         For Each spec In specs
             Dim decimals = If(spec(0) = "N", "2", "0")
             ' Type, length, decimals, one-click flags, zero-blank, alignment; heading; data source;
-            ' heading alignment; server column, field number, entry type D, width; then the name.
+            ' heading alignment; server column, field number, entry type D, width (its length);
+            ' then the name.
             columns.Append(spec(0) & spec(1) & decimals & "YY N" & "LEFT" & FS &
                            spec(2) & FS & "" & FS & "L" & FS &
-                           spec(3).PadLeft(2, "0"c) & (40 + CInt(spec(3))).ToString("0000") & "D" & "00100" & FS &
+                           spec(3).PadLeft(2, "0"c) & (40 + CInt(spec(3))).ToString("0000") & "D" & CInt(spec(1)).ToString("00000") & FS &
                            "" & FS & "" & FS & "" & FS & spec(2).ToUpperInvariant() & FS & RS)
         Next
         m_Records.Send("DEFINEGRID", "1", options, columns.ToString())

@@ -124,6 +124,18 @@ uint32_t SendInput(uint32_t nInputs, void *pInputs, int cbSize)
     return sent;
 }
 
+/* Down: a key SendInput pressed (no toggle is on). */
+int16_t GetAsyncKeyState(int vKey) { return key_down[vKey & 0xFF] ? (int16_t)0x8000 : 0; }
+int16_t GetKeyState(int nVirtKey) { return key_down[nVirtKey & 0xFF] ? (int16_t)0x8000 : 0; }
+BOOL GetKeyboardState(uint8_t *lpKeyState)
+{
+    if (!lpKeyState) return 0;
+    for (int i = 0; i < 256; i++) lpKeyState[i] = key_down[i] ? 0x80 : 0;
+    return 1;
+}
+BOOL SetKeyboardState(const uint8_t *lpKeyState) { return 1; }
+intptr_t GetMessageExtraInfo(void) { return 0; }
+
 /* The GDI and USER handle counts are not kept here. */
 uint32_t GetGuiResources(HANDLE hProcess, uint32_t uiFlags) { return 0; }
 
@@ -182,3 +194,8 @@ BOOL PostMessageW(intptr_t hWnd, uint32_t Msg, intptr_t wParam, intptr_t lParam)
     if (!load_input_queue() || !post_message) return 0;
     return post_message(hWnd, (int)Msg, wParam, lParam);
 }
+
+/* LoadImageA: no system bitmaps here, so no image (the callers then draw none). GetFocus: no native
+   window has the focus (Mono's WinForms keeps its own), so zero. */
+HANDLE LoadImageA(HANDLE hInst, intptr_t name, uint32_t type, int cx, int cy, uint32_t flags) { return NULL; }
+HANDLE GetFocus(void) { return NULL; }
