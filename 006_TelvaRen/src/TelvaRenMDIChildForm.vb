@@ -133,7 +133,10 @@ Public Class TelvaRenMDIChildForm
             ' Disposing a ToolStripItem removes it from its owner's Items collection, so Items(0)
             ' is a different item on each pass and the loop ends when the menu is empty.
             Do While mContextMenu.Items.Count > 0
-                mContextMenu.Items(0).Dispose()
+                ' Taken out first: Mono leaves a merged item in the menu when it is disposed.
+                Dim item As ToolStripItem = mContextMenu.Items(0)
+                mContextMenu.Items.RemoveAt(0)
+                item.Dispose()
             Loop
             mContextMenu = Nothing
 #End Region

@@ -17,32 +17,32 @@ Partial Class ImgViewer
 
     ''This procedure is private
     ''Do not modify it using the code editor.
-    Friend WithEvents DraderexImage1 As SoltaVel.DRADEREXImage
+    Friend WithEvents DraderexImage1 As SoltaVel.AMSImage
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Dim ContextButton1 As New DevExpress.Utils.ContextButton
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(ImgViewer))
         Dim ContextButton2 As New DevExpress.Utils.ContextButton
-        Me.DraderexImage1 = New SoltaVel.DRADEREXImage
+        Me.DraderexImage1 = New SoltaVel.AMSImage
         CType(Me.DraderexImage1.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '
         'DraderexImage1
         '
         Me.DraderexImage1.AllowDrop = True
-        Me.DraderexImage1.DraderexAllowCopySave = True
-        Me.DraderexImage1.draderexColumn = 0
-        Me.DraderexImage1.draderexFieldType = Global.SoltaVel.Main.draderexFieldTypes.Image
-        Me.DraderexImage1.draderexInBuffer = False
-        Me.DraderexImage1.draderexKeyableScreens = Nothing
-        Me.DraderexImage1.draderexMaxLength = 0
-        Me.DraderexImage1.draderexName = Nothing
-        Me.DraderexImage1.draderexNumber = 0
-        Me.DraderexImage1.draderexOriginalDimensions = New System.Drawing.Rectangle(0, 0, 592, 487)
-        Me.DraderexImage1.draderexOriginalEnhancement = Nothing
-        Me.DraderexImage1.draderexOriginalReadOnlyState = False
-        Me.DraderexImage1.draderexReadonly = False
-        Me.DraderexImage1.draderexRow = 0
-        Me.DraderexImage1.draderexTextBuffer = ""
+        Me.DraderexImage1.AmsAllowCopySave = True
+        Me.DraderexImage1.amsColumn = 0
+        Me.DraderexImage1.amsFieldType = Global.SoltaVel.Main.draderexFieldTypes.ftDisplay
+        Me.DraderexImage1.amsInBuffer = False
+        Me.DraderexImage1.amsKeyableScreens = Nothing
+        Me.DraderexImage1.amsMaxLength = 0
+        Me.DraderexImage1.amsName = Nothing
+        Me.DraderexImage1.amsNumber = 0
+        Me.DraderexImage1.amsOriginalDimensions = New System.Drawing.Rectangle(0, 0, 592, 487)
+        Me.DraderexImage1.amsOriginalEnhancement = Nothing
+        Me.DraderexImage1.amsOriginalReadOnlyState = False
+        Me.DraderexImage1.amsReadonly = False
+        Me.DraderexImage1.amsRow = 0
+        Me.DraderexImage1.amsTextBuffer = ""
         Me.DraderexImage1.Cursor = System.Windows.Forms.Cursors.Default
         Me.DraderexImage1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.DraderexImage1.Location = New System.Drawing.Point(0, 0)

@@ -46,7 +46,7 @@ Public Class ImgViewer
 
             'Change the current active child form to this form.
             Me.ShowForm(Nothing)
-            Me.DraderexImage1.draderexTextBuffer = Me.mFileName
+            Me.DraderexImage1.amsTextBuffer = Me.mFileName
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in ImgViewer:OpenFile.", ex)
         End Try

@@ -42,6 +42,9 @@ Public Class Find
                 'Find(text to be found, start char   index, end char index, options)
                 FoundIndex = Me.TextViewerToSearch.Find(txtFind.Text, 0, TextViewerToSearch.SelectionStart, System.Windows.Forms.RichTextBoxFinds.Reverse)
             End If
+            ' Mono's RichTextBox.Find returns the hit without selecting it, so the hit is selected
+            ' here, as Find does on Windows; the next search starts from it.
+            If FoundIndex <> -1 Then TextViewerToSearch.Select(FoundIndex, txtFind.Text.Length)
 
 
             If FoundIndex = -1 Then

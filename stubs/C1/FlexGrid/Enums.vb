@@ -2,6 +2,13 @@
 ' client code uses, with the members it names (plus the defaults the grid starts with).
 Namespace C1.Win.C1FlexGrid
 
+    ''' <summary>What Subtotal does: Clear removes the subtotal rows, Sum adds rows holding sums.</summary>
+    Public Enum AggregateEnum
+        None = 0
+        Clear = 1
+        Sum = 2
+    End Enum
+
     Public Enum AllowDraggingEnum
         None = 0
         Columns = 1

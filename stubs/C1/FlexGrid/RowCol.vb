@@ -179,6 +179,7 @@ Namespace C1.Win.C1FlexGrid
 
         Friend mCells As New Dictionary(Of Column, CellData)
         Private mSelected As Boolean
+        Friend mNode As Node
 
         Friend Sub New(ByVal grid As C1FlexGrid)
             MyBase.New(grid)
@@ -244,6 +245,20 @@ Namespace C1.Win.C1FlexGrid
         Friend Sub SetSelectedQuiet(ByVal value As Boolean)
             mSelected = value
         End Sub
+
+        ''' <summary>True for the subtotal rows Subtotal adds (the outline's nodes).</summary>
+        Public ReadOnly Property IsNode() As Boolean
+            Get
+                Return mNode IsNot Nothing
+            End Get
+        End Property
+
+        ''' <summary>The row's outline node (Nothing for a row that is not a subtotal row).</summary>
+        Public ReadOnly Property Node() As Node
+            Get
+                Return mNode
+            End Get
+        End Property
 
         Default Public Property Item(ByVal col As Integer) As Object
             Get
