@@ -1,6 +1,7 @@
 ' Stand-in for Excel (outside code), the program behind the ProgId Excel.Application, under the names
 ' of its interop types: it opens (reads) the workbooks it is given, as text lines, and keeps them in its
-' Workbooks; it shows no window.
+' Workbooks; it shows no window. The instances started in the process stay listed in Running, where
+' what a user would see open in Excel (the workbooks, and whether it was made visible) can be read.
 Imports System.IO
 Imports System.Runtime.InteropServices
 
@@ -13,7 +14,23 @@ Namespace Excel
     End Enum
 
     Public Class Application
+        Private Shared ReadOnly mRunning As New List(Of Application)
         Private ReadOnly mWorkbooks As New Workbooks
+
+        Public Sub New()
+            SyncLock mRunning
+                mRunning.Add(Me)
+            End SyncLock
+        End Sub
+
+        ''' <summary>The instances started in this process, the first started first.</summary>
+        Public Shared ReadOnly Property Running() As Application()
+            Get
+                SyncLock mRunning
+                    Return mRunning.ToArray()
+                End SyncLock
+            End Get
+        End Property
 
         Public Property Visible As Boolean
         Public Property WindowState As XlWindowState = XlWindowState.xlNormal

@@ -1,11 +1,10 @@
 Imports System.Globalization
-Imports System.Runtime.InteropServices
 Imports AxPivotCubeXLib
 Imports ObviTia
 
 ''' <summary>
 ''' J30, the cube viewer: 035's cube control on the PivotCubeX stand-in with the sample cube that
-''' ships in bin/, exporting it as a DRADEREX report and sending it to Excel.
+''' ships in bin/, exporting it as a DRADEREX report.
 ''' </summary>
 Public Class CubeTests
     Private Shared Function NewCube() As DRADEREXCubeControl
@@ -51,34 +50,6 @@ Public Class CubeTests
         Dim cube As DRADEREXCubeControl = NewCube()
         Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Sub() cube.LoadCube(bad))
         Assert.Equal("Error loading cube file: " & bad, ex.Message)
-    End Sub
-
-    <Fact>
-    Public Sub SendToExcelHandsTheGridToExcel()
-        Dim cube As DRADEREXCubeControl = NewCube()
-        cube.LoadCube(Sample)
-        AppDomain.CurrentDomain.SetData(ExcelStandIn.OpenedKey, Nothing)
-        cube.SendToExcel()
-        Dim opened As String = CStr(AppDomain.CurrentDomain.GetData(ExcelStandIn.OpenedKey))
-        Assert.NotNull(opened)
-        Assert.Equal(GridLines(cube), File.ReadAllLines(opened))
-    End Sub
-End Class
-
-''' <summary>
-''' Test double for Excel, found by CreateObject through its ProgId: it notes the workbook it is
-''' asked to open where the test can read it.
-''' </summary>
-<ProgId("Excel.Application")>
-Public Class ExcelStandIn
-    Friend Const OpenedKey As String = "CubeTests.ExcelOpened"
-    Public Property Visible As Boolean
-    Public ReadOnly Property Workbooks As New ExcelWorkbooks
-End Class
-
-Public Class ExcelWorkbooks
-    Public Sub Open(ByVal strFileName As String)
-        AppDomain.CurrentDomain.SetData(ExcelStandIn.OpenedKey, strFileName)
     End Sub
 End Class
 

@@ -5,7 +5,7 @@ Imports TelvaRen
 ''' <summary>
 ''' J30 through the cube viewer's start, cube.exe (005 CubeMain): the sample cube given on the
 ''' command line opens in CubeForm and shows its grid; a changed view saved and opened again shows
-''' the same layout.
+''' the same layout; its Send To Excel button opens the grid in Excel.
 ''' </summary>
 Public Class CubeViewerTests
     <Fact>
@@ -38,5 +38,18 @@ Public Class CubeViewerTests
         Assert.Equal(changed, GridLines(again))
         Assert.False(TelvaRenMDIChildForm.mtbbMainSave.Enabled)
         again.MdiParent.Close()
+    End Sub
+
+    <Fact>
+    Public Sub SendToExcelButtonOpensTheGridInExcel()
+        Dim frm As CubeForm = CubeMain.StartCubeForm({Sample})
+        Dim bar As CubeToolbar = Find(Of CubeToolbar)(frm.MdiParent)
+        Dim before As Integer = Excel.Application.Running.Length
+        GetType(ToolBar).GetMethod("OnButtonClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+            Invoke(bar, {New ToolBarButtonClickEventArgs(bar.Buttons(2))})
+        Dim opened As Excel.Application = Excel.Application.Running.Skip(before).Single()
+        Assert.True(opened.Visible)
+        Assert.Equal(GridLines(frm), opened.Workbooks.Single().Rows)
+        frm.MdiParent.Close()
     End Sub
 End Class
