@@ -3,7 +3,10 @@ Partial Class ReportViewerForm
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing Then
             Me.Visible = False
-            Me.MdiParent = Nothing
+            ' Under Mono the MDI client disposes a closed child from inside its Closed event, after
+            ' taking it out of the client, and then still reads its MdiParent there; the form is
+            ' detached from the parent already in that case.
+            If Me.Parent IsNot Nothing Then Me.MdiParent = Nothing
 
             If mMainMenu IsNot Nothing Then
                 For Each objMenuItem As ToolStripMenuItem In mMainMenu.Items

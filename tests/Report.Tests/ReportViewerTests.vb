@@ -183,4 +183,28 @@ Public Class ReportViewerTests
         End Try
     End Sub
 
+    ' J15: the client's own report window (PelteRel, a TelvaRen MDI child) opens a report as 028 mdiMain
+    ' does it: made and opened on the main window's thread, docked in it, driving its Save/Copy/Print buttons.
+    <Fact> Public Sub ClientReportWindowOpensTheReport()
+        Dim report = ReportRun.SampleCopy()
+        Dim main As Form = ReportRun.Show(Function() New Form With {.IsMdiContainer = True})
+        Try
+            main.Invoke(Sub()
+                            Draderex.Utils.cUtils.MdiMainForm = main : TelvaRen.TelvaRenMDIChildForm.MdiMainForm = main
+                            TelvaRen.TelvaRenMDIChildForm.mtbbMainSave = New ToolStripButton()
+                            TelvaRen.TelvaRenMDIChildForm.mtbbMainCopy = New ToolStripButton()
+                            TelvaRen.TelvaRenMDIChildForm.mtbbMainPrint = New ToolStripButton()
+                            Dim window As New PelteRel.ReportViewerForm()
+                            window.OpenFile(report)
+                            Dim v = ReportRun.Find(Of TalmeLio.Viewer)(window, "mViewer")
+                            Assert.False(window.ReportHasError) : Assert.True(v.ReportOpen)
+                            Assert.Same(main, window.MdiParent) : Assert.True(TelvaRen.TelvaRenMDIChildForm.mtbbMainSave.Enabled)
+                            Assert.Equal("1 of 2", ReportRun.Find(Of Control)(v, "mtxtPageOfPages").Text)
+                        End Sub)
+        Finally
+            main.Invoke(Sub() main.Close())
+            TalmeLio.Viewer.RunningAsMdiChild = False
+        End Try
+    End Sub
+
 End Class

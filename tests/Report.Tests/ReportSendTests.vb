@@ -1,0 +1,67 @@
+Imports System.IO
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+''' <summary>
+''' J22 Send: BelreLin's File > Send mails the open report as the user names it in the Send Report
+''' dialog, through the mail path (013 MailSendManager, the launcher FenvoZaLauncher64.exe and the
+''' stand-in mail client, registered as the user's default before the mail set-up is first read).
+''' The mail has no recipient, so the client's compose window comes up and the user sends it.
+''' </summary>
+Public Class ReportSendTests
+
+    <Fact>
+    Public Sub SendMailsTheReportAsPdf()
+        MailClient.Program.Register(True)
+        Dim report As String = ReportRun.SampleCopy()
+        Dim outbox As String = MailClient.Outbox.Folder()
+        Dim sent As Func(Of String()) = Function() If(Directory.Exists(outbox), Directory.GetFiles(outbox, "*.eml"), New String() {})
+        Dim sentBefore As New HashSet(Of String)(sent())
+        Dim main As BelreLin.MainForm = ReportRun.Show(Function() New BelreLin.MainForm() With {.CommandLine = New TalmeLio.CommandLine({"BelreLin.exe", report})})
+        Try
+            ' File > Send...
+            main.BeginInvoke(New Action(Sub() DirectCast(main.MainMenuStrip.Items("mmiFile"), ToolStripMenuItem).DropDownItems("mmiSend").PerformClick()))
+            Dim dialog As Form = Nothing
+            Assert.True(ViewerHost.WaitFor(Function()
+                                               dialog = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Name = "SendForm" AndAlso f.IsHandleCreated)
+                                               Return dialog IsNot Nothing
+                                           End Function), "no Send Report dialog")
+            ' The name offered is the report's; PDF is the format chosen at first.
+            dialog.Invoke(Sub() ReportRun.Find(Of Button)(dialog, "mbtnOK").PerformClick())
+
+            Assert.True(MailUser.SendTo("sample.pdf - Message", "Boss@Example.com"), "no compose window")
+            Dim eml As String = Nothing
+            Assert.True(ViewerHost.WaitFor(Function()
+                                               Dim newest As String = sent().FirstOrDefault(Function(f) Not sentBefore.Contains(f))
+                                               If newest IsNot Nothing Then eml = File.ReadAllText(newest)
+                                               Return eml IsNot Nothing AndAlso Not FenvoZa.Messaging.MailSendManager.Busy
+                                           End Function, 60000), "the mail was not sent")
+            Assert.Contains(vbCrLf & "To: Boss@Example.com" & vbCrLf, eml)
+            Dim attached As Match = Regex.Match(eml, "filename=""sample\.pdf""\r\n(?:.+\r\n)*\r\n([A-Za-z0-9+/=\r\n]+)")
+            Assert.True(attached.Success, "no sample.pdf attached")
+            Dim pdf As String = Path.ChangeExtension(report, "pdf")
+            File.WriteAllBytes(pdf, Convert.FromBase64String(attached.Groups(1).Value.Replace(vbCrLf, "")))
+            Assert.Equal(ReportRun.ReportPageWords(report), ReportRun.PdfPageWords(pdf))
+        Finally
+            ' A launcher still waiting for the user is ended, as the client's exit does.
+            SyncLock Draderex.Utils.cUtils.ProcsToKillIfNecessary
+                For Each launcher As Process In Draderex.Utils.cUtils.ProcsToKillIfNecessary.ToList()
+                    If Not launcher.HasExited Then launcher.Kill()
+                Next
+            End SyncLock
+            main.Invoke(Sub() main.Close())
+        End Try
+    End Sub
+End Class
+
+''' <summary>The wait MailUser (shared with Viewers.Tests) plays the user with.</summary>
+Friend NotInheritable Class ViewerHost
+    Friend Shared Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal milliseconds As Integer = 30000) As Boolean
+        Dim sw As Stopwatch = Stopwatch.StartNew()
+        Do
+            If condition() Then Return True
+            Threading.Thread.Sleep(50)
+        Loop While sw.ElapsedMilliseconds < milliseconds
+        Return condition()
+    End Function
+End Class
