@@ -105,7 +105,7 @@ Public Class Connections
                 If files(i).Extension = ".DraderexCF" Or files(i).Extension = ".DraderexCNF" Then
 
 
-                    Dim UserName1 As String = files(i).Name.Substring(0, files(i).ToString.IndexOf("."))
+                    Dim UserName1 As String = files(i).Name.Substring(0, files(i).Name.IndexOf("."))
                     Dim aConnection As New Connection
                     aConnection.ConnectionType = Connection.ConnectionTypes.DraderexCNF
                     aConnection.ConnectionFileName = ApplicationDirectory.Directory + "\Users\" + files(i).Name

@@ -17,5 +17,12 @@ Public Enum InterfaceName
     GridServer
     DeliveryServer
     AgentServer
+    ' The server processes' interfaces the client also reports in SignonRet, named as the server names them.
+    Delivery
+    Dl_Via
+    OnLinePrint
+    PrintServer
+    IndexNetGetDocProc
+    MileVan
 
 End Enum

@@ -213,4 +213,22 @@ Public Class Win32
         Return GetGuiResources(GetCurrentProcess(), GR_USEROBJECTS)
     End Function
 
+    ''' <summary>
+    ''' The user32 calls the client makes on its own windows, done through WinForms.
+    ''' </summary>
+    Public Class User32
+        ''' <summary>Brings the program's window with this handle to the front and activates it.</summary>
+        Public Shared Function ForceForegroundWindow(ByVal hWnd As Integer) As Boolean
+            Dim frm = TryCast(Control.FromHandle(New IntPtr(hWnd)), Form)
+            If frm IsNot Nothing Then frm.Activate()
+            Return frm IsNot Nothing
+        End Function
+
+        ''' <summary>Moves the mouse pointer to a point on the screen.</summary>
+        Public Shared Function SetCursorPos(ByVal x As Integer, ByVal y As Integer) As Boolean
+            Cursor.Position = New Point(x, y)
+            Return True
+        End Function
+    End Class
+
 End Class

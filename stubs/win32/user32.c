@@ -199,3 +199,6 @@ BOOL PostMessageW(intptr_t hWnd, uint32_t Msg, intptr_t wParam, intptr_t lParam)
    window has the focus (Mono's WinForms keeps its own), so zero. */
 HANDLE LoadImageA(HANDLE hInst, intptr_t name, uint32_t type, int cx, int cy, uint32_t flags) { return NULL; }
 HANDLE GetFocus(void) { return NULL; }
+
+/* GetScrollInfo: Mono's controls have no native scroll bars to report on, so it fails (zero). */
+BOOL GetScrollInfo(intptr_t hWnd, int nBar, void *lpsi) { return 0; }

@@ -76,6 +76,13 @@ Namespace C1.Win.C1Command
 
     Public Class C1OutBar
         Inherits Control
+        Implements System.ComponentModel.ISupportInitialize
+
+        ' The designer brackets its settings with these; the bar lays itself out as they come.
+        Public Sub BeginInit() Implements System.ComponentModel.ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements System.ComponentModel.ISupportInitialize.EndInit
+        End Sub
 
         Private ReadOnly mPages As C1OutPageCollection
         Private mSelected As C1OutPage
