@@ -12,7 +12,7 @@ Partial Class CommandLinkMaint
         End If
         MyBase.Dispose(disposing)
     End Sub
-    Friend WithEvents AmsListBox1 As SoltaVel.amsListBox
+    Friend WithEvents AmsListBox1 As SoltaVel.draderexListBox
     Friend WithEvents lblHeader As System.Windows.Forms.Label
     Friend WithEvents cmdOK As System.Windows.Forms.Button
     Friend WithEvents cmdCancel As System.Windows.Forms.Button
@@ -28,7 +28,7 @@ Partial Class CommandLinkMaint
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.AmsListBox1 = New SoltaVel.amsListBox()
+        Me.AmsListBox1 = New SoltaVel.draderexListBox()
         Me.lblHeader = New System.Windows.Forms.Label()
         Me.cmdOK = New System.Windows.Forms.Button()
         Me.cmdCancel = New System.Windows.Forms.Button()

@@ -175,7 +175,7 @@ Public Class Connect
             Dim index As Integer
             ' Profiles are listed for mUserID, so UserID should be set before the form is shown or
             ' the list is refreshed.
-            Connections.LoadAmsCFfiles(Me.mUserID)
+            Connections.LoadDraderexCFfiles(Me.mUserID)
             ' Binding the list can raise SelectedIndexChanged, which reads the selected profile's
             ' file right away.
             Me.cboConnections.DataSource = Connections
@@ -224,8 +224,8 @@ Public Class Connect
             If Not theConnection Is Nothing AndAlso Not theConnection.ConnectionName Is Nothing Then
 
                 ' A profile's settings live in the application directory under Users, named after
-                ' the connection with the .AmsCNF extension.
-                ReadAmsConnectionFile(appPath.Directory + "\Users\" + theConnection.ConnectionName + ".AmsCNF")
+                ' the connection with the .DraderexCNF extension the connection options write.
+                ReadAmsConnectionFile(appPath.Directory + "\Users\" + theConnection.ConnectionName + "." + DRADEREX_FILE_EXT)
                 cmdOK.Enabled = True
 
             End If
@@ -248,7 +248,7 @@ Public Class Connect
             Try
                 fs = File.Open(fileToRead, FileMode.Open, FileAccess.Read, FileShare.Read)
             Catch ex1 As Exception
-                ' If the .AmsCNF file cannot be opened for any reason, the same name with the
+                ' If the .DraderexCNF file cannot be opened for any reason, the same name with the
                 ' .AmsCF extension is tried instead. The cut is at the first dot anywhere in the
                 ' path, so no folder in the path may contain a dot.
                 Dim index As Integer = fileToRead.IndexOf(".")
@@ -381,10 +381,10 @@ Public Class Connect
 
                 ' Get the currently selected connection and find its associated file.
                 Dim CNF As System.IO.FileInfo
-                ' As when reading, the .AmsCNF file is preferred and the .AmsCF file is the
+                ' As when reading, the .DraderexCNF file is preferred and the .AmsCF file is the
                 ' fallback.
                 If cboConnections.Items.Count > 0 Then
-                    CNF = New System.IO.FileInfo(appPath.Directory + "\Users\" + DirectCast(Me.cboConnections.SelectedItem, Connection).ConnectionName + ".AmsCNF")
+                    CNF = New System.IO.FileInfo(appPath.Directory + "\Users\" + DirectCast(Me.cboConnections.SelectedItem, Connection).ConnectionName + "." + DRADEREX_FILE_EXT)
                 End If
                 If CNF.Exists Then
                     DeleteFile(CNF)

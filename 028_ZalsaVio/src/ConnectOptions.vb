@@ -90,7 +90,7 @@ Public Class ConnectOptions
                 If Not mConn.Password Is Nothing AndAlso Not mConn.PromptForPassword Then
                     lblPW.Visible = True
                     txtPassword.Visible = True
-                    txtPassword.Text = CType(mConn, Login).Password
+                    txtPassword.Text = CType(mConn, Draderex.Utils.Login).Password
                 Else
                     txtPassword.Visible = False
                     lblPW.Visible = False

@@ -10,7 +10,7 @@ Public Class Connecting
             mCancelled = value
         End Set
     End Property
-    Private Sub cmdCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub cmdCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
         mCancelled = True
         cmdCancel.Enabled = False
     End Sub

@@ -54,6 +54,48 @@ Public Class DeliveryGrid
     Private mCurRow As Integer
 #End Region
 
+    ''' <summary>
+    ''' Sets up what the grid's members expect before it takes input: its context menu, the row
+    ''' styles of the document states, the tooltip shown by mTimer after the pointer rests on a row,
+    ''' the menu font, and its double-click, sort and key handlers.
+    ''' </summary>
+    Public Sub New()
+        MyBase.New()
+        Try
+            Me.ContextMenu = New ctxGridsDelivery
+            Me.Font = Common.FontInfoList(cUtils.MenuFontIndex).RegFontNL
+
+            csInProgress = Styles.Add("InProgress")
+            csInProgress.Font = New Font(Me.Font, FontStyle.Italic)
+            csInProgress.ForeColor = Color.DarkGreen
+            csNotDownloaded = Styles.Add("NotDownloaded")
+            csNotDownloaded.ForeColor = Color.Gray
+            csDownloaded = Styles.Add("Downloaded")
+            csDownloaded.ForeColor = Color.Black
+            csFileOpen = Styles.Add("FileOpen")
+            csFileOpen.ForeColor = Color.Blue
+            csRequestedFromServer = Styles.Add("RequestedFromServer")
+            csRequestedFromServer.ForeColor = Color.DarkOrange
+            csEmailPending = Styles.Add("EmailPending")
+            csEmailPending.ForeColor = Color.Purple
+            csEmailFaxNotSent = Styles.Add("EmailFaxNotSent")
+            csEmailFaxNotSent.ForeColor = Color.Red
+            csFailedToPrint = Styles.Add("FailedToPrint")
+            csFailedToPrint.ForeColor = Color.Red
+            csFailedToPrint.BackColor = Color.MistyRose
+
+            tt = New ToolTip
+            mTimer = New System.Windows.Forms.Timer With {.Interval = 700}
+
+            AddHandler cUtils.OnMenuFontIndexChange, AddressOf Me.UpdateFont
+            AddHandler Me.DoubleClick, AddressOf DeliveryGrid_DoubleClick
+            AddHandler Me.AfterSort, AddressOf DeliveryGrid_AfterSort
+            AddHandler Me.KeyUp, AddressOf DeliveryGrid_KeyUp
+        Catch ex As Exception
+            GarreFenDlg.ShowError("An error occurred in DeliveryGrid.New", ex)
+        End Try
+    End Sub
+
 
 
 #Region "Class Properties"

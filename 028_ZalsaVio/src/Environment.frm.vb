@@ -497,12 +497,12 @@ Partial Friend Class frmZalsaVioSettings
     ''' <summary>
     ''' Must be set before the form loads, because Load reads its FontIndex.
     ''' </summary>
-    Public Property TreeViewControl() As amsTreeViewCtl
+    Public Property TreeViewControl() As draderexTreeViewCtl
 
     ''' <summary>
     ''' Must be set before the form loads, because Load reads its FontIndex.
     ''' </summary>
-    Public Property FavoritesControl() As amsOutlookBar
+    Public Property FavoritesControl() As draderexOutlookBar
 
 #End Region
 

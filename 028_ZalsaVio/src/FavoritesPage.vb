@@ -11,8 +11,8 @@ Public Class FavoritesPage
     ''' <summary>
     ''' Shared, so every FavoritesPage reads and writes the same right-clicked link.
     ''' </summary>
-    Public Shared cl As amsCommandLink
-    Public Shared FavoritesContainer As SoltaVel.amsOutlookBar
+    Public Shared cl As draderexCommandLink
+    Public Shared FavoritesContainer As SoltaVel.draderexOutlookBar
     Private mDownloaded As Boolean = False
     Dim mCommand1 As C1.Win.C1Command.C1Command
     Private WithEvents mCtxToolbarMenu As ctxToolBar
@@ -106,12 +106,12 @@ Public Class FavoritesPage
             dt = MdiMainFrm.oAcntDb.GetDataTable(sql, False)
 
             Dim s$ = ""
-            Dim link As amsCommandLink
+            Dim link As draderexCommandLink
             Dim dr As DataRow
             Try
                 If Not dt Is Nothing Then
                     For Each dr In dt.Rows
-                        link = New amsCommandLink
+                        link = New draderexCommandLink
                         ' Rows with a null CommandText are skipped. A null MenuOption or
                         ' ModDescription becomes an empty string.
                         If Not TypeOf dr("CommandText") Is DBNull Then

@@ -12,8 +12,8 @@ Partial Class FileMaint
         End If
         MyBase.Dispose(disposing)
     End Sub
-    Friend WithEvents AmsListBox1 As SoltaVel.amsListBox
-    Friend WithEvents AmsLabel1 As SoltaVel.amsLabel
+    Friend WithEvents AmsListBox1 As SoltaVel.draderexListBox
+    Friend WithEvents AmsLabel1 As SoltaVel.draderexLabel
     'Required by the Windows Form Designer
     Private components As System.ComponentModel.IContainer
     Friend WithEvents Label1 As System.Windows.Forms.Label
@@ -28,8 +28,8 @@ Partial Class FileMaint
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FileMaint))
-        Me.AmsListBox1 = New SoltaVel.amsListBox()
-        Me.AmsLabel1 = New SoltaVel.amsLabel()
+        Me.AmsListBox1 = New SoltaVel.draderexListBox()
+        Me.AmsLabel1 = New SoltaVel.draderexLabel()
         Me.Label1 = New System.Windows.Forms.Label()
         Me.cmdCancel = New System.Windows.Forms.Button()
         Me.cmdContinue = New System.Windows.Forms.Button()
@@ -49,30 +49,30 @@ Partial Class FileMaint
         '
         'AmsLabel1
         '
-        Me.AmsLabel1.amsAlignment = System.Windows.Forms.HorizontalAlignment.Left
-        Me.AmsLabel1.amsAutoEnterField = False
-        Me.AmsLabel1.amsBlink = False
-        Me.AmsLabel1.amsColumn = 0
-        Me.AmsLabel1.amsControlState = SoltaVel.iAmsBufferControl.buffCtlState.Normal
-        Me.AmsLabel1.amsDataSource = Nothing
-        Me.AmsLabel1.amsEnhancement = Nothing
+        Me.AmsLabel1.draderexAlignment = System.Windows.Forms.HorizontalAlignment.Left
+        Me.AmsLabel1.draderexAutoEnterField = False
+        Me.AmsLabel1.draderexBlink = False
+        Me.AmsLabel1.draderexColumn = 0
+        Me.AmsLabel1.draderexControlState = SoltaVel.iDraderexBufferControl.buffCtlState.G
+        Me.AmsLabel1.draderexDataSource = Nothing
+        Me.AmsLabel1.draderexEnhancement = Nothing
         Me.AmsLabel1.garreFenString = Nothing
-        Me.AmsLabel1.amsFieldChanged = False
-        Me.AmsLabel1.amsFieldPosition = 0
-        Me.AmsLabel1.amsFieldType = SoltaVel.Main.amsFieldTypes.Undefined
-        Me.AmsLabel1.amsHasError = False
-        Me.AmsLabel1.amsKeyableScreens = Nothing
-        Me.AmsLabel1.amsLength = 0
-        Me.AmsLabel1.amsMaxLength = 0
-        Me.AmsLabel1.amsName = Nothing
-        Me.AmsLabel1.amsNumber = 0
-        Me.AmsLabel1.amsOriginalDimensions = New System.Drawing.Rectangle(16, 16, 232, 16)
-        Me.AmsLabel1.amsOriginalEnhancement = Nothing
-        Me.AmsLabel1.amsOriginalReadOnlyState = False
-        Me.AmsLabel1.amsReadonly = False
-        Me.AmsLabel1.amsRow = 0
-        Me.AmsLabel1.amsText = "Choose a new location for the file"
-        Me.AmsLabel1.amsTextBuffer = Nothing
+        Me.AmsLabel1.draderexFieldChanged = False
+        Me.AmsLabel1.draderexFieldPosition = 0
+        Me.AmsLabel1.draderexFieldType = SoltaVel.Main.draderexFieldTypes.ftOptional
+        Me.AmsLabel1.draderexHasError = False
+        Me.AmsLabel1.draderexKeyableScreens = Nothing
+        Me.AmsLabel1.draderexLength = 0
+        Me.AmsLabel1.draderexMaxLength = 0
+        Me.AmsLabel1.draderexName = Nothing
+        Me.AmsLabel1.draderexNumber = 0
+        Me.AmsLabel1.draderexOriginalDimensions = New System.Drawing.Rectangle(16, 16, 232, 16)
+        Me.AmsLabel1.draderexOriginalEnhancement = Nothing
+        Me.AmsLabel1.draderexOriginalReadOnlyState = False
+        Me.AmsLabel1.draderexReadonly = False
+        Me.AmsLabel1.draderexRow = 0
+        Me.AmsLabel1.draderexText = "Choose a new location for the file"
+        Me.AmsLabel1.draderexTextBuffer = Nothing
         Me.AmsLabel1.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.AmsLabel1.Location = New System.Drawing.Point(16, 16)
         Me.AmsLabel1.Name = "AmsLabel1"

@@ -5,7 +5,7 @@ Imports DevExpress.XtraEditors
 
 'This form will show the information about each field on the current form
 Public Class FormInfo
-    Private pnl As SoltaVel.amsPanel
+    Private pnl As SoltaVel.draderexPanel
     Private WithEvents grd As C1.Win.C1FlexGrid.C1FlexGrid = New C1.Win.C1FlexGrid.C1FlexGrid
     Private Const strKeditPath32 As String = "C:\Program Files\KEDITW\KEDITW32.exe"
     Private Const strKeditPath64 As String = "C:\Program Files (x86)\KEDITW\KEDITW32.exe"
@@ -19,8 +19,8 @@ Public Class FormInfo
             ActiveForm.FindFormAtTopOfFormStack(ActiveForm, ActiveForm)
             'First Find the panel on the form
             For Each ctlX As Control In ActiveForm.Controls
-                If TypeOf ctlX Is amsPanel Then
-                    pnl = CType(ctlX, amsPanel)
+                If TypeOf ctlX Is draderexPanel Then
+                    pnl = CType(ctlX, draderexPanel)
                     Exit For
                 End If
             Next
@@ -119,16 +119,16 @@ Public Class FormInfo
             grd(0, 16) = "Buffer"
             grd(0, 17) = "Font"
             Dim iRow As Integer = 0
-            Dim iAmsBuffer As iAmsBufferControl
+            Dim iAmsBuffer As iDraderexBufferControl
             For ix As Integer = 0 To pnl.Controls.Count - 1
                 Dim ctlX As Control = pnl.Controls(ix)
-                If TypeOf ctlX Is iAmsBufferControl Then
-                    iAmsBuffer = CType(ctlX, iAmsBufferControl)
+                If TypeOf ctlX Is iDraderexBufferControl Then
+                    iAmsBuffer = CType(ctlX, iDraderexBufferControl)
                 End If
                 ' When the box is checked, only buffer controls with amsMaxLength above zero are
                 ' listed. When it is unchecked, every control on the panel is listed. iAmsBuffer
                 ' keeps the previous control's value, so it is read only behind a TypeOf check.
-                If (TypeOf ctlX Is iAmsBufferControl AndAlso iAmsBuffer.amsMaxLength > 0) _
+                If (TypeOf ctlX Is iDraderexBufferControl AndAlso iAmsBuffer.draderexMaxLength > 0) _
                 OrElse (CheckBufferCtlsOnly.CheckState = CheckState.Unchecked) Then
                     iRow += 1
                     grd(iRow, 1) = ctlX.Top
@@ -138,17 +138,17 @@ Public Class FormInfo
                     grd(iRow, 14) = ctlX.TabStop
                     grd(iRow, 15) = ctlX.TabIndex
                     grd(iRow, 17) = ctlX.Font.ToString
-                    If TypeOf ctlX Is iAmsBufferControl Then
-                        grd(iRow, 5) = iAmsBuffer.amsName
-                        grd(iRow, 6) = iAmsBuffer.amsNumber
-                        grd(iRow, 7) = iAmsBuffer.amsMaxLength
-                        grd(iRow, 8) = iAmsBuffer.amsLength
-                        grd(iRow, 9) = iAmsBuffer.amsAutoEnterField
-                        grd(iRow, 10) = iAmsBuffer.amsEnhancement
-                        grd(iRow, 11) = iAmsBuffer.amsFieldPosition
-                        grd(iRow, 12) = iAmsBuffer.amsFieldType
-                        grd(iRow, 13) = iAmsBuffer.amsKeyableScreens
-                        grd(iRow, 16) = iAmsBuffer.amsTextBuffer
+                    If TypeOf ctlX Is iDraderexBufferControl Then
+                        grd(iRow, 5) = iAmsBuffer.draderexName
+                        grd(iRow, 6) = iAmsBuffer.draderexNumber
+                        grd(iRow, 7) = iAmsBuffer.draderexMaxLength
+                        grd(iRow, 8) = iAmsBuffer.draderexLength
+                        grd(iRow, 9) = iAmsBuffer.draderexAutoEnterField
+                        grd(iRow, 10) = iAmsBuffer.draderexEnhancement
+                        grd(iRow, 11) = iAmsBuffer.draderexFieldPosition
+                        grd(iRow, 12) = iAmsBuffer.draderexFieldType
+                        grd(iRow, 13) = iAmsBuffer.draderexKeyableScreens
+                        grd(iRow, 16) = iAmsBuffer.draderexTextBuffer
                     End If
                 End If
             Next

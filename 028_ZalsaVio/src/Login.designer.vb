@@ -36,7 +36,7 @@ Partial Class Login
         Me.lblPWInfo = New System.Windows.Forms.Label()
         Me.lblDescription = New System.Windows.Forms.Label()
         Me.CmdLogin = New System.Windows.Forms.Button()
-        Me.pbKeyboard = New SoltaVel.amsKeyboardIcon()
+        Me.pbKeyboard = New SoltaVel.draderexKeyboardIcon()
         Me.GroupBox1.SuspendLayout()
         CType(Me.pbKeyboard, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
@@ -259,6 +259,6 @@ Partial Class Login
     Friend WithEvents lblRetypePW As System.Windows.Forms.Label
     Friend WithEvents lblPWInfo As System.Windows.Forms.Label
     Friend WithEvents CmdLogin As System.Windows.Forms.Button
-    Friend WithEvents pbKeyboard As SoltaVel.amsKeyboardIcon
+    Friend WithEvents pbKeyboard As SoltaVel.draderexKeyboardIcon
     Friend WithEvents lblDescription As System.Windows.Forms.Label
 End Class

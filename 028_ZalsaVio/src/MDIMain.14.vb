@@ -33,7 +33,6 @@ Imports DevExpress.ClipboardSource.SpreadsheetML
 Imports DevComponents.DotNetBar2
 Imports DevComponents.DotNetBar
 Imports DevComponents.DotNetBar.Controls
-Imports System.Windows.Forms.ComboBox
 Imports System.Xml.Linq
 Imports System.Text.RegularExpressions.Regex
 Imports System.Security
@@ -57,7 +56,7 @@ Imports AmsBulkEmail
 Partial Public Class mdiMain
     Inherits DalreLix.DalreLix
 
-    Private WithEvents AmsFiles As SoltaVel.amsOutlookBar
+    Private WithEvents AmsFiles As SoltaVel.draderexOutlookBar
 
     Private Sub RequestFileFromServer(ByVal grd As DeliveryGrid, ByVal OpenFile As Boolean)
         Dim abyData() As Byte
@@ -263,10 +262,10 @@ Partial Public Class mdiMain
                                     ' with single quotes doubled. DeleteDate is written as
                                     ' yyyy-MM-dd, for example 2024-03-05.
                                     rowsAffected = Me.oPgmsDb.ExecuteNonQuery("Update DeliverDtl dt Set dt.ClientLoc='DELETED', dt.DeleteDate = '" & Format(cUtils.GetDateTime, "yyyy-MM-dd") & "'  Where dt.FileName= '" & rfi.FileName.ToUpper.Replace("'", "''") & "' AND SeqNo='" & (rfi.SeqNo & "").Replace("'", "''") _
-                                        & "' AND Via='" & CType(oConn, Login).UserID.ToUpper.Replace("'", "''") & "' and Acnt='" & CType(oConn, Login).Company.ToUpper.Replace("'", "''") & "'")
+                                        & "' AND Via='" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "' and Acnt='" & CType(oConn, Draderex.Utils.Login).Company.ToUpper.Replace("'", "''") & "'")
                                 Catch ex As Exception
                                     rowsAffected = Me.oPgmsDb.ExecuteNonQuery("Update DeliverDtl dt Set dt.ClientLoc='DELETED', dt.DeleteDate = '" & Format(cUtils.GetDateTime, "yyyy-MM-dd") & "'  Where dt.FileName= '" & rfi.FileName.ToUpper.Replace("'", "''") & "' AND SeqNo='" & (rfi.SeqNo & "").Replace("'", "''") _
-                                        & "' AND Via='" & CType(oConn, Login).UserID.ToUpper.Replace("'", "''") & "' and Acnt='" & CType(oConn, Login).Company.ToUpper.Replace("'", "''") & "'")
+                                        & "' AND Via='" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "' and Acnt='" & CType(oConn, Draderex.Utils.Login).Company.ToUpper.Replace("'", "''") & "'")
                                 End Try
 
                                 ' A result of -1 is treated as failure. Any other count, including
@@ -317,12 +316,12 @@ Partial Public Class mdiMain
                     Try
                         ' The page row is matched against the tab that is currently selected, not
                         ' against a fixed tab constant.
-                        Me.oAcntDb.ExecuteNonQuery("Delete From MuClientOutPages Where OutPageID='" & page.OutPageGuid & "' and UserName = '" & CType(oConn, Login).UserID.ToUpper.Replace("'", "''") & "' and TabPageIndex = " & Me.LeftPaneTabControl.SelectedIndex)
+                        Me.oAcntDb.ExecuteNonQuery("Delete From MuClientOutPages Where OutPageID='" & page.OutPageGuid & "' and UserName = '" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "' and TabPageIndex = " & Me.LeftPaneTabControl.SelectedIndex)
                     Catch ex As Exception
                         Try
-                            Me.oAcntDb.ExecuteNonQuery("Delete From MuClientOutPages Where OutPageID='" & page.OutPageGuid & "' and UserName = '" & CType(oConn, Login).UserID.ToUpper.Replace("'", "''") & "' and TabPageIndex = " & Me.LeftPaneTabControl.SelectedIndex)
+                            Me.oAcntDb.ExecuteNonQuery("Delete From MuClientOutPages Where OutPageID='" & page.OutPageGuid & "' and UserName = '" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "' and TabPageIndex = " & Me.LeftPaneTabControl.SelectedIndex)
                         Catch ex2 As Exception
-                            Throw New Exception("Data access error. SQL - Delete From MuClientOutPages Where OutPageID='" & page.OutPageGuid & "' and UserName = '" & CType(oConn, Login).UserID.ToUpper & "' and TabPageIndex = " & Me.LeftPaneTabControl.SelectedIndex, ex)
+                            Throw New Exception("Data access error. SQL - Delete From MuClientOutPages Where OutPageID='" & page.OutPageGuid & "' and UserName = '" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper & "' and TabPageIndex = " & Me.LeftPaneTabControl.SelectedIndex, ex)
                         End Try
                     End Try
                     If rowsAffected = -1 Then
@@ -330,7 +329,7 @@ Partial Public Class mdiMain
                         Throw New Exception("There was an error deleting the page.")
                     End If
 
-                    CType(page.Parent, SoltaVel.amsOutlookBar).Pages.Remove(page)
+                    CType(page.Parent, SoltaVel.draderexOutlookBar).Pages.Remove(page)
 
                 Else
                     mbox.MsgBox(0, "The following files were open and therefore the Page could not be deleted. Close the files and try again." & vbCrLf & sFilesOpen, "Page could not be Deleted", amsMessageBox.mbButtonFlags.MB_OK Or amsMessageBox.mbButtonFlags.MB_TASKMODAL)
@@ -357,9 +356,9 @@ Partial Public Class mdiMain
             Try
                 ' ClientLoc holds the page name in upper case, so both names are upper-cased here.
                 ' Only files listed in DeliverHdr for this user and company are moved.
-                rowsAffected = Me.oPgmsDb.ExecuteNonQuery("Update DeliverDtl dt Set dt.ClientLoc='" & cUtils.CleanSqlString(newName.ToUpper) & "' Where dt.ClientLoc ='" & cUtils.CleanSqlString(oldName.ToUpper) & "' and dt.FileName In(Select FileName from DeliverHdr where UserName='" & CType(oConn, Login).UserID.ToUpper.Replace("'", "''") & "' and Acnt='" & CType(oConn, Login).Company.ToUpper.Replace("'", "''") & "')")
+                rowsAffected = Me.oPgmsDb.ExecuteNonQuery("Update DeliverDtl dt Set dt.ClientLoc='" & cUtils.CleanSqlString(newName.ToUpper) & "' Where dt.ClientLoc ='" & cUtils.CleanSqlString(oldName.ToUpper) & "' and dt.FileName In(Select FileName from DeliverHdr where UserName='" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "' and Acnt='" & CType(oConn, Draderex.Utils.Login).Company.ToUpper.Replace("'", "''") & "')")
             Catch ex As Exception
-                rowsAffected = Me.oPgmsDb.ExecuteNonQuery("Update DeliverDtl dt Set dt.ClientLoc='" & cUtils.CleanSqlString(newName.ToUpper) & "' Where dt.ClientLoc ='" & cUtils.CleanSqlString(oldName.ToUpper) & "' and dt.FileName In(Select FileName from DeliverHdr where UserName='" & CType(oConn, Login).UserID.ToUpper.Replace("'", "''") & "' and Acnt='" & CType(oConn, Login).Company.ToUpper.Replace("'", "''") & "')")
+                rowsAffected = Me.oPgmsDb.ExecuteNonQuery("Update DeliverDtl dt Set dt.ClientLoc='" & cUtils.CleanSqlString(newName.ToUpper) & "' Where dt.ClientLoc ='" & cUtils.CleanSqlString(oldName.ToUpper) & "' and dt.FileName In(Select FileName from DeliverHdr where UserName='" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "' and Acnt='" & CType(oConn, Draderex.Utils.Login).Company.ToUpper.Replace("'", "''") & "')")
             End Try
             If rowsAffected = -1 Then
                 Throw New Exception("There was an error updating the file location.")
@@ -367,10 +366,10 @@ Partial Public Class mdiMain
             Try
                 ' OutPageText keeps the name's original case and is matched against the currently
                 ' selected tab.
-                rowsAffected = Me.oAcntDb.ExecuteNonQuery("Update MuClientOutPages Set OutPageText='" & cUtils.CleanSqlString(newName) & "' Where UserName='" & CType(oConn, Login).UserID.ToUpper.Replace("'", "''") & "' and OutPageText = '" & cUtils.CleanSqlString(oldName) & "' and TabPageIndex = " & Me.LeftPaneTabControl.SelectedIndex)
+                rowsAffected = Me.oAcntDb.ExecuteNonQuery("Update MuClientOutPages Set OutPageText='" & cUtils.CleanSqlString(newName) & "' Where UserName='" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "' and OutPageText = '" & cUtils.CleanSqlString(oldName) & "' and TabPageIndex = " & Me.LeftPaneTabControl.SelectedIndex)
 
             Catch ex As Exception
-                rowsAffected = Me.oAcntDb.ExecuteNonQuery("Update MuClientOutPages Set OutPageText='" & cUtils.CleanSqlString(newName) & "' Where UserName='" & CType(oConn, Login).UserID.ToUpper.Replace("'", "''") & "' and OutPageText = '" & cUtils.CleanSqlString(oldName) & "' and TabPageIndex = " & Me.LeftPaneTabControl.SelectedIndex)
+                rowsAffected = Me.oAcntDb.ExecuteNonQuery("Update MuClientOutPages Set OutPageText='" & cUtils.CleanSqlString(newName) & "' Where UserName='" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "' and OutPageText = '" & cUtils.CleanSqlString(oldName) & "' and TabPageIndex = " & Me.LeftPaneTabControl.SelectedIndex)
             End Try
             If rowsAffected = -1 Then
 
@@ -397,18 +396,18 @@ Partial Public Class mdiMain
                     ' The page's TabIndex is stored as its order. A failed insert is tried once
                     ' more, and a second failure is reported by ShowError.
                     rowsAffected = Me.oAcntDb.ExecuteNonQuery("Insert Into MuClientOutPages(OutPageIndex, OutPageText, TabPageIndex, UserName, OutPageID)  Values(" _
-                        & page.TabIndex & ", '" & cUtils.CleanSqlString(page.Text) & "'," & FILES_TAB_INDEX & ", '" & CType(oConn, Login).UserID.ToUpper.Replace("'", "''") & "','" & page.OutPageGuid & "')")
+                        & page.TabIndex & ", '" & cUtils.CleanSqlString(page.Text) & "'," & FILES_TAB_INDEX & ", '" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "','" & page.OutPageGuid & "')")
                 Catch ex As Exception
                     rowsAffected = Me.oAcntDb.ExecuteNonQuery("Insert Into MuClientOutPages(OutPageIndex, OutPageText, TabPageIndex, UserName, OutPageID)  Values(" _
-                        & page.TabIndex & ", '" & cUtils.CleanSqlString(page.Text) & "'," & FILES_TAB_INDEX & ", '" & CType(oConn, Login).UserID.ToUpper.Replace("'", "''") & "','" & page.OutPageGuid & "')")
+                        & page.TabIndex & ", '" & cUtils.CleanSqlString(page.Text) & "'," & FILES_TAB_INDEX & ", '" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "','" & page.OutPageGuid & "')")
                 End Try
             Else
                 Try
                     rowsAffected = Me.oAcntDb.ExecuteNonQuery("Insert Into MuClientOutPages(OutPageIndex, OutPageText, TabPageIndex, UserName, OutPageID)  Values(" _
-                        & page.TabIndex & ", '" & cUtils.CleanSqlString(page.Text) & "'," & FAVORITES_TAB_INDEX & ", '" & CType(oConn, Login).UserID.ToUpper.Replace("'", "''") & "','" & page.OutPageGuid & "')")
+                        & page.TabIndex & ", '" & cUtils.CleanSqlString(page.Text) & "'," & FAVORITES_TAB_INDEX & ", '" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "','" & page.OutPageGuid & "')")
                 Catch ex As Exception
                     rowsAffected = Me.oAcntDb.ExecuteNonQuery("Insert Into MuClientOutPages(OutPageIndex, OutPageText, TabPageIndex, UserName, OutPageID)  Values(" _
-                        & page.TabIndex & ", '" & cUtils.CleanSqlString(page.Text) & "'," & FAVORITES_TAB_INDEX & ", '" & CType(oConn, Login).UserID.ToUpper.Replace("'", "''") & "','" & page.OutPageGuid & "')")
+                        & page.TabIndex & ", '" & cUtils.CleanSqlString(page.Text) & "'," & FAVORITES_TAB_INDEX & ", '" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "','" & page.OutPageGuid & "')")
                 End Try
 
             End If

@@ -415,9 +415,9 @@ Partial Public Class mdiMain
             If (Not frm Is Nothing) Then
                 frm.Dispose()
             End If
-            ' A UIHelperException is shown only when AllowSendToAMS is set; every other exception
+            ' A UIHelperException is shown only when AllowSendToDRADEREX is set; every other exception
             ' is always shown.
-            If (TypeOf (ex) IsNot TelvaRen.UIHelperException OrElse CType(ex, TelvaRen.UIHelperException).AllowSendToAMS) Then
+            If (TypeOf (ex) IsNot TelvaRen.UIHelperException OrElse CType(ex, TelvaRen.UIHelperException).AllowSendToDRADEREX) Then
                 ShowError("An error occurred in mdiMain:OpenMdiChild", ex)
             End If
         Finally

@@ -21,7 +21,6 @@ Imports DevComponents.DotNetBar
 Partial Public Class mdiMain
     Inherits DalreLix.DalreLix
 
-    Private Property AmsFiles As SoltaVel.amsOutlookBar
 
 
     ''' <summary>

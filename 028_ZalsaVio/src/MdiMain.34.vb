@@ -63,15 +63,18 @@ Partial Public Class mdiMain
     Private Sub DoTunnelConnectionStateChange(ByVal connectionState As SolvoVia.SolvoVia.TunnelManager.ConnectionState)
         ' The status text and the log entry are written for every state, including the ones the
         ' Select below does nothing with.
-        Me.UpdateConnectingStatus("Tunnel state: " & connectionState.ToString)
+        Me.UpdateConnectingStatus("Tunnel state: " & StateName(connectionState))
         'send this message to the remoteError Server
-        Draderex.Utils.GarreFenDlg.LogMessage("Tunnel connection state has changed to " & connectionState.ToString)
+        Draderex.Utils.GarreFenDlg.LogMessage("Tunnel connection state has changed to " & StateName(connectionState))
+        ' The tunnel goes Reconnecting when it drops and Connected (Reconnected) when it is back;
+        ' when the server refuses to continue the session it stays Disconnected with
+        ' SessionRequestError set.
         Select Case connectionState
-            Case SolvoVia.SolvoVia.TunnelManager.ConnectionState.Connected
-                ' Only a reconnect that comes back as a fresh connection gets here. The flags skip
+            Case SolvoVia.SolvoVia.TunnelManager.ConnectionState.Disconnected
+                ' Only a reconnect the server refused gets here. The flags skip
                 ' the case before communications have started, when a prior session is being
                 ' ended, and when this session or the whole client is already shutting down.
-                If mCommunicationsStarted = True AndAlso mTerminatePriorSession = "N" AndAlso mTerminatingCurrentSession = False AndAlso mApplicationIsClosingDown = False Then
+                If TunnelMgr IsNot Nothing AndAlso TunnelMgr.SessionRequestError AndAlso mCommunicationsStarted = True AndAlso mTerminatePriorSession = "N" AndAlso mTerminatingCurrentSession = False AndAlso mApplicationIsClosingDown = False Then
                     Dim SessionTerminated As String = ""
                     ' Idle time is counted in whole minutes from the last user activity. For
                     ' example, activity at 08:00 with a reconnect at 18:30 gives 630 minutes,
@@ -106,9 +109,12 @@ Partial Public Class mdiMain
                         ReEnableMdiControlsLockedWhenTunnelWentDown()
                         KillSession()
                     End If
+                Else
+                    DisableMdiControlsbecauseConnectionIsDown()
                 End If
             Case SolvoVia.SolvoVia.TunnelManager.ConnectionState.DisconnectRequested
             Case SolvoVia.SolvoVia.TunnelManager.ConnectionState.Reconnecting
+                DisableMdiControlsbecauseConnectionIsDown()
             Case SolvoVia.SolvoVia.TunnelManager.ConnectionState.Reconnected
                 ' The window stays locked until the menu channel has also reconnected. A
                 ' reconnected tunnel alone is not enough.
@@ -116,8 +122,6 @@ Partial Public Class mdiMain
                     ReEnableMdiControlsLockedWhenTunnelWentDown()
                     Me.GetConnectionInfoForThisConnection()
                 End If
-            Case SolvoVia.SolvoVia.TunnelManager.ConnectionState.Disconnected
-                DisableMdiControlsbecauseConnectionIsDown()
         End Select
     End Sub
 #End Region
@@ -125,14 +129,14 @@ Partial Public Class mdiMain
 #Region "DoMenuChannelConnectionStateChange"
     Private Sub DoMenuChannelConnectionStateChange(ByVal channelConnectionState As SolvoVia.SolvoVia.ClientChannelManager.ConnectionState)
         'send this message to the remoteError Server
-        Draderex.Utils.GarreFenDlg.LogMessage("Menu channel connection state has changed to " & channelConnectionState.ToString)
+        Draderex.Utils.GarreFenDlg.LogMessage("Menu channel connection state has changed to " & StateName(channelConnectionState))
     End Sub
 #End Region
 
 #Region "DoDeliveryChannelConnectionStateChange"
     Private Sub DoDeliveryChannelReceiverStateChange(ByVal channelConnectionState As SolvoVia.SolvoVia.ClientChannelManager.ConnectionState)
         'send this message to the remoteError Server
-        Draderex.Utils.GarreFenDlg.LogMessage("Delivery channel connection state has changed to " & channelConnectionState.ToString)
+        Draderex.Utils.GarreFenDlg.LogMessage("Delivery channel connection state has changed to " & StateName(channelConnectionState))
         'Extra code for if the channel is to be used for more than long running server processes sending RDC data. It handles exceptions like channel failure and reconnect.
         Select Case channelConnectionState
             Case SolvoVia.SolvoVia.ClientChannelManager.ConnectionState.Disconnected 'Delivery channel status only changes in the Tunnel disconnected state. 
@@ -216,6 +220,7 @@ Partial Public Class mdiMain
         Locked = 1
         LockedAndCountingDownToLogoff = 2
         LoggingOff = 3
+        CountingDownToLogoff = 4
     End Enum
 #End Region
 

@@ -262,7 +262,7 @@ Public Class StartMenuEx
             ' Values placed inside SQL literals go through CleanSqlString. The user ID is
             ' upper-cased to match how rows are stored and looked up in these tables.
             dTbl = MdiMainFrm.oAcntDb.GetDataTable("SELECT OutPageID, OutPageIndex, OutPageText, TabPageIndex FROM MuClientOutPages " &
-                                                  "Where UserName = '" & cUtils.CleanSqlString(DirectCast(cUtils.Connection, Login).UserID.ToUpper) & "' and TabPageIndex = " & MdiMainFrm.FAVORITES_TAB_INDEX & " Order by OutPageIndex", False)
+                                                  "Where UserName = '" & cUtils.CleanSqlString(DirectCast(cUtils.Connection, Draderex.Utils.Login).UserID.ToUpper) & "' and TabPageIndex = " & MdiMainFrm.FAVORITES_TAB_INDEX & " Order by OutPageIndex", False)
             If Not (dTbl Is Nothing) Then
                 For Each rw As DataRow In dTbl.Rows
                     Dim ts As New amsToolStripMenuItem
@@ -351,7 +351,7 @@ Public Class StartMenuEx
             ' steps of 10.
             dTbl = MdiMainFrm.oAcntDb.GetDataTable("SELECT  TOP " & UserSettingsSavedInDatabaseOnServer.UserSettings.HistoryItemsToShow &
                                                    " MenuOption, Description, convert(DateTimeRun, SQL_CHAR) as DateTimeRun " &
-                                                   "FROM MuClientHistory Where UserName = '" & cUtils.CleanSqlString(DirectCast(cUtils.Connection, Login).UserID.ToUpper) & "' Order by DateTimeRun Desc", False)
+                                                   "FROM MuClientHistory Where UserName = '" & cUtils.CleanSqlString(DirectCast(cUtils.Connection, Draderex.Utils.Login).UserID.ToUpper) & "' Order by DateTimeRun Desc", False)
 
             If Not (dTbl Is Nothing) Then
 
@@ -399,7 +399,7 @@ Public Class StartMenuEx
 
                 ts.ButtonText = Format(cUtils.GetDateTime, "yyyy-MM-dd HH:mm:ss")
                 If mCanLoadSaveHistory Then
-                    MdiMainFrm.oAcntDb.ExecuteNonQueryReturnException("Insert Into MuClientHistory VALUES('" & cUtils.CleanSqlString(DirectCast(cUtils.Connection, Login).UserID.ToUpper) & "','" & cUtils.CleanSqlString(ts.MenuOption) & "','" & cUtils.CleanSqlString(ts.ModDescription) & "','" & cUtils.CleanSqlString(ts.ButtonText) & "')")
+                    MdiMainFrm.oAcntDb.ExecuteNonQueryReturnException("Insert Into MuClientHistory VALUES('" & cUtils.CleanSqlString(DirectCast(cUtils.Connection, Draderex.Utils.Login).UserID.ToUpper) & "','" & cUtils.CleanSqlString(ts.MenuOption) & "','" & cUtils.CleanSqlString(ts.ModDescription) & "','" & cUtils.CleanSqlString(ts.ButtonText) & "')")
                     ts.LevelID = 0
                 End If
             End If
@@ -437,7 +437,7 @@ Public Class StartMenuEx
                 If TypeOf (tsmi.UserData) Is TreeNodeTag Then
                     Dim ts As TreeNodeTag = tsmi.UserData
                     If ts.LevelID = 1000 Then
-                        MdiMainFrm.oAcntDb.ExecuteNonQueryReturnException("Insert Into MuClientHistory VALUES('" & cUtils.CleanSqlString(DirectCast(cUtils.Connection, Login).UserID.ToUpper) & "','" & cUtils.CleanSqlString(ts.MenuOption) & "','" & cUtils.CleanSqlString(ts.ModDescription) & "','" & cUtils.CleanSqlString(ts.ButtonText) & "')")
+                        MdiMainFrm.oAcntDb.ExecuteNonQueryReturnException("Insert Into MuClientHistory VALUES('" & cUtils.CleanSqlString(DirectCast(cUtils.Connection, Draderex.Utils.Login).UserID.ToUpper) & "','" & cUtils.CleanSqlString(ts.MenuOption) & "','" & cUtils.CleanSqlString(ts.ModDescription) & "','" & cUtils.CleanSqlString(ts.ButtonText) & "')")
                         ts.LevelID = 0
                     End If
                 End If
@@ -819,7 +819,7 @@ Public Class StartMenuEx
         Dim dTbl As DataTable
         Try
             Me.mTsmiRecentDelivs.DropDownItems.Clear()
-            dTbl = modMain.MdiMainFrm.oPgmsDb.GetDataTable("Select TOP " & UserSettingsSavedInDatabaseOnServer.UserSettings.RecentDeliveriesToShow & " d.*, h.* from DeliverDtl d, DeliverHdr h Where d.Via= '" & cUtils.CleanSqlString(DirectCast(modMain.MdiMainFrm.oConn, Login).UserID.ToUpper) & "' and d.FileName = h.FileName order by d.SentDate Desc", False)
+            dTbl = modMain.MdiMainFrm.oPgmsDb.GetDataTable("Select TOP " & UserSettingsSavedInDatabaseOnServer.UserSettings.RecentDeliveriesToShow & " d.*, h.* from DeliverDtl d, DeliverHdr h Where d.Via= '" & cUtils.CleanSqlString(DirectCast(modMain.MdiMainFrm.oConn, Draderex.Utils.Login).UserID.ToUpper) & "' and d.FileName = h.FileName order by d.SentDate Desc", False)
             If Not (dTbl Is Nothing) Then
                 For Each rwFile As DataRow In dTbl.Rows
                     Dim rfi As RowFileInfo = New RowFileInfo
@@ -903,7 +903,7 @@ Public Class StartMenuEx
             Me.RemoveRecentItems()
 
             dTbl = MdiMainFrm.oAcntDb.GetDataTable("Select MenuOption, Description, convert(DateTimeRun, SQL_CHAR) as DateTimeRun From MuClientHistory " &
-                                                   "Where UserName= '" & cUtils.CleanSqlString(DirectCast(modMain.MdiMainFrm.oConn, Login).UserID.ToUpper) & _
+                                                   "Where UserName= '" & cUtils.CleanSqlString(DirectCast(modMain.MdiMainFrm.oConn, Draderex.Utils.Login).UserID.ToUpper) & _
                                                    "' and DateTimeRun > Now() -30 Order by DateTimeRun Desc", False)
             If Not (dTbl Is Nothing) Then
                 Dim iCtr As Integer

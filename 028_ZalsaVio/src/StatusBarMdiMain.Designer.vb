@@ -135,7 +135,7 @@ Partial Class StatusBarMdiMain
         '
         Me.pbl.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
         Me.pbl.FillColor = System.Drawing.Color.Green
-        Me.pbl.FillDirection = SoltaVel.ProgressBarLooping.ProgressFillDirection.[Default]
+        Me.pbl.FillDirection = SoltaVel.ProgressBarLooping.ProgressFillDirection.LeftToRight
         Me.pbl.FillTextColor = System.Drawing.Color.Black
         Me.pbl.FillValue = CType(0, Long)
         Me.pbl.Location = New System.Drawing.Point(550, 0)

@@ -50,7 +50,7 @@ Public Class StatusBarMdiMain
 #End Region
 
 #Region "Status field declarations"
-    Friend WithEvents pbKeyboard As New SoltaVel.amsKeyboardIcon
+    Friend WithEvents pbKeyboard As New SoltaVel.draderexKeyboardIcon
     Private mBasicBytesToolTipMessage As String = "Click at any time for detailed network performance information." & vbCrLf & vbCrLf & "Shows number of bytes sent to/from the server."
     Private mCurrentBytesToolTipMessage As String = mBasicBytesToolTipMessage
 #End Region

@@ -217,7 +217,7 @@ Public Class ctxToolBar
                     For Each tp As C1.Win.C1Command.C1OutPage In TabPage.Pages
                         ' The page being shown and the History page are never offered as targets.
                         If Not tp.Text = TabPage.SelectedPage.Text And Not tp.Text = "History" Then
-                            cmMaint.DraderexListBox1.Items.Add(tp.Text)
+                            cmMaint.AmsListBox1.Items.Add(tp.Text)
                         End If
                     Next
 
@@ -244,7 +244,7 @@ Public Class ctxToolBar
                             End If
                         End If
                         For Each tpg As C1.Win.C1Command.C1OutPage In TabPage.Pages
-                            If tpg.Text = System.Convert.ToString(cmMaint.DraderexListBox1.SelectedItem) Then
+                            If tpg.Text = System.Convert.ToString(cmMaint.AmsListBox1.SelectedItem) Then
                                 Dim targetFP As FavoritesPage = CType(tpg.Controls(0), FavoritesPage)
                                 Dim tixMenuOptionIndex As Integer
                                 Try

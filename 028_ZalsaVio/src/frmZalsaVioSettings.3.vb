@@ -192,12 +192,12 @@ Partial Class frmZalsaVioSettings
     Private Sub cboScheme_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboScheme.SelectedIndexChanged
         Try
             If gTraceEnabled Then GarreFenDlg.LogMessage("In frmMain:cboScheme_SelectedIndexChanged")
-            If cboScheme.Text.ToUpper.StartsWith(DRADEREXKey) Then
+            If cboScheme.Text.ToUpper.StartsWith(AMSKey) Then
                 lblColorDesc.Text = "You may not change the colors of the Draderex Schemes. If you wish to change your screen colors, select an alternate scheme or click the Add new scheme button."
-                mUsingDRADEREXScheme = True
+                mUsingAMSScheme = True
             Else
                 lblColorDesc.Text = "To change your screen colors select the Color Scheme you want to change, then click on the colored box next to the item you want to change."
-                mUsingDRADEREXScheme = False
+                mUsingAMSScheme = False
             End If
             ' Selection changes made by code during saving or default-making must not prompt or
             ' reload.
@@ -325,7 +325,7 @@ Partial Class frmZalsaVioSettings
             Do While strBadScheme
                 sn = InputBox("Scheme Name:", "Save Scheme As", existingSchemeName)
                 If sn = "" Then Return Nothing
-                If sn.Length > 2 AndAlso sn.Substring(0, 3).ToUpper = DRADEREXKey Then
+                If sn.Length > 2 AndAlso sn.Substring(0, 3).ToUpper = AMSKey Then
                     XtraMessageBox.Show("User scheme names cannot begin with DRADEREX.  Please select another name.", "Bad Scheme Name!", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Else
                     strBadScheme = False

@@ -126,7 +126,6 @@ Partial Friend Class frmZalsaVioSettings
     ''' against an older value keep that value until they are rebuilt.
     ''' </summary>
     Public Const AMSKey As String = "AMS"
-    Public Property DS As DataSet
     ''' <summary>
     ''' Fields declared with Dim at class level are Private and start as False, Nothing or 0.
     ''' </summary>
@@ -163,25 +162,9 @@ Partial Friend Class frmZalsaVioSettings
 
 #Region "Properties"
 
-    ''' <summary>
-    ''' Because this field is WithEvents, assigning a new amsTab rewires any Handles-clause handlers
-    ''' to it. Setting it to Nothing detaches them.
-    ''' </summary>
-    Private WithEvents _LeftPaneTabControl As amsTab
     Private mLeftPaneTabControlCurrentVisible As Boolean
     Private mLeftPaneTabControlCurrentSelectedIndex As Integer
 
-    ''' <summary>
-    ''' As a WithEvents field, its Handles-clause handlers follow whatever instance is assigned
-    ''' here.
-    ''' </summary>
-    Private WithEvents _TreeViewControl As amsTreeViewCtl
-
-    ''' <summary>
-    ''' As a WithEvents field, its Handles-clause handlers follow whatever instance is assigned
-    ''' here.
-    ''' </summary>
-    Private WithEvents _FavoritesControl As amsOutlookBar
 
     ''' <summary>
     ''' Starts as an empty string rather than Nothing, so string comparisons on it work before any

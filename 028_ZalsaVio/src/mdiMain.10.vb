@@ -374,13 +374,13 @@ Partial Public Class mdiMain
         ' Channel events arrive off the UI thread. Post queues the handler on the captured
         ' WinForms context and returns without waiting. WinFormSyncContext must be set before the
         ' channel raises events.
-        Me.WinFormSyncContext.Post(New SendOrPostCallback(AddressOf sendStoC_OnChannelStateChanged), Nothing)
+        Me.WinFormSyncContext.Post(Sub(state) DoDeliveryChannelReceiverStateChange(ChannelConnectionState), Nothing)
 
     End Sub
 
     Private Sub DeliveryChannel_DataAvailable(ByVal BytesAvailable As Integer) Handles DeliveryChannel.OnDataAvailable
 
-        Me.WinFormSyncContext.Post(New SendOrPostCallback(AddressOf recvStoC_OnDataAvailable), Nothing)
+        Me.WinFormSyncContext.Post(New SendOrPostCallback(AddressOf oDeliveryComm_DataAvailable), Nothing)
 
     End Sub
 

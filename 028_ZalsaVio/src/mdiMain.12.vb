@@ -19,7 +19,6 @@ Partial Public Class mdiMain
 
 #Region "Properties"
 
-    Private Property AmsFiles() As amsOutlookBar
 
 #End Region
 
@@ -329,7 +328,7 @@ Partial Public Class mdiMain
             ' The job row is the top row of the current selection.
             Dim jobFile As RowFileInfo = grd.GetFileInfo(grd.Selection.r1)
             If jobFile IsNot Nothing Then
-                Dim reply = mbox.MsgBox(IntPtr.Zero.ToInt32, "You can run the job as it was run last time, or show the job screen to make changes. Do you want to show the job sceen?", "Show Job Screen?", Constants.MB_YESNOCANCEL)
+                Dim reply = mbox.MsgBox(IntPtr.Zero.ToInt32, "You can run the job as it was run last time, or show the job screen to make changes. Do you want to show the job sceen?", "Show Job Screen?", Draderex.Utils.amsMessageBox.mbFlags.YESNOCANCEL)
                 If reply = vbYes Then
                     ' The command is MenuOpt, JobLibDateTime, a Y or N flag and JobLibName,
                     ' separated by spaces. Y shows the job screen and N reruns the job as it

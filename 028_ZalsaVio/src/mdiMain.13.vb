@@ -157,7 +157,7 @@ Partial Public Class mdiMain
                                         ' Index 0 is left Nothing, and the arguments occupy
                                         ' indices 1 to 3.
                                         Dim InputArgs(3) As String
-                                        Dim rpt As New TalmeLio.DRADEREXReport(False)
+                                        Dim rpt As New TalmeLio.AMSReport(False)
                                         InputArgs(1) = sPath & fi.FileName
                                         InputArgs(2) = "/P"
                                         InputArgs(3) = PrinterName
@@ -262,7 +262,7 @@ Partial Public Class mdiMain
                                         End Try
                                     ElseIf fi.FileName.EndsWith(".ARF") Then
                                         Dim InputArgs(2) As String
-                                        Dim rpt As New TalmeLio.DRADEREXReport(False)
+                                        Dim rpt As New TalmeLio.AMSReport(False)
                                         InputArgs(1) = sPath & fi.FileName
                                         InputArgs(2) = "/P"
                                         Dim cmdLine As New TalmeLio.CommandLine(InputArgs)
@@ -335,15 +335,15 @@ Partial Public Class mdiMain
 
                     ' The choices are every other page whose first control is a DeliveryGrid. The
                     ' current grid is left out, so the target can never be the source.
-                    For Each Page In DraderexFiles.Pages
+                    For Each Page In AmsFiles.Pages
                         If TypeOf Page.Controls(0) Is DeliveryGrid Then
                             If Not grd Is CType(Page.Controls(0), DeliveryGrid) Then
-                                MaintFiles.DraderexListBox1.Items.Add(Page.Text)
+                                MaintFiles.AmsListBox1.Items.Add(Page.Text)
                             End If
                         End If
                     Next
                     ' The first page is preselected only when there is at least one to choose.
-                    If MaintFiles.DraderexListBox1.Items.Count > 0 Then MaintFiles.DraderexListBox1.SelectedIndex = 0
+                    If MaintFiles.AmsListBox1.Items.Count > 0 Then MaintFiles.AmsListBox1.SelectedIndex = 0
                     MaintFiles.StartPosition = FormStartPosition.CenterParent
                     MaintFiles.ShowDialog(Me)
                     If MaintFiles.DialogResult = DialogResult.OK Then
@@ -357,7 +357,7 @@ Partial Public Class mdiMain
                             If MaintFiles.newPages.Count > 0 Then
                                 For x As Integer = 0 To MaintFiles.newPages.Count - 1
                                     Dim bFound As Boolean
-                                    For Each Page In DraderexFiles.Pages
+                                    For Each Page In AmsFiles.Pages
                                         If Page.Text = Convert.ToString(MaintFiles.newPages(x)) Then
                                             bFound = True
                                             Exit For
@@ -373,7 +373,7 @@ Partial Public Class mdiMain
 
                                         ' This finds the page just added so its TabIndex can be
                                         ' stored as OutPageIndex in the insert below.
-                                        For Each Page In DraderexFiles.Pages
+                                        For Each Page In AmsFiles.Pages
                                             If Page.Name = Convert.ToString(MaintFiles.newPages(x)) Then
                                                 bFound = True
                                                 Exit For

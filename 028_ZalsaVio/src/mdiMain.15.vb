@@ -62,7 +62,7 @@ Partial Public Class mdiMain
                 End If
             Next
             For pageCount As Integer = 0 To list.Count - 1
-                Me.AmsFiles.Pages.Remove(list(pageCount))
+                Me.AmsFiles.Pages.Remove(DirectCast(list(pageCount), C1OutPage))
             Next
         Catch ex As Exception
             ShowError("An error occurred clearing file pages grid", ex)
@@ -140,9 +140,9 @@ Partial Public Class mdiMain
                     DirectCast(fp.UIChildForm, PelteRel.ReportViewerForm).UpdateAllOpenReportPrefs = New PelteRel.ReportViewerForm.UpdateAllOpenReportPrefsDelegate(AddressOf UpdateAllOpenReportViewersPreferences)
                 Catch ex As Exception
                     fp.UIChildForm.Close()
-                    ' A UIHelperException that has AllowSendToAMS off is not shown; any other
+                    ' A UIHelperException that has AllowSendToDRADEREX off is not shown; any other
                     ' exception always is.
-                    If Not TypeOf ex Is TelvaRen.UIHelperException OrElse DirectCast(ex, TelvaRen.UIHelperException).AllowSendToAMS Then
+                    If Not TypeOf ex Is TelvaRen.UIHelperException OrElse DirectCast(ex, TelvaRen.UIHelperException).AllowSendToDRADEREX Then
                         ShowError("An error occurred opening a report.", ex)
                     End If
                     Exit Sub

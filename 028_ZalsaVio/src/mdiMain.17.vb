@@ -371,13 +371,13 @@ Partial Public Class mdiMain
                 Case "LOCKSCREEN"
                     ' Lock and unlock apply only while the current process has a form attached.
                     If CrntClientForServerProcess IsNot Nothing AndAlso
-                        CrntClientForServerProcess.AmsFormPropertyExtention.Form IsNot Nothing Then
-                        CrntClientForServerProcess.LockOrUnlockFormsControls(ClientForServerProcess.LockScreen.Lock)
+                        CrntClientForServerProcess.DraderexFormPropertyExtention.Form IsNot Nothing Then
+                        CrntClientForServerProcess.LockOrUnlockFormsControls(ClientForServerProcess.LockScreen.LockTheFields)
                     End If
                 Case "UNLOCKSCREEN"
                     If CrntClientForServerProcess IsNot Nothing AndAlso
-                        CrntClientForServerProcess.AmsFormPropertyExtention.Form IsNot Nothing Then
-                        CrntClientForServerProcess.LockOrUnlockFormsControls(ClientForServerProcess.LockScreen.Unlock)
+                        CrntClientForServerProcess.DraderexFormPropertyExtention.Form IsNot Nothing Then
+                        CrntClientForServerProcess.LockOrUnlockFormsControls(ClientForServerProcess.LockScreen.UnlockTheFields)
                     End If
 
                 Case "BROWSE"

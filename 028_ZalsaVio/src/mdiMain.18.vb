@@ -503,11 +503,11 @@ Partial Public Class mdiMain
                 ' Screen.GetBounds covers the whole screen, including the taskbar area.
                 Me.Bounds = currScreen
 
-                tsbFullScreen.Image = My.Resources.Icons.un_full_screen
+                tsbFullScreen.Image = Draderex.Utils.My.Resources.Icons.un_full_screen
                 tsbFullScreen.Checked = True
                 tsbFullScreen.Text = "Exit full Screen"
 
-                tsmiViewFullScreen.Image = My.Resources.Icons.un_full_screen
+                tsmiViewFullScreen.Image = Draderex.Utils.My.Resources.Icons.un_full_screen
                 ' The spaces line up the F11 shortcut text in the menu.
                 tsmiViewFullScreen.Text = "Exit full Screen                                 F11"
 
@@ -533,11 +533,11 @@ Partial Public Class mdiMain
                 Me.Bounds = mNonMeMaxBounds
 
                 Me.WindowState = mNonMeMaxWindowState
-                tsbFullScreen.Image = My.Resources.Icons.fullscreen
+                tsbFullScreen.Image = Draderex.Utils.My.Resources.Icons.fullscreen
                 tsbFullScreen.Checked = False
                 tsbFullScreen.Text = "Full Screen"
 
-                tsmiViewFullScreen.Image = My.Resources.Icons.fullscreen
+                tsmiViewFullScreen.Image = Draderex.Utils.My.Resources.Icons.fullscreen
                 tsmiViewFullScreen.Text = "Full Screen                                      F11"
 
                 Visible = True

@@ -233,7 +233,7 @@ Partial Public Class mdiMain
             End If
 
             If oConn Is Nothing = False Then
-                CType(oConn, Login).MacAddress = Me.GetMacForLocalIp(TunnelMgr.TunnelLocalIpAddress)
+                CType(oConn, Draderex.Utils.Login).MacAddress = Me.GetMacForLocalIp(TunnelMgr.TunnelLocalIpAddress)
                 GarreFenFrm.LastUsedLocalIp = TunnelMgr.TunnelLocalIpAddress
 
                 Call Me.GetConnectionInfoForThisConnection()
@@ -276,11 +276,11 @@ Partial Public Class mdiMain
 
             If pCommandParams(1) Is Nothing = False Then
                 mServerName = pCommandParams(1)
-                CType(oConn, Login).ServerName = mServerName
-                oConn.InboxPath = appsPath.Directory + "\Users\" + CType(oConn, Login).UserID + "\" + CType(oConn, Login).ServerName + "\" + CType(oConn, Login).Company + "\Inbox"
+                CType(oConn, Draderex.Utils.Login).ServerName = mServerName
+                oConn.InboxPath = appsPath.Directory + "\Users\" + CType(oConn, Draderex.Utils.Login).UserID + "\" + CType(oConn, Draderex.Utils.Login).ServerName + "\" + CType(oConn, Draderex.Utils.Login).Company + "\Inbox"
             End If
-            oEnv.DataSourcePath = appsPath.Directory + "\Users\" + CType(oConn, Login).UserID + "\" + mServerName + "\" + CType(oConn, Login).Company + "\DataSource"
-            oEnv.InboxPath = appsPath.Directory + "\Users\" + CType(oConn, Login).UserID + "\" + mServerName + "\" + CType(oConn, Login).Company + "\Inbox"
+            oEnv.DataSourcePath = appsPath.Directory + "\Users\" + CType(oConn, Draderex.Utils.Login).UserID + "\" + mServerName + "\" + CType(oConn, Draderex.Utils.Login).Company + "\DataSource"
+            oEnv.InboxPath = appsPath.Directory + "\Users\" + CType(oConn, Draderex.Utils.Login).UserID + "\" + mServerName + "\" + CType(oConn, Draderex.Utils.Login).Company + "\Inbox"
             oAgentProxyServer = New AgentProxyServer
             oAgentProxyServer.ServerIPAddress = "127.0.0.1"
 
@@ -310,7 +310,7 @@ Partial Public Class mdiMain
 
 
             'Store the connected start time
-            mConnectionInfo.SetPropertySheetItem(ConnectionInformation.PropertysheetItem.ConnectTime, cUtils.GetDateTime.ToString("T"))
+            mConnectionInfo.SetPropertySheetItem(ConnectionInformation.PropertysheetItem.TimeOfLastLogOn, cUtils.GetDateTime.ToString("T"))
 
             UpdateConnectingStatus("Starting up document delivery system.")
 
@@ -481,7 +481,7 @@ Partial Public Class mdiMain
                         .Token = crntReqAndRunningMenuOptsInfo.Token
                         If tempToken = 0 Then
                             If Not TelvaRenMDIChildForm.CurrentActiveForm Is Nothing AndAlso
-                                    TypeOf TelvaRenMDIChildForm.CurrentActiveForm Is IMainInterface.amsFormBase Then
+                                    TypeOf TelvaRenMDIChildForm.CurrentActiveForm Is IMainInterface.draderexFormBase Then
                                 .mFormToPositionOver = TelvaRenMDIChildForm.CurrentActiveForm
                             End If
                         End If

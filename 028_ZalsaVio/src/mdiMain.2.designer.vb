@@ -60,17 +60,14 @@ Partial Class mdiMain
     Private WithEvents ImageList1 As System.Windows.Forms.ImageList
     Friend WithEvents tpMenu As System.Windows.Forms.TabPage
     Friend WithEvents mImageList As System.Windows.Forms.ImageList
-    Friend WithEvents LeftPaneTabControl As soltaVel.draderexTab
+    Friend WithEvents LeftPaneTabControl As soltaVel.amsTab
     Friend WithEvents PrintDialog1 As System.Windows.Forms.PrintDialog
     Friend WithEvents C1CommandHolder1 As C1.Win.C1Command.C1CommandHolder
-    Private WithEvents DraderexMenu As soltaVel.draderexOutlookBar
     Friend WithEvents C1OutPageMenu As C1.Win.C1Command.C1OutPage
     Friend WithEvents tpFavorites As System.Windows.Forms.TabPage
     Friend WithEvents tpFiles As System.Windows.Forms.TabPage
-    Private WithEvents DraderexFavorites As soltaVel.draderexOutlookBar
     Private WithEvents C1OutPageFavorites As outPage
     Private WithEvents C1ToolBar2 As FavoritesPage
-    Private WithEvents DraderexFiles As soltaVel.draderexOutlookBar
     Private WithEvents C1OutPageInbox As outPage
     Private WithEvents C1OutPageDeleted As outPage
     Private components As System.ComponentModel.IContainer

@@ -27,7 +27,7 @@ Partial Public Class mdiMain
             Me.mPasswordPromptFormForMenuOptsThatRequireAPassword = New Password(CmdParams)
             Me.mPasswordPromptFormForMenuOptsThatRequireAPassword.StartPosition = FormStartPosition.CenterParent
             If Me.oConn IsNot Nothing Then
-                If CType(Me.oConn, Login).Company.Length > 0 Then Me.mPasswordPromptFormForMenuOptsThatRequireAPassword.Text = CType(Me.oConn, Login).Company & " [Password Required]"
+                If CType(Me.oConn, Draderex.Utils.Login).Company.Length > 0 Then Me.mPasswordPromptFormForMenuOptsThatRequireAPassword.Text = CType(Me.oConn, Draderex.Utils.Login).Company & " [Password Required]"
             End If
 
             ErrorLogger("Showing Password Dialog...")
@@ -49,7 +49,7 @@ Partial Public Class mdiMain
             ' One message: fields split by Chr(255) and ended by vbNullChar. The fields are the
             ' token, the current password, the new password and the cancel flag. On cancel the
             ' dialog's boxes are still sent, with the flag "Y".
-            Dim bites() As Byte = oOut.ProcessBytes("PasswordRet" & Chr(255) & Me.mPasswordPromptFormForMenuOptsThatRequireAPassword.amsToken & Chr(255) & Me.mPasswordPromptFormForMenuOptsThatRequireAPassword.txtPassword.Text & Chr(255) & Me.mPasswordPromptFormForMenuOptsThatRequireAPassword.txtNewPW.Text & Chr(255) & canceledYorN & vbNullChar, "N")
+            Dim bites() As Byte = oOut.ProcessBytes("PasswordRet" & Chr(255) & Me.mPasswordPromptFormForMenuOptsThatRequireAPassword.draderexToken & Chr(255) & Me.mPasswordPromptFormForMenuOptsThatRequireAPassword.txtPassword.Text & Chr(255) & Me.mPasswordPromptFormForMenuOptsThatRequireAPassword.txtNewPW.Text & Chr(255) & canceledYorN & vbNullChar, "N")
             SendBytesToServer(bites)
         Catch ex As Exception
             ShowError("An error occurred displaying the password dialog.", ex)

@@ -140,7 +140,7 @@ Partial Public Class mdiMain
                         If Connection.ConnectionFailedErrorShown = False Then
                             Connection.ConnectionFailedErrorShown = True
 
-                            ShowAmsMessageBox("Sign In", lErrMessage, "&Continue")
+                            ShowDraderexMessageBox("Sign In", lErrMessage, "&Continue")
                         End If
                         ' BeginInvoke runs the retry after this handler has returned, not inside
                         ' it.
@@ -245,13 +245,13 @@ Partial Public Class mdiMain
                             If lClientForServerProcess IsNot Nothing AndAlso lClientForServerProcess.FatalErrorShown = False Then
                                 lClientForServerProcess.FatalErrorShown = True
                             End If
-                            ShowAmsMessageBox("Bad Menu Procedure!", "The AMS Server did not recognize '" & lReqAndRunMenuOpts.MenuOption & _
+                            ShowDraderexMessageBox("Bad Menu Procedure!", "The AMS Server did not recognize '" & lReqAndRunMenuOpts.MenuOption & _
                                               "'. Please try again.", "&Continue")
                         Else
                             If lClientForServerProcess IsNot Nothing AndAlso lClientForServerProcess.FatalErrorShown = False Then
                                 lClientForServerProcess.FatalErrorShown = True
                             End If
-                            ShowAmsMessageBox("Bad Menu Procedure!", "The AMS Server did not recognize '" & lReqAndRunMenuOpts.MenuOption & _
+                            ShowDraderexMessageBox("Bad Menu Procedure!", "The AMS Server did not recognize '" & lReqAndRunMenuOpts.MenuOption & _
                                               "'. Please try again.", "&Continue")
                         End If
 
@@ -263,7 +263,7 @@ Partial Public Class mdiMain
                         End If
                         mRequestedAndRunningMenuOpts.Remove(lReqAndRunMenuOpts)
                         HideProgressBarClientForServerProcessIfNotNeeded()
-                        ShowAmsMessageBox("Menu Option Not Allowed!", "You do not have permission to use menu option '" & _
+                        ShowDraderexMessageBox("Menu Option Not Allowed!", "You do not have permission to use menu option '" & _
                                           lReqAndRunMenuOpts.MenuOption & "'.  If you believe this menu option should be available to you, please contact " & _
                                           "your supervisor or have your supervisor contact the AMS help desk.", "&Continue")
 
@@ -276,7 +276,7 @@ Partial Public Class mdiMain
                         End If
                         mRequestedAndRunningMenuOpts.Remove(lReqAndRunMenuOpts)
                         HideProgressBarClientForServerProcessIfNotNeeded()
-                        ShowAmsMessageBox("Menu Option Not Installed", "The menu option '" & lReqAndRunMenuOpts.MenuOption & _
+                        ShowDraderexMessageBox("Menu Option Not Installed", "The menu option '" & lReqAndRunMenuOpts.MenuOption & _
                                           "' is not installed on the server.  The reason for this could be:" + vbCrLf + "    1) The menu option is not licensed for use on the server" + _
                                           vbCrLf + "    2) The menu option is temporarily unavailable" + _
                                           vbCrLf + "If you believe this menu option should be available to you, please contact " & _
@@ -284,17 +284,17 @@ Partial Public Class mdiMain
 
 
                     Case "SYSDOWN", "SYSSTOP" 'Show Server Is Not Running
-                        ShowAmsMessageBox(lErrCode, "Your AMS server indicates that it is being shutdown. " + _
+                        ShowDraderexMessageBox(lErrCode, "Your AMS server indicates that it is being shutdown. " + _
                             "No additional request can be made at this time.  You should log off.", "&Continue")
                     Case "WARNSYSDOWN", "WARNSYSUP"
-                        ShowAmsMessageBox(lErrCode, lErrMessage, "&Continue")
+                        ShowDraderexMessageBox(lErrCode, lErrMessage, "&Continue")
                     Case "RUNNING" 'This status comes back from server when the server is already processing PutRows or GetRows requests.
 
                         'No need to throw exception; just show message box.
-                        ShowAmsMessageBox(lErrCode, lErrMessage, "&Continue")
+                        ShowDraderexMessageBox(lErrCode, lErrMessage, "&Continue")
 
                     Case "FILENOTFOUND" 'Show File Not Found - Contact AMS Support
-                        ShowAmsMessageBox("File Not Found!", "The file '" + lErrMessage + _
+                        ShowDraderexMessageBox("File Not Found!", "The file '" + lErrMessage + _
                                           "' could not be found on the server. Please contact AMS Tech Support.", "&Continue")
                     Case "ERROR" 'Show Server Error!
 
@@ -311,7 +311,7 @@ Partial Public Class mdiMain
                             End If
                             lClientForServerProcess.FatalErrorShown = True
                         End If
-                        ShowAmsMessageBox("Server Error!", lExtendedErrorMessage, "&Continue")
+                        ShowDraderexMessageBox("Server Error!", lExtendedErrorMessage, "&Continue")
                         SetConnectedState(False)
                     Case "NOPASSWORD"
                         If lReqAndRunMenuOpts Is Nothing Then
@@ -485,8 +485,6 @@ Partial Public Class mdiMain
 
 #Region "Process delivery commands"
 
-    Public Property UserSignedIn As Boolean
-    Private Property DeliveryChannel As SolvoVia.SolvoVia.ClientChannelManager
 
     ''' <summary>
     ''' Shows the server's text and then ends the session, unless the user has already disconnected.
@@ -506,7 +504,7 @@ Partial Public Class mdiMain
     Private Sub MenuSysStop(ByVal pCommands() As String)
         Try
             ' The flag is set before KillSession runs, so it is already true during teardown.
-            mAmsServerIsGoingDown = True
+            mDraderexServerIsGoingDown = True
             KillSession()
         Catch ex As Exception
             ShowError("Client Error in mdiMain:MenuSysStop", ex)

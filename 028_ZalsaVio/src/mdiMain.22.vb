@@ -237,7 +237,7 @@ Partial Public Class mdiMain
                 Dim lMsg As New DraderexMessage
                 With lMsg
                     .draderexNumButtonsToShow = 2
-                    .draderexButtonPositionOnForm = DraderexMessage.ButtonPosition.Left
+                    .draderexButtonPositionOnForm = DraderexMessage.ButtonPosition.Horizontal
                     .Button1.Text = "&NOW"
                     .Button1.DialogResult = DialogResult.OK
                     lMsg.AcceptButton = .Button1

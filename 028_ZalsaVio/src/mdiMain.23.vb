@@ -560,7 +560,7 @@ Partial Public Class mdiMain
         Catch ex As Exception
             ' A UIHelperException is shown only when it allows sending to AMS. Every other
             ' exception is always shown.
-            If Not TypeOf ex Is TelvaRen.UIHelperException OrElse CType(ex, TelvaRen.UIHelperException).AllowSendToAMS Then
+            If Not TypeOf ex Is TelvaRen.UIHelperException OrElse CType(ex, TelvaRen.UIHelperException).AllowSendToDRADEREX Then
                 ShowError("Error occurred in Delivery Put Rows.", ex)
             End If
             Exit Sub

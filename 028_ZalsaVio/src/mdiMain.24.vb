@@ -5,7 +5,7 @@ Imports C1.Win.C1Report
 Partial Public Class mdiMain
   Inherits DalreLix.DalreLix
 
-  Private WithEvents AmsFavorites As SoltaVel.amsOutlookBar
+  Private WithEvents AmsFavorites As SoltaVel.draderexOutlookBar
 
 
   Private Sub ProcessPutRowsCommandToViewGridFile(ByVal fileName As String, ByVal seqNo As String, ByVal viewSwitch As String, ByVal printSwitch As String, ByVal addedToGrid As Boolean, ByVal printerName As String, ByVal downLoadSw As String)

@@ -93,7 +93,7 @@ Partial Public Class mdiMain
                 If gfo.RegFont.Size >= fs Then Exit For
             Next
             If fi < 0 Then fi = 0
-            DraderexFavorites.FontIndex = fi
+            AmsFavorites.FontIndex = fi
 
             If UserSettingsSavedInDb.ShowUnderLineLetters Then
                 If System.Windows.Forms.SystemInformation.MenuAccessKeysUnderlined = False Then
@@ -273,11 +273,11 @@ Partial Public Class mdiMain
             ' connected.
             If Not TunnelMgr Is Nothing AndAlso TunnelMgr.TunnelConnectionState = TunnelManager.ConnectionState.connected AndAlso
                 Not MenuChannel Is Nothing AndAlso MenuChannel.ChannelConnectionState = ClientChannelManager.ConnectionState.connected Then
-                StatusBarMdiMain1.DraderexCompany = oConn.Company.ToUpper
-                StatusBarMdiMain1.DraderexUser = oConn.UserID.ToUpper
+                StatusBarMdiMain1.AmsCompany = oConn.Company.ToUpper
+                StatusBarMdiMain1.AmsUser = oConn.UserID.ToUpper
             Else
-                StatusBarMdiMain1.DraderexCompany = ""
-                StatusBarMdiMain1.DraderexUser = ""
+                StatusBarMdiMain1.AmsCompany = ""
+                StatusBarMdiMain1.AmsUser = ""
             End If
 
             mSettingUpMdiForm = False
@@ -351,7 +351,7 @@ Partial Public Class mdiMain
                     setRRules = True
                 End If
                 If setRRules Then
-                    ShowSettingsForm(Me, LeftPaneTabControl, tvMenu, DraderexFavorites, 3)
+                    ShowSettingsForm(Me, LeftPaneTabControl, tvMenu, AmsFavorites, 3)
                 End If
             End If
         Catch ex As Exception
@@ -468,7 +468,7 @@ Partial Public Class mdiMain
             grd.Command1 = C1Command1
             grd.TabStop = True
             opg.Controls.Add(grd)
-            DraderexFavorites.Pages.Add(opg)
+            AmsFavorites.Pages.Add(opg)
             AddPageToDatabase(opg)
 
         Catch ex As Exception
@@ -480,7 +480,7 @@ Partial Public Class mdiMain
         Dim pageTorem As C1.Win.C1Command.C1OutPage
         Dim pagesToRemove As New ArrayList
         Try
-            For Each pageTorem In DraderexFavorites.Pages
+            For Each pageTorem In AmsFavorites.Pages
                 ' Only the My Favorites page survives. Its links are emptied and Downloaded is
                 ' reset so it loads again.
                 If pageTorem.Text = "My Favorites" Then
@@ -500,7 +500,7 @@ Partial Public Class mdiMain
                 End If
             Next
             For j As Integer = 0 To pagesToRemove.Count - 1
-                DraderexFavorites.Pages.Remove(pagesToRemove(j))
+                AmsFavorites.Pages.Remove(pagesToRemove(j))
             Next
         Catch ex As Exception
             ShowError("An error occurred clearing favorites pages", ex)

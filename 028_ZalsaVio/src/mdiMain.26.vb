@@ -54,7 +54,7 @@ Partial Public Class mdiMain
             If Not UserSignedIn Then Exit Sub
             ' This cast requires oConn to be a Login. The id is uppercased, so rows are keyed the
             ' same way whatever case the user typed.
-            CurrentUserId = CType(oConn, Login).UserID.ToUpper()
+            CurrentUserId = CType(oConn, Draderex.Utils.Login).UserID.ToUpper()
 
             ' 05/06/13 use a string builder and insert a bunch of rows in one go
             ' to save server 
@@ -268,7 +268,7 @@ Partial Public Class mdiMain
                 .TreeViewWidth = LeftPaneTabControl.Width / Me.Width
             End With
 
-            ShowSettingsForm(Me, LeftPaneTabControl, tvMenu, DraderexFavorites, TabToShow)
+            ShowSettingsForm(Me, LeftPaneTabControl, tvMenu, AmsFavorites, TabToShow)
 
         Catch ex As Exception
             ShowError("Client Error in mdiMain:ShowEnvForm", ex)
@@ -280,7 +280,7 @@ Partial Public Class mdiMain
     End Sub
 
 
-    Public Sub ShowSettingsForm(ByVal pParent As Form, ByVal LeftPaneTabControl As draderexTab, ByVal TreeViewControl As draderexTreeViewCtl, ByVal FavoritesControl As SoltaVel.draderexOutlookBar, Optional ByVal TabToShow As Integer = 0)
+    Public Sub ShowSettingsForm(ByVal pParent As Form, ByVal LeftPaneTabControl As amsTab, ByVal TreeViewControl As draderexTreeViewCtl, ByVal FavoritesControl As SoltaVel.draderexOutlookBar, Optional ByVal TabToShow As Integer = 0)
         Try
             Dim f As New frmZalsaVioSettings
             f.EnvParent = oEnv
@@ -396,10 +396,10 @@ Partial Public Class mdiMain
             ' Left Pane tool strip
             Dim button As ToolStripButton = CType(tsMain.Items(GetButtonIndex("TreeView")), ToolStripButton)
             If LeftPaneTabControl.Visible = True Then
-                button.Image = My.Resources.Icons.menu_tree_opt3_close
+                button.Image = Draderex.Utils.My.Resources.Icons.menu_tree_opt3_close
                 button.ToolTipText = "Hide left pane (Ctrl-Q)"
             Else
-                button.Image = My.Resources.Icons.menu_tree_opt3_open
+                button.Image = Draderex.Utils.My.Resources.Icons.menu_tree_opt3_open
                 button.ToolTipText = "Show left pane (Ctrl-Q)"
             End If
 
@@ -410,9 +410,9 @@ Partial Public Class mdiMain
             Dim statusMdiMain As StatusBarMdiMain = Me.StatusBarMdiMain1
 
             statusMdiMain.Visible = oEnv.ShowStatusBar  'View/Status Bar
-            statusMdiMain.DraderexShowTime = oEnv.ShowTime      'Sets Time,Date, Insert fields vissibility,  and regini.ini updetes 35330
-            statusMdiMain.DraderexShowDate = oEnv.ShowDate      'Sets Time,Date, Insert fields vissibility,  and regini.ini updetes 35330
-            statusMdiMain.DraderexInsertOn = oEnv.InsertStartUpMode    'Insert start up mode
+            statusMdiMain.AmsShowTime = oEnv.ShowTime      'Sets Time,Date, Insert fields vissibility,  and regini.ini updetes 35330
+            statusMdiMain.AmsShowDate = oEnv.ShowDate      'Sets Time,Date, Insert fields vissibility,  and regini.ini updetes 35330
+            statusMdiMain.AmsInsertOn = oEnv.InsertStartUpMode    'Insert start up mode
             statusMdiMain.SM.MaxItemsToShow = oEnv.MaximumItemsToShow
             statusMdiMain.SM.MinItemsToShow = oEnv.MinimumItemsToShow
 
@@ -492,7 +492,7 @@ Partial Public Class mdiMain
             With DraderexMessage
                 .draderexNumButtonsToShow = 1
                 .Button1.Text = ButtonText
-                .draderexButtonPositionOnForm = DraderexMessage.ButtonPosition.Center
+                .draderexButtonPositionOnForm = DraderexMessage.ButtonPosition.Horizontal
                 .lblMessage.Text = Message
                 .Text = CaptionText
                 ' The form is owned by the main window while it is shown, so it stays above it,

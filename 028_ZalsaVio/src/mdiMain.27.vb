@@ -59,7 +59,7 @@ Partial Public Class mdiMain
                         mConnectionInfo.SetPropertySheetItem(ConnectionInformation.PropertysheetItem.MenuOptStarts, mCrntClientForServerProcessCounter.ToString)
                         ' Average is total load seconds over the process counter, three
                         ' decimals. Example: 4.5 seconds over 3 gives "1.500".
-                        mConnectionInfo.SetPropertySheetItem(ConnectionInformation.PropertysheetItem.AvgSecondsToLoadMenuOpt, (mTotalSecondsToLoadMenuOpts / mCrntClientForServerProcessCounter).ToString("0.000"))
+                        mConnectionInfo.SetPropertySheetItem(ConnectionInformation.PropertysheetItem.AvgMenuOptStartTime, (mTotalSecondsToLoadMenuOpts / mCrntClientForServerProcessCounter).ToString("0.000"))
                         ' Only the first entry with this token is timed, so the total is never
                         ' added to twice for one load.
                         Exit For
@@ -88,8 +88,8 @@ Partial Public Class mdiMain
         Try ' 20657546
             If cUtils.AppIsClosing Then Exit Sub
             If WindowState = FormWindowState.Minimized Then WindowState = mPriorNonMinimizedWindowState
-            If (CrntClientForServerProcess IsNot Nothing AndAlso CrntClientForServerProcess.AmsFormPropertyExtention IsNot Nothing) Then
-                GarreFenDlg.ShowError(msg, exp, CrntClientForServerProcess.MenuOption, CrntClientForServerProcess.AmsFormPropertyExtention.ScreenName)
+            If (CrntClientForServerProcess IsNot Nothing AndAlso CrntClientForServerProcess.DraderexFormPropertyExtention IsNot Nothing) Then
+                GarreFenDlg.ShowError(msg, exp, CrntClientForServerProcess.MenuOption, CrntClientForServerProcess.DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError(msg, exp)
             End If
@@ -190,8 +190,8 @@ Partial Public Class mdiMain
                     If mCrntClientForServerProcess Is closingProcess Then
                         mCrntClientForServerProcess = Nothing
                     End If
-                    If fromServer AndAlso Not closingProcess.AmsFormPropertyExtention Is Nothing AndAlso Not closingProcess.AmsFormPropertyExtention.Form Is Nothing Then
-                        closingProcess.AmsFormPropertyExtention.Form.ShutDownFromServer = True
+                    If fromServer AndAlso Not closingProcess.DraderexFormPropertyExtention Is Nothing AndAlso Not closingProcess.DraderexFormPropertyExtention.Form Is Nothing Then
+                        closingProcess.DraderexFormPropertyExtention.Form.ShutDownFromServer = True
                     End If
                     ' This entry must be removed before the MenuOptionFinishedLoading call
                     ' below, or a screen that never loaded would be timed as a load.
@@ -303,9 +303,9 @@ Partial Public Class mdiMain
                 cUtils.CrntAmsForm = Nothing
             End If
             If mUserSignedIn Then
-                Me.Text = (DirectCast(oConn, Login)).Company.ToUpper
+                Me.Text = (DirectCast(oConn, Draderex.Utils.Login)).Company.ToUpper
             Else
-                Me.Text = AMS_NOT_CONNECTED
+                Me.Text = DRADEREX_NOT_CONNECTED
             End If
             Me.Refresh()
 
@@ -511,23 +511,23 @@ Partial Public Class mdiMain
                 tsMain.Items(tsMain.GetButtonIndex("UserDefinedToolbar")).Enabled = connected
                 tsmiOptionsMaintainUserDefinedToolbar.Enabled = connected
 
-                tsmiGetHelpWithAmsSoftware.Enabled = connected
+                tsmiGetHelpWithDraderexSoftware.Enabled = connected
                 tsmiHelpUsingZalsaVioHelp.Enabled = connected
-                AmsSoftwareDocumentationWebsiteToolStripMenuItem.Enabled = connected
-                AMSUserForumWebsiteToolStripMenuItem.Enabled = connected
+                DraderexSoftwareDocumentationWebsiteToolStripMenuItem.Enabled = connected
+                DRADEREXUserForumWebsiteToolStripMenuItem.Enabled = connected
                 Tsbutton = DirectCast(tsMain.Items(GetButtonIndex("Connect")), ToolStripButton)
             Catch ex As Exception
                 Throw New Exception("Cannot find toolbar button in main toolbar!" & ControlChars.CrLf & ex.Message)
             End Try
             If connected = True Then
-                Tsbutton.Image = My.Resources.Icons.disconnect
+                Tsbutton.Image = Draderex.Utils.My.Resources.Icons.disconnect
                 Tsbutton.ToolTipText = "Disconnect"
                 tsmiConnectionsDisconnect.Enabled = connected
                 tsmiConnectionsReConnect.Enabled = Not connected
                 If Not oConn Is Nothing Then
-                    Me.Text = (DirectCast(oConn, Login)).Company.ToUpper
+                    Me.Text = (DirectCast(oConn, Draderex.Utils.Login)).Company.ToUpper
                 Else
-                    Me.Text = AMS_NOT_CONNECTED
+                    Me.Text = DRADEREX_NOT_CONNECTED
                 End If
                 Me.Refresh()
                 StatusBarMdiMain1.AmsWriteLock = False
@@ -535,11 +535,11 @@ Partial Public Class mdiMain
                 FocusToCommandLine()
                 ResetTypeAhead()
             Else
-                Tsbutton.Image = My.Resources.Icons.connect
+                Tsbutton.Image = Draderex.Utils.My.Resources.Icons.connect
                 Tsbutton.ToolTipText = "Connect"
                 tsmiConnectionsDisconnect.Enabled = connected
                 tsmiConnectionsReConnect.Enabled = Not connected
-                Me.Text = AMS_NOT_CONNECTED
+                Me.Text = DRADEREX_NOT_CONNECTED
                 Me.Refresh()
                 StatusBarMdiMain1.AmsWriteLock = False
                 StatusBarMdiMain1.AmsCompany = ""
@@ -553,7 +553,7 @@ Partial Public Class mdiMain
                 tsMain.Items(tsMain.GetButtonIndex("NextScreen")).Enabled = False
                 tsMain.Items(tsMain.GetButtonIndex("TreeView")).Enabled = False
                 LeftPaneTabControl.Visible = False
-                tsMain.Items(tsMain.GetButtonIndex("TreeView")).Image = My.Resources.Icons.menu_tree_opt3_open
+                tsMain.Items(tsMain.GetButtonIndex("TreeView")).Image = Draderex.Utils.My.Resources.Icons.menu_tree_opt3_open
                 ' On disconnect the user-defined toolbar is taken off the panel.
                 If ToolStripPanel1.Contains(tsUserDefined) Then ToolStripPanel1.Controls.Remove(tsUserDefined)
             End If

@@ -94,7 +94,7 @@ Partial Public Class mdiMain
                     Loop
                     sw.Stop()
 
-                    GarreFenDlg.LogMessage("In SessionTimer_Tick after waiting for the tunnel to stabilize, the tunnel state is " & TunnelMgr.TunnelConnectionState.ToString & ".")
+                    GarreFenDlg.LogMessage("In SessionTimer_Tick after waiting for the tunnel to stabilize, the tunnel state is " & StateName(TunnelMgr.TunnelConnectionState) & ".")
 
                     ' DoEvents above can run a close or terminate handler, so the flags are
                     ' checked again before continuing.

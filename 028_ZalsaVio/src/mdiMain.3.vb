@@ -14,16 +14,16 @@ Partial Public Class mdiMain
         Me.LeftPaneTabControl = New SoltaVel.amsTab()
         Me.tpMenu = New System.Windows.Forms.TabPage()
         Me.txtTreeViewSearch = New System.Windows.Forms.TextBox()
-        Me.tvMenu = New SoltaVel.amsTreeViewCtl()
+        Me.tvMenu = New SoltaVel.draderexTreeViewCtl()
         Me.tpFavorites = New System.Windows.Forms.TabPage()
         Me.tpFiles = New System.Windows.Forms.TabPage()
-        Me.AmsMenu = New SoltaVel.amsOutlookBar()
+        Me.AmsMenu = New SoltaVel.draderexOutlookBar()
         Me.C1OutPageMenu = New C1.Win.C1Command.C1OutPage()
-        Me.AmsFavorites = New SoltaVel.amsOutlookBar()
-        Me.AmsFiles = New SoltaVel.amsOutlookBar()
+        Me.AmsFavorites = New SoltaVel.draderexOutlookBar()
+        Me.AmsFiles = New SoltaVel.draderexOutlookBar()
         Me.mImageList = New System.Windows.Forms.ImageList(Me.components)
         Me.PrintDialog1 = New System.Windows.Forms.PrintDialog()
-        Me.MenuStrip1 = New SoltaVel.amsMenuStrip()
+        Me.MenuStrip1 = New SoltaVel.draderexMenuStrip()
         Me.tsmiFile = New System.Windows.Forms.ToolStripMenuItem()
         Me.tsmiFileOpen = New System.Windows.Forms.ToolStripMenuItem()
         Me.ToolStripSeparator1 = New System.Windows.Forms.ToolStripSeparator()
@@ -52,9 +52,9 @@ Partial Public Class mdiMain
         Me.tsmiOptionsRefreshLookupTables = New System.Windows.Forms.ToolStripMenuItem()
         Me.tsmiOptionsResetTypeAhead = New System.Windows.Forms.ToolStripMenuItem()
         Me.tsmiHelp = New System.Windows.Forms.ToolStripMenuItem()
-        Me.tsmiGetHelpWithAmsSoftware = New System.Windows.Forms.ToolStripMenuItem()
-        Me.AmsSoftwareDocumentationWebsiteToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.AMSUserForumWebsiteToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.tsmiGetHelpWithDraderexSoftware = New System.Windows.Forms.ToolStripMenuItem()
+        Me.DraderexSoftwareDocumentationWebsiteToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.DRADEREXUserForumWebsiteToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.tsmiHelpUsingZalsaVioHelp = New System.Windows.Forms.ToolStripMenuItem()
         Me.tsmiRevisionHistory = New System.Windows.Forms.ToolStripMenuItem()
         Me.ToolStripSeparator5 = New System.Windows.Forms.ToolStripSeparator()
@@ -186,8 +186,8 @@ Partial Public Class mdiMain
         '
         'tvMenu
         '
-        Me.tvMenu.amsName = Nothing
-        Me.tvMenu.amsNumber = 0
+        Me.tvMenu.draderexName = Nothing
+        Me.tvMenu.draderexNumber = 0
         Me.tvMenu.Dock = System.Windows.Forms.DockStyle.Bottom
         Me.tvMenu.Font = New System.Drawing.Font("Microsoft Sans Serif", 10.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.tvMenu.Indent = 15
@@ -459,31 +459,31 @@ Partial Public Class mdiMain
         '
         'tsmiHelp
         '
-        Me.tsmiHelp.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.tsmiGetHelpWithAmsSoftware, Me.AmsSoftwareDocumentationWebsiteToolStripMenuItem, Me.AMSUserForumWebsiteToolStripMenuItem, Me.tsmiHelpUsingZalsaVioHelp, Me.tsmiRevisionHistory, Me.ToolStripSeparator5, Me.tsmiHelpAbout})
+        Me.tsmiHelp.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.tsmiGetHelpWithDraderexSoftware, Me.DraderexSoftwareDocumentationWebsiteToolStripMenuItem, Me.DRADEREXUserForumWebsiteToolStripMenuItem, Me.tsmiHelpUsingZalsaVioHelp, Me.tsmiRevisionHistory, Me.ToolStripSeparator5, Me.tsmiHelpAbout})
         Me.tsmiHelp.Name = "tsmiHelp"
         Me.tsmiHelp.Size = New System.Drawing.Size(49, 23)
         Me.tsmiHelp.Text = "&Help"
         '
-        'tsmiGetHelpWithAmsSoftware
+        'tsmiGetHelpWithDraderexSoftware
         '
-        Me.tsmiGetHelpWithAmsSoftware.Enabled = False
-        Me.tsmiGetHelpWithAmsSoftware.Name = "tsmiGetHelpWithAmsSoftware"
-        Me.tsmiGetHelpWithAmsSoftware.Size = New System.Drawing.Size(280, 30)
-        Me.tsmiGetHelpWithAmsSoftware.Text = "Get help with AMS software..."
+        Me.tsmiGetHelpWithDraderexSoftware.Enabled = False
+        Me.tsmiGetHelpWithDraderexSoftware.Name = "tsmiGetHelpWithDraderexSoftware"
+        Me.tsmiGetHelpWithDraderexSoftware.Size = New System.Drawing.Size(280, 30)
+        Me.tsmiGetHelpWithDraderexSoftware.Text = "Get help with AMS software..."
         '
-        'AmsSoftwareDocumentationWebsiteToolStripMenuItem
+        'DraderexSoftwareDocumentationWebsiteToolStripMenuItem
         '
-        Me.AmsSoftwareDocumentationWebsiteToolStripMenuItem.Enabled = False
-        Me.AmsSoftwareDocumentationWebsiteToolStripMenuItem.Name = "AmsSoftwareDocumentationWebsiteToolStripMenuItem"
-        Me.AmsSoftwareDocumentationWebsiteToolStripMenuItem.Size = New System.Drawing.Size(280, 30)
-        Me.AmsSoftwareDocumentationWebsiteToolStripMenuItem.Text = "AMS Software Documentation..."
+        Me.DraderexSoftwareDocumentationWebsiteToolStripMenuItem.Enabled = False
+        Me.DraderexSoftwareDocumentationWebsiteToolStripMenuItem.Name = "DraderexSoftwareDocumentationWebsiteToolStripMenuItem"
+        Me.DraderexSoftwareDocumentationWebsiteToolStripMenuItem.Size = New System.Drawing.Size(280, 30)
+        Me.DraderexSoftwareDocumentationWebsiteToolStripMenuItem.Text = "AMS Software Documentation..."
         '
-        'AMSUserForumWebsiteToolStripMenuItem
+        'DRADEREXUserForumWebsiteToolStripMenuItem
         '
-        Me.AMSUserForumWebsiteToolStripMenuItem.Enabled = False
-        Me.AMSUserForumWebsiteToolStripMenuItem.Name = "AMSUserForumWebsiteToolStripMenuItem"
-        Me.AMSUserForumWebsiteToolStripMenuItem.Size = New System.Drawing.Size(280, 30)
-        Me.AMSUserForumWebsiteToolStripMenuItem.Text = "AMS Community Forum..."
+        Me.DRADEREXUserForumWebsiteToolStripMenuItem.Enabled = False
+        Me.DRADEREXUserForumWebsiteToolStripMenuItem.Name = "DRADEREXUserForumWebsiteToolStripMenuItem"
+        Me.DRADEREXUserForumWebsiteToolStripMenuItem.Size = New System.Drawing.Size(280, 30)
+        Me.DRADEREXUserForumWebsiteToolStripMenuItem.Text = "AMS Community Forum..."
         '
         'tsmiHelpUsingZalsaVioHelp
         '

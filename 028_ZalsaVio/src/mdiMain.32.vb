@@ -37,15 +37,15 @@ Partial Public Class mdiMain
 
     Private Sub DraderexOutlookBarFavorites_SelectedPageChanged(ByVal sender As System.Object,
                                                            ByVal e As System.EventArgs) _
-        Handles DraderexFavorites.SelectedPageChanged
+        Handles AmsFavorites.SelectedPageChanged
         Try
             Cursor = Cursors.WaitCursor
 
             ' A Favorites page downloads its items once. This happens only when it is not yet
             ' downloaded, the user is signed in, and the ping test leaves the tunnel connected.
-            If DraderexFavorites.SelectedPage.Controls.Count > 0 Then
-                If TypeOf DraderexFavorites.SelectedPage.Controls(0) Is FavoritesPage Then
-                    Dim lFavoritesPage As FavoritesPage = DirectCast(DraderexFavorites.SelectedPage.Controls(0), FavoritesPage)
+            If AmsFavorites.SelectedPage.Controls.Count > 0 Then
+                If TypeOf AmsFavorites.SelectedPage.Controls(0) Is FavoritesPage Then
+                    Dim lFavoritesPage As FavoritesPage = DirectCast(AmsFavorites.SelectedPage.Controls(0), FavoritesPage)
                     'Load it if it's not loaded.
                     'This is only used for setting the text/colors/icons/adding things to favorites menu.
                     'Changes made to this screen won't be seen until app is restarted.
@@ -70,23 +70,23 @@ Partial Public Class mdiMain
     ''' Focus on any of the outlook bars counts as user activity.
     ''' </summary>
     Private Sub DraderexOutlookBarFavorites_GotFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) _
-        Handles DraderexFavorites.GotFocus
+        Handles AmsFavorites.GotFocus
         Draderex.Utils.cUtils.UpdateLastUserActiveDateAndTime()
     End Sub
 
     Private Sub DraderexOutlookBarFiles_GotFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) _
-        Handles DraderexFiles.GotFocus
+        Handles AmsFiles.GotFocus
         Draderex.Utils.cUtils.UpdateLastUserActiveDateAndTime()
     End Sub
 
     Private Sub DraderexOutlookBarMenu_GotFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) _
-        Handles DraderexMenu.GotFocus
+        Handles AmsMenu.GotFocus
         Draderex.Utils.cUtils.UpdateLastUserActiveDateAndTime()
     End Sub
 
     Private Sub DraderexOutlookBarFavorites_ControlRemoved(ByVal sender As Object,
                                                       ByVal e As System.Windows.Forms.ControlEventArgs) _
-        Handles DraderexFavorites.ControlRemoved
+        Handles AmsFavorites.ControlRemoved
         ' The bar is re-laid out after a page is removed so that it keeps growing from the bottom
         ' up.
         SetOutBarHeight(CType(sender, C1OutBar))
@@ -94,7 +94,7 @@ Partial Public Class mdiMain
 
     Private Sub DraderexOutlookBarFiles_ControlRemoved(ByVal sender As Object,
                                                   ByVal e As System.Windows.Forms.ControlEventArgs) _
-        Handles DraderexFiles.ControlRemoved
+        Handles AmsFiles.ControlRemoved
         SetOutBarHeight(CType(sender, C1OutBar))
     End Sub
 
@@ -103,7 +103,7 @@ Partial Public Class mdiMain
 
             Dim lMenuOpt As String
             If TypeOf e.CallerLink Is draderexCommandLink Then
-                Dim lCommandLink As draderexCommandLink = DirectCast(e.CallerLink, SoltaVel.draderexCommandLink)
+                Dim lCommandLink As draderexCommandLink = DirectCast(e.CallerLink, draderexCommandLink)
 
                 ' Only draderexCommandLink checks for an already open screen. A C1CommandLink click
                 ' below always sends a new request.
@@ -151,7 +151,7 @@ Partial Public Class mdiMain
                 'Select the correct width tab.
 
                 If LeftPaneTabControl.SelectedIndex = TabType.Menu Then
-                    DraderexMenu.SelectedIndex = DraderexMenu.mCrntPageIdx
+                    AmsMenu.SelectedIndex = AmsMenu.mCrntPageIdx
                     ' The width rule is: a saved width at or above the form width is capped at 85%
                     ' of the form, and no saved width gives 15%. For example, a 1000 px form with
                     ' a saved 1200 gives 850, and with a saved 0 gives 150.
@@ -172,9 +172,9 @@ Partial Public Class mdiMain
                         CreateEmptyFavoritesAndFilesTabPages()
                     End If
 
-                    If DraderexFavorites.SelectedPage.Controls.Count > 0 Then
-                        If TypeOf DraderexFavorites.SelectedPage.Controls(0) Is FavoritesPage Then
-                            Dim lFavoritesPage As FavoritesPage = DirectCast(DraderexFavorites.SelectedPage.Controls(0), FavoritesPage)
+                    If AmsFavorites.SelectedPage.Controls.Count > 0 Then
+                        If TypeOf AmsFavorites.SelectedPage.Controls(0) Is FavoritesPage Then
+                            Dim lFavoritesPage As FavoritesPage = DirectCast(AmsFavorites.SelectedPage.Controls(0), FavoritesPage)
                             'Load it if it's not loaded.
                             'This is only used for setting the text/colors/icons/adding things to favorites menu.
                             'Changes made to this screen won't be seen until app is restarted.
@@ -192,7 +192,7 @@ Partial Public Class mdiMain
                         End If
                     End If
 
-                    DraderexFavorites.SelectedIndex = DraderexFavorites.mCrntPageIdx
+                    AmsFavorites.SelectedIndex = AmsFavorites.mCrntPageIdx
                     If UserSettingsSavedInDb.FavoritesTabWidth > 0 Then
                         If UserSettingsSavedInDb.FavoritesTabWidth >= Me.Width Then
                             LeftPaneTabControl.Width = CInt(Me.Width * 0.85)
@@ -211,17 +211,17 @@ Partial Public Class mdiMain
                     ' Every Files page must have at least one control, because Controls(0) is read
                     ' here without a count check. Grids on pages that are not selected are
                     ' disabled.
-                    For Each lPage As C1OutPage In DraderexFiles.Pages
-                        If DraderexFiles.SelectedPage IsNot lPage Then
+                    For Each lPage As C1OutPage In AmsFiles.Pages
+                        If AmsFiles.SelectedPage IsNot lPage Then
                             If TypeOf lPage.Controls(0) Is DeliveryGrid Then
                                 lPage.Controls(0).Enabled = False
                             End If
                         End If
                     Next
 
-                    If DraderexFiles.SelectedPage.Controls.Count > 0 Then
-                        If TypeOf DraderexFiles.SelectedPage.Controls(0) Is DeliveryGrid Then
-                            Dim lDeliveryGrid As DeliveryGrid = DirectCast(DraderexFiles.SelectedPage.Controls(0), DeliveryGrid)
+                    If AmsFiles.SelectedPage.Controls.Count > 0 Then
+                        If TypeOf AmsFiles.SelectedPage.Controls(0) Is DeliveryGrid Then
+                            Dim lDeliveryGrid As DeliveryGrid = DirectCast(AmsFiles.SelectedPage.Controls(0), DeliveryGrid)
                             If lDeliveryGrid.DownLoaded = False AndAlso mUserSignedIn Then
                                 ' mLockDeliveryGrid is True only while this UpdateGrid call runs.
                                 mLockDeliveryGrid = True
@@ -236,7 +236,7 @@ Partial Public Class mdiMain
                         End If
                     End If
 
-                    DraderexFiles.SelectedIndex = DraderexFiles.mCrntPageIdx
+                    AmsFiles.SelectedIndex = AmsFiles.mCrntPageIdx
                     If UserSettingsSavedInDb.FilesTabWidth > 0 Then
                         If UserSettingsSavedInDb.FilesTabWidth >= Me.Width Then
                             LeftPaneTabControl.Width = CInt(Me.Width * 0.85)
@@ -298,12 +298,12 @@ Partial Public Class mdiMain
 
             'Update the connection info screen, if it's showing.
             mConnectionInfo.SetPropertySheetItem(
-                ConnectionInformation.PropertysheetItem.TotalBytesSent, TunnelMgr.TotalBytesSent.ToString("N0"))
+                ConnectionInformation.PropertysheetItem.BytesSent, TunnelMgr.TotalBytesSent.ToString("N0"))
             mConnectionInfo.SetPropertySheetItem(
-                ConnectionInformation.PropertysheetItem.TotalBytesReceived,
+                ConnectionInformation.PropertysheetItem.BytesReceived,
                 TunnelMgr.TotalBytesReceived.ToString("N0"))
             mConnectionInfo.SetPropertySheetItem(
-                ConnectionInformation.PropertysheetItem.TotalBytesInBothDirections,
+                ConnectionInformation.PropertysheetItem.BytesTotal,
                 TunnelMgr.TotalBytesOverall.ToString(
                     "N0"))
 

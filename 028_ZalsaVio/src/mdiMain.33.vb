@@ -167,9 +167,9 @@ Partial Public Class mdiMain
                 CreateEmptyFavoritesAndFilesTabPages()
             End If
 
-            If DraderexFavorites.SelectedPage.Controls.Count > 0 Then
-                If TypeOf DraderexFavorites.SelectedPage.Controls(0) Is FavoritesPage Then
-                    oFavoritesPage = CType(DraderexFavorites.SelectedPage.Controls(0), FavoritesPage)
+            If AmsFavorites.SelectedPage.Controls.Count > 0 Then
+                If TypeOf AmsFavorites.SelectedPage.Controls(0) Is FavoritesPage Then
+                    oFavoritesPage = CType(AmsFavorites.SelectedPage.Controls(0), FavoritesPage)
                     ' Check connection to see if can Download Favorites
                     TestTunnelToSeeIfCanSendPing(False)
                     ' Command1 is assigned before loading so that the loaded links use the shared
@@ -181,16 +181,16 @@ Partial Public Class mdiMain
                 End If             ' if one page
             End If          ' something in page link
 
-            For Each oPage In DraderexFavorites.Pages
-                oForm.DraderexListBox1.Items.Add(oPage.Text)
+            For Each oPage In AmsFavorites.Pages
+                oForm.AmsListBox1.Items.Add(oPage.Text)
             Next
 
             ' The first page is preselected so the dialog never opens with nothing chosen.
-            If oForm.DraderexListBox1.Items.Count > 0 Then oForm.DraderexListBox1.SelectedIndex = 0
+            If oForm.AmsListBox1.Items.Count > 0 Then oForm.AmsListBox1.SelectedIndex = 0
 
             oForm.StartPosition = FormStartPosition.CenterParent
 
-            oForm.DraderexLabel1.Text = "Choose Page to copy Menu Option to"
+            oForm.AmsLabel1.Text = "Choose Page to copy Menu Option to"
             oForm.Label1.Text = "Favorite Pages"
 
             oForm.ShowDialog(Me)
@@ -211,7 +211,7 @@ Partial Public Class mdiMain
 
                 ' When no page text matches PageName, oPage keeps the last page the loop visited.
                 ' That page becomes the target.
-                For Each oPage In DraderexFavorites.Pages
+                For Each oPage In AmsFavorites.Pages
                     If oPage.Text = oForm.PageName Then Exit For
                 Next
 

@@ -10,7 +10,7 @@ Partial Public Class mdiMain
 
     'Variables used to initially find a TreeNode by searching TreeView Nodes
 
-    Private AmsMenu As SoltaVel.amsOutlookBar
+    Private WithEvents AmsMenu As SoltaVel.draderexOutlookBar
 
     Public Property ScreenMode() As amsScreenMode
         Get
@@ -46,10 +46,10 @@ Partial Public Class mdiMain
     Private Sub tbcMenus_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles LeftPaneTabControl.VisibleChanged
         Dim treeViewButton As ToolStripButton = CType(Me.tsMain.Items(GetButtonIndex("TreeView")), ToolStripButton)
         If Me.LeftPaneTabControl.Visible Then
-            treeViewButton.Image = My.Resources.Icons.menu_tree_opt3_close
+            treeViewButton.Image = Draderex.Utils.My.Resources.Icons.menu_tree_opt3_close
             treeViewButton.ToolTipText = "Hide left pane (Ctrl-Q)"
             treeViewButton.Checked = True
-            Me.tsmiViewMenus.Image = My.Resources.Icons.menu_tree_opt3_close
+            Me.tsmiViewMenus.Image = Draderex.Utils.My.Resources.Icons.menu_tree_opt3_close
             Me.tsmiViewMenus.Checked = True
             Me.LeftPaneTabControl.Focus()
             ' When the pane is shown again, the tree gets focus and the last current node is
@@ -59,10 +59,10 @@ Partial Public Class mdiMain
                 Me.tvMenu.SelectedNode = mCrntNode
             End If
         Else
-            treeViewButton.Image = My.Resources.Icons.menu_tree_opt3_open
+            treeViewButton.Image = Draderex.Utils.My.Resources.Icons.menu_tree_opt3_open
             treeViewButton.ToolTipText = "Show left pane (Ctrl-Q)"
             treeViewButton.Checked = False
-            Me.tsmiViewMenus.Image = My.Resources.Icons.menu_tree_opt3_open
+            Me.tsmiViewMenus.Image = Draderex.Utils.My.Resources.Icons.menu_tree_opt3_open
             Me.tsmiViewMenus.Checked = False
         End If
     End Sub

@@ -225,11 +225,11 @@ Partial Public Class mdiMain : Inherits DalreLix.DalreLix
         Try
             If modMain.traceApp Then GarreFenDlg.LogMessage("In mdiMain:mnuHelpAbout_click")
             GarreFenDlg.LogMessage("Menu Help About")
-            Dim frmAbout As About
+            Dim frmAbout As About.About
 
             HideKeyboard()
 
-            frmAbout = New About
+            frmAbout = New About.About
             frmAbout.Icon = Me.Icon
             frmAbout.ShowMoreButton = True
 
@@ -514,7 +514,7 @@ Partial Public Class mdiMain : Inherits DalreLix.DalreLix
         End Try
     End Sub
 
-    Private Sub tsmiGetHelpWithZalvaLin_Click(sender As Object, e As EventArgs) Handles tsmiGetHelpWithZalvaLin.Click
+    Private Sub tsmiGetHelpWithZalvaLin_Click(sender As Object, e As EventArgs) Handles tsmiGetHelpWithDraderexSoftware.Click
         Try
             HideKeyboard()
             ' Any failure to launch the browser, including a null oConn, is ignored. The cursor is
@@ -538,7 +538,7 @@ Partial Public Class mdiMain : Inherits DalreLix.DalreLix
         End Try
     End Sub
 
-    Private Sub ZalvaLinDocumentationWebsiteToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ZalvaLinDocumentationWebsiteToolStripMenuItem.Click
+    Private Sub ZalvaLinDocumentationWebsiteToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DraderexSoftwareDocumentationWebsiteToolStripMenuItem.Click
         Try
             HideKeyboard()
             Me.Cursor = Cursors.AppStarting

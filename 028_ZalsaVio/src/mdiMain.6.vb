@@ -30,8 +30,6 @@ Partial Public Class mdiMain
 
 #End Region
 
-    Private Property mTypeAhead As KeyBoardHook
-    Private Property TunnelMgr As TunnelManager
 
 #Region "UI Events"
 
@@ -530,17 +528,17 @@ Partial Public Class mdiMain
                                 & "no ClientForServerProcess are in the collection.")
                     End If
                     mTypeAhead.FormIsAmsFormBase = True
-                    If mCrntClientForServerProcess.AmsFormPropertyExtention.Form IsNot Nothing Then
+                    If mCrntClientForServerProcess.DraderexFormPropertyExtention.Form IsNot Nothing Then
                         UpdateWriteLock _
-                            (mCrntClientForServerProcess.AmsFormPropertyExtention.ScreenIsLocked)
+                            (mCrntClientForServerProcess.DraderexFormPropertyExtention.ScreenIsLocked)
                         GarreFenDlg.LogMessage _
                             ("Mdi child window " _
-                            & CType(mCrntClientForServerProcess.AmsFormPropertyExtention. _
+                            & CType(mCrntClientForServerProcess.DraderexFormPropertyExtention. _
                                             Form, Form).Text & " now active")
                     End If
                     cUtils.CrntMenuOpt = mCrntClientForServerProcess.MenuOption
                     cUtils.CrntFormFileName = mCrntClientForServerProcess.CrntFormFileInfo.ModName
-                    cUtils.CrntScreenName = mCrntClientForServerProcess.AmsFormPropertyExtention.ScreenName
+                    cUtils.CrntScreenName = mCrntClientForServerProcess.DraderexFormPropertyExtention.ScreenName
                     ' The flat menu and the tree menu are highlighted by different routines.
                     If Not mFlatMenu Then
                         HighlightMenuOptNode(tvMenu.Nodes, mCrntClientForServerProcess.MenuOption)
@@ -604,12 +602,12 @@ Partial Public Class mdiMain
             Case &HF030, &HF120
 
                 If mCrntClientForServerProcess IsNot Nothing _
-                   AndAlso mCrntClientForServerProcess.AmsFormPropertyExtention IsNot Nothing _
-                   AndAlso mCrntClientForServerProcess.AmsFormPropertyExtention.Form IsNot Nothing Then
-                    oForm = CType(mCrntClientForServerProcess.AmsFormPropertyExtention.Form, TelvaRenMDIChildForm)
+                   AndAlso mCrntClientForServerProcess.DraderexFormPropertyExtention IsNot Nothing _
+                   AndAlso mCrntClientForServerProcess.DraderexFormPropertyExtention.Form IsNot Nothing Then
+                    oForm = CType(mCrntClientForServerProcess.DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm)
                     ' Shows the panel that eWindowsBeforeStateChange hid, then repaints the form.
                     oForm.PanelCtl.Visible = True
-                    CType(mCrntClientForServerProcess.AmsFormPropertyExtention.Form, Form).Refresh()
+                    CType(mCrntClientForServerProcess.DraderexFormPropertyExtention.Form, Form).Refresh()
                 End If
 
                 Dim workingMinValue As Boolean = True
@@ -619,7 +617,7 @@ Partial Public Class mdiMain
                 If workingMinValue = (mUserDisconnected _
                     AndAlso mSessionEndedMessage.Length > 0) Then
 
-                    ShowAmsMessageBox("Your session has ended", mSessionEndedMessage, "&Continue")
+                    ShowDraderexMessageBox("Your session has ended", mSessionEndedMessage, "&Continue")
                     ' Cleared so the message is shown only once.
                     mSessionEndedMessage = ""
                     ' BeginInvoke runs the reconnect after this window-state handler has returned.
@@ -654,12 +652,12 @@ Partial Public Class mdiMain
         Select Case NewState
             Case &HF030, &HF120
                 If mCrntClientForServerProcess IsNot Nothing AndAlso
-                            mCrntClientForServerProcess.AmsFormPropertyExtention IsNot Nothing _
+                            mCrntClientForServerProcess.DraderexFormPropertyExtention IsNot Nothing _
                                     AndAlso
-                            mCrntClientForServerProcess.AmsFormPropertyExtention.Form IsNot Nothing Then
+                            mCrntClientForServerProcess.DraderexFormPropertyExtention.Form IsNot Nothing Then
                     ' The panel stays hidden until eWindowStateChange shows it after the same
                     ' command.
-                    Dim bform As TelvaRenMDIChildForm = CType(mCrntClientForServerProcess.AmsFormPropertyExtention.Form, TelvaRenMDIChildForm)
+                    Dim bform As TelvaRenMDIChildForm = CType(mCrntClientForServerProcess.DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm)
                     bform.PanelCtl.Visible = False
                     ' DoEvents lets the hidden panel be processed before the window state changes.
                     Application.DoEvents()

@@ -50,7 +50,9 @@ Partial Public Class mdiMain
         Try
             ' Every key is logged before any handling. mTypeAhead must already exist, or no
             ' shortcut below runs and the user sees an error dialog.
-            mTypeAhead.LogMessageToFile("mdiMain_KeyDown: " & Chr(e.KeyValue) & " " & e.KeyValue.ToString)
+            ' KeyCode is the key's code, which is what KeyValue holds on .NET (on Mono KeyValue also
+            ' carries the modifier keys).
+            mTypeAhead.LogMessageToFile("mdiMain_KeyDown: " & Chr(e.KeyCode) & " " & CInt(e.KeyCode).ToString)
             If Me.ActiveControl Is LeftPaneTabControl Then
                 ' If last key was navigation, go ahead and navigate.
                 If Not e.Alt AndAlso Not e.Shift AndAlso Not e.Control Then
@@ -75,7 +77,7 @@ Partial Public Class mdiMain
             ' Ctrl-only shortcuts. Ctrl+O has no Exit Sub, but the blocks below need Alt or no
             ' modifier, so nothing else runs for it.
             If e.Control AndAlso Not e.Shift AndAlso Not e.Alt Then
-                Select Case e.KeyValue
+                Select Case e.KeyCode
                     Case Keys.K : ShowCommandLine()
                         e.Handled = True
                         Exit Sub
@@ -107,16 +109,16 @@ Partial Public Class mdiMain
             ' Alt+K and Alt+J show their menu items only while keys are held. mdiMain_KeyUp hides
             ' both on any key release.
             If e.Alt AndAlso Not e.Control AndAlso Not e.Shift Then
-                If e.KeyValue = Keys.K Then
+                If e.KeyCode = Keys.K Then
                     tsmiAltK.Visible = True
-                ElseIf e.KeyValue = Keys.J Then
+                ElseIf e.KeyCode = Keys.J Then
                     tsmiAltJ.Visible = True
                 End If
             End If
             If Not e.Control AndAlso Not e.Alt AndAlso Not e.Shift Then
                 ' F11 toggles maximize whatever screen is active. The other function keys go to
                 ' the current server process only when all its references are set.
-                If e.KeyValue = Keys.F11 Then
+                If e.KeyCode = Keys.F11 Then
                     ToggleMax()
                     e.Handled = True
                     Exit Sub
@@ -125,55 +127,55 @@ Partial Public Class mdiMain
                     ' the panel of the process form is enabled. That form must be an
                     ' TelvaRenMDIChildForm, or the cast throws and an error is shown.
                     If ActiveMdiChild IsNot Nothing AndAlso TypeOf ActiveMdiChild Is draderexFormBase AndAlso DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).PanelCtl.Enabled Then
-                        Select Case e.KeyValue
+                        Select Case e.KeyCode
                             Case Keys.F1
                                 ' Legacy forms route F1 to F8 through the button named FKEY1 to
                                 ' FKEY8, which must be an draderexButton. Other forms use
                                 ' CheckAndProcess3DFKey, and only they handle F9 and F10.
                                 If DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).draderexLegacy Then
-                                    mCrntClientForServerProcess.CheckAndProcessFKey(DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.FieldsAndGridColsByDraderexName("FKEY1"), draderexButton))
+                                    mCrntClientForServerProcess.CheckAndProcessFKey(DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.FieldsAndGridColsByAmsName("FKEY1"), draderexButton))
                                 Else
                                     mCrntClientForServerProcess.CheckAndProcess3DFKey(draderexButton.FKey.F1)
                                 End If
                             Case Keys.F2
                                 If DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).draderexLegacy Then
-                                    mCrntClientForServerProcess.CheckAndProcessFKey(DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.FieldsAndGridColsByDraderexName("FKEY2"), draderexButton))
+                                    mCrntClientForServerProcess.CheckAndProcessFKey(DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.FieldsAndGridColsByAmsName("FKEY2"), draderexButton))
                                 Else
                                     mCrntClientForServerProcess.CheckAndProcess3DFKey(draderexButton.FKey.F2)
                                 End If
                             Case Keys.F3
                                 If DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).draderexLegacy Then
-                                    mCrntClientForServerProcess.CheckAndProcessFKey(DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.FieldsAndGridColsByDraderexName("FKEY3"), draderexButton))
+                                    mCrntClientForServerProcess.CheckAndProcessFKey(DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.FieldsAndGridColsByAmsName("FKEY3"), draderexButton))
                                 Else
                                     mCrntClientForServerProcess.CheckAndProcess3DFKey(draderexButton.FKey.F3)
                                 End If
                             Case Keys.F4
                                 If DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).draderexLegacy Then
-                                    mCrntClientForServerProcess.CheckAndProcessFKey(DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.FieldsAndGridColsByDraderexName("FKEY4"), draderexButton))
+                                    mCrntClientForServerProcess.CheckAndProcessFKey(DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.FieldsAndGridColsByAmsName("FKEY4"), draderexButton))
                                 Else
                                     mCrntClientForServerProcess.CheckAndProcess3DFKey(draderexButton.FKey.F4)
                                 End If
                             Case Keys.F5
                                 If DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).draderexLegacy Then
-                                    mCrntClientForServerProcess.CheckAndProcessFKey(DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.FieldsAndGridColsByDraderexName("FKEY5"), draderexButton))
+                                    mCrntClientForServerProcess.CheckAndProcessFKey(DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.FieldsAndGridColsByAmsName("FKEY5"), draderexButton))
                                 Else
                                     mCrntClientForServerProcess.CheckAndProcess3DFKey(draderexButton.FKey.F5)
                                 End If
                             Case Keys.F6
                                 If DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).draderexLegacy Then
-                                    mCrntClientForServerProcess.CheckAndProcessFKey(DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.FieldsAndGridColsByDraderexName("FKEY6"), draderexButton))
+                                    mCrntClientForServerProcess.CheckAndProcessFKey(DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.FieldsAndGridColsByAmsName("FKEY6"), draderexButton))
                                 Else
                                     mCrntClientForServerProcess.CheckAndProcess3DFKey(draderexButton.FKey.F6)
                                 End If
                             Case Keys.F7
                                 If DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).draderexLegacy Then
-                                    mCrntClientForServerProcess.CheckAndProcessFKey(DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.FieldsAndGridColsByDraderexName("FKEY7"), draderexButton))
+                                    mCrntClientForServerProcess.CheckAndProcessFKey(DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.FieldsAndGridColsByAmsName("FKEY7"), draderexButton))
                                 Else
                                     mCrntClientForServerProcess.CheckAndProcess3DFKey(draderexButton.FKey.F7)
                                 End If
                             Case Keys.F8
                                 If DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).draderexLegacy Then
-                                    mCrntClientForServerProcess.CheckAndProcessFKey(DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.FieldsAndGridColsByDraderexName("FKEY8"), draderexButton))
+                                    mCrntClientForServerProcess.CheckAndProcessFKey(DirectCast(mCrntClientForServerProcess.DraderexFormPropertyExtention.FieldsAndGridColsByAmsName("FKEY8"), draderexButton))
                                 Else
                                     mCrntClientForServerProcess.CheckAndProcess3DFKey(draderexButton.FKey.F8)
                                 End If

@@ -45,7 +45,7 @@ Partial Public Class mdiMain
             'This was done for legacy forms so that when a form was docked (i.e., undocked) it would appear centered and would not be too big so it
             'could not be seen.
             'In thsi code, I change the form so that I can see at least part of it (and the part that the user wants to see.
-            If form.amsLegacy AndAlso Not form.PanelCtl Is Nothing Then 'if the PanelCtl is not visible, then the child screen is not being displayed.
+            If form.draderexLegacy AndAlso Not form.PanelCtl Is Nothing Then 'if the PanelCtl is not visible, then the child screen is not being displayed.
                 Dim dxSpace, dySpace As Integer
 
                 dxSpace = form.ClientRectangle.Width - form.PanelCtl.Width 'this comes from DevExpress but will not do perfectly.
@@ -89,7 +89,7 @@ Partial Public Class mdiMain
                 End If
             Next
 
-            Dim amsDI As amsDocInfo = CType(e.Document.Tag, amsDocInfo)
+            Dim amsDI As draderexDocInfo = CType(e.Document.Tag, draderexDocInfo)
             Dim blnMovedDoc As Boolean
             ' Regrouping happens only during programmatic docking, when there is more than one
             ' document and a recorded target group.
@@ -147,7 +147,7 @@ Partial Public Class mdiMain
                         ' The document goes before the first tab with a higher SeqNum. It counts
                         ' itself because its own SeqNum equals intOldDocSeq. Tabs 1,3,2 with this
                         ' document at 2 give Move(Doc, 1), so the order becomes 1,2,3.
-                        If DirectCast(doct.Tag, amsDocInfo).SeqNum <= intOldDocSeq Then intTabCnt += 1 : Continue For
+                        If DirectCast(doct.Tag, draderexDocInfo).SeqNum <= intOldDocSeq Then intTabCnt += 1 : Continue For
                         TabView.Controller.Move(Doc, intTabCnt)
                         Exit For
 
@@ -161,12 +161,12 @@ Partial Public Class mdiMain
                 ReDim arrDocSeqNos(grpParent.Items.Count - 1)
                 'get the current tab sequence numbers and sort the array
                 For intTabCnt = 0 To grpParent.Items.Count - 1
-                    arrDocSeqNos(intTabCnt) = DirectCast(grpParent.Items(intTabCnt).Tag, amsDocInfo).SeqNum
+                    arrDocSeqNos(intTabCnt) = DirectCast(grpParent.Items(intTabCnt).Tag, draderexDocInfo).SeqNum
                 Next
                 Array.Sort(arrDocSeqNos)
                 'assign new seq numbers to each tab so that they are sequential.
                 For intTabCnt = 0 To grpParent.Items.Count - 1
-                    DirectCast(grpParent.Items(intTabCnt).Tag, amsDocInfo).SeqNum = arrDocSeqNos(intTabCnt)
+                    DirectCast(grpParent.Items(intTabCnt).Tag, draderexDocInfo).SeqNum = arrDocSeqNos(intTabCnt)
                 Next
 
             End If
@@ -242,17 +242,18 @@ Partial Public Class mdiMain
             GarreFenDlg.LogMessage("ProcessCommandLineArgs")
             oConn.PromptForPassword = True
             ' These defaults hold unless a command-line option or connection file changes them.
-            oConn.ConnectionTypeOriginal = Draderex.Utils.Connection.ConnectionTypes.Menu
+            oConn.ConnectionTypeOriginal = Draderex.Utils.Connection.ConnectionTypes.Client
             If ArgArray.Length > 1 Then
                 If ArgArray.Length > 2 Then sArgs = ArgArray(1) & ", "
                 For i As Integer = 0 To ArgArray.Length - 1
-                    ' Any piece ending in AmsCNF or AmsCF (case-sensitive, no dot needed) is taken
-                    ' as a connection file. It wins over every other option, and the method
-                    ' returns once the connection attempt is made.
-                    If ArgArray(i).EndsWith("AmsCNF") OrElse ArgArray(i).EndsWith("AmsCF") Then
+                    ' Any piece ending in DraderexCNF (what the connection manager writes), AmsCNF
+                    ' or AmsCF (case-sensitive, no dot needed) is taken as a connection file. It
+                    ' wins over every other option, and the method returns once the connection
+                    ' attempt is made.
+                    If ArgArray(i).EndsWith(DRADEREX_FILE_EXT) OrElse ArgArray(i).EndsWith("AmsCNF") OrElse ArgArray(i).EndsWith("AmsCF") Then
                         'The EXE can also be started with a connection file in the command line.
                         GetArgsFromFile(ArgArray(i).Trim)
-                        oConn.ConnectionType = Draderex.Utils.Connection.ConnectionTypes.ConnectFileMaybeEncrypted
+                        oConn.ConnectionType = Draderex.Utils.Connection.ConnectionTypes.DraderexCNF
                         GarreFenDlg.LogMessage("ProcessCommandLineArgs: Started with connection file .AMSCNF")
                         If Not ConnectToServer() Then UserCancelledSignOn()
                         Exit Sub
@@ -380,7 +381,7 @@ Partial Public Class mdiMain
                 mFrmConnect.ShowDialog(Me)
                 If mFrmConnect.DialogResult = DialogResult.OK Then
                     'User entered the db connection info and clicked OK.
-                    oConn.ConnectionType = Draderex.Utils.Connection.ConnectionTypes.Menu 'The connection type does not need to be known to the client.
+                    oConn.ConnectionType = Draderex.Utils.Connection.ConnectionTypes.Client 'The connection type does not need to be known to the client.
                     If Not mFrmConnect.Connection Is Nothing Then
                         oConn = DirectCast(mFrmConnect.Connection.Clone, Draderex.Utils.Connection)
                         'This connection is used to connect to the server.

@@ -21,8 +21,6 @@ Partial Public Class mdiMain
 
 #Region " Declarations "
 
-    Public mAmsServerIsGoingDown As Boolean
-
 #End Region
 
 #Region " Properties "
@@ -215,7 +213,7 @@ Partial Public Class mdiMain
                 mTerminatingCurrentSession = False
                 Draderex.Utils.cUtils.UpdateLastUserActiveDateAndTime()
                 Draderex.Utils.cUtils.LastScreenDataFromServer = Draderex.Utils.cUtils.GetDateTime
-                mAmsServerIsGoingDown = False
+                mDraderexServerIsGoingDown = False
                 mWaitingForSignOn = True
                 mSessionTimedOut = False
                 mSessionLocked = False
@@ -245,7 +243,7 @@ Partial Public Class mdiMain
                 ' Cancelling it returns before the Connecting form is created or the menus are
                 ' disabled.
                 If oConn.ValidateConnection = False Then
-                    oConn.ConnectionType = Draderex.Utils.Connection.ConnectionTypes.Login
+                    oConn.ConnectionType = Draderex.Utils.Connection.ConnectionTypes.Client
                     If PromptForMissingCredentials("", True) = False Then
                         Return False
                     End If
@@ -503,7 +501,7 @@ Partial Public Class mdiMain
     Private Sub OnTunnelMetricsChanged(ByVal ConnectionMetrics As TunnelManager.ConnectionMetric) Handles TunnelMgr.OnConnectionMetricChanged
         WinFormSyncContext.Post(
             Sub()
-                UpdateConnectionInfo(ConnectionMetrics)
+                DoUpdateConnectionInfo(ConnectionMetrics)
             End Sub, Nothing)
 
     End Sub
@@ -603,7 +601,7 @@ Partial Public Class mdiMain
     Private Sub NewTunnelConnectionState(ByVal TunnelConnectionState As TunnelManager.ConnectionState) Handles TunnelMgr.OnConnectionStateChanged
         WinFormSyncContext.Post(
             Sub()
-                Exit Sub
+                DoTunnelConnectionStateChange(TunnelConnectionState)
             End Sub, Nothing)
     End Sub
 
@@ -624,7 +622,7 @@ Partial Public Class mdiMain
     Private Sub NewMenuChannelState(ByVal ChannelConnectionState As ClientChannelManager.ConnectionState) Handles MenuChannel.OnChannelStateChanged
         WinFormSyncContext.Post(
             Sub()
-                Exit Sub
+                DoMenuChannelConnectionStateChange(ChannelConnectionState)
             End Sub, Nothing)
     End Sub
 

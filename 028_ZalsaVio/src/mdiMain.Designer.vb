@@ -11,7 +11,7 @@ Partial Public Class mdiMain
     Friend WithEvents tsbPrintScreen As System.Windows.Forms.ToolStripButton
     Friend WithEvents tsbClearField As System.Windows.Forms.ToolStripButton
     Friend WithEvents tsbClearAllFields As System.Windows.Forms.ToolStripButton
-    Friend WithEvents tsUserDefined As SoltaVel.draderexToolStrip
+    Friend WithEvents tsUserDefined As SoltaVel.amsToolStrip
     Friend WithEvents tsmiRevisionHistory As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents Splitter1 As NJFLib.Controls.CollapsibleSplitter
     Friend WithEvents tvMenu As SoltaVel.draderexTreeViewCtl
@@ -35,9 +35,7 @@ Partial Public Class mdiMain
     Private mLastTunnelErrorMessage As String = ""
     Private mAveragePing As Integer = 0
     Private mDeliveryQue As New Queue()
-    Private mShutDownClientTimer As New System.Windows.Forms.Timer()
     Private mIgnoreStateChange As Boolean = False
-    Private mTypeAhead As New Draderex.Utils.KeyBoardHook()
     Private mCmds() As String = {""}
     Private mSessionEndedMessage As String = ""
     Private mTerminatePriorSession As String = "N"
@@ -47,7 +45,6 @@ Partial Public Class mdiMain
     Private mNetworkSpeedMessageHasBeenShown As Boolean = False
     Private mRequestedAndRunningMenuOpts As New RequestedAndRunningMenuOpts()
     Private mCancelledProcs As New CancelledProcs()
-    Private mSessionTimer As New System.Windows.Forms.Timer()
     Private mDurrationOfLastSleepInMinutes As Integer = -1
     Private mMaxSecondsInactiveTillLockSession As Integer = -1
     Private mMaxSecondsInactiveTillLogoff As Integer = -1
@@ -65,7 +62,6 @@ Partial Public Class mdiMain
     Private mServerVersion As String = "V1"
     Private mServerDataPort As Integer = 1583
     Private mReportViewerExePath As String = Application.StartupPath & "\BelreLin.exe"
-    Friend C1Command1 As New C1.Win.C1Command.C1Command()
     Friend ctxUserDefined As New ContextMenuStrip()
     Friend ctxMainMenu As New ContextMenuStrip()
     Friend ctxReportMenu As New ContextMenuStrip()

@@ -41,7 +41,7 @@ Partial Public Class mdiMain
     ''' This timer also ticks on the UI thread, so shutdown steps run here are interleaved with
     ''' other UI messages rather than running in parallel with them.
     ''' </summary>
-    Private WithEvents mShutDownClientTimer As System.Windows.Forms.Timer
+    Private WithEvents mShutDownClientTimer As New System.Windows.Forms.Timer()
 
     Private Const TreeViewCtxFontItemNum As Integer = 12
 
@@ -84,7 +84,7 @@ Partial Public Class mdiMain
     Private mTimeToWaitForShutDown As Integer
 
     Private mSentExitRetToMenuSystem As Boolean
-    Private WithEvents mTypeAhead As KeyBoardHook
+    Private WithEvents mTypeAhead As New KeyBoardHook()
     Public mDraderexServerIsGoingDown As Boolean
 #End Region
 
@@ -133,7 +133,7 @@ Partial Public Class mdiMain
     ''' can touch controls directly, but a slow handler freezes the window, and ticks stop while the
     ''' message loop is blocked.
     ''' </summary>
-    Private WithEvents mSessionTimer As System.Windows.Forms.Timer
+    Private WithEvents mSessionTimer As New System.Windows.Forms.Timer()
     ''' <summary>
     ''' Until it is first assigned, this holds Date.MinValue. Any elapsed time measured from it
     ''' before the first tick is therefore about two thousand years.
@@ -236,7 +236,7 @@ Partial Public Class mdiMain
     End Property
 
 #Region "C1Command1"
-    Private WithEvents C1Command1 As C1.Win.C1Command.C1Command
+    Friend WithEvents C1Command1 As New C1.Win.C1Command.C1Command()
 #End Region
 
 #Region " Screen Time Out Variables "
@@ -353,7 +353,7 @@ Partial Public Class mdiMain
     Friend WithEvents tsmiAltK As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents tsmiAltJ As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ToolStripPanel1 As System.Windows.Forms.ToolStripPanel
-    Friend WithEvents tsMain As draderexToolStrip
+    Friend WithEvents tsMain As amsToolStrip
     Friend WithEvents tsbOpen As System.Windows.Forms.ToolStripButton
     Friend WithEvents tsbSave As System.Windows.Forms.ToolStripButton
     Friend WithEvents tsbCopy As System.Windows.Forms.ToolStripButton
@@ -370,7 +370,7 @@ Partial Public Class mdiMain
 
 
 
-    Private mScreenMode As draderexScreenMode
+    Private mScreenMode As amsScreenMode
 
     Private mRunScreensFullScreen As Boolean
     Private mScreenResWidth As Integer

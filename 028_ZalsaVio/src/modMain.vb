@@ -189,6 +189,21 @@ Module modMain
                 End
             End Try
 
+            RunClient()
+
+        Catch ex As Exception
+            GarreFenDlg.ShowError("An exception occurred in Main.", ex)
+
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' The rest of Main once its checks have passed, logging has started and the COBOL runtime is
+    ''' loaded: runs the main form with the process's arguments, then cleans up after it closes.
+    ''' </summary>
+    Public Sub RunClient()
+        Try
             ' The field is assigned before Run so that MdiMainFrm does not end the process. Run
             ' blocks until the main form closes.
             mMdiMainFrm = New mdiMain()

@@ -7,7 +7,9 @@
 '   ERROR         SYYSIGN, the sign-on message
 ' and a good one
 '   STARTDELIVERY DELIVERY, the delivery channel's port (setting DeliveryPort)
-' after which the delivery channel's service sends LOADMENU. Other records are logged.
+' after which the delivery channel's service sends LOADMENU. A second session of a user (ALREADY),
+' expired passwords (EXPIRED) and the operator's commands to the clients are SessionControl's; a menu
+' option request (MenuRet) is answered by MenuOptions. Other records are logged.
 Public Class MenuProcessor
     Implements IChannelService
 
@@ -53,6 +55,8 @@ Public Class MenuProcessor
                 SignOn(fields)
                 SessionControl.SignedOn(m_Channel, m_Records)
 
+            Case "MENURET"
+                MenuOptions.Request(m_Channel, m_Records, fields)
             Case "READY"
                 Dim signOn = ServerUsers.SignOnOf(m_Channel.Session)
                 TunnelServer.Log("Menu channel {0}: {1} is ready.", m_Channel.Number, If(signOn Is Nothing, "the client", signOn.SessionName))

@@ -47,7 +47,6 @@ Module Program
                 Case Else
                     ' keepalive, status, shutdown, error, expire: SessionControl.Run.
                     If Not SessionControl.Run(server, line) Then TunnelServer.Log("Unknown command {0}. Commands: hold, drop, quit.", line)
-
             End Select
             line = Console.ReadLine()
         End While

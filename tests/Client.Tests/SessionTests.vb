@@ -1,0 +1,154 @@
+' Starting the client and its sessions with the server (J01, J02, J03, J04's run of an option, J17),
+' each with a server and a client of its own.
+Public Class SessionTests
+
+    <Fact>
+    Public Sub MissingPasswordBringsTheLoginDialog()
+        Using s As New ClientSession()
+            s.StartClient(ClientSession.SignOnArguments(pw:=""))
+            s.WaitForForm("Login")
+            Assert.Equal(ClientSession.Company, s.Query("Login.txtCompany.Text"))
+            Assert.Equal(ClientSession.User, s.Query("Login.txtName.Text"))
+            s.SetText("Login.txtPassword", ClientSession.Password)
+            s.Click("Login.CmdLogin")
+            s.WaitSignedOn()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WrongPasswordIsRefusedWithTheServersMessage()
+        Using s As New ClientSession()
+            s.StartClient(ClientSession.SignOnArguments(pw:="wrong1"))
+            s.WaitForForm("DraderexMessage")
+            Assert.Equal("Invalid user ID or password.", s.Query("DraderexMessage.lblMessage.Text"))
+            Assert.Equal("False", s.Query("mdiMain.UserSignedIn"))
+            s.Click("DraderexMessage.Button1")
+            ' The sign-on is tried again: the Login dialog asks for the password.
+            s.WaitForForm("Login")
+            Assert.Equal("", s.Query("Login.txtPassword.Text"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExpiredPasswordIsChangedAtSignOn()
+        Using s As New ClientSession()
+            s.ServerCommand("expire " & ClientSession.Company & " " & ClientSession.User)
+            s.StartClient(ClientSession.SignOnArguments())
+            s.WaitForForm("Login")
+            Assert.Equal("True", s.Query("Login.txtNewPW.Visible"))
+            s.SetText("Login.txtNewPW", "admin22")
+            s.SetText("Login.txtRetypePW", "admin22")
+            s.Click("Login.CmdLogin")
+            s.WaitSignedOn()
+            Assert.Contains(ClientSession.Company & "," & ClientSession.User & ",admin22", File.ReadAllLines(Path.Combine(s.DataFolder, "users.txt")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SecondSignOnEndsThePriorSessionWhenTheUserAgrees()
+        Using s As New ClientSession()
+            s.SignOn()
+            s.StartClient(ClientSession.SignOnArguments())
+            s.WaitForForm("MessageBoxForm")
+            Assert.Contains("Already Signed In!", s.Forms())
+            s.AnswerMessageBox(0)
+            s.WaitSignedOn()
+            ClientSession.WaitFor(Function() s.ServerLogged("is abandoned"), "the prior session to be abandoned")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ConnectionManagerProfileReconnectsAndStartsTheClient()
+        Dim profile = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Users", "Default.DraderexCNF")
+        File.Delete(profile)
+        Using s As New ClientSession()
+            s.SignOn()
+            s.Click("mdiMain.tsmiConnectionsManage")
+            s.WaitForForm("Connect")
+            s.Click("Connect.cmdAddNew")
+            s.WaitForForm("ConnectOptions")
+            s.SetText("ConnectOptions.txtIPAddress", ClientSession.Address)
+            s.SetText("ConnectOptions.txtCompany", ClientSession.Company)
+            s.SetText("ConnectOptions.txtUserID", ClientSession.User)
+            s.Click("ConnectOptions.cmdSaveAsDefault")
+            ClientSession.WaitFor(Function() File.Exists(profile) AndAlso Not s.FormOpen("ConnectOptions"), "the profile to be saved")
+            s.Click("Connect.cmdOK")
+            ClientSession.WaitFor(Function() Not s.FormOpen("Connect"), "the connection manager to close")
+
+            ' Disconnect, then connect again from the profile; it keeps no password.
+            s.Click("mdiMain.tsmiConnectionsDisconnect")
+            s.AnswerMessageBox(0)
+            ClientSession.WaitFor(Function() s.ServerLogged("received ExitRet"), "the session to end")
+            s.WaitForForm("Connect")
+            Assert.Equal("False", s.Query("mdiMain.UserSignedIn"))
+            Assert.Equal("Default", s.Query("Connect.cboConnections.Text"))
+            s.Click("Connect.cmdOK")
+            s.WaitForForm("Login")
+            s.SetText("Login.txtPassword", ClientSession.Password)
+            s.Click("Login.CmdLogin")
+            s.WaitSignedOn()
+            Assert.Equal(2, s.ServerLogCount("signed on to company"))
+            s.Click("mdiMain.tsmiFileExit")
+            Assert.True(s.ClientEnded(30000))
+
+            ' The profile as the program's argument.
+            s.StartClient(profile)
+            s.WaitForForm("Login")
+            Assert.Equal(ClientSession.Address, s.Query("Login.txtIPAddress.Text"))
+            s.SetText("Login.txtPassword", ClientSession.Password)
+            s.Click("Login.CmdLogin")
+            s.WaitSignedOn()
+        End Using
+        File.Delete(profile)
+    End Sub
+
+    <Fact>
+    Public Sub MenuTreeOptionRunsOnDoubleClick()
+        Using s As New ClientSession()
+            s.SignOn()
+            s.Probe("open mdiMain.tvMenu Invoice Entry")
+
+            ClientSession.WaitFor(Function() s.ServerLogged("menu option AR.INVENT starts"), "the option's request to the server")
+            ' The server starts the option's screen module; its screen opens in the window.
+            s.WaitForForm("draderexFormBase")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DroppedTunnelIsReconnected()
+        Using s As New ClientSession()
+            s.SignOn()
+            s.ServerCommand("drop")
+            ClientSession.WaitFor(Function() s.ServerLogged("Reconnect, session"), "the client to reconnect")
+            ClientSession.WaitFor(Function() s.Query("mdiMain.ReEnableControlsWhenConnectionComesBack") = "False", "the window to be usable again")
+            Assert.Equal("True", s.Query("mdiMain.UserSignedIn"))
+            ' The session goes on over the new connection.
+            s.ServerCommand("status")
+            ClientSession.WaitFor(Function() s.ServerLogged("received StatusRet"), "the client's status")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FileExitSendsExitRetAndEndsTheProgram()
+        Using s As New ClientSession()
+            s.SignOn()
+            s.Click("mdiMain.tsmiFileExit")
+            Assert.True(s.ClientEnded(30000))
+            Assert.True(s.ServerLogged("received ExitRet"))
+            Assert.True(s.ServerLogged("received SignoffRet"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ServerShutdownEndsTheSession()
+        Using s As New ClientSession()
+            s.SignOn()
+            s.ServerCommand("shutdown")
+            s.WaitForForm("DraderexMessage")
+            Assert.Contains("server has shut down", s.Query("DraderexMessage.lblMessage.Text"))
+            Assert.Equal("False", s.Query("mdiMain.UserSignedIn"))
+            Assert.True(s.ServerLogged("received ExitRet"))
+        End Using
+    End Sub
+
+End Class
