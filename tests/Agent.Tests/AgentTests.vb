@@ -80,6 +80,8 @@ Public Class AgentTests
         DataFile("two.txt", Encoding.ASCII.GetBytes("two" & vbCrLf))
         DataFile("binary.dat", BinaryBytes())
         File.WriteAllText(InDir("over.txt"), "a longer text that OVERWRITE must not leave behind")
+        ' The install's Users folder (the launcher makes it) holds ZIPPED's temporary file.
+        Directory.CreateDirectory(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Users"))
         ' A user signs on; the server names the inbox folder the client gave (as mdiMain builds it) in %INBOX%.
         File.WriteAllText(Path.Combine(m_Host.Server.DataFolder, "users.txt"), "DEMO,AGENT,agent1")
         Dim inbox = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c) & "\Users\AGENT\DRADEREX1\DEMO\Inbox"
