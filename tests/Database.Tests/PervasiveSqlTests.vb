@@ -44,11 +44,13 @@ Public Class PervasiveSqlTests
         ' Files tab: an Inbox row moved to Deleted (an alias in SET) and back; the retention rules' count,
         ' asked with ExecuteNonQuery, is above 0 while old rows wait.
         Using pgms As New DataPervasive(Nothing, "V1Pgms", SampleServer.DbUser, SampleServer.DbPassword, SampleServer.DbPort, m_Server.Tunnel)
+            Const BackToInbox = "Update DeliverDtl dt Set dt.ClientLoc='INBOX' Where dt.FileName= 'AGING.TXT' AND SeqNo='000001'"
+            pgms.ExecuteNonQueryReturnException(BackToInbox)
             Try
                 Assert.Equal(1, pgms.ExecuteNonQueryReturnException("Update DeliverDtl dt Set dt.ClientLoc='DELETED' Where dt.ClientLoc = 'INBOX' And dt.FileName= 'AGING.TXT' AND SeqNo='000001' AND Via='ADMIN' and Acnt='DEMO'"))
                 Assert.True(pgms.ExecuteNonQueryReturnException("SELECT Count(FileName) as RecCount FROM DeliverDtl where ClientLoc = 'DELETED' AND via = 'ADMIN' and SentDate < '2026-02-01'") > 0)
             Finally
-                pgms.ExecuteNonQueryReturnException("Update DeliverDtl dt Set dt.ClientLoc='INBOX' Where dt.FileName= 'AGING.TXT' AND SeqNo='000001'")
+                pgms.ExecuteNonQueryReturnException(BackToInbox)
             End Try
         End Using
     End Sub

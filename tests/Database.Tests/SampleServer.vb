@@ -17,37 +17,16 @@ Public NotInheritable Class SampleServer
     Public Const CompanyDbName As String = "V1DEMO"
     Public Const DbPort As Integer = 1583
 
-    Private ReadOnly m_Lines As New List(Of String)
-    Private ReadOnly m_Process As Process
-    Private ReadOnly m_ProcessId As Integer
+    Private ReadOnly m_Server As ServerProcess
 
     Public ReadOnly Property Tunnel As TunnelManager
     Public ReadOnly Property MenuChannel As ClientChannelManager
     Public ReadOnly Property DataFolder As String
 
     Public Sub New()
-        Dim binFolder = AppDomain.CurrentDomain.BaseDirectory
-        DataFolder = Path.GetFullPath(Path.Combine(binFolder, "..", "stubs", "DraderexServer", "SampleData"))
-        Dim start As New ProcessStartInfo()
-        If Type.GetType("Mono.Runtime") IsNot Nothing Then
-            start.FileName = Process.GetCurrentProcess().MainModule.FileName
-            start.Arguments = """" & Path.Combine(binFolder, "DraderexServer.exe") & """ """ & DataFolder & """"
-        Else
-            start.FileName = Path.Combine(binFolder, "DraderexServer.exe")
-            start.Arguments = """" & DataFolder & """"
-        End If
-        start.UseShellExecute = False
-        start.RedirectStandardInput = True
-        start.RedirectStandardOutput = True
-        start.RedirectStandardError = True
-        m_Process = Process.Start(start)
-        m_ProcessId = m_Process.Id
-        AddHandler m_Process.OutputDataReceived, AddressOf OnLine
-        AddHandler m_Process.ErrorDataReceived, AddressOf OnLine
-        m_Process.BeginOutputReadLine()
-        m_Process.BeginErrorReadLine()
+        DataFolder = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "stubs", "DraderexServer", "SampleData"))
+        m_Server = New ServerProcess(DataFolder, False)
         Try
-            WaitForLine("Listening on")
             Tunnel = New TunnelManager()
             Tunnel.BeginConnectToServer("127.0.0.1", 50100)
             Dim tunnelUp = WaitUntil(Function() Tunnel.TunnelConnectionState = TunnelManager.ConnectionState.Connected)
@@ -65,34 +44,12 @@ Public NotInheritable Class SampleServer
         End Try
     End Sub
 
-    Private Sub OnLine(ByVal sender As Object, ByVal e As DataReceivedEventArgs)
-        If e.Data Is Nothing Then Return
-        SyncLock m_Lines
-            m_Lines.Add(e.Data)
-        End SyncLock
-    End Sub
-
     Public Function HasLine(ByVal text As String) As Boolean
-        SyncLock m_Lines
-            Return m_Lines.Any(Function(line) line.Contains(text))
-        End SyncLock
+        Return m_Server.HasLine(text)
     End Function
 
-    Public Sub WaitForLine(ByVal text As String)
-        If Not WaitUntil(Function() HasLine(text)) Then
-            SyncLock m_Lines
-                Throw New TimeoutException("The server did not log """ & text & """. Its log:" & Environment.NewLine & String.Join(Environment.NewLine, m_Lines))
-            End SyncLock
-        End If
-    End Sub
-
     Public Shared Function WaitUntil(ByVal condition As Func(Of Boolean), Optional ByVal milliseconds As Integer = 20000) As Boolean
-        Dim watch = Stopwatch.StartNew()
-        While Not condition()
-            If watch.ElapsedMilliseconds > milliseconds Then Return False
-            Thread.Sleep(50)
-        End While
-        Return True
+        Return ServerProcess.WaitUntil(condition, milliseconds)
     End Function
 
     ''' <summary>The fields of the next record the server sends on the channel, read as the client's
@@ -120,13 +77,7 @@ Public NotInheritable Class SampleServer
             Tunnel.BeginDisconnectFromServer()
             WaitUntil(Function() Tunnel.TunnelConnectionState = TunnelManager.ConnectionState.Disconnected, 8000)
         End If
-        Try
-            Process.GetProcessById(m_ProcessId).Kill()
-        Catch ex As ArgumentException
-            ' Already gone.
-        End Try
-        m_Process.WaitForExit(5000)
-        m_Process.Dispose()
+        If m_Server IsNot Nothing Then m_Server.Dispose()
     End Sub
 
 End Class

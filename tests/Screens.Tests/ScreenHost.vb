@@ -10,9 +10,7 @@ Friend NotInheritable Class ScreenHost
 
     Public Const ScreenPort As Integer = 50020
 
-    Private ReadOnly m_Lines As New List(Of String)
-    Private ReadOnly m_Process As Process
-    Private ReadOnly m_ProcessId As Integer
+    Private ReadOnly m_Server As ServerProcess
 
     Public ReadOnly Tunnel As TunnelManager
     Public ReadOnly MenuChannel As ClientChannelManager
@@ -26,26 +24,7 @@ Friend NotInheritable Class ScreenHost
         Dim binFolder = AppDomain.CurrentDomain.BaseDirectory
         Directory.SetCurrentDirectory(binFolder)
         GarreFenDlg.StartErrorLogging()
-        Dim dataFolder = Path.GetFullPath(Path.Combine(binFolder, "..", "stubs", "DraderexServer", "SampleData"))
-        Dim start As New ProcessStartInfo()
-        If Type.GetType("Mono.Runtime") IsNot Nothing Then
-            start.FileName = Process.GetCurrentProcess().MainModule.FileName
-            start.Arguments = """" & Path.Combine(binFolder, "DraderexServer.exe") & """ """ & dataFolder & """"
-        Else
-            start.FileName = Path.Combine(binFolder, "DraderexServer.exe")
-            start.Arguments = """" & dataFolder & """"
-        End If
-        start.UseShellExecute = False
-        start.RedirectStandardInput = True
-        start.RedirectStandardOutput = True
-        start.RedirectStandardError = True
-        m_Process = Process.Start(start)
-        m_ProcessId = m_Process.Id
-        AddHandler m_Process.OutputDataReceived, AddressOf OnLine
-        AddHandler m_Process.ErrorDataReceived, AddressOf OnLine
-        m_Process.BeginOutputReadLine()
-        m_Process.BeginErrorReadLine()
-        If Not Pump(Function() HasLine("Listening on"), 20000) Then Throw New TimeoutException("The server did not start: " & ServerLog())
+        m_Server = New ServerProcess(Path.GetFullPath(Path.Combine(binFolder, "..", "stubs", "DraderexServer", "SampleData")), False)
 
         ' What mdiMain is before any option runs: the MDI parent, the fonts, the shared main window
         ' of the child forms and the full-screen, float and dock callbacks it gives them.
@@ -113,23 +92,12 @@ Friend NotInheritable Class ScreenHost
         form.Bounds = form.BoundsBeforeFullScreen
     End Sub
 
-    Private Sub OnLine(ByVal sender As Object, ByVal e As DataReceivedEventArgs)
-        If e.Data Is Nothing Then Return
-        SyncLock m_Lines
-            m_Lines.Add(e.Data)
-        End SyncLock
-    End Sub
-
     Public Function HasLine(ByVal text As String) As Boolean
-        SyncLock m_Lines
-            Return m_Lines.Any(Function(line) line.Contains(text))
-        End SyncLock
+        Return m_Server.HasLine(text)
     End Function
 
     Public Function ServerLog() As String
-        SyncLock m_Lines
-            Return String.Join(Environment.NewLine, m_Lines)
-        End SyncLock
+        Return m_Server.Log()
     End Function
 
     ''' <summary>Runs the window messages (the session's posted work included) until condition holds.</summary>
@@ -211,13 +179,7 @@ Friend NotInheritable Class ScreenHost
             cUtils.AcntDB = Nothing
             If MainWindow IsNot Nothing Then MainWindow.Dispose()
         Finally
-            Try
-                Process.GetProcessById(m_ProcessId).Kill()
-            Catch ex As ArgumentException
-                ' Already gone.
-            End Try
-            m_Process.WaitForExit(5000)
-            m_Process.Dispose()
+            m_Server.Dispose()
         End Try
     End Sub
 
