@@ -5,7 +5,8 @@
 '             database user and password, company database user and password (each in the client's
 '             digit cipher, see EncryptDbInfo), session name, (not read), restrict to menu (Y/N),
 '             seconds till logoff
-' Records from the client (Ready, GetError, ...) are logged.
+' Records from the client (Ready, GetError, AgentRet, ...) are logged. The console command "agent" asks
+' the agent of each signed-on client for the command list over this channel (RequestAgents).
 '
 ' Menu.csv: the real server hands the file to the client through the agent. Until the agent's side
 ' stands in this program, the file is copied into the inbox folder the client named in SignonRet, which
@@ -18,6 +19,7 @@ Public Class DeliveryService
     Private m_Channel As ServerChannel
     Private m_Records As ChannelRecords
     Private m_SignOn As ServerUsers.SignOn
+    Private Shared ReadOnly s_Open As New List(Of DeliveryService)
 
     Public Shared Function PortOf(ByVal settings As ServerSettings) As Integer
         Return Integer.Parse(settings.Value("DeliveryPort", "50002"))
@@ -37,6 +39,9 @@ Public Class DeliveryService
             TunnelServer.Log("Delivery channel {0}: {1} not placed: {2}", m_Channel.Number, MenuFileName, ex.Message)
         End Try
         SendLoadMenu()
+        SyncLock s_Open
+            s_Open.Add(Me)
+        End SyncLock
     End Sub
 
     Public Sub DataReceived(ByVal data As Byte()) Implements IChannelService.DataReceived
@@ -49,8 +54,28 @@ Public Class DeliveryService
     End Sub
 
     Public Sub Closed() Implements IChannelService.Closed
+        SyncLock s_Open
+            s_Open.Remove(Me)
+        End SyncLock
         TunnelServer.Log("Delivery channel {0} closed.", m_Channel.Number)
     End Sub
+
+    ''' <summary>Sends an Agent request for the data folder's command list (AgentJob.Load) on each open
+    ''' delivery channel, as the server asks a signed-on client's agent for work. Returns their number.</summary>
+    Public Shared Function RequestAgents() As Integer
+        Dim open As List(Of DeliveryService)
+        SyncLock s_Open
+            open = s_Open.ToList()
+        End SyncLock
+        For Each service In open
+            Try
+                AgentService.SendRequest(service.m_Channel, service.m_Records, AgentJob.Load(service.m_Channel.Settings, service.m_SignOn))
+            Catch ex As Exception
+                TunnelServer.Log("Delivery channel {0}: Agent request not sent: {1}", service.m_Channel.Number, ex.Message)
+            End Try
+        Next
+        Return open.Count
+    End Function
 
     Private Sub Process(ByVal fields As String())
         If fields.Length > 0 AndAlso String.Equals(fields(0), "Ready", StringComparison.OrdinalIgnoreCase) Then

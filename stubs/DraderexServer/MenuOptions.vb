@@ -3,12 +3,14 @@
 ' The option is looked up in the data folder's Menu.csv (level, description, option[, BROKEN]):
 '   an option the menu does not hold          ERROR INVALIDPROC  option FS token FS
 '   an option the menu marks BROKEN            ERROR NOTINSTALLED option FS token FS
-'   any other option                           STARTMENUOPT option FS token FS port, port
+'   any other option                           STARTMENUOPT option FS token FS port FS RS, port
 ' where port is the screen module's (ScreenModuleService, setting Screen.Port): every option runs the
 ' sample screen, the one module process this stand-in has.
 Public NotInheritable Class MenuOptions
 
     Private Const FS As Char = ChrW(28)
+    ' Ends the option's field of STARTMENUOPT; the client then takes the option's name up to the first FS.
+    Private Const RS As Char = ChrW(30)
 
     Private Sub New()
     End Sub
@@ -28,7 +30,7 @@ Public NotInheritable Class MenuOptions
         Else
             Dim port = ScreenModuleService.PortOf(channel.Settings).ToString()
             TunnelServer.Log("Menu channel {0}: menu option {1} starts on port {2}.", channel.Number, menuOption, port)
-            records.Send("STARTMENUOPT", menuOption & FS & token & FS & port, port)
+            records.Send("STARTMENUOPT", menuOption & FS & token & FS & port & FS & RS, port)
         End If
     End Sub
 

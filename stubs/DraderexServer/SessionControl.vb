@@ -165,6 +165,8 @@ Public NotInheritable Class SessionControl
     '''                          end their sessions
     '''   error CODE message     ERROR with that code and message
     '''   expire COMPANY USER    the user's password has expired from now on
+    '''   agent                  an Agent request on each delivery channel: the client's agent runs the
+    '''                          command list (AgentService)
     ''' </summary>
     Public Shared Function Run(ByVal server As TunnelServer, ByVal line As String) As Boolean
         Dim parts = line.Trim().Split(New Char() {" "c}, 3, StringSplitOptions.RemoveEmptyEntries)
@@ -184,6 +186,8 @@ Public NotInheritable Class SessionControl
                 If parts.Length < 3 Then Return False
                 Expire(server.Settings, parts(1), parts(2))
                 TunnelServer.Log("The password of {0} in company {1} has expired.", parts(2), parts(1))
+            Case "agent"
+                TunnelServer.Log("Agent requested of {0} session(s).", DeliveryService.RequestAgents())
             Case Else
                 Return False
         End Select

@@ -166,13 +166,15 @@ Public Class ClientChannelManager
         DontNotify
         NotifyAnyDataavailable
         NotifyMessageavailable
-        ' Names the client's other parts use; they arm a notification for the next whole message,
-        ' or turn notifications off.
+        ' Names the client's other parts use; each arms a notification for the next whole message
+        ' (028 re-arms its delivery channel with NoNotification once it has read the queue, as it
+        ' re-arms the menu channel with Trappable_Event, so later deliveries and agent requests are
+        ' still seen).
         ChannelDataRecievedEvent = NotifyMessageavailable
         DataIsAppended = NotifyMessageavailable
         Trappable_Event = NotifyMessageavailable
         NotifyWhenBufferIsEmpty = NotifyMessageavailable
-        NoNotification = DontNotify
+        NoNotification = NotifyMessageavailable
     End Enum
 
     Public Property DataavailableNotificationOption As DataavailableNotificationOptions

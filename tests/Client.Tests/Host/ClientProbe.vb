@@ -12,6 +12,7 @@
 '   log                   the client's log file (GarreFenDlg.LogFileName)
 '   select <path> <text>  selects the first node of a tree view whose text holds the text
 '   open <path> <text>    selects that node and double-clicks it, without waiting
+'   static <Type.Field> <text>  sets a shared field of a client type, e.g. ZalsaVio.modMain.traceApp
 Friend Module ClientProbe
 
     Private Const AnyMember As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.FlattenHierarchy
@@ -37,6 +38,13 @@ Friend Module ClientProbe
     Private Function Run(ByVal line As String) As String
         Dim parts = line.Split(New Char() {" "c}, 3)
         If parts(0) = "log" Then Return Draderex.Utils.GarreFenDlg.LogFileName
+        If parts(0) = "static" Then
+            Dim dot = parts(1).LastIndexOf("."c)
+            Dim owner = AppDomain.CurrentDomain.GetAssemblies().Select(Function(a) a.GetType(parts(1).Substring(0, dot))).First(Function(t) t IsNot Nothing)
+            Dim field = owner.GetField(parts(1).Substring(dot + 1), AnyMember)
+            field.SetValue(Nothing, Convert.ChangeType(parts(2), field.FieldType))
+            Return "done"
+        End If
         Dim ui = UiForm()
         If ui Is Nothing Then Throw New InvalidOperationException("No window is open yet.")
         Select Case parts(0)
