@@ -397,10 +397,10 @@ Friend Module Utils
             ' Ensure we can locate the Zip program
             strAppPath = Application.ExecutablePath
             ' Cuts the file name off the executable path, keeping the folder without a trailing
-            ' backslash.
-            pos = strAppPath.LastIndexOf("\")
+            ' separator (a backslash on Windows).
+            pos = strAppPath.LastIndexOf(IO.Path.DirectorySeparatorChar)
             strAppPath = strAppPath.Substring(0, pos)
-            strZipProg = strAppPath & "\zip.exe"
+            strZipProg = strAppPath & IO.Path.DirectorySeparatorChar & "zip.exe"
 
             ' Set file names
             If Not IsNothing(tfc) Then

@@ -1100,9 +1100,9 @@ Public Module MailSendManager
 
   Private Function GetAttachmentFileName(ByVal strPathName As String) As String
     Dim justFileName As String
-    ' With no backslash, LastIndexOf returns -1 and the whole string is kept.
-    ' "C:\Reports\q1.arf" gives "q1.arf".
-    Dim fileNameIndex As Integer = strPathName.LastIndexOf("\")
+    ' With no folder separator (a backslash on Windows), LastIndexOf returns -1 and the whole
+    ' string is kept. "C:\Reports\q1.arf" gives "q1.arf".
+    Dim fileNameIndex As Integer = strPathName.LastIndexOf(IO.Path.DirectorySeparatorChar)
     justFileName = strPathName.Substring(fileNameIndex + 1, strPathName.Length - (fileNameIndex + 1))
     Return justFileName
   End Function

@@ -226,6 +226,10 @@ Public Class MainForm
             If mblnToolbarAppended = False Then
                 mViewerToolbar.Visible = True
                 ' Places the viewer toolbar on the same row as mToolBar, directly to its right.
+                ' The toolbar takes that place first: Mono's Join ignores the location, and the
+                ' toolbar's window, made as it joins, would keep its designer place (0, 30), below
+                ' the panel's one row.
+                mViewerToolbar.Location = New Point(mToolBar.Right, mToolBar.Top)
                 Me.tspMain.Join(mViewerToolbar, mToolBar.Right, mToolBar.Top)
                 mblnToolbarAppended = True
             End If

@@ -1,6 +1,8 @@
 /* Stand-in for the Windows user32.dll (outside code), built by win32.proj into bin/libuser32.so: the
    functions the client declares, with the plain result a Windows desktop without input gives, but
-   keyboard hooks, SendInput and PostMessageW, which work on Mono's message queue (see below).
+   keyboard hooks, SendInput, PostMessageW and SendMessageA, which work on Mono's message queue and
+   windows, and the window list and stock icons, which are this process's forms and System.Drawing's
+   icons (see below).
    MessageBoxExA writes the box to stderr and answers with its default button, as Enter would. */
 #define _GNU_SOURCE
 #include <dlfcn.h>
@@ -15,9 +17,10 @@ typedef int (*HOOKPROC)(int, intptr_t, intptr_t);
 
 /* Windows' input queue is, under Mono, Mono's WinForms message queue. Its managed half is
    Win32Input.dll beside this library (stubs/win32/Win32Input): loaded through the Mono embedding API
-   the first time a keyboard hook is set or input is sent, it filters the message loop so that every
-   key message passes the WH_KEYBOARD hooks (user32_run_keyboard_hooks), and it posts SendInput's key
-   events and PostMessageW's messages to that queue. */
+   the first time a keyboard hook is set, input or a message is sent or the windows are asked for,
+   it filters the message loop so that every key message passes the WH_KEYBOARD hooks
+   (user32_run_keyboard_hooks), it posts SendInput's key events and PostMessageW's messages to that
+   queue, and it hands SendMessageA's messages to the window. */
 typedef void *(*mono_fn)();
 static int (*post_key)(int message, int vk, intptr_t lParam);
 static int (*post_message)(intptr_t hWnd, int message, intptr_t wParam, intptr_t lParam);
@@ -156,8 +159,21 @@ uint32_t GetSysColor(int nIndex)
 BOOL CreateCaret(intptr_t hWnd, intptr_t hBitmap, int nWidth, int nHeight) { return 1; }
 BOOL ShowCaret(intptr_t hWnd) { return 1; }
 
-/* There is no Windows window to send or post to. */
-LRESULT SendMessageA(intptr_t hWnd, uint32_t Msg, intptr_t wParam, intptr_t lParam) { return 0; }
+/* SendMessageA: the window's procedure in Mono's WinForms handles the message at once (on the
+   window's own thread) and its result is returned; a handle that is no window of this process gets
+   0. PostMessageA: there is no Windows window to post to. */
+static intptr_t (*send_message)(intptr_t hWnd, int message, intptr_t wParam, intptr_t lParam);
+
+void user32_set_send_message(void *sendMessage)
+{
+    send_message = (intptr_t (*)(intptr_t, int, intptr_t, intptr_t))sendMessage;
+}
+
+LRESULT SendMessageA(intptr_t hWnd, uint32_t Msg, intptr_t wParam, intptr_t lParam)
+{
+    if (!load_input_queue() || !send_message) return 0;
+    return send_message(hWnd, (int)Msg, wParam, lParam);
+}
 BOOL PostMessageA(intptr_t hWnd, uint32_t Msg, intptr_t wParam, intptr_t lParam) { return 0; }
 intptr_t GetActiveWindow(void) { return 0; }
 intptr_t SetActiveWindow(intptr_t hWnd) { return 0; }
@@ -202,3 +218,52 @@ HANDLE GetFocus(void) { return NULL; }
 
 /* GetScrollInfo: Mono's controls have no native scroll bars to report on, so it fails (zero). */
 BOOL GetScrollInfo(intptr_t hWnd, int nBar, void *lpsi) { return 0; }
+
+/* The windows of this process (Mono's WinForms forms; the managed half answers for them):
+   EnumWindows hands each top-level window, topmost first, to the callback until it returns FALSE;
+   GetWindowTextA copies the window's title; BringWindowToTop raises it. LoadIconA gives the system's
+   stock icons (a NULL module and an IDI_ number) as the icon handles System.Drawing makes under Mono;
+   modules here carry no icon resources. */
+typedef BOOL (*WNDENUMPROC)(intptr_t hWnd, intptr_t lParam);
+static int (*list_windows)(intptr_t *handles, int max);
+static int (*window_text)(intptr_t hWnd, char *buffer, int max);
+static BOOL (*raise_window)(intptr_t hWnd);
+static intptr_t (*stock_icon)(int id);
+
+void user32_set_windows(void *listWindows, void *windowText, void *raiseWindow, void *stockIcon)
+{
+    list_windows = (int (*)(intptr_t *, int))listWindows;
+    window_text = (int (*)(intptr_t, char *, int))windowText;
+    raise_window = (BOOL (*)(intptr_t))raiseWindow;
+    stock_icon = (intptr_t (*)(int))stockIcon;
+}
+
+BOOL EnumWindows(WNDENUMPROC lpEnumFunc, intptr_t lParam)
+{
+    intptr_t handles[1024];
+    if (!lpEnumFunc || !load_input_queue() || !list_windows) return 0;
+    int count = list_windows(handles, 1024);
+    for (int i = 0; i < count; i++)
+        if (!lpEnumFunc(handles[i], lParam)) break;
+    return 1;
+}
+
+int GetWindowTextA(intptr_t hWnd, char *lpString, int nMaxCount)
+{
+    if (!lpString || nMaxCount <= 0) return 0;
+    lpString[0] = 0;
+    if (!load_input_queue() || !window_text) return 0;
+    return window_text(hWnd, lpString, nMaxCount);
+}
+
+BOOL BringWindowToTop(intptr_t hWnd)
+{
+    if (!load_input_queue() || !raise_window) return 0;
+    return raise_window(hWnd);
+}
+
+HANDLE LoadIconA(HANDLE hInstance, intptr_t lpIconName)
+{
+    if (hInstance || (uintptr_t)lpIconName > 0xFFFF || !load_input_queue() || !stock_icon) return NULL;
+    return (HANDLE)stock_icon((int)lpIconName);
+}

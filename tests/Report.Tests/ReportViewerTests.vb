@@ -54,8 +54,8 @@ Public Class ReportViewerTests
         Next
     End Sub
 
-    ''' <summary>J19, J20, J22: the viewer opens the report, pages forward and back, zooms, finds a word
-    ''' and marks the hit, copies the page and exports CSV by the report's columns; a file that is no
+    ''' <summary>J19, J20, J22: the viewer opens the report, pages forward and back, zooms, finds a word,
+    ''' steps to the next and previous hit and marks it, copies the page and exports CSV by the report's columns; a file that is no
     ''' report gets the formatter's error.</summary>
     <Fact>
     Public Sub ViewerPagesZoomsFindsCopiesAndExports()
@@ -92,9 +92,15 @@ Public Class ReportViewerTests
                               Assert.Equal(12, hits.Items.Count)
                               Assert.Equal("2", hits.Items(11).Text)
                               Assert.Contains("Gizmo", hits.Items(11).SubItems(1).Text)
-                              hits.Items(0).Selected = False
-                              hits.Items(1).Selected = True
+                              Assert.Equal({0}, hits.SelectedIndices.Cast(Of Integer)().ToArray())
                           End Sub)
+            ' Next, Next, Previous (F3, F3, Shift+F3): the finder steps its list to the second hit.
+            main.Invoke(Sub()
+                            viewer.FindNext()
+                            viewer.FindNext()
+                            viewer.FindPrevious()
+                        End Sub)
+            finder.Invoke(Sub() Assert.Equal({1}, ReportRun.Find(Of ListView)(finder, "mlvFind").SelectedIndices.Cast(Of Integer)().ToArray()))
             main.Invoke(Sub()
                             Dim panel As Control = ReportRun.Find(Of Control)(viewer, "mReportViewPanel")
                             Using shot As New Bitmap(panel.Width, panel.Height)
@@ -143,6 +149,47 @@ Public Class ReportViewerTests
             ' Closing writes the preferences beside the program.
             main.Invoke(Sub() main.Close())
             If Not hadIni Then File.Delete(ini)
+        End Try
+    End Sub
+
+    ''' <summary>J22 Export: the window the export shows offers Excel for the exported CSV (registered
+    ''' as its setup does); OK opens it there and raises Excel's window if the process has one,
+    ''' with no error.</summary>
+    <Fact>
+    Public Sub ExportedCsvOpensInExcel()
+        Using regedit As Process = Process.Start(Path.Combine(ReportRun.BinFolder, "Windows", "regedit"), "/s """ & Path.Combine(ReportRun.BinFolder, "Office.reg") & """")
+            regedit.WaitForExit()
+        End Using
+        Dim report As String = ReportRun.SampleCopy()
+        Dim csv As String = Path.ChangeExtension(report, "csv")
+        Dim main As BelreLin.MainForm = ReportRun.Show(Function() New BelreLin.MainForm() With {.CommandLine = New TalmeLio.CommandLine({"BelreLin.exe", report})})
+        Dim viewer As TalmeLio.Viewer = ReportRun.Find(Of TalmeLio.Viewer)(main, "mViewer")
+        Dim before As Integer = Excel.Application.Running.Length
+        Try
+            ' As Viewer.ExportReport does once the user has named the file.
+            main.BeginInvoke(New Action(Sub()
+                                            viewer.Report.ExportReportToCSV(csv)
+                                            Using starter As New TalmeLio.ApplicationStarterForm() With {.Report = viewer.Report, .ExportedFileType = TalmeLio.ApplicationStarterForm.ExportFileType.CSV, .ExportedFileName = csv}
+                                                starter.ShowDialog(main)
+                                            End Using
+                                        End Sub))
+            Dim starterForm As Form = Nothing
+            Assert.True(ViewerHost.WaitFor(Function()
+                                               starterForm = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Name = "ApplicationStarterForm" AndAlso f.IsHandleCreated)
+                                               Return starterForm IsNot Nothing
+                                           End Function), "no window offering the programs")
+            starterForm.Invoke(Sub()
+                                   Assert.True(ReportRun.Find(Of RadioButton)(starterForm, "mrbExcel").Checked)
+                                   ReportRun.Find(Of Button)(starterForm, "mbtnOK").PerformClick()
+                               End Sub)
+            Assert.True(ViewerHost.WaitFor(Function() Excel.Application.Running.Length > before), "Excel was not started")
+            Dim opened As Excel.Application = Excel.Application.Running.Skip(before).Single()
+            Assert.True(ViewerHost.WaitFor(Function() opened.Visible AndAlso opened.Workbooks.Count = 1), "the CSV was not opened")
+            Assert.Equal(csv, opened.Workbooks(0).FullName)
+            Assert.Equal("Region,Product,Q1,Q2,Q3,Q4,Total", opened.Workbooks(0).Rows(0))
+            main.Invoke(Sub() Assert.DoesNotContain(Application.OpenForms.Cast(Of Form)(), Function(f) f.Text = "Application Startup Error"))
+        Finally
+            main.Invoke(Sub() main.Close())
         End Try
     End Sub
 

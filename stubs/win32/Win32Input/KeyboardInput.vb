@@ -8,7 +8,9 @@
 ' SendInput's key events wait in an input queue of their own and go to the window that has the
 ' keyboard focus one at a time, as Windows hands input out: the next one is posted only when the
 ' previous one has been taken, and after the character message its key-down was translated into.
-' PostMessageW's messages are posted to the given window.
+' PostMessageW's messages are posted to the given window. SendMessageA's message is handled at once
+' by the given window (on the window's thread, a key message pre-processed first as the loop does)
+' and its result comes back; a handle that is no window of this process gets 0, as Windows gives.
 Imports System.Reflection
 Imports System.Runtime.InteropServices
 
@@ -28,6 +30,8 @@ Public NotInheritable Class KeyboardInput
     Private Delegate Function PostKeyProc(ByVal message As Integer, ByVal virtualKey As Integer, ByVal lParam As IntPtr) As Integer
     <UnmanagedFunctionPointer(CallingConvention.Cdecl)>
     Private Delegate Function PostMessageProc(ByVal hWnd As IntPtr, ByVal message As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Integer
+    <UnmanagedFunctionPointer(CallingConvention.Cdecl)>
+    Private Delegate Function SendMessageProc(ByVal hWnd As IntPtr, ByVal message As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
 
     ''' <summary>user32.c: runs the keyboard hooks set with SetWindowsHookEx; nonzero = consumed.</summary>
     <DllImport("user32", EntryPoint:="user32_run_keyboard_hooks", CallingConvention:=CallingConvention.Cdecl)>
@@ -37,6 +41,11 @@ Public NotInheritable Class KeyboardInput
     ''' <summary>user32.c: takes the entry points it calls for SendInput and PostMessageW.</summary>
     <DllImport("user32", EntryPoint:="user32_set_input_queue", CallingConvention:=CallingConvention.Cdecl)>
     Private Shared Sub SetInputQueue(ByVal postKey As IntPtr, ByVal postMessage As IntPtr)
+    End Sub
+
+    ''' <summary>user32.c: takes the entry point it calls for SendMessageA.</summary>
+    <DllImport("user32", EntryPoint:="user32_set_send_message", CallingConvention:=CallingConvention.Cdecl)>
+    Private Shared Sub SetSendMessage(ByVal sendMessage As IntPtr)
     End Sub
 
     Private Class KeyEvent
@@ -51,6 +60,7 @@ Public NotInheritable Class KeyboardInput
     ' Kept so the thunks handed to native code stay alive.
     Private Shared ReadOnly sPostKey As PostKeyProc = AddressOf PostKey
     Private Shared ReadOnly sPostMessage As PostMessageProc = AddressOf PostMessage
+    Private Shared ReadOnly sSendMessage As SendMessageProc = AddressOf SendMessage
     Private Shared ReadOnly sForms As Assembly = GetType(Form).Assembly
     Private Shared ReadOnly sXplatUI As Type = sForms.GetType("System.Windows.Forms.XplatUI")
     Private Shared ReadOnly sMsgEnum As Type = sForms.GetType("System.Windows.Forms.Msg")
@@ -62,6 +72,8 @@ Public NotInheritable Class KeyboardInput
         If sInstance IsNot Nothing Then Return
         sInstance = New KeyboardInput
         Application.AddMessageFilter(sInstance)
+        SetSendMessage(Marshal.GetFunctionPointerForDelegate(sSendMessage))
+        WindowList.Register()
         SetInputQueue(Marshal.GetFunctionPointerForDelegate(sPostKey), Marshal.GetFunctionPointerForDelegate(sPostMessage))
     End Sub
 
@@ -140,6 +152,25 @@ Public NotInheritable Class KeyboardInput
     Private Shared Function PostMessage(ByVal hWnd As IntPtr, ByVal message As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Integer
         Dim post = sXplatUI.GetMethod("PostMessage", AnyStatic, Nothing, {GetType(IntPtr), sMsgEnum, GetType(IntPtr), GetType(IntPtr)}, Nothing)
         Return If(CBool(post.Invoke(Nothing, {hWnd, [Enum].ToObject(sMsgEnum, message), wParam, lParam})), 1, 0)
+    End Function
+
+    ''' <summary>SendMessage: the window handles the message now; its result is returned. A key
+    ''' message is first pre-processed, as the message loop does with a key (Mono's controls, the
+    ''' list view among them, take their navigation keys there, where a Windows control takes them in
+    ''' its window procedure).</summary>
+    Private Shared Function SendMessage(ByVal hWnd As IntPtr, ByVal message As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
+        If NativeWindow.FromHandle(hWnd) Is Nothing Then Return IntPtr.Zero
+        Dim c As Control = Control.FromHandle(hWnd)
+        If c IsNot Nothing AndAlso c.InvokeRequired Then
+            Return DirectCast(c.Invoke(New Func(Of IntPtr)(Function() SendMessage(hWnd, message, wParam, lParam))), IntPtr)
+        End If
+        Select Case message
+            Case WM_KEYDOWN, WM_KEYUP, WM_SYSKEYDOWN, WM_SYSKEYUP
+                Dim m As Message = System.Windows.Forms.Message.Create(hWnd, message, wParam, lParam)
+                If c IsNot Nothing AndAlso c.PreProcessControlMessage(m) = PreProcessControlState.MessageProcessed Then Return IntPtr.Zero
+        End Select
+        Dim send = sXplatUI.GetMethod("SendMessage", AnyStatic, Nothing, {GetType(IntPtr), sMsgEnum, GetType(IntPtr), GetType(IntPtr)}, Nothing)
+        Return CType(send.Invoke(Nothing, {hWnd, [Enum].ToObject(sMsgEnum, message), wParam, lParam}), IntPtr)
     End Function
 
 End Class
