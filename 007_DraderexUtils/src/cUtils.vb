@@ -212,11 +212,12 @@ Public Class cUtils
     End Property
     Public Shared Property MdiMainForm() As Form
         Get
-            ' When the main form is missing or disposed, this getter shows a message, reports
-            ' to the server, calls GarreFenDlg.DeQueLogFileRecords and asks the
+            ' When the main form was set and has since been disposed, this getter shows a message,
+            ' reports to the server, calls GarreFenDlg.DeQueLogFileRecords and asks the
             ' application to exit. Application.Exit does not end the current call, so callers
-            ' still get Nothing back and must not dereference it.
-            If mMdiMainForm Is Nothing OrElse mMdiMainForm.IsDisposed Then
+            ' still get Nothing back and must not dereference it. A program that never set a
+            ' main form (the launcher, the setup) gets Nothing, which the callers test for.
+            If mMdiMainForm IsNot Nothing AndAlso mMdiMainForm.IsDisposed Then
                 Dim sMsg As String = "The Main Form (mdiMain) has become unavailable. The program can not continue."
                 MessageBox.Show(sMsg, "Fatal Error in .NET runtime", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 GarreFenDlg.ErrorToServerOnly(sMsg)

@@ -22,7 +22,11 @@ Public Class DraderexStartupTests
         Dim started As String = Nothing
         Dim watch As New Thread(Sub() started = WatchForClient(before, 20000))
         watch.Start()
-        CallMember(Module1, Nothing, "UpdateAndStartClient", Stopwatch.StartNew())
+        ' ZalsaVio.exe is started as bin\ZalsaVio.exe; Mono looks for its assemblies only in the folder
+        ' before the last "/", so MONO_PATH names bin/ (Windows finds them beside the exe).
+        Using env As IDisposable = WindowsEnvironment("MONO_PATH", Bin)
+            CallMember(Module1, Nothing, "UpdateAndStartClient", Stopwatch.StartNew())
+        End Using
         watch.Join()
         Return started
     End Function
@@ -67,6 +71,7 @@ Public Class DraderexStartupTests
         Directory.CreateDirectory(Updates)
         File.Copy(ClientExe, Path.Combine(Updates, "ZalsaVio.exe"), True)
         File.SetLastWriteTime(Path.Combine(Updates, "ZalsaVio.exe"), newer)
+        newer = File.GetLastWriteTime(Path.Combine(Updates, "ZalsaVio.exe")) ' as set: Mono keeps whole microseconds
         File.WriteAllBytes(Path.Combine(Updates, "J23Update.dll"), New Byte() {77, 90, 0, 1})
         File.Delete(NorL)
         Dim list As String = Path.Combine(NewFolder("regsvr32"), "registered")
@@ -127,7 +132,7 @@ Public Class DraderexStartupTests
         File.WriteAllBytes(Path.Combine(Updates, "J23Blocked.dll"), New Byte() {77, 90})
         Try
             Using person As New User(Function(f) False)
-                ' The fourth start asks no more: it copies and registers, then starts the client.
+                ' With Updates\BlockUpdate nothing is asked or copied; the client is still started.
                 Dim started As String = RunBehindTheChecks()
                 Assert.Empty(person.Seen.Where(Function(s) Not s.StartsWith("Splash")))
                 Assert.NotNull(started)
