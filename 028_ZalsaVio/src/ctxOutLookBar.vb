@@ -79,7 +79,7 @@ Public Class ctxOutLookBar
                                 AddOutPageGrid(op, cName)
                                 CType(Me.SourceControl, C1.Win.C1Command.C1OutBar).Pages.Add(op)
                                 RaiseEvent AddPageToDatabase(op)
-                            ElseIf CType(Me.SourceControl, draderexOutlookBar).Name = "DraderexOutlookBarFavorites" Then
+                            ElseIf CType(Me.SourceControl, draderexOutlookBar).Name = "AmsOutlookBarFavorites" Then
                                 mAddOutPageFavorites(cName)
                             End If
                         End If

@@ -163,8 +163,9 @@ Partial Public Class mdiMain : Inherits DalreLix.DalreLix
     ''' matches.
     ''' </summary>
     Private Sub txtTreeViewSearch_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles txtTreeViewSearch.TextChanged
-        ' mIgnoreStateChange keeps the prompt text set on focus changes from starting a search.
-        If Not mIgnoreStateChange AndAlso Not txtTreeViewSearch.Text = "Search..." Then
+        ' mIgnoreStateChange keeps the prompt text set on focus changes from starting a search;
+        ' the prompt the designer sets starts none either.
+        If Not mIgnoreStateChange AndAlso Not txtTreeViewSearch.Text = "Search... (Ctrl-H)" Then
             tvMenu.Visible = False 'Resolve flickering issues
             ClearSearchedNodes(tvMenu.Nodes, tvMenu.BackColor, tvMenu.ForeColor)
             tvMenu.CollapseAll()

@@ -3,12 +3,14 @@
 ' The option is looked up in the data folder's Menu.csv (level, description, option[, BROKEN]):
 '   an option the menu does not hold          ERROR INVALIDPROC  option FS token FS
 '   an option the menu marks BROKEN            ERROR NOTINSTALLED option FS token FS
-'   any other option                           STARTMENUOPT option FS token FS port, port
-' where port is the screen module's (ScreenModuleService, setting Screen.Port): every option runs the
-' sample screen, the one module process this stand-in has.
+'   any other option                           STARTMENUOPT option FS token FS port FS RS, port
+' where port is the next port of the screen module's (ScreenModuleService, settings Screen.Port and
+' Screen.Ports): every option runs the sample screen, the one module process this stand-in has, and
+' each start gets a port of its own, as each of the server's menu option processes has.
 Public NotInheritable Class MenuOptions
 
     Private Const FS As Char = ChrW(28)
+    Private Const RS As Char = ChrW(30)
 
     Private Sub New()
     End Sub
@@ -26,9 +28,11 @@ Public NotInheritable Class MenuOptions
             TunnelServer.Log("Menu channel {0}: menu option {1} is not installed.", channel.Number, menuOption)
             records.Send("ERROR", "NOTINSTALLED", menuOption & FS & token & FS)
         Else
-            Dim port = ScreenModuleService.PortOf(channel.Settings).ToString()
+            Dim portNumber = ScreenModuleService.NextPort(channel.Settings)
+            channel.Session.Server.Services.Register(portNumber, Function() New ScreenModuleService())
+            Dim port = portNumber.ToString()
             TunnelServer.Log("Menu channel {0}: menu option {1} starts on port {2}.", channel.Number, menuOption, port)
-            records.Send("STARTMENUOPT", menuOption & FS & token & FS & port, port)
+            records.Send("STARTMENUOPT", menuOption & FS & token & FS & port & FS & RS, port)
         End If
     End Sub
 

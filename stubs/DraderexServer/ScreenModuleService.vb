@@ -1,6 +1,7 @@
 ' Stand-in for the DRADEREX server: the menu option process that drives a screen (the module side of
-' a screen session), on the channel port of setting Screen.Port (default 50020), which the menu
-' processor hands the client in STARTMENUOPT. When the client opens the channel it is sent
+' a screen session), on the channel port of setting Screen.Port (default 50020), or the next one of
+' Screen.Ports for each further start, which the menu processor hands the client in STARTMENUOPT.
+' When the client opens the channel it is sent
 '   SELECTFORMFILE CUSTINQ 100 N   (the sample screen DLL CUSTINQ_100.DLL in the client's folder)
 ' and on FormFileRet 0 the customer inquiry screen CUSTSCRN: SELECTFORM, SCREENWRITE, FUNKEYS,
 ' FIELDATTR, SCREENMSG, SCREENREAD. Each ScreenRet is answered from the fields the user sent and the
@@ -32,6 +33,18 @@ Public Class ScreenModuleService
 
     Public Shared Function PortOf(ByVal settings As ServerSettings) As Integer
         Return Integer.Parse(settings.Value("Screen.Port", "50020"))
+    End Function
+
+    Private Shared s_NextPortIndex As Integer
+
+    ''' <summary>The port of the next menu option start, in turn from Screen.Ports (default Screen.Port
+    ''' and the 49 after it): the client tells its running options apart by their ports.</summary>
+    Public Shared Function NextPort(ByVal settings As ServerSettings) As Integer
+        Dim first = PortOf(settings)
+        Dim range = settings.Value("Screen.Ports", first.ToString() & "-" & (first + 49).ToString()).Split("-"c)
+        first = Integer.Parse(range(0))
+        Dim last = If(range.Length > 1, Integer.Parse(range(1)), first)
+        Return first + (Interlocked.Increment(s_NextPortIndex) - 1) Mod (last - first + 1)
     End Function
 
     Public Sub Open(ByVal channel As ServerChannel) Implements IChannelService.Open

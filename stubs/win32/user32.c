@@ -1,7 +1,9 @@
 /* Stand-in for the Windows user32.dll (outside code), built by win32.proj into bin/libuser32.so: the
    functions the client declares, with the plain result a Windows desktop without input gives, but
    keyboard hooks, SendInput and PostMessageW, which work on Mono's message queue (see below).
-   MessageBoxExA writes the box to stderr and answers with its default button, as Enter would. */
+   MessageBoxExA shows the box as a WinForms message box (Win32Input's MessageBoxes) and answers with the
+   button the user picks; where that half cannot be reached it writes the box to stderr and answers
+   with its default button, as Enter would. */
 #define _GNU_SOURCE
 #include <dlfcn.h>
 #include <stdint.h>
@@ -26,6 +28,13 @@ void user32_set_input_queue(void *postKey, void *postMessage)
 {
     post_key = (int (*)(int, int, intptr_t))postKey;
     post_message = (int (*)(intptr_t, int, intptr_t, intptr_t))postMessage;
+}
+
+static int (*show_message_box)(const char *text, const char *caption, uint32_t type);
+
+void user32_set_message_box(void *showMessageBox)
+{
+    show_message_box = (int (*)(const char *, const char *, uint32_t))showMessageBox;
 }
 
 static int load_input_queue(void)
@@ -55,6 +64,9 @@ static int load_input_queue(void)
     if (!install) return 0;
     void *exc = 0;
     runtime_invoke(install, (void *)0, (void *)0, &exc);
+    void *boxes = class_from_name(get_image(assembly), "Win32Input", "MessageBoxes");
+    void *boxesInstall = boxes ? method_from_name(boxes, "Install", 0) : 0;
+    if (boxesInstall) runtime_invoke(boxesInstall, (void *)0, (void *)0, &exc);
     return post_key != 0;
 }
 
@@ -170,6 +182,8 @@ int MessageBoxExA(intptr_t hWnd, const char *lpText, const char *lpCaption, uint
     if (set > 6) set = 0;
     if (def > 2 || sets[set][def] == 0) def = 0;
     fprintf(stderr, "[MessageBox] %s: %s\n", lpCaption ? lpCaption : "", lpText ? lpText : "");
+    load_input_queue();
+    if (show_message_box) return show_message_box(lpText ? lpText : "", lpCaption ? lpCaption : "", uType);
     return sets[set][def];
 }
 

@@ -12,6 +12,9 @@
 '   log                   the client's log file (GarreFenDlg.LogFileName)
 '   select <path> <text>  selects the first node of a tree view whose text holds the text
 '   open <path> <text>    selects that node and double-clicks it, without waiting
+'   mouse <path> <x> <y>  a left click (mouse down and up) at that point of a control, without waiting
+'   menu <path> <x> <y> <item>  a right mouse down there, the control's context menu shown there
+'                         and its item of that index clicked while it shows, without waiting
 Friend Module ClientProbe
 
     Private Const AnyMember As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.FlattenHierarchy
@@ -78,6 +81,22 @@ Friend Module ClientProbe
                                               Dim tree = DirectCast(Resolve(parts(1)), TreeView)
                                               tree.SelectedNode = FindNode(tree.Nodes, parts(2))
                                               Invoke(tree, "OnNodeMouseDoubleClick", New TreeNodeMouseClickEventArgs(tree.SelectedNode, MouseButtons.Left, 2, 0, 0))
+                                          End Sub))
+                Return "posted"
+            Case "mouse", "menu"
+                Dim xy = parts(2).Split(" "c).Select(Function(v) Integer.Parse(v)).ToArray()
+                ui.BeginInvoke(New Action(Sub()
+                                              Dim target = DirectCast(Resolve(parts(1)), Control)
+                                              If parts(0) = "menu" Then
+                                                  Invoke(target, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, xy(0), xy(1), 0))
+                                                  ' As Mono's WinForms opens a context menu on a right click.
+                                                  Invoke(target.ContextMenuStrip, "SetSourceControl", target)
+                                                  target.ContextMenuStrip.Show(target, xy(0), xy(1))
+                                                  target.ContextMenuStrip.Items(xy(2)).PerformClick()
+                                              Else
+                                                  Invoke(target, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, xy(0), xy(1), 0))
+                                                  Invoke(target, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, xy(0), xy(1), 0))
+                                              End If
                                           End Sub))
                 Return "posted"
             Case "nodes"
