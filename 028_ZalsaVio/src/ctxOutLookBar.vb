@@ -73,13 +73,13 @@ Public Class ctxOutLookBar
                             op.OutPageGuid = Guid.NewGuid.ToString
                             ' Only the files bar gets a grid and a database event; the favorites
                             ' bar passes the name to AddOutPageFavorites, which must be set first.
-                            If CType(Me.SourceControl, draderexOutlookBar).Name = "DraderexOutlookBarFiles" Then
+                            If CType(Me.SourceControl, draderexOutlookBar).Name = "AmsOutlookBarFiles" Then
                                 ' GridAdded fires before the page joins the bar; if the grid
                                 ' fails, the page is still added without one.
                                 AddOutPageGrid(op, cName)
                                 CType(Me.SourceControl, C1.Win.C1Command.C1OutBar).Pages.Add(op)
                                 RaiseEvent AddPageToDatabase(op)
-                            ElseIf CType(Me.SourceControl, draderexOutlookBar).Name = "DraderexOutlookBarFavorites" Then
+                            ElseIf CType(Me.SourceControl, draderexOutlookBar).Name = "AmsOutlookBarFavorites" Then
                                 mAddOutPageFavorites(cName)
                             End If
                         End If

@@ -548,8 +548,8 @@ Partial Public Class mdiMain
             If traceApp Then
                 GarreFenDlg.LogMessage("Leave mdiMain:ReadDeliveryBytes")
             End If
-            ' This runs even after an error. A connected channel is always left with no
-            ' data-available notification when reading ends.
+            ' This runs even after an error. A connected channel is always left armed for the
+            ' next message when reading ends.
             If DeliveryChannel IsNot Nothing AndAlso DeliveryChannel.ChannelConnectionState = SolvoVia.SolvoVia.ClientChannelManager.ConnectionState.Connected Then
                 DeliveryChannel.DataavailableNotificationOption = SolvoVia.SolvoVia.ClientChannelManager.DataavailableNotificationOptions.NoNotification
             End If

@@ -2,7 +2,7 @@
 ' DraderexServer.exe <data folder>: reads <data folder>/settings.txt, listens for tunnels and serves
 ' channels through the services registered below, relaying other ports as the settings say.
 ' Console commands (one a line on standard input): hold, drop, quit. See TunnelServer. Commands to
-' the signed-on clients (keepalive, status, shutdown, error, expire): see SessionControl.
+' the signed-on clients (keepalive, status, shutdown, error, expire, deliver): see SessionControl.
 
 Module Program
 
@@ -45,7 +45,7 @@ Module Program
                     Exit While
                 Case ""
                 Case Else
-                    ' keepalive, status, shutdown, error, expire: SessionControl.Run.
+                    ' keepalive, status, shutdown, error, expire, deliver: SessionControl.Run.
                     If Not SessionControl.Run(server, line) Then TunnelServer.Log("Unknown command {0}. Commands: hold, drop, quit.", line)
             End Select
             line = Console.ReadLine()

@@ -58,6 +58,13 @@ Public NotInheritable Class ServerDatabase
         Return builder.ConnectionString
     End Function
 
+    ''' <summary>An open connection to the programs database (the delivered documents' tables).</summary>
+    Public Shared Function OpenPgms(ByVal settings As ServerSettings) As Npgsql.NpgsqlConnection
+        Dim connection As New Npgsql.NpgsqlConnection(ConnectionString(settings, PgmsDatabaseName(settings)))
+        connection.Open()
+        Return connection
+    End Function
+
     Private Shared Sub PrepareDatabase(ByVal settings As ServerSettings, ByVal name As String, ByVal sqlFile As String)
         Using maintenance As New Npgsql.NpgsqlConnection(ConnectionString(settings, settings.Value("Database.Maintenance", "postgres")))
             maintenance.Open()

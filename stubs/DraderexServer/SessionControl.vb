@@ -165,6 +165,7 @@ Public NotInheritable Class SessionControl
     '''                          end their sessions
     '''   error CODE message     ERROR with that code and message
     '''   expire COMPANY USER    the user's password has expired from now on
+    '''   deliver COMPANY USER FILE [options]   a document for the user (DeliveryService.Deliver)
     ''' </summary>
     Public Shared Function Run(ByVal server As TunnelServer, ByVal line As String) As Boolean
         Dim parts = line.Trim().Split(New Char() {" "c}, 3, StringSplitOptions.RemoveEmptyEntries)
@@ -180,6 +181,8 @@ Public NotInheritable Class SessionControl
             Case "error"
                 If parts.Length < 2 Then Return False
                 SendToAll("ERROR", parts(1), If(parts.Length > 2, parts(2), ""))
+            Case "deliver"
+                Return DeliveryService.Deliver(server.Settings, line.Trim().Substring(parts(0).Length))
             Case "expire"
                 If parts.Length < 3 Then Return False
                 Expire(server.Settings, parts(1), parts(2))

@@ -166,13 +166,14 @@ Public Class ClientChannelManager
         DontNotify
         NotifyAnyDataavailable
         NotifyMessageavailable
-        ' Names the client's other parts use; they arm a notification for the next whole message,
-        ' or turn notifications off.
+        ' Names the client's other parts use; they arm a notification for the next whole message.
+        ' NoNotification is what the client sets on its delivery channel once it has read it, which
+        ' must go on bringing the server's later records (PUTROWS, Agent, ERROR): it re-arms too.
         ChannelDataRecievedEvent = NotifyMessageavailable
         DataIsAppended = NotifyMessageavailable
         Trappable_Event = NotifyMessageavailable
         NotifyWhenBufferIsEmpty = NotifyMessageavailable
-        NoNotification = DontNotify
+        NoNotification = NotifyMessageavailable
     End Enum
 
     Public Property DataavailableNotificationOption As DataavailableNotificationOptions

@@ -4,7 +4,8 @@
 -- delivered documents (028 Files tab, start menu, retention rules, 007 fax) and the data dictionary of
 -- the select wizard (022). Pervasive CHAR fields are varchar here: the client trims what it reads.
 
--- A delivered document ...
+-- A delivered document (its bytes: the file of that name in the Deliveries folder) ... The job's date
+-- and time are a date and a time, as the Files tab reads them (DeliveryGrid GetFileInfo, Properties).
 CREATE TABLE DeliverHdr (
     FileName   varchar(60)  NOT NULL PRIMARY KEY,
     JobName    varchar(10)  NOT NULL DEFAULT '',
@@ -13,14 +14,15 @@ CREATE TABLE DeliverHdr (
     RepTitle   varchar(100) NOT NULL DEFAULT '',
     UserName   varchar(8)   NOT NULL,
     MenuOpt    varchar(30)  NOT NULL DEFAULT '',
-    JoblibDate varchar(8)   NOT NULL DEFAULT '00000000',
-    JoblibTime varchar(6)   NOT NULL DEFAULT '000000',
+    JoblibDate date         NOT NULL,
+    JoblibTime time         NOT NULL,
     JoblibName varchar(30)  NOT NULL DEFAULT '',
     Acnt       varchar(8)   NOT NULL
 );
 
 -- ... and each delivery of it: Type I inbox, E e-mail, F fax; ClientLoc is the Files page
--- (INBOX, DELETED, DELETEDDELETED or a page of the user's); Via the user it went to.
+-- (INBOX, DELETED, DELETEDDELETED or a page of the user's); Via the user it went to; SeqNo four
+-- characters (0001), as PUTROWS carries it; DoneSw Y once the file was put into the inbox.
 CREATE TABLE DeliverDtl (
     FileName       varchar(60)  NOT NULL,
     SeqNo          varchar(6)   NOT NULL,
@@ -76,12 +78,12 @@ CREATE TABLE DataSets (
 
 -- Sample rows (company DEMO, user ADMIN of the sample users.txt).
 INSERT INTO DeliverHdr VALUES
-    ('SALES01.ARF', 'ARRPT', 4096, 'Sales by customer', 'SALES BY CUSTOMER', 'ADMIN', 'AR.SALES', '20260105', '093000', 'ARLIB', 'DEMO'),
-    ('AGING.TXT', 'ARAGE', 1024, 'Aged trial balance', 'AGED TRIAL BALANCE', 'ADMIN', 'AR.AGING', '20260106', '161500', 'ARLIB', 'DEMO');
+    ('SALES01.ARF', 'ARRPT', 4096, 'Sales by customer', 'SALES BY CUSTOMER', 'ADMIN', 'AR.SALES', '2026-01-05', '09:30:00', 'ARLIB', 'DEMO'),
+    ('AGING.TXT', 'ARAGE', 1024, 'Aged trial balance', 'AGED TRIAL BALANCE', 'ADMIN', 'AR.AGING', '2026-01-06', '16:15:00', 'ARLIB', 'DEMO');
 
 INSERT INTO DeliverDtl (FileName, SeqNo, Type, ViewSw, DoneSw, DestName, ClientLoc, SentDate, SentTime, Via, Acnt) VALUES
-    ('SALES01.ARF', '000001', 'I', 'Y', 'Y', '', 'INBOX', '2026-01-05', '09:30:05', 'ADMIN', 'DEMO'),
-    ('AGING.TXT', '000001', 'I', 'Y', 'Y', '', 'INBOX', '2026-01-06', '16:15:10', 'ADMIN', 'DEMO');
+    ('SALES01.ARF', '0001', 'I', 'Y', 'Y', '', 'INBOX', '2026-01-05', '09:30:05', 'ADMIN', 'DEMO'),
+    ('AGING.TXT', '0001', 'I', 'Y', 'Y', '', 'INBOX', '2026-01-06', '16:15:10', 'ADMIN', 'DEMO');
 
 INSERT INTO DataSets VALUES
     ('CUST', 'Customer master');

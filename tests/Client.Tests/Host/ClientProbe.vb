@@ -12,6 +12,13 @@
 '   log                   the client's log file (GarreFenDlg.LogFileName)
 '   select <path> <text>  selects the first node of a tree view whose text holds the text
 '   open <path> <text>    selects that node and double-clicks it, without waiting
+'   popup <path> <row>    clicks, then right-clicks that row of a grid and opens its context menu
+'                         there (as the window system does: mouse down, up, WM_CONTEXTMENU); the
+'                         enabled items' texts joined by " | "; "popup <path> at <y>": at that
+'                         height of any control
+'   choose <file>         at the open file dialog: types the full name and presses its Save/Open
+'   rows <path> <cols>    a grid's data rows: the named columns' values (names joined by ",")
+'                         joined by ",", the rows joined by " | "
 Friend Module ClientProbe
 
     Private Const AnyMember As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.FlattenHierarchy
@@ -80,6 +87,57 @@ Friend Module ClientProbe
                                               Invoke(tree, "OnNodeMouseDoubleClick", New TreeNodeMouseClickEventArgs(tree.SelectedNode, MouseButtons.Left, 2, 0, 0))
                                           End Sub))
                 Return "posted"
+            Case "popup"
+                Dim words = parts(2).Split(" "c)
+                Return CStr(ui.Invoke(New Func(Of String)(
+                    Function()
+                        Dim grid = DirectCast(Resolve(parts(1)), Control)
+                        Dim at As New Point(grid.ClientSize.Width \ 2, 0)
+                        If words(0) = "at" Then
+                            at.Y = CInt(words(1))
+                        Else
+                            Dim gridRow As Object = CallByName(CallByName(grid, "Rows", CallType.Get), "Item", CallType.Get, CInt(words(0)))
+                            at.Y = CInt(CallByName(gridRow, "Top", CallType.Get)) + 2
+                            ' In the row's first shown cell (the fixed column is narrower).
+                            at.X = 30
+                            ' A click on the row first: it alone is selected.
+                            Invoke(grid, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, at.X, at.Y, 0))
+                            Invoke(grid, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, at.X, at.Y, 0))
+                        End If
+                        Invoke(grid, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, at.X, at.Y, 0))
+                        Invoke(grid, "OnMouseUp", New MouseEventArgs(MouseButtons.Right, 1, at.X, at.Y, 0))
+                        ' The window system's WM_CONTEXTMENU at that point opens the control's menu.
+                        Dim screen = grid.PointToScreen(at)
+                        Invoke(grid, "WndProc", Message.Create(grid.Handle, &H7B, grid.Handle, New IntPtr((screen.Y << 16) Or (screen.X And &HFFFF))))
+                        Return String.Join(" | ", grid.ContextMenuStrip.Items.Cast(Of ToolStripItem)().Where(Function(i) i.Visible AndAlso i.Enabled AndAlso i.Text.Length > 0).Select(Function(i) i.Text))
+                    End Function)))
+            Case "choose"
+                Return CStr(ui.Invoke(New Func(Of String)(
+                    Function()
+                        Dim dialog = Application.OpenForms.Cast(Of Form)().Last(Function(f) f.Visible AndAlso TypeOf f.AcceptButton Is Button AndAlso Descendants(f).OfType(Of ComboBox)().Any(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown))
+                        Descendants(dialog).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = parts(1) & If(parts.Length > 2, " " & parts(2), "")
+                        dialog.BeginInvoke(New Action(Sub() dialog.AcceptButton.PerformClick()))
+                        Return dialog.Text
+                    End Function)))
+            Case "rows"
+                Return CStr(ui.Invoke(New Func(Of String)(
+                    Function()
+                        Dim grid As Object = Resolve(parts(1))
+                        Dim names = parts(2).Split(","c)
+                        Dim found As New List(Of String)
+                        For r = CInt(grid.Rows.Fixed) To CInt(grid.Rows.Count) - 1
+                            Dim cells As New List(Of String)
+                            For Each name In names
+                                Dim c = -1
+                                For i = 0 To CInt(grid.Cols.Count) - 1
+                                    If CStr(grid.Cols(i).Name) = name Then c = i
+                                Next
+                                cells.Add(Text(If(c < 0, "", grid(r, c))).Trim())
+                            Next
+                            found.Add(String.Join(",", cells))
+                        Next
+                        Return String.Join(" | ", found)
+                    End Function)))
             Case "nodes"
                 Return CStr(ui.Invoke(New Func(Of String)(
                     Function()
@@ -112,6 +170,15 @@ Friend Module ClientProbe
             If found IsNot Nothing Then Return found
         Next
         Return Nothing
+    End Function
+
+    Private Function Descendants(ByVal parent As Control) As List(Of Control)
+        Dim found As New List(Of Control)
+        For Each c As Control In parent.Controls
+            found.Add(c)
+            found.AddRange(Descendants(c))
+        Next
+        Return found
     End Function
 
     Private Sub AddNodes(
