@@ -112,7 +112,7 @@ Public Class BarsTests
         Dim delivery = m_Session.Query(StartMenu & "ctxDelivs.Items(0).UserData.FileName")
         File.Delete(Path.Combine(m_Session.Query("mdiMain.oConn.InboxPath").Replace("\"c, "/"c), delivery))
         m_Session.Click(StartMenu & "ctxDelivs.Items(0)")
-        ClientSession.WaitFor(Function() m_Session.ServerLogged("received GetDeliveryRet|" & delivery), "the request of " & delivery)
+        ClientSession.WaitFor(Function() m_Session.ServerLogged(": " & delivery & " 0001 requested again"), "the request of " & delivery)
     End Sub
 
     <Fact>
@@ -121,8 +121,8 @@ Public Class BarsTests
         File.Delete(Path.Combine(inbox, "AgentPut.txt"))
         File.WriteAllLines(Path.Combine(m_Session.DataFolder, "Agent.txt"), {"HOSTNAME", "PUTFILE %INBOX%\AgentPut.txt < Deliveries/Welcome.txt"})
         m_Session.ServerCommand("agent")
-        ClientSession.WaitFor(Function() m_Session.ServerLogged(" done"), "the agent's job")
-        Assert.True(m_Session.ServerLogged("HOSTNAME: answered " & Net.Dns.GetHostName()))
+        ClientSession.WaitFor(Function() m_Session.ServerLogged("HOSTNAME: answered " & Net.Dns.GetHostName()), "the agent's job")
+        ClientSession.WaitFor(Function() File.Exists(Path.Combine(inbox, "AgentPut.txt")), "the agent's PUTFILE")
         Assert.True(m_Session.ServerLogged("received AgentRet"))
         Assert.Equal(File.ReadAllBytes(Path.Combine(m_Session.DataFolder, "Deliveries", "Welcome.txt")), File.ReadAllBytes(Path.Combine(inbox, "AgentPut.txt")))
     End Sub

@@ -17,7 +17,7 @@ Public Class SignOnTests
     End Sub
 
     <Fact>
-    Public Sub SignOnIsCheckedAgainstTheUsersAndLoadMenuFollowsOnTheDeliveryChannel()
+    Public Sub SignOnIsCheckedAgainstTheUsersAndTheDeliveryChannelAsksTheAgentForTheMenu()
         Dim signOn = SampleServer.ReadRecord(m_Server.MenuChannel)
         Assert.Equal({"SIGNON", "DRADEREX1"}, signOn.Take(2).ToArray())
         Assert.Contains("Dl_Via=20050919", signOn(2))
@@ -33,14 +33,8 @@ Public Class SignOnTests
         Dim delivery = m_Server.Tunnel.CreateChannel(CInt(startDelivery(2)))
         delivery.ChannelMessageType = ClientChannelManager.MessageType.TwoByteLengthIncudesItsOwnLenth
         delivery.ConnectToRemoteHost()
-        Dim loadMenu = SampleServer.ReadRecord(delivery)
-        Assert.Equal("LOADMENU", loadMenu(0))
-        Assert.Equal({"1583", "V1"}, {loadMenu(3), loadMenu(4)})
-        ' The company database's user and password, in the digit cipher mdiMain.DeCryptDBInfo reads.
-        Dim decrypt = Function(digits As String) New String(Enumerable.Range(0, digits.Length \ 3).Select(Function(j) ChrW(255 - j - CInt(digits.Substring(j * 3, 3)))).ToArray())
-        Assert.Equal({SampleServer.DbUser, SampleServer.DbPassword}, {decrypt(loadMenu(7)), decrypt(loadMenu(8))})
-        Assert.Equal(File.ReadAllText(Path.Combine(m_Server.DataFolder, "Menu.csv")), File.ReadAllText(Path.Combine(inbox, "Menu.csv")))
-        Directory.Delete(inbox, True)
+        ' Menu.csv goes into the inbox through the client's agent before LOADMENU (the client tests run both).
+        Assert.StartsWith("Agent" & vbNullChar, SampleServer.ReadRecord(delivery)(0))
     End Sub
 
 End Class
