@@ -83,12 +83,12 @@ Partial Friend Class frmZalsaVioSettings
                 mESFiles.DefaultSchemeName = oUtils.StripFileNameFromPath(CStr(oFoundRows(0)("SchemeFile")))
             End If
             Dim n As Integer
-            ' The AMSDefault match ignores case, while the user scheme match is exact. If no item
-            ' is AMSDefault, nAmsSchemeFileIndex stays 0 and the fallback below picks the first
+            ' The DraderexDefault match ignores case, while the user scheme match is exact. If no item
+            ' is DraderexDefault, nAmsSchemeFileIndex stays 0 and the fallback below picks the first
             ' item.
             For n = 0 To cboScheme.Items.Count - 1
-                ' search of the "AMSDefault" scheme                 '1513
-                If cboScheme.Items(n).ToString.ToUpper = "AMSDEFAULT" Then
+                ' search of the "DraderexDefault" scheme                 '1513
+                If cboScheme.Items(n).ToString.ToUpper = "DRADEREXDEFAULT" Then
                     nAmsSchemeFileIndex = n
                 End If
                 If cboScheme.Items(n).ToString = mESFiles.DefaultSchemeName Then
@@ -101,7 +101,7 @@ Partial Friend Class frmZalsaVioSettings
             If mESFiles.DefaultSchemeName.Length = 0 Or cboScheme.SelectedIndex = -1 Then
                 'make amsDefault the default screen scheme '!513
                 cboScheme.SelectedIndex = nAmsSchemeFileIndex
-                mESFiles.DefaultSchemeName = "AMSDefault"                                      '1513
+                mESFiles.DefaultSchemeName = "DraderexDefault"                                      '1513
             End If
 
             ' Zero or a negative value means no retention is stored, so 45 days is shown. The

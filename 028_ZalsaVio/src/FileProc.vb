@@ -261,7 +261,7 @@ Public Class FileProc
                 Case ".YAC"
                     ' Always the cube viewer beside the application, whatever the file
                     ' association says.
-                    execPath = ad.Directory & "\cube.exe"
+                    execPath = Path.Combine(ad.Directory, "cube.exe")
                     p.StartInfo.Arguments = """" & f.FullName & """"
                 Case ".MSG"
                     If execPath = "" Then

@@ -84,7 +84,7 @@ Public Class PrintScreen
                 Case "To Clipboard"
                     If PictureBox1.Image IsNot Nothing Then
                         ' Place the image into the clipboard in bitmap format
-                        Clipboard.SetData(System.Windows.Forms.DataFormats.Bitmap, PictureBox1.Image)
+                        Clipboard.SetImage(PictureBox1.Image)
                         ' Hide the form
                         Me.Hide()
                     End If

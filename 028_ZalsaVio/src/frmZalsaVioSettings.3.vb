@@ -200,8 +200,9 @@ Partial Class frmZalsaVioSettings
                 mUsingAMSScheme = False
             End If
             ' Selection changes made by code during saving or default-making must not prompt or
-            ' reload.
-            If mPuttingEnvironment Or mMakingDefaultScheme Then Exit Sub
+            ' reload, nor does a list left with nothing selected (cmdDelete_Click removing the
+            ' selected scheme before it selects the first one).
+            If mPuttingEnvironment Or mMakingDefaultScheme Or cboScheme.SelectedIndex = -1 Then Exit Sub
             mCurrentSchemeName = CType(cboScheme.SelectedItem, cEnvironment).SchemeName
             mCrntSchemeFile = Application.StartupPath & "\" & mCurrentSchemeName & ".DraderexESF"
             ' mSchemeHasChanged is set even when nothing is dirty, so cmdOKColor_Click still saves

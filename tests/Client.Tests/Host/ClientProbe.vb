@@ -12,6 +12,8 @@
 '   log                   the client's log file (GarreFenDlg.LogFileName)
 '   select <path> <text>  selects the first node of a tree view whose text holds the text
 '   open <path> <text>    selects that node and double-clicks it, without waiting
+'   raise <path> <event>  raises Click, DragDrop <file>, MouseDown|MouseMove|MouseUp <x> <y> or a
+'                         ToolBar's ButtonClick <button tag> on a control, without waiting
 Friend Module ClientProbe
 
     Private Const AnyMember As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.FlattenHierarchy
@@ -78,6 +80,28 @@ Friend Module ClientProbe
                                               Dim tree = DirectCast(Resolve(parts(1)), TreeView)
                                               tree.SelectedNode = FindNode(tree.Nodes, parts(2))
                                               Invoke(tree, "OnNodeMouseDoubleClick", New TreeNodeMouseClickEventArgs(tree.SelectedNode, MouseButtons.Left, 2, 0, 0))
+                                          End Sub))
+                Return "posted"
+            Case "raise"
+                ' raise <path> Click | DragDrop <file> | MouseDown/MouseMove/MouseUp <x> <y> | ButtonClick <tag>
+                Dim args = If(parts.Length > 2, parts(2), "").Split(New Char() {" "c}, 2)
+                ui.BeginInvoke(New Action(Sub()
+                                              Dim target = Resolve(parts(1))
+                                              Select Case args(0)
+                                                  Case "Click"
+                                                      Invoke(target, "OnClick", EventArgs.Empty)
+                                                  Case "DragDrop"
+                                                      Dim data As New DataObject(DataFormats.FileDrop, New String() {args(1)})
+                                                      Dim drag As New DragEventArgs(data, 0, 0, 0, DragDropEffects.All, DragDropEffects.None)
+                                                      Invoke(target, "OnDragEnter", drag)
+                                                      Invoke(target, "OnDragDrop", drag)
+                                                  Case "ButtonClick"
+                                                      Dim button = DirectCast(target, ToolBar).Buttons.Cast(Of ToolBarButton)().First(Function(b) CStr(b.Tag) = args(1))
+                                                      Invoke(target, "OnButtonClick", New ToolBarButtonClickEventArgs(button))
+                                                  Case Else
+                                                      Dim xy = args(1).Split(" "c)
+                                                      Invoke(target, "On" & args(0), New MouseEventArgs(MouseButtons.Left, 1, CInt(xy(0)), CInt(xy(1)), 0))
+                                              End Select
                                           End Sub))
                 Return "posted"
             Case "nodes"
