@@ -1,10 +1,14 @@
-/* Stand-in for the Windows shell32.dll (outside code), built by win32.proj into bin/libshell32.so:
+/* Stand-in for the Windows shell32.dll (outside code), built by win32.proj into bin/libshell32.so.
    SHFileOperationA with FO_DELETE, the way the client sends a file to the Recycle Bin (007
    WindowStuff.Recycle): each file of the list pFrom (ended by two NULs; Windows backslashes taken as
    separators) goes, with FOF_ALLOWUNDO, into the user's trash folder ($XDG_DATA_HOME/Trash/files,
    else ~/.local/share/Trash/files), under a new name when one of that name is there already;
    without FOF_ALLOWUNDO it is deleted. Other operations are refused. The result is 0 when every file
-   went. */
+   went.
+   FindExecutable, which names the program registered to open a file. This machine has no Windows file
+   associations, so only a program file is its own executable; any other existing file has no
+   association (SE_ERR_NOASSOC, an empty result) and the caller falls back to its own choice of program.
+   A missing file gives SE_ERR_FNF. */
 #include <errno.h>
 #include <stdint.h>
 #include <stdio.h>
@@ -12,6 +16,7 @@
 #include <string.h>
 #include <sys/stat.h>
 #include <unistd.h>
+#include <strings.h>
 
 #define FO_DELETE 3
 #define FOF_ALLOWUNDO 0x40
@@ -72,4 +77,43 @@ int32_t SHFileOperationA(SHFILEOPSTRUCTA *op) {
         if ((op->fFlags & FOF_ALLOWUNDO) ? to_trash(path) != 0 : unlink(path) != 0) result = 2;
     }
     return result;
+}
+#define SE_ERR_FNF 2
+#define SE_ERR_NOASSOC 31
+
+static int is_program(const char *file)
+{
+    size_t n = strlen(file);
+    return n > 4 && strcasecmp(file + n - 4, ".exe") == 0;
+}
+
+int32_t FindExecutableA(const char *lpFile, const char *lpDirectory, char *lpResult)
+{
+    if (lpResult) lpResult[0] = 0;
+    if (lpFile == NULL || access(lpFile, F_OK) != 0) return SE_ERR_FNF;
+    if (!is_program(lpFile)) return SE_ERR_NOASSOC;
+    if (lpResult) strcpy(lpResult, lpFile);
+    return 42;
+}
+
+int32_t FindExecutable(const char *lpFile, const char *lpDirectory, char *lpResult)
+{
+    return FindExecutableA(lpFile, lpDirectory, lpResult);
+}
+
+/* The UTF-16 form: the same answer, the file name narrowed to ASCII for the checks. */
+int32_t FindExecutableW(const uint16_t *lpFile, const uint16_t *lpDirectory, uint16_t *lpResult)
+{
+    char file[1024];
+    size_t i = 0;
+    if (lpResult) lpResult[0] = 0;
+    if (lpFile == NULL) return SE_ERR_FNF;
+    for (; lpFile[i] && i < sizeof file - 1; i++) file[i] = (char)lpFile[i];
+    file[i] = 0;
+    int32_t rc = FindExecutableA(file, NULL, NULL);
+    if (rc > 32 && lpResult) {
+        for (i = 0; lpFile[i]; i++) lpResult[i] = lpFile[i];
+        lpResult[i] = 0;
+    }
+    return rc;
 }

@@ -23,6 +23,8 @@
 '   choose <file>         at the open file dialog: types the full name and presses its Save/Open
 '   rows <path> <cols>    a grid's data rows: the named columns' values (names joined by ",")
 '                         joined by ",", the rows joined by " | "
+'   raise <path> <event>  raises Click, DragDrop <file>, MouseDown|MouseMove|MouseUp <x> <y> or a
+'                         ToolBar's ButtonClick <button tag> on a control, without waiting
 Friend Module ClientProbe
 
     Private Const AnyMember As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.FlattenHierarchy
@@ -165,6 +167,28 @@ Friend Module ClientProbe
                         Next
                         Return String.Join(" | ", found)
                     End Function)))
+            Case "raise"
+                ' raise <path> Click | DragDrop <file> | MouseDown/MouseMove/MouseUp <x> <y> | ButtonClick <tag>
+                Dim args = If(parts.Length > 2, parts(2), "").Split(New Char() {" "c}, 2)
+                ui.BeginInvoke(New Action(Sub()
+                                              Dim target = Resolve(parts(1))
+                                              Select Case args(0)
+                                                  Case "Click"
+                                                      Invoke(target, "OnClick", EventArgs.Empty)
+                                                  Case "DragDrop"
+                                                      Dim data As New DataObject(DataFormats.FileDrop, New String() {args(1)})
+                                                      Dim drag As New DragEventArgs(data, 0, 0, 0, DragDropEffects.All, DragDropEffects.None)
+                                                      Invoke(target, "OnDragEnter", drag)
+                                                      Invoke(target, "OnDragDrop", drag)
+                                                  Case "ButtonClick"
+                                                      Dim button = DirectCast(target, ToolBar).Buttons.Cast(Of ToolBarButton)().First(Function(b) CStr(b.Tag) = args(1))
+                                                      Invoke(target, "OnButtonClick", New ToolBarButtonClickEventArgs(button))
+                                                  Case Else
+                                                      Dim xy = args(1).Split(" "c)
+                                                      Invoke(target, "On" & args(0), New MouseEventArgs(MouseButtons.Left, 1, CInt(xy(0)), CInt(xy(1)), 0))
+                                              End Select
+                                          End Sub))
+                Return "posted"
             Case "nodes"
                 Return CStr(ui.Invoke(New Func(Of String)(
                     Function()
