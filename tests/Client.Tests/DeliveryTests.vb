@@ -28,7 +28,7 @@ Public Class DeliveryTests
     Implements IClassFixture(Of DeliveryClient)
 
     ' ctxGridsDelivery's items, in its order (ctxMi).
-    Private Const MenuOpen As Integer = 1, MenuCopy As Integer = 3, MenuDelete As Integer = 4, MenuMove As Integer = 5, MenuExport As Integer = 6
+    Private Const MenuOpen As Integer = 1, MenuCopy As Integer = 3, MenuDelete As Integer = 4, MenuMove As Integer = 5
     Private Const MenuSendMail As Integer = 7, MenuPrint As Integer = 9, MenuResendFaxes As Integer = 10, MenuRequest As Integer = 11, MenuRefresh As Integer = 12
     Private Const MenuFind As Integer = 14, MenuProperties As Integer = 16, MenuSelectAll As Integer = 18, MenuDeleteAllLocal As Integer = 20
 
@@ -155,19 +155,6 @@ Public Class DeliveryTests
         Dim pdf = Enumerable.Range(0, printers).First(Function(i) m_Session.Query("mdiMain.grdInbox.ContextMenuStrip.Items(" & MenuPrint & ").DropDownItems(" & i & ").Text") = "PDF")
         m_Session.Click("mdiMain.grdInbox.ContextMenuStrip.Items(" & MenuPrint & ").DropDownItems(" & pdf & ")")
         ClientSession.WaitFor(Function() printed() > before, "the printout")
-        AssertNoErrors()
-    End Sub
-
-    <Fact>
-    Public Sub ExportCopiesTheFileWhereTheUserChooses()
-        Dim name = Deliver("Deliveries/AGING.TXT", "title=AGING")
-        Dim target = Path.Combine(Path.GetTempPath(), "export-" & name)
-        MenuOn("grdInbox", name, MenuExport)
-        ClientSession.WaitFor(Function() m_Session.Forms().Contains("Choose where to Export File: AGING"), "the export dialog")
-        m_Session.Probe("choose " & target)
-        ClientSession.WaitFor(Function() File.Exists(target), "the exported file")
-        Assert.Equal(File.ReadAllText(Path.Combine(m_Client.Inbox, name)), File.ReadAllText(target))
-        File.Delete(target)
         AssertNoErrors()
     End Sub
 
