@@ -1,34 +1,13 @@
 ' The client's bars, used as a user would with the server stand-in: the command box (J09), the
 ' status bar's Start menu (J08), the user-defined toolbar and its maintenance windows (J10), and the
 ' server's agent requests during a session with the AgentTester window (J16).
-Public NotInheritable Class BarsClient
-    Implements IDisposable
-
-    Public ReadOnly Session As New ClientSession()
-
-    Public Sub New()
-        Session.SignOn()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Session.Dispose()
-    End Sub
-
-    ''' <summary>Types the text into the command box and presses Enter.</summary>
-    Public Shared Sub TypeCommand(ByVal s As ClientSession, ByVal text As String)
-        s.SetText("mdiMain.StatusBarMdiMain1.cboCommandBar", text)
-        s.Probe("key mdiMain.StatusBarMdiMain1.cboCommandBar Enter")
-    End Sub
-
-End Class
-
 Public Class BarsTests
-    Implements IClassFixture(Of BarsClient)
+    Implements IClassFixture(Of SignedOnClient)
 
     Private Const StartMenu As String = "mdiMain.StatusBarMdiMain1.SM."
     Private ReadOnly m_Session As ClientSession
 
-    Public Sub New(ByVal client As BarsClient)
+    Public Sub New(ByVal client As SignedOnClient)
         m_Session = client.Session
     End Sub
 
@@ -45,23 +24,23 @@ Public Class BarsTests
 
     <Fact>
     Public Sub CommandBoxRunsTheMenuOptionTypedInIt()
-        BarsClient.TypeCommand(m_Session, "ar.custmnt")
+        m_Session.TypeCommand("ar.custmnt")
         WaitForOption("AR.CUSTMNT")
         Assert.Equal("", m_Session.Query("mdiMain.StatusBarMdiMain1.cboCommandBar.Text"))
     End Sub
 
     <Fact>
     Public Sub CommandBoxBuiltInCommandsShowTheirWindows()
-        BarsClient.TypeCommand(m_Session, "HELP")
+        m_Session.TypeCommand("HELP")
         CloseMessage("Command Line Help")
-        BarsClient.TypeCommand(m_Session, "DEBUGHELP")
+        m_Session.TypeCommand("DEBUGHELP")
         CloseMessage("Debug Help")
-        BarsClient.TypeCommand(m_Session, "SHOWERROR")
+        m_Session.TypeCommand("SHOWERROR")
         m_Session.WaitForForm("GarreFenFrm")
         Assert.Contains("ShowError was entered", m_Session.Query("GarreFenFrm.txtErrMsg.Text"))
         m_Session.Probe("call GarreFenFrm.Close")
         ' Anything else goes to the server as a menu option; it refuses one not on the menu.
-        BarsClient.TypeCommand(m_Session, "NOSUCHOPT")
+        m_Session.TypeCommand("NOSUCHOPT")
         m_Session.WaitForForm("DraderexMessage")
         Assert.Equal("Bad Menu Procedure!", m_Session.Query("DraderexMessage.Text"))
         m_Session.Click("DraderexMessage.Button1")
@@ -70,10 +49,10 @@ Public Class BarsTests
 
     <Fact>
     Public Sub SessionTimeoutCommandSetsTheLimitsButNotALockAfterTheLogoff()
-        BarsClient.TypeCommand(m_Session, "SESSIONTIMEOUT 100 200")
+        m_Session.TypeCommand("SESSIONTIMEOUT 100 200")
         ClientSession.WaitFor(Function() m_Session.Query("mdiMain.mMaxSecondsInactiveTillLogoff") = "200", "the new limits")
         Assert.Equal("100", m_Session.Query("mdiMain.mMaxSecondsInactiveTillLockSession"))
-        BarsClient.TypeCommand(m_Session, "SESSIONTIMEOUT 50 20")
+        m_Session.TypeCommand("SESSIONTIMEOUT 50 20")
         CloseMessage("Wrong values")
         Assert.NotEqual("50", m_Session.Query("mdiMain.mMaxSecondsInactiveTillLockSession"))
         Assert.NotEqual("20", m_Session.Query("mdiMain.mMaxSecondsInactiveTillLogoff"))
@@ -132,7 +111,7 @@ Public Class BarsTests
         ' AGENTTEST opens the tester only in the program's debug mode.
         m_Session.Probe("static ZalsaVio.modMain.bRunningUnderDebug True")
         Try
-            BarsClient.TypeCommand(m_Session, "AGENTTEST")
+            m_Session.TypeCommand("AGENTTEST")
             m_Session.WaitForForm("AgentTester")
         Finally
             m_Session.Probe("static ZalsaVio.modMain.bRunningUnderDebug False")
@@ -187,7 +166,7 @@ Public Class BarsSessionTests
             ClientSession.WaitFor(Function() s.Query(button & ".ImageIndex") = "0", "the button's icon")
 
             ' BYE ends the program.
-            BarsClient.TypeCommand(s, "BYE")
+            s.TypeCommand("BYE")
             Assert.True(s.ClientEnded(30000))
 
             s.StartClient(ClientSession.SignOnArguments())

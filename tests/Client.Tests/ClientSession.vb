@@ -149,6 +149,12 @@ Public NotInheritable Class ClientSession
         Probe("click " & path)
     End Sub
 
+    ''' <summary>Types the text into the status bar's command box and presses Enter.</summary>
+    Public Sub TypeCommand(ByVal text As String)
+        SetText("mdiMain.StatusBarMdiMain1.cboCommandBar", text)
+        Probe("key mdiMain.StatusBarMdiMain1.cboCommandBar Enter")
+    End Sub
+
     ''' <summary>The visible forms as "Type:Text" joined by " | ".</summary>
     Public Function Forms() As String
         Return If(Probe("forms"), "")

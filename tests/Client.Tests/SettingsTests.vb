@@ -1,28 +1,13 @@
 ' Options > Client Configuration (J11), File > Print Screen (J12) and local files opened with File > Open
 ' or dropped on the window (J15), in a signed-on client. One client serves these tests.
-Public NotInheritable Class SettingsClient
-    Implements IDisposable
-
-    Public ReadOnly Session As New ClientSession()
-
-    Public Sub New()
-        Session.SignOn()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Session.Dispose()
-    End Sub
-
-End Class
-
 Public Class SettingsTests
-    Implements IClassFixture(Of SettingsClient)
+    Implements IClassFixture(Of SignedOnClient)
 
     Private Shared ReadOnly s_Bin As String = AppDomain.CurrentDomain.BaseDirectory
     Private ReadOnly m_Session As ClientSession
     Private ReadOnly m_Folder As String = Path.Combine(Path.GetTempPath(), "SettingsTests-" & Guid.NewGuid().ToString("N"))
 
-    Public Sub New(ByVal client As SettingsClient)
+    Public Sub New(ByVal client As SignedOnClient)
         m_Session = client.Session
         Directory.CreateDirectory(m_Folder)
     End Sub

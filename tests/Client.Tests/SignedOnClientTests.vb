@@ -1,4 +1,5 @@
-' The client started with key=value arguments and signed on (J01, J03), then used as a user would:
+' The client started with key=value arguments and signed on (J01, J03), one for each test class that
+' takes it as its fixture, then used as a user would:
 ' the main window (J04 menu tree), the menu search, lock and unlock (J13), About (J14), the server's
 ' keep-alive and status requests, and an error from the server (J18). One client serves these tests.
 Public NotInheritable Class SignedOnClient

@@ -1,27 +1,12 @@
 ' Screens in tabs (J05 from the client) and favorites (J06), driven as a user drives the window:
 ' the menu tree, its node menu, the command bar, the keys of the main window and of a screen, the
 ' Favorites bar and its page menu. Every menu option of the server stand-in runs the sample screen.
-Public NotInheritable Class TabsClient
-    Implements IDisposable
-
-    Public ReadOnly Session As New ClientSession()
-
-    Public Sub New()
-        Session.SignOn()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Session.Dispose()
-    End Sub
-
-End Class
-
 Public Class ScreenTabsTests
-    Implements IClassFixture(Of TabsClient)
+    Implements IClassFixture(Of SignedOnClient)
 
     Private ReadOnly m_Session As ClientSession
 
-    Public Sub New(ByVal client As TabsClient)
+    Public Sub New(ByVal client As SignedOnClient)
         m_Session = client.Session
     End Sub
 
@@ -106,8 +91,7 @@ Public Class ScreenTabsTests
     <Fact>
     Public Sub PlusOptionOnTheCommandBarStartsASecondInstance()
         OpenFromTree("Sales by Customer", "AR.SALES")
-        m_Session.SetText("mdiMain.StatusBarMdiMain1.cboCommandBar", "+AR.SALES")
-        m_Session.Probe("key mdiMain.StatusBarMdiMain1.cboCommandBar Return")
+        m_Session.TypeCommand("+AR.SALES")
         ClientSession.WaitFor(Function() Tabs() = 2 AndAlso Not m_Session.FormOpen("SpinnerForm"), "the second instance")
         Assert.Equal(2, m_Session.ServerLogCount("menu option AR.SALES starts"))
         Assert.Equal("AR.SALES", m_Session.Query("mdiMain.TabView.Documents(0).Caption"))

@@ -178,10 +178,9 @@ Public Class ReportViewerTests
                                                starterForm = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Name = "ApplicationStarterForm" AndAlso f.IsHandleCreated)
                                                Return starterForm IsNot Nothing
                                            End Function), "no window offering the programs")
-            starterForm.Invoke(Sub()
-                                   Assert.True(ReportRun.Find(Of RadioButton)(starterForm, "mrbExcel").Checked)
-                                   ReportRun.Find(Of Button)(starterForm, "mbtnOK").PerformClick()
-                               End Sub)
+            ' Its Load preselects the first program the registry offers.
+            Assert.True(ViewerHost.WaitFor(Function() CBool(starterForm.Invoke(Function() ReportRun.Find(Of RadioButton)(starterForm, "mrbExcel").Checked))), "Excel is not offered")
+            starterForm.Invoke(Sub() ReportRun.Find(Of Button)(starterForm, "mbtnOK").PerformClick())
             Assert.True(ViewerHost.WaitFor(Function() Excel.Application.Running.Length > before), "Excel was not started")
             Dim opened As Excel.Application = Excel.Application.Running.Skip(before).Single()
             Assert.True(ViewerHost.WaitFor(Function() opened.Visible AndAlso opened.Workbooks.Count = 1), "the CSV was not opened")
