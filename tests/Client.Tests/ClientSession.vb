@@ -11,8 +11,7 @@ Public NotInheritable Class ClientSession
     Public Const Password As String = "admin1"
 
     Private Shared ReadOnly s_Bin As String = AppDomain.CurrentDomain.BaseDirectory
-    Private ReadOnly m_ServerLines As New List(Of String)
-    Private ReadOnly m_Server As Process
+    Private ReadOnly m_Server As ServerProcess
     Private ReadOnly m_Clients As New List(Of Process)
     Private m_Client As Process
     Private m_Replies As BlockingCollection(Of String)
@@ -37,8 +36,7 @@ Public NotInheritable Class ClientSession
         Directory.CreateDirectory(Path.Combine(s_Bin, "Updates"))
         Directory.CreateDirectory(Path.Combine(s_Bin, "Users"))
 
-        m_Server = Start("DraderexServer.exe", """" & DataFolder & """", AddressOf OnServerLine)
-        WaitFor(Function() ServerLogged("Listening on"), "the server to listen")
+        m_Server = New ServerProcess(DataFolder, True)
     End Sub
 
     Private Shared Function Start(ByVal program As String, ByVal arguments As String, ByVal onLine As DataReceivedEventHandler) As Process
@@ -57,29 +55,17 @@ Public NotInheritable Class ClientSession
         Return started
     End Function
 
-    Private Sub OnServerLine(ByVal sender As Object, ByVal e As DataReceivedEventArgs)
-        If e.Data Is Nothing Then Return
-        SyncLock m_ServerLines
-            m_ServerLines.Add(e.Data)
-        End SyncLock
-    End Sub
-
     Public Function ServerLogged(ByVal text As String) As Boolean
-        SyncLock m_ServerLines
-            Return m_ServerLines.Any(Function(l) l.Contains(text))
-        End SyncLock
+        Return m_Server.HasLine(text)
     End Function
 
     Public Function ServerLogCount(ByVal text As String) As Integer
-        SyncLock m_ServerLines
-            Return m_ServerLines.Where(Function(l) l.Contains(text)).Count()
-        End SyncLock
+        Return m_Server.LineCount(text)
     End Function
 
     ''' <summary>An operator command on the server's console (drop, keepalive, error ..., expire ...).</summary>
     Public Sub ServerCommand(ByVal line As String)
-        m_Server.StandardInput.WriteLine(line)
-        m_Server.StandardInput.Flush()
+        m_Server.Command(line)
     End Sub
 
     ''' <summary>Starts a client with these arguments; it becomes the one the probes go to.</summary>
@@ -200,7 +186,7 @@ Public NotInheritable Class ClientSession
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each started In m_Clients.Concat({m_Server})
+        For Each started In m_Clients
             Try
                 If Not started.HasExited Then Process.GetProcessById(started.Id).Kill()
                 started.WaitForExit(5000)
@@ -208,10 +194,7 @@ Public NotInheritable Class ClientSession
                 ' Already gone.
             End Try
         Next
-        Try
-            Directory.Delete(DataFolder, True)
-        Catch
-        End Try
+        m_Server.Dispose()
     End Sub
 
 End Class
