@@ -68,8 +68,9 @@ Partial Public Class mdiMain
     End Sub
     Public Sub FindinMenuTree(mnuOption As String)
         Try
-            ' Showing the pane raises VisibleChanged, which reselects mCrntNode. Tab 0 is the menu
-            ' tree the highlighting works on.
+            ' Showing a hidden pane raises VisibleChanged, which reselects the mCrntNode of before the
+            ' search; the pane already showing (as it is for the Files tab) raises nothing. Tab 0 is
+            ' the menu tree the highlighting works on.
             Me.LeftPaneTabControl.Visible = True
             Me.LeftPaneTabControl.SelectedIndex = 0
             If mFlatMenu = False Then
@@ -77,6 +78,8 @@ Partial Public Class mdiMain
                 ' HighlightParentNode then moves it up to the option's category.
                 HighlightMenuOptNode(Me.tvMenu.Nodes, mnuOption)
                 HighlightParentNode()
+                ' The tree then selects the node found, as VisibleChanged does for mCrntNode.
+                If mCrntNode IsNot Nothing Then Me.tvMenu.SelectedNode = mCrntNode
             Else
                 HighlightFlatMenuNodes(mnuOption)
             End If

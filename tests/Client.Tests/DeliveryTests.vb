@@ -28,7 +28,7 @@ Public Class DeliveryTests
     Implements IClassFixture(Of DeliveryClient)
 
     ' ctxGridsDelivery's items, in its order (ctxMi).
-    Private Const MenuOpen As Integer = 1, MenuCopy As Integer = 3, MenuDelete As Integer = 4, MenuMove As Integer = 5
+    Private Const MenuOpen As Integer = 1, MenuCopy As Integer = 3, MenuDelete As Integer = 4, MenuMove As Integer = 5, MenuExport As Integer = 6
     Private Const MenuSendMail As Integer = 7, MenuPrint As Integer = 9, MenuResendFaxes As Integer = 10, MenuRequest As Integer = 11, MenuRefresh As Integer = 12
     Private Const MenuFind As Integer = 14, MenuProperties As Integer = 16, MenuSelectAll As Integer = 18, MenuDeleteAllLocal As Integer = 20
 
@@ -159,6 +159,19 @@ Public Class DeliveryTests
     End Sub
 
     <Fact>
+    Public Sub ExportCopiesTheFileWhereTheUserChooses()
+        Dim name = Deliver("Deliveries/SALES01.ARF", "title=SALES")
+        Dim target = Path.Combine(Path.GetTempPath(), "export-" & name)
+        Assert.Contains("Export...", MenuOn("grdInbox", name, MenuExport))
+        ClientSession.WaitFor(Function() m_Session.Forms().Contains("Choose where to Export File: SALES"), "the export dialog")
+        m_Session.Probe("choose " & target)
+        ClientSession.WaitFor(Function() File.Exists(target) AndAlso Not m_Session.Forms().Contains("Choose where"), "the exported file")
+        Assert.Equal(File.ReadAllBytes(Path.Combine(m_Client.Inbox, name)), File.ReadAllBytes(target))
+        File.Delete(target)
+        AssertNoErrors()
+    End Sub
+
+    <Fact>
     Public Sub PagesAreAddedRenamedAndDeletedAndDocumentsMoveToThem()
         Dim name = Deliver("Deliveries/AGING.TXT")
         Dim page = "Page" & DateTime.Now.ToString("HHmmss")
@@ -209,6 +222,10 @@ Public Class DeliveryTests
         ClientSession.WaitFor(Function() Not m_Session.FormOpen("PropertySheet"), "the properties to close")
         MenuOn("grdInbox", name, MenuFind)
         ClientSession.WaitFor(Function() m_Session.Query("mdiMain.LeftPaneTabControl.SelectedIndex") = "0", "the menu tab")
+        ' The option found is painted, and the tree selects its category (mCrntNode).
+        ClientSession.WaitFor(Function() m_Session.Query("mdiMain.tvMenu.SelectedNode") <> "null", "the tree's selected node")
+        Assert.EndsWith("Reports", m_Session.Query("mdiMain.tvMenu.SelectedNode.Text"))
+        Assert.Equal("Color [Blue]", m_Session.Query("mdiMain.tvMenu.SelectedNode.Nodes(1).BackColor"))
         m_Session.Probe("set mdiMain.LeftPaneTabControl.SelectedIndex 2")
         MenuOn("grdInbox", name, MenuSelectAll)
         ClientSession.WaitFor(Function() m_Session.Query("mdiMain.grdInbox.Selection.r2") = (CInt(m_Session.Query("mdiMain.grdInbox.Rows.Count")) - 1).ToString() AndAlso m_Session.Query("mdiMain.grdInbox.Selection.r1") = "1", "all rows selected")

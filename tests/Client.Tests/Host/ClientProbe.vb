@@ -20,6 +20,7 @@
 '                         there (as the window system does: mouse down, up, WM_CONTEXTMENU); the
 '                         enabled items' texts joined by " | "; "popup <path> at <y>": at that
 '                         height of any control
+'   choose <file>         at the open file dialog: types the full name and presses its Save/Open
 '   rows <path> <cols>    a grid's data rows: the named columns' values (names joined by ",")
 '                         joined by ",", the rows joined by " | "
 '   raise <path> <event>  raises Click, DragDrop <file>, MouseDown|MouseMove|MouseUp <x> <y> or a
@@ -124,8 +125,11 @@ Friend Module ClientProbe
                         If words(0) = "at" Then
                             at.Y = CInt(words(1))
                         Else
-                            Dim gridRow As Object = CallByName(CallByName(grid, "Rows", CallType.Get), "Item", CallType.Get, CInt(words(0)))
-                            at.Y = CInt(CallByName(gridRow, "Top", CallType.Get)) + 2
+                            ' As a user would: the row scrolled into view first, then clicked where it
+                            ' shows (a row's Top counts from the first row, so a row below the view or
+                            ' a scrolled grid got the click on another row or on none).
+                            Dim cell = DirectCast(CallByName(grid, "GetCellRect", CallType.Method, CInt(words(0)), CInt(CallByName(CallByName(grid, "Cols", CallType.Get), "Fixed", CallType.Get))), Rectangle)
+                            at.Y = cell.Top + 2
                             ' In the row's first shown cell (the fixed column is narrower).
                             at.X = 30
                             ' A click on the row first: it alone is selected.
@@ -138,6 +142,14 @@ Friend Module ClientProbe
                         Dim screen = grid.PointToScreen(at)
                         Invoke(grid, "WndProc", Message.Create(grid.Handle, &H7B, grid.Handle, New IntPtr((screen.Y << 16) Or (screen.X And &HFFFF))))
                         Return String.Join(" | ", grid.ContextMenuStrip.Items.Cast(Of ToolStripItem)().Where(Function(i) i.Visible AndAlso i.Enabled AndAlso i.Text.Length > 0).Select(Function(i) i.Text))
+                    End Function)))
+            Case "choose"
+                Return CStr(ui.Invoke(New Func(Of String)(
+                    Function()
+                        Dim dialog = Application.OpenForms.Cast(Of Form)().Last(Function(f) f.Visible AndAlso TypeOf f.AcceptButton Is Button AndAlso Descendants(f).OfType(Of ComboBox)().Any(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown))
+                        Descendants(dialog).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = parts(1) & If(parts.Length > 2, " " & parts(2), "")
+                        dialog.BeginInvoke(New Action(Sub() dialog.AcceptButton.PerformClick()))
+                        Return dialog.Text
                     End Function)))
             Case "rows"
                 Return CStr(ui.Invoke(New Func(Of String)(
@@ -212,6 +224,15 @@ Friend Module ClientProbe
             If found IsNot Nothing Then Return found
         Next
         Return Nothing
+    End Function
+
+    Private Function Descendants(ByVal parent As Control) As List(Of Control)
+        Dim found As New List(Of Control)
+        For Each c As Control In parent.Controls
+            found.Add(c)
+            found.AddRange(Descendants(c))
+        Next
+        Return found
     End Function
 
     Private Sub AddNodes(
