@@ -232,4 +232,50 @@ Public Class DeliveryTests
         AssertNoErrors()
     End Sub
 
+    <Fact>
+    Public Sub SendMailSendsTheDocumentThroughTheMailClient()
+        ' The mail stand-in is the user's default mail client; the compose window is the user's.
+        MailClient.Program.Register(True)
+        Dim name = Deliver("Deliveries/AGING.TXT", "title=AGED TRIAL BALANCE")
+        Dim outbox = MailClient.Outbox.Folder()
+        Dim sent = Function() If(Directory.Exists(outbox), Directory.GetFiles(outbox, "*.eml").Select(Function(f) File.ReadAllText(f)).FirstOrDefault(Function(t) t.Contains("filename=""" & name & """")), Nothing)
+        Assert.Contains("Send Mail", MenuOn("grdInbox", name, MenuSendMail))
+        Assert.True(MailUser.SendTo("AGED TRIAL BALANCE - Message", "customer@example.com"), "no compose window")
+        ClientSession.WaitFor(Function() sent() IsNot Nothing, "the mail with " & name)
+        AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub FaxThatFailedIsOfferedForResendAndResendSendsIt()
+        Dim outbox = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "FaxOutbox")
+        Dim held = outbox & ".held"
+        Dim jobs = Function() If(Directory.Exists(outbox), Directory.GetFiles(outbox, "*.job").Where(Function(j) File.ReadAllText(j).Contains("Recipient=Resend Desk")).Count(), 0)
+        Dim faxError = Sub()
+                           m_Session.WaitForForm("GarreFenFrm")
+                           Assert.Contains("An error occurred Faxing in DeliveryPutRows.", m_Session.Query("GarreFenFrm.ErrString"))
+                           m_Session.Probe("call GarreFenFrm.Close")
+                       End Sub
+        Dim name As String
+        ' The fax service cannot queue faxes: its outbox is not there (a file stands in its way).
+        If Directory.Exists(outbox) Then Directory.Move(outbox, held)
+        File.WriteAllText(outbox, "")
+        Try
+            name = Deliver("Deliveries/AGING.TXT", "type=F dest=5551234 Resend Desk")
+            faxError()
+            ' Not sent: the row stays in the Inbox; re-sent while the service still cannot queue it,
+            ' it fails again and stays there.
+            Assert.Contains("Re-send Unsent Faxes", MenuOn("grdInbox", name, MenuResendFaxes))
+            faxError()
+            Assert.Equal("EmailFaxNotSent", m_Session.Query("mdiMain.grdInbox.Rows(" & RowOf("grdInbox", name) & ").Style.Name"))
+        Finally
+            File.Delete(outbox)
+            If Directory.Exists(held) Then Directory.Move(held, outbox)
+        End Try
+        Dim before = jobs()
+        Assert.Contains("Re-send Unsent Faxes", MenuOn("grdInbox", name, MenuResendFaxes))
+        ClientSession.WaitFor(Function() RowOf("grdInbox", name) = -1 AndAlso RowOf("grdDeleted", name) >= 1, name & " faxed and on the Deleted page")
+        Assert.Equal(before + 1, jobs())
+        AssertNoErrors()
+    End Sub
+
 End Class
