@@ -1317,10 +1317,15 @@ Public Class cUtils
             For i = 0 To ProcessList.Length - 1
                 ' The upper-cased process name is compared with ProcessName as passed, so
                 ' callers pass it in upper case without ".exe". Access-denied errors are only
-                ' logged. With no match or an error the result is False.
-                If ProcessList(i).ProcessName.ToUpper() = ProcessName Then
-                    Return True
-                End If
+                ' logged. With no match or an error the result is False. A process that ended
+                ' after the list was taken has no name to read any more; it is passed over, so
+                ' that the processes after it are still compared.
+                Try
+                    If ProcessList(i).ProcessName.ToUpper() = ProcessName Then
+                        Return True
+                    End If
+                Catch exExited As InvalidOperationException
+                End Try
             Next
 
         Catch ex As Exception

@@ -218,9 +218,7 @@ Partial Friend Class frmZalsaVioSettings
         Try
             If cEnvironment.gTraceEnabled Then GarreFenDlg.LogMessage("In frmMain:cmdDelete_click")
 
-            ' The length check stops Substring(0, 3) from throwing on names shorter than three
-            ' characters.
-            If cboScheme.Text.Length > 2 AndAlso cboScheme.Text.Substring(0, 3).ToUpper = AMSKey Then
+            If cboScheme.Text.ToUpper.StartsWith(DRADEREXKey) Then
                 DevExpress.XtraEditors.XtraMessageBox.Show("Can't Delete AMS Schemes. Only user created schemes can be deleted.", "Delete Error", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
                 Exit Sub
             End If

@@ -117,9 +117,9 @@ Partial Friend Class frmZalsaVioSettings
                     End If
 
                     ' The scheme is still recorded in the XML above, but its file is not
-                    ' rewritten. The match needs AMSKey to be upper case, because only the
+                    ' rewritten. The match needs DRADEREXKey to be upper case, because only the
                     ' scheme name is upper-cased.
-                    If Not env.SchemeName.ToUpper.StartsWith(AMSKey) Then
+                    If Not env.SchemeName.ToUpper.StartsWith(DRADEREXKey) Then
                         ' Prevents overwriting the Key File
                         settingsFile = Application.StartupPath & "\" & env.SchemeName & ".DraderexESF"
                         EnvParent.WriteEnvironmentSettingsFile(settingsFile, env.CompanyName, env.UserName, env.DefaultScheme, env)

@@ -192,7 +192,7 @@ Partial Class frmZalsaVioSettings
     Private Sub cboScheme_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboScheme.SelectedIndexChanged
         Try
             If gTraceEnabled Then GarreFenDlg.LogMessage("In frmMain:cboScheme_SelectedIndexChanged")
-            If cboScheme.Text.ToUpper.StartsWith(AMSKey) Then
+            If cboScheme.Text.ToUpper.StartsWith(DRADEREXKey) Then
                 lblColorDesc.Text = "You may not change the colors of the Draderex Schemes. If you wish to change your screen colors, select an alternate scheme or click the Add new scheme button."
                 mUsingAMSScheme = True
             Else
@@ -314,8 +314,8 @@ Partial Class frmZalsaVioSettings
     End Sub
 
     ''' <summary>
-    ''' Asks again until the name passes the prefix check, using the first three characters in upper
-    ''' case. On success mAddSchemeToList is set True for the following save.
+    ''' Asks again until the name passes the prefix check (DRADEREXKey, the name in upper case).
+    ''' On success mAddSchemeToList is set True for the following save.
     ''' </summary>
     Private Function GetSchemeName(Optional ByVal existingSchemeName As String = "") As String
         Dim strBadScheme As Boolean
@@ -326,7 +326,7 @@ Partial Class frmZalsaVioSettings
             Do While strBadScheme
                 sn = InputBox("Scheme Name:", "Save Scheme As", existingSchemeName)
                 If sn = "" Then Return Nothing
-                If sn.Length > 2 AndAlso sn.Substring(0, 3).ToUpper = AMSKey Then
+                If sn.ToUpper.StartsWith(DRADEREXKey) Then
                     XtraMessageBox.Show("User scheme names cannot begin with DRADEREX.  Please select another name.", "Bad Scheme Name!", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Else
                     strBadScheme = False

@@ -126,6 +126,8 @@ Partial Friend Class frmZalsaVioSettings
     ''' against an older value keep that value until they are rebuilt.
     ''' </summary>
     Public Const AMSKey As String = "AMS"
+    ' The prefix of the built-in schemes (DraderexDefault); user scheme names may not begin with it.
+    Public Const DRADEREXKey As String = "DRADEREX"
     ''' <summary>
     ''' Fields declared with Dim at class level are Private and start as False, Nothing or 0.
     ''' </summary>

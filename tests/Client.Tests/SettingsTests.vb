@@ -111,6 +111,10 @@ Public Class SettingsTests
         m_Session.AnswerMessageBox(0)
         ClientSession.WaitFor(Function() Not File.Exists(schemeFile), "the scheme file to be deleted")
         ClientSession.WaitFor(Function() Not File.ReadAllText(xml).Contains(scheme & ".DraderexESF"), "the scheme to leave " & xml)
+        ' The built-in scheme cannot be deleted.
+        m_Session.Probe("set frmZalsaVioSettings.cboScheme.Text DraderexDefault")
+        Assert.Equal("DraderexDefault", m_Session.Query("frmZalsaVioSettings.cboScheme.Text"))
+        Assert.Equal("False", m_Session.Query("frmZalsaVioSettings.cmdDelete.Enabled"))
         m_Session.Click("frmZalsaVioSettings.cmdCancel")
         Closed("frmZalsaVioSettings")
     End Sub
@@ -142,6 +146,44 @@ Public Class SettingsTests
         OpenPrintScreen()
         PrintScreenButton("To Clipboard")
         Closed("PrintScreen")
+    End Sub
+
+    <Fact>
+    Public Sub PrintScreenSavesASelectedAreaAsAFileAndNumbered()
+        OpenPrintScreen()
+        PrintScreenButton("Select Area")
+        m_Session.WaitForForm("PrintScreenGetArea")
+        ' A drag over the overlay from (10,20) to (130,80): an area of 120 by 60.
+        m_Session.Probe("raise PrintScreenGetArea MouseDown 10 20")
+        m_Session.Probe("raise PrintScreenGetArea MouseMove 130 80")
+        m_Session.Probe("raise PrintScreenGetArea MouseUp 130 80")
+        Closed("PrintScreenGetArea")
+        Assert.Equal("120", m_Session.Query("PrintScreen.PictureBox1.Image.Width"))
+        Assert.Equal("60", m_Session.Query("PrintScreen.PictureBox1.Image.Height"))
+
+        Dim saved = Path.Combine(m_Folder, "area.png")
+        PrintScreenButton("Save As")
+        ChooseFile(saved)
+        Closed("PrintScreen")
+        Using shot = Image.FromFile(saved)
+            Assert.Equal(New Size(120, 60), shot.Size)
+        End Using
+
+        ' Save Numbered offers the next number each time: the first in the folder chosen, the
+        ' second there by itself.
+        OpenPrintScreen()
+        PrintScreenButton("Save Numbered")
+        m_Session.WaitForForm("DialogForm")
+        Assert.Equal("ScreenCapture_0001", m_Session.Query("DialogForm.owner.fileNameComboBox.Text"))
+        ChooseFile(Path.Combine(m_Folder, "ScreenCapture_0001.jpg"))
+        Closed("PrintScreen")
+        OpenPrintScreen()
+        PrintScreenButton("Save Numbered")
+        m_Session.WaitForForm("DialogForm")
+        m_Session.Click("DialogForm.owner.openSaveButton")
+        Closed("PrintScreen")
+        Assert.Equal({"ScreenCapture_0001.jpg", "ScreenCapture_0002.jpg"}, Directory.GetFiles(m_Folder, "ScreenCapture*").Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
+        Assert.Equal("True", m_Session.Query("mdiMain.Enabled"))
     End Sub
 
     <Fact>

@@ -13,6 +13,7 @@ Module ClientHost
         Draderex.Utils.GarreFenDlg.StartErrorLogging()
         Draderex.Utils.GarreFenDlg.LogMessage("Starting Client, Version " & Application.ProductVersion)
         Application.EnableVisualStyles()
+        ModalDialogs.Watch()
 
         Dim probe As New Thread(AddressOf ClientProbe.Serve) With {.IsBackground = True}
         probe.Start()

@@ -1,0 +1,46 @@
+' Test helper (not part of the product): stands in for what Windows does when a modal dialog ends,
+' which Mono's WinForms leaves undone for a dialog ended by Hide().
+' On Windows, ShowDialog disables the program's other windows for the dialog's modal loop only and
+' enables them again when the loop ends, however the dialog ended. Mono's Form.ShowDialog sets
+' Enabled = False on every open form and sets it back only in OnFormClosed, which it does not raise
+' for a dialog ended by Hide() whose closing is cancelled (PrintScreen hides itself to be reused) or
+' whose DialogResult is None (PrintScreenGetArea). Those forms then stayed disabled: the main window
+' after Print Screen, and Print Screen itself after Select Area, so that its next ShowDialog failed
+' ("Forms that are not enabled cannot be displayed as a modal dialog").
+' When a dialog's modal loop ends Mono destroys its window; the forms that dialog disabled and did
+' not enable again are enabled then.
+Friend Module ModalDialogs
+
+    Private ReadOnly s_Watched As New HashSet(Of Form)
+    Private ReadOnly s_DisabledByShowDialog As FieldInfo = GetType(Form).GetField("disabled_by_showdialog", BindingFlags.NonPublic Or BindingFlags.Instance)
+
+    Public Sub Watch()
+        If s_DisabledByShowDialog IsNot Nothing Then AddHandler Application.Idle, AddressOf OnIdle
+    End Sub
+
+    ''' <summary>Watches each form that shows (a dialog shows for its whole modal loop), and enables
+    ''' again what a watched dialog that has ended left disabled.</summary>
+    Private Sub OnIdle(ByVal sender As Object, ByVal e As EventArgs)
+        For Each shown In Application.OpenForms.Cast(Of Form)().ToList()
+            If s_Watched.Add(shown) Then
+                AddHandler shown.HandleDestroyed, AddressOf OnHandleDestroyed
+                AddHandler shown.Disposed, Sub() s_Watched.Remove(shown)
+            End If
+        Next
+        For Each dialog In s_Watched.ToList()
+            OnHandleDestroyed(dialog, EventArgs.Empty)
+        Next
+    End Sub
+
+    Private Sub OnHandleDestroyed(ByVal sender As Object, ByVal e As EventArgs)
+        Dim dialog = DirectCast(sender, Form)
+        ' A window recreated while its dialog shows is no end of the dialog.
+        If dialog.Modal OrElse dialog.Visible Then Return
+        Dim disabled = DirectCast(s_DisabledByShowDialog.GetValue(dialog), ArrayList)
+        For Each other As Form In disabled
+            If Not other.IsDisposed Then other.Enabled = True
+        Next
+        disabled.Clear()
+    End Sub
+
+End Module
