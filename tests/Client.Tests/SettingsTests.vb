@@ -33,10 +33,14 @@ Public Class SettingsTests
 
     ''' <summary>Types a file name into the open file dialog and accepts it.</summary>
     Private Sub ChooseFile(ByVal fileName As String)
-        m_Session.WaitForForm("DialogForm")
-        m_Session.Probe("set DialogForm.owner.fileNameComboBox.Text " & fileName)
-        m_Session.Click("DialogForm.owner.openSaveButton")
-        Closed("DialogForm")
+        ChooseFile(m_Session, fileName)
+    End Sub
+
+    Friend Shared Sub ChooseFile(ByVal s As ClientSession, ByVal fileName As String)
+        s.WaitForForm("DialogForm")
+        s.Probe("set DialogForm.owner.fileNameComboBox.Text " & fileName)
+        s.Click("DialogForm.owner.openSaveButton")
+        Closed(s, "DialogForm")
     End Sub
 
     <Fact>

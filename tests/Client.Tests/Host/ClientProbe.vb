@@ -20,7 +20,6 @@
 '                         there (as the window system does: mouse down, up, WM_CONTEXTMENU); the
 '                         enabled items' texts joined by " | "; "popup <path> at <y>": at that
 '                         height of any control
-'   choose <file>         at the open file dialog: types the full name and presses its Save/Open
 '   rows <path> <cols>    a grid's data rows: the named columns' values (names joined by ",")
 '                         joined by ",", the rows joined by " | "
 '   raise <path> <event>  raises Click, DragDrop <file>, MouseDown|MouseMove|MouseUp <x> <y> or a
@@ -143,14 +142,6 @@ Friend Module ClientProbe
                         Invoke(grid, "WndProc", Message.Create(grid.Handle, &H7B, grid.Handle, New IntPtr((screen.Y << 16) Or (screen.X And &HFFFF))))
                         Return String.Join(" | ", grid.ContextMenuStrip.Items.Cast(Of ToolStripItem)().Where(Function(i) i.Visible AndAlso i.Enabled AndAlso i.Text.Length > 0).Select(Function(i) i.Text))
                     End Function)))
-            Case "choose"
-                Return CStr(ui.Invoke(New Func(Of String)(
-                    Function()
-                        Dim dialog = Application.OpenForms.Cast(Of Form)().Last(Function(f) f.Visible AndAlso TypeOf f.AcceptButton Is Button AndAlso Descendants(f).OfType(Of ComboBox)().Any(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown))
-                        Descendants(dialog).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = parts(1) & If(parts.Length > 2, " " & parts(2), "")
-                        dialog.BeginInvoke(New Action(Sub() dialog.AcceptButton.PerformClick()))
-                        Return dialog.Text
-                    End Function)))
             Case "rows"
                 Return CStr(ui.Invoke(New Func(Of String)(
                     Function()
@@ -224,15 +215,6 @@ Friend Module ClientProbe
             If found IsNot Nothing Then Return found
         Next
         Return Nothing
-    End Function
-
-    Private Function Descendants(ByVal parent As Control) As List(Of Control)
-        Dim found As New List(Of Control)
-        For Each c As Control In parent.Controls
-            found.Add(c)
-            found.AddRange(Descendants(c))
-        Next
-        Return found
     End Function
 
     Private Sub AddNodes(
