@@ -53,7 +53,8 @@ Public Class ReportViewerThumbnail
         Dim imgGrph As System.Drawing.Graphics = Nothing
         Try
             Dim frmt As Integer = AMSREPORTFORMATTER.FormatType.PREP
-            Dim h As Integer
+            ' The handle is kept whole for ReleaseHdc; the formatter takes its 32-bit value.
+            Dim h As IntPtr
             rf.SetReportFileName(ReportFileName)
             rf.SetFormatOperation(frmt)
             rf.ExecuteFormatOperation()
@@ -87,7 +88,7 @@ Public Class ReportViewerThumbnail
                 XtraMessageBox.Show(Me, "Failed to get HDC for Image.")
                 Exit Sub
             End If
-            rf.SetHDC(h)
+            rf.SetHDC(h.ToInt32)
 
             rf.SetRenderBitmapWidth(PictureBox1.Image.Width)
             rf.SetRenderBitmapHeight(PictureBox1.Image.Height)
@@ -115,7 +116,8 @@ Public Class ReportViewerThumbnail
     Private Sub ShowPage(ByVal PageNumToShow As Integer)
         Dim imgGrph As System.Drawing.Graphics = Nothing
         Try
-            Dim h As Integer
+            ' The handle is kept whole for ReleaseHdc; the formatter takes its 32-bit value.
+            Dim h As IntPtr
             Dim frmt As Integer
             If mPageOrientation <> 1 Then  'Landscape
                 mImgWidth = PictureBox1.Width
@@ -134,7 +136,7 @@ Public Class ReportViewerThumbnail
                 Exit Sub
             End If
 
-            rf.SetHDC(h)
+            rf.SetHDC(h.ToInt32)
             rf.SetRenderBitmapWidth(PictureBox1.Image.Width)
             rf.SetRenderBitmapHeight(PictureBox1.Image.Height)
             rf.SetColorRefLeft(RGB(200, 240, 255))

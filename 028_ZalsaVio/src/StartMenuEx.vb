@@ -1356,7 +1356,8 @@ Public Class StartMenuEx
 
             ' mKeyDown is true while Thumbnail_KeyDown runs. Focus lost during that handler's own
             ' Close is then left to KeyDown, so the restore steps don't run twice.
-            If Not Me.ctxDelivs.Focused And Not mKeyDown Then
+            ' A preview already closing (its Close takes the focus from it) is left to that Close.
+            If Not Me.ctxDelivs.Focused And Not mKeyDown And Not Me.mRvtn.Disposing Then
                 Me.mRvtn.Close()
                 ' Restores auto-close, which DeliveryItemChanged turned off while the preview was
                 ' up, then returns focus to the list and reselects the item that was hovered.

@@ -16,10 +16,14 @@ Public Class BarsTests
     End Sub
 
     Private Sub CloseMessage(ByVal caption As String)
-        m_Session.WaitForForm("MessageBoxForm")
-        Assert.Equal(caption, m_Session.Query("MessageBoxForm.Text"))
-        m_Session.AnswerMessageBox(0)
-        ClientSession.WaitFor(Function() Not m_Session.FormOpen("MessageBoxForm"), "the message to close")
+        CloseMessage(m_Session, caption)
+    End Sub
+
+    Friend Shared Sub CloseMessage(ByVal s As ClientSession, ByVal caption As String)
+        s.WaitForForm("MessageBoxForm")
+        Assert.Equal(caption, s.Query("MessageBoxForm.Text"))
+        s.AnswerMessageBox(0)
+        ClientSession.WaitFor(Function() Not s.FormOpen("MessageBoxForm"), "the message to close")
     End Sub
 
     <Fact>
@@ -126,6 +130,136 @@ Public Class BarsTests
 
 End Class
 
+' The command box's built-ins that act on the main window, the current screen and the logs (J09), on a
+' client of their own: the screens and windows the other bars tests leave open would stand in their way.
+Public Class BarsCommandTests
+    Implements IClassFixture(Of SignedOnClient)
+
+    Private ReadOnly m_Session As ClientSession
+
+    Public Sub New(ByVal client As SignedOnClient)
+        m_Session = client.Session
+    End Sub
+
+    Private Const Screen As String = "mdiMain.CrntClientForServerProcess.DraderexFormPropertyExtention.Form"
+
+    ''' <summary>The sample screen of AR.CUSTMNT from the command box (opened, or brought forward) as the current one.</summary>
+    Private Sub OpenScreen()
+        m_Session.TypeCommand("ar.custmnt")
+        ClientSession.WaitFor(Function() m_Session.Query(Screen & ".Text").StartsWith("AR.CUSTMNT") AndAlso m_Session.Query("mdiMain.ActiveMdiChild.Text") = "AR.CUSTMNT", "the screen to be the current one")
+    End Sub
+
+    <Fact>
+    Public Sub FullScreenCommandsToggleTheMainWindowAndTheScreen()
+        ' MEMAX: the main window without its border over the whole screen, and back.
+        Dim bounds = m_Session.Query("mdiMain.Bounds")
+        m_Session.TypeCommand("MEMAX")
+        ClientSession.WaitFor(Function() m_Session.Query("mdiMain.FormBorderStyle") = "None", "the main window to go full screen")
+        Assert.Equal("True", m_Session.Query("mdiMain.tsbFullScreen.Checked"))
+        m_Session.TypeCommand("MEMAX")
+        ClientSession.WaitFor(Function() m_Session.Query("mdiMain.FormBorderStyle") = "Sizable", "the main window to come back")
+        Assert.Equal(bounds, m_Session.Query("mdiMain.Bounds"))
+
+        ' AUTOFULLSCREEN: the active screen leaves its tab for the whole screen, and goes back.
+        OpenScreen()
+        Dim floating = Function() m_Session.Query("mdiMain.TabView.FloatDocuments.Count")
+        Assert.Equal("0", floating())
+        m_Session.TypeCommand("AUTOFULLSCREEN")
+        Try
+            ClientSession.WaitFor(Function() floating() = "1", "the screen to go full screen")
+            Assert.Equal("None", m_Session.Query("mdiMain.TabView.FloatDocuments(0).Form.FormBorderStyle"))
+        Finally
+            m_Session.TypeCommand("AUTOFULLSCREEN")
+        End Try
+        ClientSession.WaitFor(Function() floating() = "0", "the screen to go back into its tab")
+        Assert.False(m_Session.FormOpen("GarreFenFrm"))
+    End Sub
+
+    <Fact>
+    Public Sub ScreenCommandsLockTheFieldsShowTheFormInfoAndBrowse()
+        OpenScreen()
+        ' The first field of the sample screen's panel is the customer number.
+        Dim customerNumber = Screen & ".PanelCtl.Controls(1)"
+        Assert.Equal("CUSTNO", m_Session.Query(customerNumber & ".Name"))
+        m_Session.TypeCommand("LOCKSCREEN")
+        ClientSession.WaitFor(Function() m_Session.Query(customerNumber & ".Enabled") = "False", "the fields to lock")
+        Assert.Equal("True", m_Session.Query("mdiMain.CrntClientForServerProcess.DraderexFormPropertyExtention.ScreenIsLocked"))
+        m_Session.TypeCommand("UNLOCKSCREEN")
+        ClientSession.WaitFor(Function() m_Session.Query(customerNumber & ".Enabled") = "True", "the fields to unlock")
+
+        ' FORMINFO lists the screen's buffer fields, or all its panel's controls.
+        m_Session.TypeCommand("FORMINFO")
+        m_Session.WaitForForm("FormInfo")
+        Assert.Equal("AR.CUSTMNT; CUSTINQ; CUSTSCRN", m_Session.Query("FormInfo.Text"))
+        Dim first = CInt(m_Session.Query("FormInfo.grd.Rows.Count")) - 1
+        m_Session.Probe("set FormInfo.CheckBufferCtlsOnly.Checked " & (m_Session.Query("FormInfo.CheckBufferCtlsOnly.Checked") = "False"))
+        Dim second = CInt(m_Session.Query("FormInfo.grd.Rows.Count")) - 1
+        Assert.Equal(CInt(m_Session.Query(Screen & ".PanelCtl.Controls.Count")), Math.Max(first, second))
+        Assert.InRange(Math.Min(first, second), 1, Math.Max(first, second) - 1)
+        m_Session.Probe("call FormInfo.Close")
+
+        ' BROWSE answers the screen's server with BrowseRet (no file).
+        m_Session.TypeCommand("BROWSE")
+        ClientSession.WaitFor(Function() m_Session.ServerLogged("received BrowseRet||"), "the BrowseRet")
+        Assert.False(m_Session.FormOpen("GarreFenFrm"))
+    End Sub
+
+    <Fact>
+    Public Sub SendLogsCopiesTheLogsOfTheLastDaysIntoUnSentLogs()
+        Dim bin = AppDomain.CurrentDomain.BaseDirectory
+        Dim unsent = Path.Combine(bin, "UnSentLogs")
+        Dim current = Path.GetFileName(m_Session.Probe("log").Replace("\"c, "/"c))
+        Dim old = Path.Combine(bin, "BarsTestsOld.log")
+        File.WriteAllText(old, "a session log of three days ago")
+        File.SetLastWriteTime(old, Date.Now.AddDays(-3))
+        File.Delete(Path.Combine(unsent, current))
+        File.Delete(Path.Combine(unsent, "BarsTestsOld.log"))
+        Try
+            m_Session.TypeCommand("SENDLOGS")
+            BarsTests.CloseMessage(m_Session, "Log files sent")
+            Assert.True(File.Exists(Path.Combine(unsent, current)))
+            Assert.False(File.Exists(Path.Combine(unsent, "BarsTestsOld.log")))
+            ' With the days to go back.
+            m_Session.TypeCommand("SENDLOGS 5")
+            BarsTests.CloseMessage(m_Session, "Log files sent")
+            Assert.True(File.Exists(Path.Combine(unsent, "BarsTestsOld.log")))
+        Finally
+            File.Delete(old)
+            File.Delete(Path.Combine(unsent, "BarsTestsOld.log"))
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ShowSessionLogCommandOpensExplorer()
+        m_Session.TypeCommand("SHOWSL")
+        ' No session folder of this user is on the server's drive here, so Explorer opens on its own.
+        Dim explorer As Integer = 0
+        ClientSession.WaitFor(Function()
+                                  explorer = ExplorerOfTheClient()
+                                  Return explorer <> 0
+                              End Function, "Explorer to start")
+        Process.GetProcessById(explorer).Kill()
+        Assert.False(m_Session.FormOpen("GarreFenFrm"))
+        Assert.DoesNotContain("Client Error in mdiMain:StatusBarMdiMain1:Command", m_Session.ClientLog())
+    End Sub
+
+    ''' <summary>The id of an Explorer.EXE started by a client this test process started, or 0.</summary>
+    Private Shared Function ExplorerOfTheClient() As Integer
+        Dim parentOf = Function(pid As String) File.ReadAllText("/proc/" & pid & "/stat").Split(")"c).Last().Trim().Split(" "c)(1)
+        Dim self = CStr(Process.GetCurrentProcess().Id)
+        For Each folder In Directory.GetDirectories("/proc")
+            Dim pid = Path.GetFileName(folder)
+            Try
+                If pid.All(AddressOf Char.IsDigit) AndAlso File.ReadAllText(folder & "/cmdline").Contains("Explorer.EXE") AndAlso parentOf(parentOf(pid)) = self Then Return CInt(pid)
+            Catch ex As IOException
+                ' Ended meanwhile.
+            End Try
+        Next
+        Return 0
+    End Function
+
+End Class
+
 Public Class BarsSessionTests
 
     <Fact>
@@ -187,6 +321,19 @@ Public Class BarsSessionTests
             ClientSession.WaitFor(Function() s.Query("ToolBarMaint.ListView1.Items.Count") = CStr(before), "the row to go")
             s.Click("ToolBarMaint.cmdOk")
             ClientSession.WaitFor(Function() s.Query("mdiMain.tsUserDefined.Items.Count") = CStr(before), "the button to go")
+            Assert.DoesNotContain("Client Error", s.ClientLog())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OffCommandEndsTheSessionAndOffersToConnectAgain()
+        Using s As New ClientSession()
+            s.SignOn()
+            s.TypeCommand("OFF")
+            ClientSession.WaitFor(Function() s.ServerLogged("received ExitRet"), "the session to end")
+            s.WaitForForm("Connect")
+            Assert.Equal("False", s.Query("mdiMain.UserSignedIn"))
+            Assert.Equal("0", s.Query("mdiMain.tvMenu.Nodes.Count"))
             Assert.DoesNotContain("Client Error", s.ClientLog())
         End Using
     End Sub
