@@ -15,17 +15,6 @@ Public Class BarsTests
         ClientSession.WaitFor(Function() m_Session.ServerLogged("menu option " & menuOption & " starts"), "the request for " & menuOption)
     End Sub
 
-    Private Sub CloseMessage(ByVal caption As String)
-        CloseMessage(m_Session, caption)
-    End Sub
-
-    Friend Shared Sub CloseMessage(ByVal s As ClientSession, ByVal caption As String)
-        s.WaitForForm("MessageBoxForm")
-        Assert.Equal(caption, s.Query("MessageBoxForm.Text"))
-        s.AnswerMessageBox(0)
-        ClientSession.WaitFor(Function() Not s.FormOpen("MessageBoxForm"), "the message to close")
-    End Sub
-
     <Fact>
     Public Sub CommandBoxRunsTheMenuOptionTypedInIt()
         m_Session.TypeCommand("ar.custmnt")
@@ -36,9 +25,9 @@ Public Class BarsTests
     <Fact>
     Public Sub CommandBoxBuiltInCommandsShowTheirWindows()
         m_Session.TypeCommand("HELP")
-        CloseMessage("Command Line Help")
+        m_Session.CloseMessage("Command Line Help")
         m_Session.TypeCommand("DEBUGHELP")
-        CloseMessage("Debug Help")
+        m_Session.CloseMessage("Debug Help")
         m_Session.TypeCommand("SHOWERROR")
         m_Session.WaitForForm("GarreFenFrm")
         Assert.Contains("ShowError was entered", m_Session.Query("GarreFenFrm.txtErrMsg.Text"))
@@ -57,7 +46,7 @@ Public Class BarsTests
         ClientSession.WaitFor(Function() m_Session.Query("mdiMain.mMaxSecondsInactiveTillLogoff") = "200", "the new limits")
         Assert.Equal("100", m_Session.Query("mdiMain.mMaxSecondsInactiveTillLockSession"))
         m_Session.TypeCommand("SESSIONTIMEOUT 50 20")
-        CloseMessage("Wrong values")
+        m_Session.CloseMessage("Wrong values")
         Assert.NotEqual("50", m_Session.Query("mdiMain.mMaxSecondsInactiveTillLockSession"))
         Assert.NotEqual("20", m_Session.Query("mdiMain.mMaxSecondsInactiveTillLogoff"))
     End Sub
@@ -216,12 +205,12 @@ Public Class BarsCommandTests
         File.Delete(Path.Combine(unsent, "BarsTestsOld.log"))
         Try
             m_Session.TypeCommand("SENDLOGS")
-            BarsTests.CloseMessage(m_Session, "Log files sent")
+            m_Session.CloseMessage("Log files sent")
             Assert.True(File.Exists(Path.Combine(unsent, current)))
             Assert.False(File.Exists(Path.Combine(unsent, "BarsTestsOld.log")))
             ' With the days to go back.
             m_Session.TypeCommand("SENDLOGS 5")
-            BarsTests.CloseMessage(m_Session, "Log files sent")
+            m_Session.CloseMessage("Log files sent")
             Assert.True(File.Exists(Path.Combine(unsent, "BarsTestsOld.log")))
         Finally
             File.Delete(old)

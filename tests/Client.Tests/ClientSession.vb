@@ -160,6 +160,23 @@ Public NotInheritable Class ClientSession
         Click("MessageBoxForm.buttons(" & button & ")")
     End Sub
 
+    ''' <summary>Closes the open message box of this caption with its first button.</summary>
+    Public Sub CloseMessage(ByVal caption As String)
+        WaitForForm("MessageBoxForm")
+        Assert.Equal(caption, Query("MessageBoxForm.Text"))
+        AnswerMessageBox(0)
+        WaitFor(Function() Not FormOpen("MessageBoxForm"), "the message to close")
+    End Sub
+
+    ''' <summary>Types a file name into the open file dialog and accepts it.</summary>
+    Public Sub ChooseFile(ByVal fileName As String)
+        WaitForForm("DialogForm")
+        Probe("set DialogForm.owner.fileNameComboBox.Text " & fileName)
+        Click("DialogForm.owner.openSaveButton")
+        WaitFor(Function() Not FormOpen("DialogForm"), "DialogForm to close")
+        Assert.False(FormOpen("GarreFenFrm"), "An error dialog is open.")
+    End Sub
+
     Public Function ClientLog() As String
         Dim fileName = Probe("log")
         Using reader As New StreamReader(New FileStream(fileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))

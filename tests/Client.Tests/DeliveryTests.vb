@@ -164,7 +164,7 @@ Public Class DeliveryTests
         Dim target = Path.Combine(Path.GetTempPath(), "export-" & name)
         Assert.Contains("Export...", MenuOn("grdInbox", name, MenuExport))
         ClientSession.WaitFor(Function() m_Session.Forms().Contains("Choose where to Export File: SALES"), "the export dialog")
-        SettingsTests.ChooseFile(m_Session, target)
+        m_Session.ChooseFile(target)
         ClientSession.WaitFor(Function() File.Exists(target), "the exported file")
         Assert.Equal(File.ReadAllBytes(Path.Combine(m_Client.Inbox, name)), File.ReadAllBytes(target))
         File.Delete(target)

@@ -31,18 +31,6 @@ Public Class SettingsTests
         Assert.False(s.FormOpen("GarreFenFrm"), "An error dialog is open.")
     End Sub
 
-    ''' <summary>Types a file name into the open file dialog and accepts it.</summary>
-    Private Sub ChooseFile(ByVal fileName As String)
-        ChooseFile(m_Session, fileName)
-    End Sub
-
-    Friend Shared Sub ChooseFile(ByVal s As ClientSession, ByVal fileName As String)
-        s.WaitForForm("DialogForm")
-        s.Probe("set DialogForm.owner.fileNameComboBox.Text " & fileName)
-        s.Click("DialogForm.owner.openSaveButton")
-        Closed(s, "DialogForm")
-    End Sub
-
     <Fact>
     Public Sub MainAppSettingsAreSavedAndTakeEffect()
         OpenSettings(0)
@@ -167,7 +155,7 @@ Public Class SettingsTests
 
         Dim saved = Path.Combine(m_Folder, "area.png")
         PrintScreenButton("Save As")
-        ChooseFile(saved)
+        m_Session.ChooseFile(saved)
         Closed("PrintScreen")
         Using shot = Image.FromFile(saved)
             Assert.Equal(New Size(120, 60), shot.Size)
@@ -179,7 +167,7 @@ Public Class SettingsTests
         PrintScreenButton("Save Numbered")
         m_Session.WaitForForm("DialogForm")
         Assert.Equal("ScreenCapture_0001", m_Session.Query("DialogForm.owner.fileNameComboBox.Text"))
-        ChooseFile(Path.Combine(m_Folder, "ScreenCapture_0001.jpg"))
+        m_Session.ChooseFile(Path.Combine(m_Folder, "ScreenCapture_0001.jpg"))
         Closed("PrintScreen")
         OpenPrintScreen()
         PrintScreenButton("Save Numbered")
@@ -195,7 +183,7 @@ Public Class SettingsTests
         Dim text = Path.Combine(m_Folder, "note.txt")
         File.WriteAllText(text, "Hello from a local file")
         m_Session.Click("mdiMain.tsmiFileOpen")
-        ChooseFile(text)
+        m_Session.ChooseFile(text)
         m_Session.WaitForForm("TextViewer")
 
         ' Files dropped on the main window.
