@@ -406,7 +406,7 @@ Partial Public Class mdiMain
                         + "SENDLOGS - Send session log files to AMS. Optional parameter is the number of days back to get log files"
                     XtraMessageBox.Show(Me, strMsg, "Command Line Help", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
-                Case "KILLClientForServerProcess"
+                Case "KILLCLIENTFORSERVERPROCESS"
                     ShutDownModule(CrntClientForServerProcess.MenuOption, False, CrntClientForServerProcess.PortNumber)
                 Case "SHOWFOCUSED"
                     If arrCommandLine.Length > 1 Then
