@@ -25,9 +25,9 @@ Public Class BarsTests
     <Fact>
     Public Sub CommandBoxBuiltInCommandsShowTheirWindows()
         m_Session.TypeCommand("HELP")
-        m_Session.CloseMessage("Command Line Help")
+        m_Session.CloseCommandMessage("Command Line Help")
         m_Session.TypeCommand("DEBUGHELP")
-        m_Session.CloseMessage("Debug Help")
+        m_Session.CloseCommandMessage("Debug Help")
         m_Session.TypeCommand("SHOWERROR")
         m_Session.WaitForForm("GarreFenFrm")
         Assert.Contains("ShowError was entered", m_Session.Query("GarreFenFrm.txtErrMsg.Text"))
@@ -46,7 +46,7 @@ Public Class BarsTests
         ClientSession.WaitFor(Function() m_Session.Query("mdiMain.mMaxSecondsInactiveTillLogoff") = "200", "the new limits")
         Assert.Equal("100", m_Session.Query("mdiMain.mMaxSecondsInactiveTillLockSession"))
         m_Session.TypeCommand("SESSIONTIMEOUT 50 20")
-        m_Session.CloseMessage("Wrong values")
+        m_Session.CloseCommandMessage("Wrong values")
         Assert.NotEqual("50", m_Session.Query("mdiMain.mMaxSecondsInactiveTillLockSession"))
         Assert.NotEqual("20", m_Session.Query("mdiMain.mMaxSecondsInactiveTillLogoff"))
     End Sub
@@ -205,12 +205,12 @@ Public Class BarsCommandTests
         File.Delete(Path.Combine(unsent, "BarsTestsOld.log"))
         Try
             m_Session.TypeCommand("SENDLOGS")
-            m_Session.CloseMessage("Log files sent")
+            m_Session.CloseCommandMessage("Log files sent")
             Assert.True(File.Exists(Path.Combine(unsent, current)))
             Assert.False(File.Exists(Path.Combine(unsent, "BarsTestsOld.log")))
             ' With the days to go back.
             m_Session.TypeCommand("SENDLOGS 5")
-            m_Session.CloseMessage("Log files sent")
+            m_Session.CloseCommandMessage("Log files sent")
             Assert.True(File.Exists(Path.Combine(unsent, "BarsTestsOld.log")))
         Finally
             File.Delete(old)

@@ -168,6 +168,13 @@ Public NotInheritable Class ClientSession
         WaitFor(Function() Not FormOpen("MessageBoxForm"), "the message to close")
     End Sub
 
+    ''' <summary>Closes the message box a typed command shows, then waits until the command has ended
+    ''' (it clears the command box): text typed before that is cleared with it.</summary>
+    Public Sub CloseCommandMessage(ByVal caption As String)
+        CloseMessage(caption)
+        WaitFor(Function() Query("mdiMain.StatusBarMdiMain1.cboCommandBar.Text") = "", "the command to end")
+    End Sub
+
     ''' <summary>Types a file name into the open file dialog and accepts it.</summary>
     Public Sub ChooseFile(ByVal fileName As String)
         WaitForForm("DialogForm")
