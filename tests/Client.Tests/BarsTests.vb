@@ -26,6 +26,8 @@ Public Class BarsTests
     Public Sub CommandBoxBuiltInCommandsShowTheirWindows()
         m_Session.TypeCommand("HELP")
         m_Session.CloseCommandMessage("Command Line Help")
+        m_Session.TypeCommand("?")
+        m_Session.CloseCommandMessage("Command Line Help")
         m_Session.TypeCommand("DEBUGHELP")
         m_Session.CloseCommandMessage("Debug Help")
         m_Session.TypeCommand("SHOWERROR")
@@ -38,6 +40,18 @@ Public Class BarsTests
         Assert.Equal("Bad Menu Procedure!", m_Session.Query("DraderexMessage.Text"))
         m_Session.Click("DraderexMessage.Button1")
         ClientSession.WaitFor(Function() Not m_Session.FormOpen("DraderexMessage"), "the message to close")
+        ' A name of more than 16 characters is refused before it reaches the server.
+        m_Session.TypeCommand("AR.CUSTOMERMAINTAIN")
+        m_Session.CloseCommandMessage("")
+        Assert.False(m_Session.ServerLogged("AR.CUSTOMERMAINTAIN"))
+    End Sub
+
+    <Fact>
+    Public Sub AsCommandCollapsesTheMenuTree()
+        m_Session.Probe("call mdiMain.tvMenu.ExpandAll")
+        ClientSession.WaitFor(Function() m_Session.Query("mdiMain.tvMenu.Nodes(0).IsExpanded") = "True", "the tree to expand")
+        m_Session.TypeCommand("AS")
+        ClientSession.WaitFor(Function() m_Session.Query("mdiMain.tvMenu.Nodes(0).IsExpanded") = "False", "the tree to collapse")
     End Sub
 
     <Fact>
@@ -232,6 +246,18 @@ Public Class BarsCommandTests
         Assert.DoesNotContain("Client Error in mdiMain:StatusBarMdiMain1:Command", m_Session.ClientLog())
     End Sub
 
+    <Fact>
+    Public Sub DebugCommandsListTheWindowsAndShutTheScreen()
+        OpenScreen()
+        m_Session.TypeCommand("FINDFORMS")
+        m_Session.WaitForForm("MessageBoxForm")
+        Assert.Contains("MDI Child=AR.CUSTMNT", m_Session.Query("MessageBoxForm.msgbox_text"))
+        m_Session.CloseCommandMessage("MdiChildren Info")
+        ' As DEBUGHELP spells it; the command box hands it on in upper case.
+        m_Session.TypeCommand("KILLClientForServerProcess")
+        ClientSession.WaitFor(Function() Not m_Session.FormOpen("draderexFormBase") AndAlso m_Session.ServerLogged("received ExitRet"), "the screen to shut down")
+    End Sub
+
     ''' <summary>The id of an Explorer.EXE started by a client this test process started, or 0.</summary>
     Private Shared Function ExplorerOfTheClient() As Integer
         Dim parentOf = Function(pid As String) File.ReadAllText("/proc/" & pid & "/stat").Split(")"c).Last().Trim().Split(" "c)(1)
@@ -315,7 +341,7 @@ Public Class BarsSessionTests
     End Sub
 
     <Fact>
-    Public Sub OffCommandEndsTheSessionAndOffersToConnectAgain()
+    Public Sub OffCommandEndsTheSessionHelloOffersToConnectAndExitEnds()
         Using s As New ClientSession()
             s.SignOn()
             s.TypeCommand("OFF")
@@ -323,7 +349,15 @@ Public Class BarsSessionTests
             s.WaitForForm("Connect")
             Assert.Equal("False", s.Query("mdiMain.UserSignedIn"))
             Assert.Equal("0", s.Query("mdiMain.tvMenu.Nodes.Count"))
+            s.Click("Connect.cmdCancel")
+            ClientSession.WaitFor(Function() Not s.FormOpen("Connect"), "the connection dialog to close")
+            s.TypeCommand("HELLO")
+            s.WaitForForm("Connect")
+            s.Click("Connect.cmdCancel")
+            ClientSession.WaitFor(Function() Not s.FormOpen("Connect"), "the connection dialog to close")
             Assert.DoesNotContain("Client Error", s.ClientLog())
+            s.TypeCommand("EXIT")
+            Assert.True(s.ClientEnded(30000))
         End Using
     End Sub
 
