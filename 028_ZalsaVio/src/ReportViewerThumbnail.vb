@@ -165,9 +165,6 @@ Public Class ReportViewerThumbnail
 
     Private Sub Form1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         Select Case e.KeyCode
-            ' End stops the whole application, not only this window.
-            Case System.Windows.Forms.Keys.Escape
-                End
             Case System.Windows.Forms.Keys.PageUp, System.Windows.Forms.Keys.Up, System.Windows.Forms.Keys.Left
                 PriorPage()
             Case System.Windows.Forms.Keys.Next, System.Windows.Forms.Keys.Down, System.Windows.Forms.Keys.Right
