@@ -88,6 +88,55 @@ Public Class BarsTests
     End Sub
 
     <Fact>
+    Public Sub StartMenuRecentDeliveryShowsItsPreviewWhileThePointerRestsOnIt()
+        ' Chosen, the delivery is brought into the inbox and opened.
+        Dim inbox = m_Session.Query("mdiMain.oConn.InboxPath").Replace("\"c, "/"c)
+        File.Delete(Path.Combine(inbox, "SALES01.ARF"))
+        m_Session.Click(StartMenu & "ctxDelivs.Items(1)")
+        m_Session.WaitForForm("ReportViewerForm")
+        Assert.Equal("DRADEREX Report Viewer - SALES01.ARF", m_Session.Query("ReportViewerForm.Text"))
+
+        ' The real pointer (the menus follow it) leaves the window, then rests on the items.
+        Pointer("mousemove 0 0")
+        m_Session.Click("mdiMain.StatusBarMdiMain1.cmdStart")
+        ClientSession.WaitFor(Function() m_Session.Query(StartMenu & "ctxStartMenu.Visible") = "True", "the start menu")
+        PointAt("mTsmiRecentDelivs")
+        ClientSession.WaitFor(Function() m_Session.Query(StartMenu & "ctxDelivs.Visible") = "True", "the recent deliveries")
+        PointAt("ctxDelivs.Items(1)")
+        m_Session.WaitForForm("ReportViewerThumbnail")
+        Assert.Equal("Report Page 1 of 1", m_Session.Query("ReportViewerThumbnail.Text"))
+
+        ' Escape closes the preview and leaves the list open on the item.
+        m_Session.Probe("key ReportViewerThumbnail Escape")
+        ClientSession.WaitFor(Function() Not m_Session.FormOpen("ReportViewerThumbnail"), "the preview to close")
+        Assert.Equal("True", m_Session.Query(StartMenu & "ctxDelivs.Items(1).Selected"))
+        Assert.False(m_Session.FormOpen("GarreFenFrm"), "An error dialog is open.")
+        m_Session.Probe("call " & StartMenu & "ctxStartMenu.Close")
+    End Sub
+
+    ''' <summary>Moves the X pointer onto a start menu item, as a user's mouse would.</summary>
+    Private Sub PointAt(ByVal item As String)
+        Dim at = Function(value As String) CInt(m_Session.Query(StartMenu & item & value))
+        Pointer("mousemove " & (at(".Owner.Bounds.X") + at(".Bounds.X") + 40) & " " & (at(".Owner.Bounds.Y") + at(".Bounds.Y") + at(".Bounds.Height") \ 2))
+    End Sub
+
+    Private Shared Sub Pointer(ByVal xdotoolArguments As String)
+        Using xdotool = Process.Start("xdotool", xdotoolArguments)
+            xdotool.WaitForExit()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StartMenuRecentHistoryRunsItsOption()
+        ' The option (run before, so perhaps still open) is brought forward or asked of the server.
+        Dim item = StartMenu & "ctxHistory.Items(0)"
+        Dim taken = "IsMenuOptionLoaded_BringItForward - " & m_Session.Query(item & ".UserData.MenuOption")
+        Dim before = Split(m_Session.ClientLog(), taken).Length
+        m_Session.Click(item)
+        ClientSession.WaitFor(Function() Split(m_Session.ClientLog(), taken).Length > before, "the main window to take up the option")
+    End Sub
+
+    <Fact>
     Public Sub ServersAgentRequestRunsTheCommandsOnTheClient()
         Dim inbox = m_Session.Query("mdiMain.oConn.InboxPath").Replace("\"c, "/"c)
         File.Delete(Path.Combine(inbox, "AgentPut.txt"))
