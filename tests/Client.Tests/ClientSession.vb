@@ -23,8 +23,9 @@ Public NotInheritable Class ClientSession
         Return {"IP=" & Address, "PORT=50001", "COMPANY=" & Company, "USER=" & userID, "PW=" & pw}
     End Function
 
-    ''' <summary>Starts the server on a copy of its sample data and waits until it listens.</summary>
-    Public Sub New()
+    ''' <summary>Starts the server on a copy of its sample data, with these settings lines added, and
+    ''' waits until it listens.</summary>
+    Public Sub New(ByVal ParamArray extraSettings As String())
         DataFolder = Path.Combine(Path.GetTempPath(), "ClientTests-" & Guid.NewGuid().ToString("N"))
         Dim sample = Path.GetFullPath(Path.Combine(s_Bin, "..", "stubs", "DraderexServer", "SampleData"))
         For Each file In Directory.GetFiles(sample, "*", SearchOption.AllDirectories)
@@ -36,6 +37,7 @@ Public NotInheritable Class ClientSession
         Directory.CreateDirectory(Path.Combine(s_Bin, "Updates"))
         Directory.CreateDirectory(Path.Combine(s_Bin, "Users"))
 
+        File.AppendAllLines(Path.Combine(DataFolder, "settings.txt"), extraSettings)
         m_Server = New ServerProcess(DataFolder, True)
     End Sub
 

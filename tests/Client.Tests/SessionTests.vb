@@ -140,6 +140,39 @@ Public Class SessionTests
     End Sub
 
     <Fact>
+    Public Sub ForcedUpdateIsHandedOverToTheLauncherUnlessBlocked()
+        Dim updates = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Updates")
+        Dim launcher = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Draderex.exe")
+        Dim installed = File.GetLastWriteTime(launcher)
+        Try
+            Using s As New ClientSession("UpdateAvailable=Y")
+                ' Updates\BlockUpdate: the server's update is not offered.
+                File.WriteAllText(Path.Combine(updates, "BlockUpdate"), "")
+                s.SignOn()
+                s.Click("mdiMain.tsmiFileExit")
+                Assert.True(s.ClientEnded(30000))
+                File.Delete(Path.Combine(updates, "BlockUpdate"))
+
+                ' A newer launcher waits; ForceUpdate.txt names a build above this one: NOW only.
+                File.Copy(launcher, Path.Combine(updates, "Draderex.exe"))
+                File.SetLastWriteTime(Path.Combine(updates, "Draderex.exe"), installed.AddMinutes(1))
+                File.WriteAllText(Path.Combine(updates, "ForceUpdate.txt"), "999" & vbCrLf)
+                s.StartClient(ClientSession.SignOnArguments())
+                s.WaitForForm("DraderexMessage")
+                Assert.Equal("False", s.Query("DraderexMessage.Button2.Enabled"))
+                s.Click("DraderexMessage.Button1")
+                Assert.True(s.ClientEnded(30000))
+                Assert.Equal(installed.AddMinutes(1), File.GetLastWriteTime(launcher))
+            End Using
+        Finally
+            For Each name In {"BlockUpdate", "ForceUpdate.txt", "Draderex.exe"}
+                File.Delete(Path.Combine(updates, name))
+            Next
+            File.SetLastWriteTime(launcher, installed)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ServerShutdownEndsTheSession()
         Using s As New ClientSession()
             s.SignOn()
