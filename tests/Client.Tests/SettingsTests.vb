@@ -217,6 +217,37 @@ Public Class SettingsTests
         Assert.False(m_Session.FormOpen("GarreFenFrm"))
     End Sub
 
+    ''' <summary>A click on a button of the main toolbar, as the mouse gives it (over it, down, up).</summary>
+    Private Sub MainToolbarButton(ByVal button As String)
+        Dim x = CInt(m_Session.Query("mdiMain." & button & ".Bounds.X")) + 5
+        Dim y = CInt(m_Session.Query("mdiMain." & button & ".Bounds.Y")) + 5
+        m_Session.Probe("raise mdiMain.tsMain MouseMove " & x & " " & y)
+        m_Session.Probe("mouse mdiMain.tsMain " & x & " " & y)
+    End Sub
+
+    <Fact>
+    Public Sub MainToolbarSavesAndPrintsTheReportWindow()
+        Dim report = Path.Combine(m_Folder, "toolbar.arf")
+        File.Copy(Path.Combine(s_Bin, "sample.arf"), report)
+        m_Session.Click("mdiMain.tsmiFileOpen")
+        m_Session.ChooseFile(report)
+        ClientSession.WaitFor(Function() m_Session.Query("mdiMain.ActiveMdiChild.Text").EndsWith("toolbar.arf"), "the report window")
+
+        Dim saved = Path.Combine(m_Folder, "saved.arf")
+        MainToolbarButton("tsbSave")
+        m_Session.ChooseFile(saved)
+        Assert.Equal(File.ReadAllBytes(report), File.ReadAllBytes(saved))
+
+        Dim printouts = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
+        Directory.CreateDirectory(printouts)
+        Dim before = Directory.GetFiles(printouts).Length
+        MainToolbarButton("tsbPrint")
+        m_Session.WaitForForm("DialogForm")
+        m_Session.Click("DialogForm.owner.accept_button")
+        ClientSession.WaitFor(Function() Directory.GetFiles(printouts).Length > before, "the printout")
+        Assert.False(m_Session.FormOpen("GarreFenFrm"))
+    End Sub
+
     Private Shared Function CommandLine(ByVal p As Process) As String
         Try
             Return File.ReadAllText("/proc/" & p.Id & "/cmdline").Replace(vbNullChar, " ")
