@@ -92,8 +92,13 @@ Public Class SignedOnClientTests
         m_Session.WaitForForm("GarreFenFrm")
         Assert.Contains("Unknown Error", m_Session.Query("GarreFenFrm.txtErrMsg.Text"))
         ClientSession.WaitFor(Function() m_Session.ClientLog().Contains("The nightly job could not finish"), "the error in the client's log")
+        ' Close & Send writes the error's log into UnSentLogs (at most ten wait there) and tells the server.
+        Dim unsent = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UnSentLogs")
+        If Directory.Exists(unsent) Then Directory.Delete(unsent, True)
         m_Session.Click("GarreFenFrm.cmdCloseAndSend")
         ClientSession.WaitFor(Function() Not m_Session.FormOpen("GarreFenFrm"), "the error dialog to close")
+        ClientSession.WaitFor(Function() m_Session.ServerLogged("received GetError"), "the server to be told")
+        Assert.Contains("The nightly job could not finish", File.ReadAllText(Directory.GetFiles(unsent, "*.log").Single()))
     End Sub
 
 End Class
