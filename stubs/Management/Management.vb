@@ -42,12 +42,6 @@ Namespace System.Management
             m_Objects = objects
         End Sub
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return m_Objects.Count
-            End Get
-        End Property
-
         Public Function GetEnumerator() As ManagementObjectEnumerator
             Return New ManagementObjectEnumerator(m_Objects)
         End Function
