@@ -155,14 +155,16 @@ Public Class SessionTests
 
                 ' A newer launcher waits; ForceUpdate.txt names a build above this one: NOW only.
                 File.Copy(launcher, Path.Combine(updates, "Draderex.exe"))
-                File.SetLastWriteTime(Path.Combine(updates, "Draderex.exe"), installed.AddMinutes(1))
+                ' (A copy keeps the time in whole seconds here.)
+                Dim newer = installed.AddTicks(-(installed.Ticks Mod TimeSpan.TicksPerSecond)).AddMinutes(1)
+                File.SetLastWriteTime(Path.Combine(updates, "Draderex.exe"), newer)
                 File.WriteAllText(Path.Combine(updates, "ForceUpdate.txt"), "999" & vbCrLf)
                 s.StartClient(ClientSession.SignOnArguments())
                 s.WaitForForm("DraderexMessage")
                 Assert.Equal("False", s.Query("DraderexMessage.Button2.Enabled"))
                 s.Click("DraderexMessage.Button1")
                 Assert.True(s.ClientEnded(30000))
-                Assert.Equal(installed.AddMinutes(1), File.GetLastWriteTime(launcher))
+                Assert.Equal(newer, File.GetLastWriteTime(launcher))
             End Using
         Finally
             For Each name In {"BlockUpdate", "ForceUpdate.txt", "Draderex.exe"}
