@@ -267,14 +267,13 @@ Partial Public Class mdiMain
                         LockSession(True)
                     End If
 
-                Case SessionLockStates.CountingDownToLogoff
+                Case SessionLockStates.Locked, SessionLockStates.CountingDownToLogoff
                     ' The 61 seconds held back cover the countdown, which starts at 60 and reaches
                     ' -1 (the log-off point) on the 61st tick. With a log-off limit of 3600, the
                     ' countdown starts once more than 3539 seconds are inactive.
                     If SecsInactive <= mMaxSecondsInactiveTillLogoff - 61 _
                             AndAlso (Not ItsNightTime OrElse SecsInactive <= 7200) Then
                         'Unless it is the nightime, we have not reached the maximum time to remain inactive
-                        'This is an edge case that probably never gets used
                     Else
                         ' Log-off is put off while a screen is open and the server sent screen
                         ' data in the last 30 seconds, so a running background process can finish.
@@ -293,8 +292,6 @@ Partial Public Class mdiMain
                             End If
                         End If
                     End If
-
-                Case SessionLockStates.Locked  'The session is locked for reason of inactivity
 
                 Case SessionLockStates.LockedAndCountingDownToLogoff
                     ' One is taken off per tick. The dialog label and the visible password form

@@ -1,5 +1,5 @@
-' Starting the client and its sessions with the server (J01, J02, J03, J04's run of an option, J17),
-' each with a server and a client of its own.
+' Starting the client and its sessions with the server (J01, J02, J03, J04's run of an option, J13's
+' auto log-off, J17), each with a server and a client of its own.
 Public Class SessionTests
 
     <Fact>
@@ -148,6 +148,22 @@ Public Class SessionTests
             Assert.Contains("server has shut down", s.Query("DraderexMessage.lblMessage.Text"))
             Assert.Equal("False", s.Query("mdiMain.UserSignedIn"))
             Assert.True(s.ServerLogged("received ExitRet"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub InactiveSessionLocksWarnsOfTheAutoLogoffAndEndsAtIt()
+        Using s As New ClientSession()
+            s.SignOn()
+            ' Locked after 3 seconds without input; the log-off, at 70, is counted down for 60 seconds.
+            s.TypeCommand("SESSIONTIMEOUT 3 70")
+            s.WaitForForm("SessionTimeOut")
+            Assert.Contains("was locked for security reasons", s.Query("SessionTimeOut.Label1.Text"))
+            ClientSession.WaitFor(Function() s.Query("SessionTimeOut.Label1.Text").Contains("your session will disconnect in"), "the log-off warning")
+            ClientSession.WaitFor(Function() s.FormOpen("Connect"), "the log-off", 90000)
+            Assert.True(s.ServerLogged("received ExitRet"))
+            Assert.Equal("False", s.Query("mdiMain.UserSignedIn"))
+            Assert.DoesNotContain("Client Error", s.ClientLog())
         End Using
     End Sub
 

@@ -9,10 +9,16 @@
 ' ("Forms that are not enabled cannot be displayed as a modal dialog").
 ' When a dialog's modal loop ends Mono destroys its window; the forms that dialog disabled and did
 ' not enable again are enabled then.
+' On Windows a timer whose Tick handler runs a modal loop (mdiMain's session timer shows the lock
+' dialog from its tick and starts itself again so that the auto log-off counts down meanwhile) still
+' gets its WM_TIMER in that loop. Mono's WinForms marks a timer busy for its whole Tick handler and
+' fires no tick of it until the handler returns; when the window's thread is idle inside such a loop,
+' the busy mark of the open forms' timers is cleared.
 Friend Module ModalDialogs
 
     Private ReadOnly s_Watched As New HashSet(Of Form)
     Private ReadOnly s_DisabledByShowDialog As FieldInfo = GetType(Form).GetField("disabled_by_showdialog", BindingFlags.NonPublic Or BindingFlags.Instance)
+    Private ReadOnly s_TimerBusy As FieldInfo = GetType(System.Windows.Forms.Timer).GetField("Busy", BindingFlags.NonPublic Or BindingFlags.Instance)
 
     Public Sub Watch()
         If s_DisabledByShowDialog IsNot Nothing Then AddHandler Application.Idle, AddressOf OnIdle
@@ -29,6 +35,17 @@ Friend Module ModalDialogs
         Next
         For Each dialog In s_Watched.ToList()
             OnHandleDestroyed(dialog, EventArgs.Empty)
+        Next
+        If s_TimerBusy Is Nothing Then Return
+        For Each owner In s_Watched
+            Dim t = owner.GetType()
+            While t IsNot GetType(Form)
+                For Each field In t.GetFields(BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.DeclaredOnly).Where(Function(f) f.FieldType Is GetType(System.Windows.Forms.Timer))
+                    Dim timer = field.GetValue(owner)
+                    If timer IsNot Nothing Then s_TimerBusy.SetValue(timer, False)
+                Next
+                t = t.BaseType
+            End While
         Next
     End Sub
 
