@@ -141,6 +141,17 @@ Public Class FavoritesTests
         ClientSession.WaitFor(Function() s.Query("mdiMain.mOutLookPagesLoaded") = "True", "the Favorites pages")
     End Sub
 
+    ''' <summary>Add to Favorites from the menu tree's node menu, onto this page.</summary>
+    Private Shared Sub AddFavorite(ByVal s As ClientSession, ByVal description As String, ByVal page As String)
+        s.Probe("set mdiMain.LeftPaneTabControl.SelectedIndex 0")
+        s.Probe("select mdiMain.tvMenu " & description)
+        s.Probe("menu mdiMain.tvMenu " & Centre(s.Query("mdiMain.tvMenu.SelectedNode.Bounds")) & " 7")
+        s.WaitForForm("FileMaint")
+        s.Probe("set FileMaint.AmsListBox1.SelectedIndex " & PageIndex(s, page))
+        s.Click("FileMaint.cmdContinue")
+        ClientSession.WaitFor(Function() Not s.FormOpen("FileMaint"), "the page choice to close")
+    End Sub
+
     <Fact>
     Public Sub FavoriteAddedFromTheTreeRunsAndItsPagesAreKeptForTheNextSignOn()
         Dim stamp = DateTime.Now.ToString("HHmmssfff")
@@ -158,13 +169,7 @@ Public Class FavoritesTests
             ClientSession.WaitFor(Function() PageIndex(s, dropped) >= 0, "the second page")
 
             ' Add to Favorites from the menu tree's node menu, onto the new page.
-            s.Probe("set mdiMain.LeftPaneTabControl.SelectedIndex 0")
-            s.Probe("select mdiMain.tvMenu Part Inquiry")
-            s.Probe("menu mdiMain.tvMenu " & Centre(s.Query("mdiMain.tvMenu.SelectedNode.Bounds")) & " 7")
-            s.WaitForForm("FileMaint")
-            s.Probe("set FileMaint.AmsListBox1.SelectedIndex " & PageIndex(s, page))
-            s.Click("FileMaint.cmdContinue")
-            ClientSession.WaitFor(Function() Not s.FormOpen("FileMaint"), "the page choice to close")
+            AddFavorite(s, "Part Inquiry", page)
             Dim links = "mdiMain.AmsFavorites.Pages(" & PageIndex(s, page) & ").Controls(0).CommandLinks"
             ClientSession.WaitFor(Function() s.Query(links & ".Count") = "1", "the favorite on its page")
             Assert.Equal("Part Inquiry", s.Query(links & "(0).Text"))
@@ -174,6 +179,15 @@ Public Class FavoritesTests
             s.Probe("mouse mdiMain.AmsFavorites " & CaptionCentre(s, PageIndex(s, page)))
             s.Probe("mouse mdiMain.AmsFavorites.SelectedPage.Controls(0) " & Centre(s.Query(links & "(0).Bounds")))
             ClientSession.WaitFor(Function() s.Query("mdiMain.ActiveMdiChild.Text") = "IN.PARTINQ", "the favorite's screen")
+
+            ' A second favorite, deleted from its own menu (right-click on it: Delete, then Yes).
+            AddFavorite(s, "Invoice Entry", page)
+            ClientSession.WaitFor(Function() s.Query(links & ".Count") = "2", "the second favorite")
+            s.Probe("set mdiMain.LeftPaneTabControl.SelectedIndex 1")
+            s.Probe("menu mdiMain.AmsFavorites.SelectedPage.Controls(0) " & Centre(s.Query(links & "(1).Bounds")) & " 1")
+            s.AnswerMessageBox(0)
+            ClientSession.WaitFor(Function() s.Query(links & ".Count") = "1", "the favorite to be deleted")
+            Assert.Equal("Part Inquiry", s.Query(links & "(0).Text"))
 
             PageMenu(s, page, 2)
             AnswerInputBox(s, renamed)
@@ -185,7 +199,7 @@ Public Class FavoritesTests
             s.Click("mdiMain.tsmiFileExit")
             Assert.True(s.ClientEnded(30000))
 
-            ' The next sign-on shows the pages as they were left, with the favorite.
+            ' The next sign-on shows the pages as they were left, with the one favorite.
             s.StartClient(ClientSession.SignOnArguments())
             s.WaitSignedOn()
             ShowFavoritesTab(s)
