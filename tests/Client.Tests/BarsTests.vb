@@ -11,8 +11,10 @@ Public Class BarsTests
         m_Session = client.Session
     End Sub
 
+    ''' <summary>Waits for the option's request and its screen, the active tab.</summary>
     Private Sub WaitForOption(ByVal menuOption As String)
         ClientSession.WaitFor(Function() m_Session.ServerLogged("menu option " & menuOption & " starts"), "the request for " & menuOption)
+        ClientSession.WaitFor(Function() m_Session.Query("mdiMain.ActiveMdiChild.Text") = menuOption, "the tab of " & menuOption)
     End Sub
 
     <Fact>
@@ -271,7 +273,7 @@ Public Class BarsSessionTests
             Dim button = "mdiMain.tsUserDefined.Items(" & (before - 1) & ")"
             Assert.Equal("Aging", s.Query(button & ".Text"))
             s.Click(button)
-            ClientSession.WaitFor(Function() s.ServerLogged("menu option AR.AGING starts"), "the button's option")
+            ClientSession.WaitFor(Function() s.Query("mdiMain.ActiveMdiChild.Text") = "AR.AGING", "the button's screen")
 
             ' An icon from amsicons.dll in place of the text.
             s.Click("mdiMain.tsmiOptionsMaintainUserDefinedToolbar")
