@@ -275,7 +275,7 @@ Public Class BarsSessionTests
             s.Click(button)
             ClientSession.WaitFor(Function() s.Query("mdiMain.ActiveMdiChild.Text") = "AR.AGING", "the button's screen")
 
-            ' An icon from amsicons.dll in place of the text.
+            ' An icon from amsicons.dll, the third, in place of the text.
             s.Click("mdiMain.tsmiOptionsMaintainUserDefinedToolbar")
             s.WaitForForm("ToolBarMaint")
             s.Probe("set ToolBarMaint.ListView1.Items(" & (before - 1) & ").Selected True")
@@ -283,12 +283,15 @@ Public Class BarsSessionTests
             s.WaitForForm("ToolbarMaintOfOneItem")
             s.Click("ToolbarMaintOfOneItem.rbIcon")
             s.WaitForForm("IconViewer")
+            s.Probe("set IconViewer.lvIcons.Items(2).Selected True")
             s.Click("IconViewer.cmdSelect")
             ClientSession.WaitFor(Function() Not s.FormOpen("IconViewer"), "the icon viewer to close")
+            ' OK is enabled once the choice of the icon has come back.
+            ClientSession.WaitFor(Function() s.Query("ToolbarMaintOfOneItem.cmdOk.Enabled") = "True", "the icon to be taken")
             s.Click("ToolbarMaintOfOneItem.cmdOk")
             ClientSession.WaitFor(Function() Not s.FormOpen("ToolbarMaintOfOneItem"), "the item window to close")
             s.Click("ToolBarMaint.cmdOk")
-            ClientSession.WaitFor(Function() s.Query(button & ".ImageIndex") = "0", "the button's icon")
+            ClientSession.WaitFor(Function() s.Query(button & ".ImageIndex") = "2", "the button's icon")
 
             ' BYE ends the program.
             s.TypeCommand("BYE")
@@ -297,7 +300,7 @@ Public Class BarsSessionTests
             s.StartClient(ClientSession.SignOnArguments())
             s.WaitSignedOn()
             Assert.Equal(CStr(before + 1), s.Query("mdiMain.tsUserDefined.Items.Count"))
-            Assert.Equal("0", s.Query(button & ".ImageIndex"))
+            Assert.Equal("2", s.Query(button & ".ImageIndex"))
             Assert.Equal("Aged Trial Balance", s.Query(button & ".ToolTipText"))
             ' The last session's run is in the start menu's Recent History and runs again from there.
             Assert.Equal("Aged Trial Balance", s.Query("mdiMain.StatusBarMdiMain1.SM.ctxHistory.Items(0).Text"))
