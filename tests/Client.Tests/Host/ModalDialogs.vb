@@ -12,8 +12,8 @@
 ' On Windows a timer whose Tick handler runs a modal loop (mdiMain's session timer shows the lock
 ' dialog from its tick and starts itself again so that the auto log-off counts down meanwhile) still
 ' gets its WM_TIMER in that loop. Mono's WinForms marks a timer busy for its whole Tick handler and
-' fires no tick of it until the handler returns; when the window's thread is idle inside such a loop,
-' the busy mark of the open forms' timers is cleared.
+' fires no tick of it until the handler returns; when the window's thread is idle while a modal
+' dialog shows, the busy mark of the open forms' timers is cleared.
 Friend Module ModalDialogs
 
     Private ReadOnly s_Watched As New HashSet(Of Form)
@@ -36,18 +36,30 @@ Friend Module ModalDialogs
         For Each dialog In s_Watched.ToList()
             OnHandleDestroyed(dialog, EventArgs.Empty)
         Next
-        If s_TimerBusy Is Nothing Then Return
+        If s_TimerBusy Is Nothing OrElse Not s_Watched.Any(Function(f) f.Modal) Then Return
         For Each owner In s_Watched
-            Dim t = owner.GetType()
-            While t IsNot GetType(Form)
-                For Each field In t.GetFields(BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.DeclaredOnly).Where(Function(f) f.FieldType Is GetType(System.Windows.Forms.Timer))
-                    Dim timer = field.GetValue(owner)
-                    If timer IsNot Nothing Then s_TimerBusy.SetValue(timer, False)
-                Next
-                t = t.BaseType
-            End While
+            For Each field In TimerFields(owner.GetType())
+                Dim timer = field.GetValue(owner)
+                If timer IsNot Nothing Then s_TimerBusy.SetValue(timer, False)
+            Next
         Next
     End Sub
+
+    Private ReadOnly s_TimerFields As New Dictionary(Of Type, List(Of FieldInfo))
+
+    ''' <summary>The timer fields of a form class and of its bases up to Form.</summary>
+    Private Function TimerFields(ByVal formType As Type) As List(Of FieldInfo)
+        Dim found As List(Of FieldInfo) = Nothing
+        If s_TimerFields.TryGetValue(formType, found) Then Return found
+        found = New List(Of FieldInfo)
+        Dim t = formType
+        While t IsNot GetType(Form)
+            found.AddRange(t.GetFields(BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.DeclaredOnly).Where(Function(f) f.FieldType Is GetType(System.Windows.Forms.Timer)))
+            t = t.BaseType
+        End While
+        s_TimerFields(formType) = found
+        Return found
+    End Function
 
     Private Sub OnHandleDestroyed(ByVal sender As Object, ByVal e As EventArgs)
         Dim dialog = DirectCast(sender, Form)
