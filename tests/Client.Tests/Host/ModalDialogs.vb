@@ -9,10 +9,16 @@
 ' ("Forms that are not enabled cannot be displayed as a modal dialog").
 ' When a dialog's modal loop ends Mono destroys its window; the forms that dialog disabled and did
 ' not enable again are enabled then.
+' On Windows a timer whose Tick handler runs a modal loop (mdiMain's session timer shows the lock
+' dialog from its tick and starts itself again so that the auto log-off counts down meanwhile) still
+' gets its WM_TIMER in that loop. Mono's WinForms marks a timer busy for its whole Tick handler and
+' fires no tick of it until the handler returns; when the window's thread is idle while a modal
+' dialog shows, the busy mark of the open forms' timers is cleared.
 Friend Module ModalDialogs
 
     Private ReadOnly s_Watched As New HashSet(Of Form)
     Private ReadOnly s_DisabledByShowDialog As FieldInfo = GetType(Form).GetField("disabled_by_showdialog", BindingFlags.NonPublic Or BindingFlags.Instance)
+    Private ReadOnly s_TimerBusy As FieldInfo = GetType(System.Windows.Forms.Timer).GetField("Busy", BindingFlags.NonPublic Or BindingFlags.Instance)
 
     Public Sub Watch()
         If s_DisabledByShowDialog IsNot Nothing Then AddHandler Application.Idle, AddressOf OnIdle
@@ -30,7 +36,30 @@ Friend Module ModalDialogs
         For Each dialog In s_Watched.ToList()
             OnHandleDestroyed(dialog, EventArgs.Empty)
         Next
+        If s_TimerBusy Is Nothing OrElse Not s_Watched.Any(Function(f) f.Modal) Then Return
+        For Each owner In s_Watched
+            For Each field In TimerFields(owner.GetType())
+                Dim timer = field.GetValue(owner)
+                If timer IsNot Nothing Then s_TimerBusy.SetValue(timer, False)
+            Next
+        Next
     End Sub
+
+    Private ReadOnly s_TimerFields As New Dictionary(Of Type, List(Of FieldInfo))
+
+    ''' <summary>The timer fields of a form class and of its bases up to Form.</summary>
+    Private Function TimerFields(ByVal formType As Type) As List(Of FieldInfo)
+        Dim found As List(Of FieldInfo) = Nothing
+        If s_TimerFields.TryGetValue(formType, found) Then Return found
+        found = New List(Of FieldInfo)
+        Dim t = formType
+        While t IsNot GetType(Form)
+            found.AddRange(t.GetFields(BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.DeclaredOnly).Where(Function(f) f.FieldType Is GetType(System.Windows.Forms.Timer)))
+            t = t.BaseType
+        End While
+        s_TimerFields(formType) = found
+        Return found
+    End Function
 
     Private Sub OnHandleDestroyed(ByVal sender As Object, ByVal e As EventArgs)
         Dim dialog = DirectCast(sender, Form)
