@@ -93,7 +93,7 @@ Public Class SettingsTests
                               End Function, "the scheme to be saved")
 
         Dim teal = ColorTranslator.ToWin32(Color.FromArgb(0, 128, 128)).ToString()
-        Assert.Equal(teal, File.ReadAllLines(schemeFile)(2))
+        ClientSession.WaitFor(Function() File.ReadAllLines(schemeFile).ElementAtOrDefault(2) = teal, "the panel colour in " & schemeFile)
         ClientSession.WaitFor(Function() File.ReadAllText(xml).Contains(scheme & ".DraderexESF"), "the scheme in " & xml)
         Assert.Equal("0,128,128", String.Join(",", {"R", "G", "B"}.Select(Function(c) m_Session.Query("draderexFormBase.PanelCtl.BackColor." & c))))
 
