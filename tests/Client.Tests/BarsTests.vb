@@ -113,7 +113,7 @@ Public Class BarsTests
         Assert.Equal("DRADEREX Report Viewer - SALES01.ARF", m_Session.Query("ReportViewerForm.Text"))
 
         ' The real pointer (the menus follow it) leaves the window, then rests on the items.
-        Pointer("mousemove 0 0")
+        ClientSession.Pointer("mousemove 0 0")
         m_Session.Click("mdiMain.StatusBarMdiMain1.cmdStart")
         ClientSession.WaitFor(Function() m_Session.Query(StartMenu & "ctxStartMenu.Visible") = "True", "the start menu")
         PointAt("mTsmiRecentDelivs")
@@ -133,13 +133,7 @@ Public Class BarsTests
     ''' <summary>Moves the X pointer onto a start menu item, as a user's mouse would.</summary>
     Private Sub PointAt(ByVal item As String)
         Dim at = Function(value As String) CInt(m_Session.Query(StartMenu & item & value))
-        Pointer("mousemove " & (at(".Owner.Bounds.X") + at(".Bounds.X") + 40) & " " & (at(".Owner.Bounds.Y") + at(".Bounds.Y") + at(".Bounds.Height") \ 2))
-    End Sub
-
-    Private Shared Sub Pointer(ByVal xdotoolArguments As String)
-        Using xdotool = Process.Start("xdotool", xdotoolArguments)
-            xdotool.WaitForExit()
-        End Using
+        ClientSession.Pointer("mousemove " & (at(".Owner.Bounds.X") + at(".Bounds.X") + 40) & " " & (at(".Owner.Bounds.Y") + at(".Bounds.Y") + at(".Bounds.Height") \ 2))
     End Sub
 
     <Fact>

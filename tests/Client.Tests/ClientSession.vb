@@ -177,6 +177,13 @@ Public NotInheritable Class ClientSession
         WaitFor(Function() Query("mdiMain.StatusBarMdiMain1.cboCommandBar.Text") = "", "the command to end")
     End Sub
 
+    ''' <summary>Moves or presses the X pointer, as a user's mouse does (xdotool's commands).</summary>
+    Public Shared Sub Pointer(ByVal xdotoolArguments As String)
+        Using xdotool = Process.Start("xdotool", xdotoolArguments)
+            xdotool.WaitForExit()
+        End Using
+    End Sub
+
     ''' <summary>Types a file name into the open file dialog and accepts it.</summary>
     Public Sub ChooseFile(ByVal fileName As String)
         WaitForForm("DialogForm")

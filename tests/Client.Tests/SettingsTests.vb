@@ -145,10 +145,9 @@ Public Class SettingsTests
         OpenPrintScreen()
         PrintScreenButton("Select Area")
         m_Session.WaitForForm("PrintScreenGetArea")
-        ' A drag over the overlay from (10,20) to (130,80): an area of 120 by 60.
-        m_Session.Probe("raise PrintScreenGetArea MouseDown 10 20")
-        m_Session.Probe("raise PrintScreenGetArea MouseMove 130 80")
-        m_Session.Probe("raise PrintScreenGetArea MouseUp 130 80")
+        ' A drag of the X pointer over the overlay (the whole screen) from (10,20) to (130,80): an area of
+        ' 120 by 60. (The real pointer, on the overlay when it shows, moves it as well.)
+        ClientSession.Pointer("mousemove 10 20 mousedown 1 mousemove 130 80 mouseup 1")
         Closed("PrintScreenGetArea")
         Assert.Equal("120", m_Session.Query("PrintScreen.PictureBox1.Image.Width"))
         Assert.Equal("60", m_Session.Query("PrintScreen.PictureBox1.Image.Height"))
