@@ -162,18 +162,14 @@ Public NotInheritable Class ClientSession
         Click("MessageBoxForm.buttons(" & button & ")")
     End Sub
 
-    ''' <summary>Closes the open message box of this caption with its first button.</summary>
-    Public Sub CloseMessage(ByVal caption As String)
+    ''' <summary>Closes the message box of this caption that a typed command shows, with its first
+    ''' button, then waits until the command has ended (it clears the command box): text typed before
+    ''' that is cleared with it.</summary>
+    Public Sub CloseCommandMessage(ByVal caption As String)
         WaitForForm("MessageBoxForm")
         Assert.Equal(caption, Query("MessageBoxForm.Text"))
         AnswerMessageBox(0)
         WaitFor(Function() Not FormOpen("MessageBoxForm"), "the message to close")
-    End Sub
-
-    ''' <summary>Closes the message box a typed command shows, then waits until the command has ended
-    ''' (it clears the command box): text typed before that is cleared with it.</summary>
-    Public Sub CloseCommandMessage(ByVal caption As String)
-        CloseMessage(caption)
         WaitFor(Function() Query("mdiMain.StatusBarMdiMain1.cboCommandBar.Text") = "", "the command to end")
     End Sub
 
