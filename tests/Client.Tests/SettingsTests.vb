@@ -85,12 +85,15 @@ Public Class SettingsTests
         m_Session.Click("DialogForm.owner.okButton")
         Closed("DialogForm")
         Assert.Equal("128", m_Session.Query("frmZalsaVioSettings.lblPanelColor.BackColor.B"))
-        ' OK asks to save the changed scheme, then to apply it to the companies using it.
+        ' OK asks to save the changed scheme, then to apply it to the companies using it. Each box is
+        ' awaited by its caption: the settings window shows as no visible form while a box does.
         m_Session.Click("frmZalsaVioSettings.cmdOKColor")
-        ClientSession.WaitFor(Function()
-                                  If m_Session.FormOpen("MessageBoxForm") Then m_Session.Click("MessageBoxForm.buttons(0)")
-                                  Return Not m_Session.FormOpen("frmZalsaVioSettings") AndAlso Not m_Session.FormOpen("MessageBoxForm")
-                              End Function, "the scheme to be saved")
+        For Each caption In {"Save Scheme Changes?", "Apply Changes?"}
+            ClientSession.WaitFor(Function() m_Session.Forms().Contains("MessageBoxForm:" & caption), "the " & caption & " box")
+            m_Session.AnswerMessageBox(0)
+            ClientSession.WaitFor(Function() Not m_Session.Forms().Contains("MessageBoxForm:" & caption), "the " & caption & " box to close")
+        Next
+        Closed("frmZalsaVioSettings")
 
         Dim teal = ColorTranslator.ToWin32(Color.FromArgb(0, 128, 128)).ToString()
         ClientSession.WaitFor(Function() File.ReadAllLines(schemeFile).ElementAtOrDefault(2) = teal, "the panel colour in " & schemeFile)
