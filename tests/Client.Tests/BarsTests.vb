@@ -333,7 +333,9 @@ Public Class BarsSessionTests
             s.WaitForForm("ToolbarMaintOfOneItem")
             s.SetText("ToolbarMaintOfOneItem.txtShortText", "Aging")
             s.Click("ToolbarMaintOfOneItem.cmdOk")
-            ClientSession.WaitFor(Function() Not s.FormOpen("ToolbarMaintOfOneItem"), "the item window to close")
+            ' The item window's answer is in the list once its dialog has returned (a click sent
+            ' sooner may run before the list takes it).
+            ClientSession.WaitFor(Function() s.Query("ToolBarMaint.ListView1.Items(" & before & ").Text").Trim() = "Aging", "the new row")
             ' The new last row moves up one, before the last of the earlier buttons.
             s.Click("ToolBarMaint.cmdUp")
             ClientSession.WaitFor(Function() s.Query("ToolBarMaint.ListView1.Items(" & (before - 1) & ").Text").Trim() = "Aging", "the row to move up")
@@ -358,7 +360,7 @@ Public Class BarsSessionTests
             ' OK is enabled once the choice of the icon has come back.
             ClientSession.WaitFor(Function() s.Query("ToolbarMaintOfOneItem.cmdOk.Enabled") = "True", "the icon to be taken")
             s.Click("ToolbarMaintOfOneItem.cmdOk")
-            ClientSession.WaitFor(Function() Not s.FormOpen("ToolbarMaintOfOneItem"), "the item window to close")
+            ClientSession.WaitFor(Function() s.Query("ToolBarMaint.ListView1.Items(" & (before - 1) & ").ImageIndex") = "2", "the row's icon")
             s.Click("ToolBarMaint.cmdOk")
             ClientSession.WaitFor(Function() s.Query(button & ".ImageIndex") = "2", "the button's icon")
 

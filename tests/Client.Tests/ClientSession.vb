@@ -139,11 +139,13 @@ Public NotInheritable Class ClientSession
 
     ''' <summary>Types the text into the status bar's command box and presses Enter.</summary>
     Public Sub TypeCommand(ByVal text As String)
+        ' As a user can: once no dialog holds the main window (its modal loop may run on hidden).
+        WaitFor(Function() Query("mdiMain.Enabled") = "True", "the main window to take keys")
         SetText("mdiMain.StatusBarMdiMain1.cboCommandBar", text)
         Probe("key mdiMain.StatusBarMdiMain1.cboCommandBar Enter")
     End Sub
 
-    ''' <summary>The visible forms as "Type:Text" joined by " | ".</summary>
+    ''' <summary>The visible forms and the dialogs still in their modal loop, as "Type:Text" joined by " | ".</summary>
     Public Function Forms() As String
         Return If(Probe("forms"), "")
     End Function

@@ -85,8 +85,8 @@ Public Class SettingsTests
         m_Session.Click("DialogForm.owner.okButton")
         Closed("DialogForm")
         Assert.Equal("128", m_Session.Query("frmZalsaVioSettings.lblPanelColor.BackColor.B"))
-        ' OK asks to save the changed scheme, then to apply it to the companies using it. Each box is
-        ' awaited by its caption: the settings window shows as no visible form while a box does.
+        ' OK asks to save the changed scheme, then to apply it to the companies using it; each box
+        ' is awaited by its caption and answered in turn.
         m_Session.Click("frmZalsaVioSettings.cmdOKColor")
         For Each caption In {"Save Scheme Changes?", "Apply Changes?"}
             ClientSession.WaitFor(Function() m_Session.Forms().Contains("MessageBoxForm:" & caption), "the " & caption & " box")
