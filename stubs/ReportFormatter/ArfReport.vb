@@ -207,20 +207,14 @@ Namespace AMSREPORTFORMATTER
         End Property
 
         ''' <summary>The print grid a page is laid out on: at least 10 characters and 6 lines an inch of
-        ''' the paper inside the margins, more when the report is wider or longer.</summary>
-        Public ReadOnly Property GridColumns() As Integer
-            Get
-                Dim paper As SizeF = PaperInches
-                Return Math.Max(Columns, CInt(Math.Floor((paper.Width - 2 * MarginInches) * 10)))
-            End Get
-        End Property
+        ''' the paper (as it is turned for the page) inside the margins, more when the report is wider or longer.</summary>
+        Public Function GridColumns(ByVal paper As SizeF) As Integer
+            Return Math.Max(Columns, CInt(Math.Floor((paper.Width - 2 * MarginInches) * 10)))
+        End Function
 
-        Public ReadOnly Property GridLines() As Integer
-            Get
-                Dim paper As SizeF = PaperInches
-                Return Math.Max(LinesPerPage, CInt(Math.Floor((paper.Height - 2 * MarginInches) * 6)))
-            End Get
-        End Property
+        Public Function GridLines(ByVal paper As SizeF) As Integer
+            Return Math.Max(LinesPerPage, CInt(Math.Floor((paper.Height - 2 * MarginInches) * 6)))
+        End Function
 
         Public ReadOnly Property ColumnSeparatorCount() As Integer
             Get

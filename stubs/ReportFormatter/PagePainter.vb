@@ -38,8 +38,12 @@ Namespace AMSREPORTFORMATTER
             Me.Height = height
             Me.Left = left
             Me.Top = top
-            Columns = report.GridColumns
-            Lines = report.GridLines
+            ' The caller hands the page's orientation as the shape of the area: the report's paper is
+            ' turned to it, so that a landscape page is laid out for the landscape paper.
+            Dim paper As SizeF = report.PaperInches
+            If (width > height) <> (paper.Width > paper.Height) Then paper = New SizeF(paper.Height, paper.Width)
+            Columns = report.GridColumns(paper)
+            Lines = report.GridLines(paper)
             CellWidth = Math.Max(0.01, (width - left - right) / Columns)
             CellHeight = Math.Max(0.01, (height - top - bottom) / Lines)
         End Sub
