@@ -42,6 +42,28 @@ Friend NotInheritable Class ReportRun
         End Using
     End Function
 
+    ''' <summary>The PDF the printer (cups-pdf, into ~/PDF) writes for what the action prints, once it
+    ''' is written whole.</summary>
+    Friend Shared Function PrintedPdf(ByVal print As Action) As String
+        Dim spool As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
+        Dim before As New HashSet(Of String)(If(Directory.Exists(spool), Directory.GetFiles(spool, "*.pdf"), New String() {}))
+
+        print()
+
+        ' The printer writes the job a little after it is handed over.
+        Dim sw As Stopwatch = Stopwatch.StartNew()
+        Do While sw.ElapsedMilliseconds < 60000
+            Thread.Sleep(500)
+            Dim printed As String = If(Directory.Exists(spool), Directory.GetFiles(spool, "*.pdf").FirstOrDefault(Function(f) Not before.Contains(f)), Nothing)
+            Try
+                If printed IsNot Nothing AndAlso PdfPageWords(printed).Count > 0 Then Return printed
+            Catch ex As Exception
+                ' Not yet written whole.
+            End Try
+        Loop
+        Throw New Xunit.Sdk.XunitException("Nothing was printed")
+    End Function
+
     ''' <summary>Runs bin/BelreLin.exe with the arguments, in a folder; returns when it ends.</summary>
     Friend Shared Sub BelreLin(ByVal folder As String, ByVal ParamArray args() As String)
         Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(BinFolder, "BelreLin.exe") & """ " &

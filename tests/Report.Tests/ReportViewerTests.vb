@@ -29,29 +29,38 @@ Public Class ReportViewerTests
     <Fact>
     Public Sub PrintOptionPrintsThePagesAndCopiesAsked()
         Dim report As String = ReportRun.SampleCopy()
-        Dim spool As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
-        Dim before As New HashSet(Of String)(If(Directory.Exists(spool), Directory.GetFiles(spool, "*.pdf"), New String() {}))
 
-        ReportRun.BelreLin(Path.GetDirectoryName(report), "sample.arf", "/P", "PDF", "/C", "2", "/PB", "2", "/PE", "2")
-
-        ' The printer writes the job a little after it is handed over.
-        Dim pages As List(Of String()) = Nothing
-        Dim sw As Stopwatch = Stopwatch.StartNew()
-        Do While pages Is Nothing AndAlso sw.ElapsedMilliseconds < 60000
-            Threading.Thread.Sleep(500)
-            Dim printed As String = If(Directory.Exists(spool), Directory.GetFiles(spool, "*.pdf").FirstOrDefault(Function(f) Not before.Contains(f)), Nothing)
-            Try
-                If printed IsNot Nothing Then pages = ReportRun.PdfPageWords(printed)
-            Catch ex As Exception
-                ' Not yet written whole.
-            End Try
-        Loop
-        Assert.NotNull(pages)
+        Dim pages As List(Of String()) = ReportRun.PdfPageWords(ReportRun.PrintedPdf(
+            Sub() ReportRun.BelreLin(Path.GetDirectoryName(report), "sample.arf", "/P", "PDF", "/C", "2", "/PB", "2", "/PE", "2")))
         Assert.Equal(2, pages.Count)
         For Each words As String() In pages
             Assert.Contains("Harbor", words)
             Assert.DoesNotContain("East", words)
         Next
+    End Sub
+
+    ''' <summary>J21 /O LANDSCAPE: the pages are printed on landscape paper and laid out for it, so their
+    ''' text reads whole.</summary>
+    <Fact>
+    Public Sub LandscapeOptionPrintsThePagesLaidOutForLandscape()
+        Dim report As String = ReportRun.SampleCopy()
+
+        Dim pdf As String = ReportRun.PrintedPdf(Sub() ReportRun.BelreLin(Path.GetDirectoryName(report), "sample.arf", "/P", "/O", "LANDSCAPE"))
+        Using document As UglyToad.PdfPig.PdfDocument = UglyToad.PdfPig.PdfDocument.Open(pdf)
+            ' (Mono hands CUPS the landscape option with pages already landscape; its filters then mark the
+            ' pages after the first as turned, so the first shows the paper.)
+            Assert.True(document.GetPage(1).Width > document.GetPage(1).Height, "the page is not landscape")
+        End Using
+        ' The words as pdftotext reads them off the paper, page by page: a squeezed letter runs into its
+        ' neighbours and breaks them.
+        Dim read As String
+        Using pdftotext As Process = Process.Start(New ProcessStartInfo("pdftotext", "-layout """ & pdf & """ -") With {
+                                                       .UseShellExecute = False, .RedirectStandardOutput = True})
+            read = pdftotext.StandardOutput.ReadToEnd()
+            pdftotext.WaitForExit()
+        End Using
+        Dim expected As List(Of String()) = ReportRun.ReportPageWords(report)
+        Assert.Equal(expected, read.Split(ChrW(12)).Take(expected.Count).Select(Function(t) t.Split({" "c, ChrW(10)}, StringSplitOptions.RemoveEmptyEntries)))
     End Sub
 
     ''' <summary>J19, J20, J22: the viewer opens the report, pages forward and back, zooms, finds a word,
