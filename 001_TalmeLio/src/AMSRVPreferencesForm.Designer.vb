@@ -178,7 +178,6 @@ Partial Class AMSRVPreferencesForm
         '
         'mbtnSave
         '
-        Me.mbtnSave.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.mbtnSave.Location = New System.Drawing.Point(418, 62)
         Me.mbtnSave.Name = "mbtnSave"
         Me.mbtnSave.Size = New System.Drawing.Size(80, 28)
@@ -187,7 +186,6 @@ Partial Class AMSRVPreferencesForm
         '
         'mbtnOpen
         '
-        Me.mbtnOpen.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.mbtnOpen.Location = New System.Drawing.Point(418, 28)
         Me.mbtnOpen.Name = "mbtnOpen"
         Me.mbtnOpen.Size = New System.Drawing.Size(80, 27)
