@@ -516,7 +516,7 @@ Module Module1
             Dim t As New Threading.Thread(AddressOf SetZalsaVioFilePermissions)
             t.Start()
             For Each updatefn In allFiles
-                slash = updatefn.LastIndexOf("\")
+                slash = updatefn.LastIndexOf(Path.DirectorySeparatorChar)
                 Dim shortName As String = updatefn.Substring(slash + 1)
                 Dim doUpdate As Boolean = True
                 If Not updatefn.ToUpper.EndsWith("DRADEREX.EXE") And Not updatefn.ToUpper.EndsWith("DRADEREX.EXENEW") And Not updatefn.ToUpper.EndsWith(".LOG") And Not updatefn.ToUpper.EndsWith("FORCEUPDATE.TXT") Then
