@@ -206,7 +206,7 @@ Partial Public Class MainForm
         Try
             msbMain.Text = "Installing the Fujitsu Net Cobol V10 (MT) runtime...please wait..."
 
-            strApplication = """" & (mstrInstallationFilesFolder & "\FujitsuNetCobolSVR101\FujitsuNetCobolSVR101.exe").ToUpper & """"
+            strApplication = mstrInstallationFilesFolder & "\FujitsuNetCobolSVR101\FujitsuNetCobolSVR101.exe"
             strParameters = String.Empty
             objProcess = Utils.StartProcess(strApplication, strParameters, False, True, True, ProcessWindowStyle.Maximized, False, True)
 
@@ -367,7 +367,7 @@ Partial Public Class MainForm
             strSetupErrorFilepath = mstrZalsaVioFolderName & "\FixZalsaVioInstallation.cmd"
             If IO.File.Exists(strSetupErrorFilepath) Then
                 UpdateStatus("Creating file associations...")
-                Shell(strSetupErrorFilepath, AppWinStyle.MinimizedNoFocus, True, -1)
+                Shell("cmd /c """ & strSetupErrorFilepath & """", AppWinStyle.MinimizedNoFocus, True, -1)
                 System.Threading.Thread.Sleep(2000)
             End If
 

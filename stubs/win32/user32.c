@@ -187,6 +187,13 @@ LRESULT SendMessageA(intptr_t hWnd, uint32_t Msg, intptr_t wParam, intptr_t lPar
     return send_message(hWnd, (int)Msg, wParam, lParam);
 }
 BOOL PostMessageA(intptr_t hWnd, uint32_t Msg, intptr_t wParam, intptr_t lParam) { return 0; }
+/* SendMessageTimeoutA: the setup broadcasts WM_SETTINGCHANGE (HWND_BROADCAST) once the COBOL run-time
+   is installed; no Windows window is there to take it, so the broadcast ends at once, done, result 0. */
+LRESULT SendMessageTimeoutA(intptr_t hWnd, uint32_t Msg, intptr_t wParam, intptr_t lParam, uint32_t fuFlags, uint32_t uTimeout, intptr_t *lpdwResult)
+{
+    if (lpdwResult) *lpdwResult = 0;
+    return 1;
+}
 intptr_t GetActiveWindow(void) { return 0; }
 intptr_t SetActiveWindow(intptr_t hWnd) { return 0; }
 
