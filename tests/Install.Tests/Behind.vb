@@ -62,6 +62,66 @@ Friend Module Behind
         Return If(File.Exists(list), File.ReadAllLines(list), New String() {})
     End Function
 
+    Private Const CobolKey As String = "Software\Fujitsu\Cobol"
+
+    ''' <summary>
+    ''' The COBOL run-time's version as the launcher and the setup read it (RTS_CurrentVersion under
+    ''' HKEY_LOCAL_MACHINE\Software\Fujitsu\Cobol), or Nothing. The key is closed at once: Mono keeps
+    ''' the values of an open key, and the run-time's installer writes them from its own process.
+    ''' </summary>
+    Public Function CobolRunTime() As Object
+        Using cobol As RegistryKey = Registry.LocalMachine.OpenSubKey(CobolKey)
+            Return cobol?.GetValue("RTS_CurrentVersion")
+        End Using
+    End Function
+
+    ''' <summary>Takes the COBOL run-time away for a run; Dispose puts back what was there.</summary>
+    Public Function NoCobolRunTime() As IDisposable
+        Dim hadFujitsu As Boolean = Registry.LocalMachine.OpenSubKey("Software\Fujitsu") IsNot Nothing
+        Dim was As Object = CobolRunTime()
+        Registry.LocalMachine.DeleteSubKeyTree(CobolKey, False)
+        Return New Restorer(Sub()
+                                If Not hadFujitsu Then
+                                    Registry.LocalMachine.DeleteSubKeyTree("Software\Fujitsu", False)
+                                ElseIf was Is Nothing Then
+                                    Registry.LocalMachine.DeleteSubKeyTree(CobolKey, False)
+                                Else
+                                    Using cobol As RegistryKey = Registry.LocalMachine.CreateSubKey(CobolKey)
+                                        cobol.SetValue("RTS_CurrentVersion", was)
+                                    End Using
+                                End If
+                            End Sub)
+    End Function
+
+    ''' <summary>
+    ''' The file associations that FixZalsaVioInstallation.cmd sets under HKEY_CLASSES_ROOT; Dispose
+    ''' removes those that were not there before. Each key is closed after a look (see CobolRunTime):
+    ''' the command interpreter's stand-in writes them from its own process.
+    ''' </summary>
+    Public Function FileAssociations() As IDisposable
+        Dim keys As String() = {".ARF", "DRADEREX Report", ".YAC", "Draderex Cube File", ".ZCD", "Draderex Cube View File", ".DraderexCNF", ".AmsCNF", "Draderex Connection File"}
+        Dim fresh As String() = keys.Where(Function(k) ClassValue(k) Is Nothing).ToArray()
+        Return New Restorer(Sub()
+                                For Each key As String In fresh
+                                    Registry.ClassesRoot.DeleteSubKeyTree(key, False)
+                                Next
+                            End Sub)
+    End Function
+
+    Private Function ClassValue(ByVal name As String) As Object
+        Using key As RegistryKey = Registry.ClassesRoot.OpenSubKey(name)
+            Return key?.GetValue("")
+        End Using
+    End Function
+
+    ''' <summary>Checks that reports and connection files open with the programs of the client folder.</summary>
+    Public Sub AssertAssociatedWith(ByVal client As String)
+        Assert.Equal("DRADEREX Report", ClassValue(".ARF"))
+        Assert.Equal("""" & client & "/BelreLin.exe"" ""%1""", ClassValue("DRADEREX Report\shell\open\command"))
+        Assert.Equal("Draderex Connection File", ClassValue(".DraderexCNF"))
+        Assert.Equal("""" & client & "/Draderex.exe"" ""%1""", ClassValue("Draderex Connection File\shell\open\command"))
+    End Sub
+
     Private NotInheritable Class Restorer
         Implements IDisposable
         Private ReadOnly mUndo As Action

@@ -18,6 +18,9 @@ Public Class DraderexStartupTests
     Private Shared Function RunBehindTheChecks() As String
         Directory.SetCurrentDirectory(Bin)
         SetField(Module1, Nothing, "mAppPath", Bin & "\")
+        ' Module1's state as a new process has it: the update window is closed at the end of an update.
+        SetField(Module1, Nothing, "mInstallFujitsuCobol", False)
+        SetField(Module1, Nothing, "fStartup", New Draderex.Startup.Startup())
         Dim before As New HashSet(Of String)(Processes())
         Dim started As String = Nothing
         Dim watch As New Thread(Sub() started = WatchForClient(before, 20000))
@@ -121,6 +124,43 @@ Public Class DraderexStartupTests
             File.Delete(Path.Combine(Bin, "FilesUpdated.txt"))
             File.SetLastWriteTime(ClientExe, installedTime)
             Directory.Delete(Path.GetDirectoryName(list), True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub InstallsTheCobolRunTimeUpdateAndSaysWhenItDidNotInstall()
+        Assert.True(File.Exists(ClientExe), "bin/ZalsaVio.exe (028) is needed: Draderex.exe starts it")
+        Dim update As String = Path.Combine(Updates, "FujitsuNetCobolSVR101.exe")
+        Directory.CreateDirectory(Updates)
+        File.Copy(Path.Combine(Bin, "FujitsuNetCobolSVR101.exe"), update, True)
+        Dim notAFolder As String = Path.Combine(NewFolder("J23Cobol"), "file")
+        File.WriteAllText(notAFolder, "")
+        Try
+            Using cobol As IDisposable = NoCobolRunTime(),
+                  person As New User(Function(f)
+                                         If Not TypeOf f Is Draderex.Utils.DraderexMessage Then Return False
+                                         DirectCast(f, Draderex.Utils.DraderexMessage).Button1.PerformClick() ' NOW
+                                         Return True
+                                     End Function)
+                ' The installer cannot write the machine's registry (its folder would be under a file).
+                Using env As IDisposable = WindowsEnvironment("MONO_REGISTRY_PATH", Path.Combine(notAFolder, "registry"))
+                    RunBehindTheChecks()
+                End Using
+                Assert.Contains("CobolUpdateMsg: Updating the Fujitsu Runtime", person.Seen)
+                Assert.Contains("MessageBoxForm: Fujitsu runtime did not install properly.", person.Seen)
+                Assert.Null(CobolRunTime())
+
+                person.Seen.Clear()
+                RunBehindTheChecks()
+                Assert.Contains("CobolUpdateMsg: Updating the Fujitsu Runtime", person.Seen)
+                Assert.DoesNotContain(person.Seen, Function(s) s.StartsWith("MessageBox"))
+                Assert.Equal("V91L10", CobolRunTime())
+            End Using
+        Finally
+            File.Delete(update)
+            File.Delete(NorL)
+            File.Delete(Path.Combine(Bin, "FilesUpdated.txt"))
+            Directory.Delete(Path.GetDirectoryName(notAFolder), True)
         End Try
     End Sub
 
