@@ -195,25 +195,18 @@ Public Class CubeForm
         Dim exp As Exception
         Dim strArf As String = String.Empty
         Dim tempFiles As CodeDom.Compiler.TempFileCollection
-        Dim enumFiles As IEnumerator
 
         Try
             tempFiles = New CodeDom.Compiler.TempFileCollection()
             ' Keeps the collection from deleting the file itself, because the viewer reads it
             ' after this method returns.
             tempFiles.KeepFiles = True
-            tempFiles.AddExtension("arf")
-            enumFiles = tempFiles.GetEnumerator()
-            ' The collection holds only the one name added above, so the first item is the report
-            ' path.
-            enumFiles.MoveNext()
-
-            strArf = CType(enumFiles.Current, String)
+            strArf = tempFiles.AddExtension("arf")
 
             mCube.ExportToDRADEREXReport(strArf)
             ' The report viewer is installed beside this program; the report path is quoted as it
             ' may hold spaces.
-            Shell("""" + Application.StartupPath + "\BelreLin.exe"" """ + strArf + """", AppWinStyle.MaximizedFocus)
+            Shell("""" + Path.Combine(Application.StartupPath, "BelreLin.exe") + """ """ + strArf + """", AppWinStyle.MaximizedFocus)
 
         Catch exp
             mErrorDialog.ShowError("Open DRADEREX Report", exp)
