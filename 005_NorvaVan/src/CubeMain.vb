@@ -36,13 +36,12 @@ Public Module CubeMain
 
     <STAThread()> Public Sub Main(ByVal args() As String)
         Application.EnableVisualStyles()
-        Dim frm As CubeForm
         Try
-            frm = StartCubeForm(args)
+            StartCubeForm(args)
         Catch ex As Exception
-            ' CubeForm has shown why the file could not be opened.
-            Exit Sub
+            ' CubeForm has queued on the main window the error telling why the file could not be
+            ' opened; the window's message loop shows it, and the window stays open for another file.
         End Try
-        Application.Run(frm.MdiParent)
+        Application.Run(Draderex.Utils.cUtils.MdiMainForm)
     End Sub
 End Module
