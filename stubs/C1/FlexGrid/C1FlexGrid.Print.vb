@@ -17,7 +17,7 @@ Namespace C1.Win.C1FlexGrid
                 doc.DocumentName = docName
                 Dim nextRow As Integer = 0
                 AddHandler doc.BeginPrint, Sub(s, e) nextRow = mRows.Fixed
-                AddHandler doc.PrintPage, Sub(s, e) nextRow = PrintPage(e, flags, nextRow)
+                AddHandler doc.PrintPage, Sub(s, e) nextRow = PrintPage(e, flags, nextRow, doc.PrintController.IsPreview)
                 If (flags And PrintGridFlags.ShowPageSetupDialog) <> 0 Then
                     Using dlg As New PageSetupDialog
                         dlg.Document = doc
@@ -28,6 +28,17 @@ Namespace C1.Win.C1FlexGrid
                     Using dlg As New PrintPreviewDialog
                         dlg.Document = doc
                         dlg.Text = docName
+                        ' Mono's preview window does nothing for its printer button (the first on its
+                        ' ToolBar): it prints the document here, through the document's own printer
+                        ' controller, which the preview replaced with its own.
+                        Dim controller As PrintController = doc.PrintController
+                        For Each bar As ToolBar In dlg.Controls.OfType(Of ToolBar)()
+                            AddHandler bar.ButtonClick, Sub(s, e)
+                                                            If Not Equals(e.Button.Tag, 0) Then Return
+                                                            doc.PrintController = controller
+                                                            doc.Print()
+                                                        End Sub
+                        Next
                         dlg.ShowDialog(Me)
                     End Using
                 ElseIf (flags And PrintGridFlags.ShowPrintDialog) <> 0 Then
@@ -43,7 +54,7 @@ Namespace C1.Win.C1FlexGrid
         End Sub
 
         ' Draws one page from the data row firstRow on and returns the row the next page starts at.
-        Private Function PrintPage(ByVal e As PrintPageEventArgs, ByVal flags As PrintGridFlags, ByVal firstRow As Integer) As Integer
+        Private Function PrintPage(ByVal e As PrintPageEventArgs, ByVal flags As PrintGridFlags, ByVal firstRow As Integer, ByVal preview As Boolean) As Integer
             Dim g As Graphics = e.Graphics
             Dim page As Rectangle = e.MarginBounds
             Dim cols As New List(Of Integer)
@@ -57,6 +68,13 @@ Namespace C1.Win.C1FlexGrid
             Dim scale As Single = 1
             If (flags And (PrintGridFlags.FitToPageWidth Or PrintGridFlags.FitToPage)) <> 0 AndAlso totalW > page.Width Then scale = CSng(page.Width / totalW)
             Dim state As Drawing2D.GraphicsState = g.Save()
+            ' A Mono (libgdiplus) printer page draws text as if each unit of its page were a point (in
+            ' its hundredths of an inch, 100/72 too large). Drawn in points, scaled to the hundredths of
+            ' an inch it is laid out in, the text has the size the preview shows.
+            If Not preview Then
+                g.PageUnit = GraphicsUnit.Point
+                g.ScaleTransform(0.72F, 0.72F)
+            End If
             g.TranslateTransform(page.Left, page.Top)
             g.ScaleTransform(scale, scale)
             Dim availH As Single = page.Height / scale
