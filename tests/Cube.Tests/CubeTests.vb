@@ -79,6 +79,24 @@ Friend Module CubeGrid
         button.DropDownItems(strTo).PerformClick()
     End Sub
 
+    ''' <summary>Clicks a button of the cube viewer's own toolbar, as the mouse does.</summary>
+    Public Sub ClickToolbarButton(ByVal frm As Form, ByVal index As Integer)
+        Dim bar As ObviTia.CubeToolbar = Find(Of ObviTia.CubeToolbar)(frm.MdiParent)
+        GetType(ToolBar).GetMethod("OnButtonClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+            Invoke(bar, {New ToolBarButtonClickEventArgs(bar.Buttons(index))})
+    End Sub
+
+    ''' <summary>Waits up to ms milliseconds for the condition, letting this thread's windows work.</summary>
+    Public Function WaitFor(ByVal condition As Func(Of Boolean), ByVal ms As Integer) As Boolean
+        Dim sw As Stopwatch = Stopwatch.StartNew()
+        Do Until condition()
+            If sw.ElapsedMilliseconds > ms Then Return False
+            Application.DoEvents()
+            Threading.Thread.Sleep(100)
+        Loop
+        Return True
+    End Function
+
     ''' <summary>A number as the grid shows it.</summary>
     Public Function N(ByVal dblValue As Double) As String
         Return dblValue.ToString("#,##0.##", CultureInfo.CurrentCulture)

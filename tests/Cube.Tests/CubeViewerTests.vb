@@ -43,13 +43,52 @@ Public Class CubeViewerTests
     <Fact>
     Public Sub SendToExcelButtonOpensTheGridInExcel()
         Dim frm As CubeForm = CubeMain.StartCubeForm({Sample})
-        Dim bar As CubeToolbar = Find(Of CubeToolbar)(frm.MdiParent)
         Dim before As Integer = Excel.Application.Running.Length
-        GetType(ToolBar).GetMethod("OnButtonClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-            Invoke(bar, {New ToolBarButtonClickEventArgs(bar.Buttons(2))})
+        ClickToolbarButton(frm, 2)
         Dim opened As Excel.Application = Excel.Application.Running.Skip(before).Single()
         Assert.True(opened.Visible)
         Assert.Equal(GridLines(frm), opened.Workbooks.Single().Rows)
         frm.MdiParent.Close()
+    End Sub
+
+    <Fact>
+    Public Sub SendToBelreLinButtonOpensTheExportedReportInTheViewer()
+        Dim frm As CubeForm = CubeMain.StartCubeForm({Sample})
+        ClickToolbarButton(frm, 3)
+        ' The viewer, a program of its own, names the report it has opened in its window's title.
+        Const Caption As String = "DRADEREX Report Viewer - "
+        Dim title As String = ""
+        Assert.True(WaitFor(Function()
+                                Using xdotool As Process = Process.Start(New ProcessStartInfo("xdotool", "search --name ""^" & Caption & ".*\.arf$"" getwindowname") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+                                    title = xdotool.StandardOutput.ReadToEnd().Trim()
+                                    xdotool.WaitForExit()
+                                End Using
+                                Return title.Length > 0
+                            End Function, 60000), "BelreLin shows no report")
+        Dim arf As String = title.Substring(Caption.Length)
+        Assert.Equal("PGAMS Cube Report", File.ReadLines(arf).First())
+        For Each viewer As Process In Process.GetProcesses().Where(Function(p) File.Exists("/proc/" & p.Id & "/cmdline") AndAlso File.ReadAllText("/proc/" & p.Id & "/cmdline").Contains(arf))
+            viewer.Kill()
+        Next
+        frm.MdiParent.Close()
+    End Sub
+
+    <Fact>
+    Public Sub CubeExeOnAFileThatIsNoCubeShowsTheErrorDialog()
+        Dim bad As String = Path.Combine(Path.GetTempPath(), "CubeViewerTestBad.yac")
+        File.WriteAllText(bad, "not a cube")
+        Dim program As New Threading.Thread(Sub() CubeMain.Main({bad}))
+        program.SetApartmentState(Threading.ApartmentState.STA)
+        program.IsBackground = True
+        program.Start()
+        Dim dialog As Draderex.Utils.GarreFenFrm = Nothing
+        Assert.True(WaitFor(Function()
+                                dialog = Application.OpenForms.OfType(Of Draderex.Utils.GarreFenFrm)().FirstOrDefault(Function(f) f.Visible)
+                                Return dialog IsNot Nothing
+                            End Function, 20000), "no error dialog")
+        Assert.Equal("Open Draderex Cube Error!", dialog.ErrString)
+        Dim host As Form = Draderex.Utils.cUtils.MdiMainForm
+        host.Invoke(New Action(Sub() host.Close()))
+        Assert.True(program.Join(10000))
     End Sub
 End Class

@@ -114,4 +114,42 @@ Public Class PowerGridTests
         Assert.Equal({",Region,Rep,Product,Units,Amount", "Grand Total,,,,50,620.74",
                       ",Total for West,,,7,116.00", ",Total for North,,,21,243.99", ",Total for East,,,22,260.75"}, File.ReadAllLines(layout))
     End Sub
+
+    <Fact>
+    Public Sub PrintGivesAPageWithTheHeadingsAndRowsWhole()
+        ' The default printer is cups-pdf: each job becomes a PDF in the PDF folder of the home.
+        Dim spool As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
+        Dim before As New HashSet(Of String)(If(Directory.Exists(spool), Directory.GetFiles(spool, "*.pdf"), New String() {}))
+        Dim shown() As String
+        Using run As New PowerGridRun(SalesFile())
+            shown = run.Shown()
+            run.Form.BeginInvoke(New Action(Sub() run.Menu("mnuFilePrintGrid").PerformClick()))
+            ' The print dialog, answered OK for the default printer.
+            Dim dialog As Form = Nothing
+            Dim sw As Stopwatch = Stopwatch.StartNew()
+            While dialog Is Nothing AndAlso sw.ElapsedMilliseconds < 20000
+                Threading.Thread.Sleep(100)
+                dialog = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "DialogForm" AndAlso f.Visible)
+            End While
+            Assert.NotNull(dialog)
+            dialog.Invoke(New Action(Sub() dialog.AcceptButton.PerformClick()))
+
+            ' Other programs may print meanwhile: the job is the new PDF holding the grid's rows.
+            Dim printed As String = ""
+            sw.Restart()
+            While Not printed.Contains("Adams") AndAlso sw.ElapsedMilliseconds < 60000
+                Threading.Thread.Sleep(500)
+                For Each pdf As String In Directory.GetFiles(spool, "*.pdf").Where(Function(f) Not before.Contains(f))
+                    Using pdftotext As Process = Process.Start(New ProcessStartInfo("pdftotext", "-layout """ & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+                        printed = pdftotext.StandardOutput.ReadToEnd()
+                        pdftotext.WaitForExit()
+                    End Using
+                    If printed.Contains("Adams") Then Exit For
+                Next
+            End While
+            For Each line As String In shown
+                Assert.Matches(String.Join(" +", line.Split("|"c).Where(Function(c) c.Length > 0).Select(Function(c) Text.RegularExpressions.Regex.Escape(c))), printed)
+            Next
+        End Using
+    End Sub
 End Class
