@@ -67,8 +67,12 @@ Public Class CubeViewerTests
                             End Function, 60000), "BelreLin shows no report")
         Dim arf As String = title.Substring(Caption.Length)
         Assert.Equal("PGAMS Cube Report", File.ReadLines(arf).First())
-        For Each viewer As Process In Process.GetProcesses().Where(Function(p) File.Exists("/proc/" & p.Id & "/cmdline") AndAlso File.ReadAllText("/proc/" & p.Id & "/cmdline").Contains(arf))
-            viewer.Kill()
+        For Each viewer As Process In Process.GetProcesses()
+            Try
+                If File.ReadAllText("/proc/" & viewer.Id & "/cmdline").Contains(arf) Then viewer.Kill()
+            Catch ex As IOException
+                ' A process that has just ended.
+            End Try
         Next
         frm.MdiParent.Close()
     End Sub
