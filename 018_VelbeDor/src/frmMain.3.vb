@@ -562,8 +562,9 @@ Partial Friend Class frmMain
 			End If
 
 			' While a scheme is being written or a default is being made, selection changes must
-			' not prompt, save or reload.
-			If mPuttingEnvironment Or mMakingDefaultScheme Then Exit Sub
+			' not prompt, save or reload, nor does a list left with nothing selected (cmdDelete_Click
+			' removing the selected scheme before it selects the first one).
+			If mPuttingEnvironment Or mMakingDefaultScheme Or cboScheme.SelectedIndex = -1 Then Exit Sub
 
 			mCurrentSchemeName = CType(cboScheme.SelectedItem, cEnvironment).SchemeName
 			mCrntSchemeFile = System.Windows.Forms.Application.StartupPath & "\" & mCurrentSchemeName & ".DraderexESF"

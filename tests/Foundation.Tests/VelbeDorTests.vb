@@ -3,10 +3,58 @@ Imports Xunit
 
 ''' <summary>
 ''' J32: VelbeDor's environment editor, opened through cEnvironment.ShowForm, adds a colour scheme
-''' and saves it to Schemes.xml and to its scheme file beside the program.
+''' and saves it to Schemes.xml and to its scheme file beside the program, and deletes a user's own
+''' scheme.
 ''' </summary>
 <Collection("ErrorDialog")>
 Public Class VelbeDorTests
+
+    ''' <summary>
+    ''' Opens the editor on its Color Schemes tab through cEnvironment.ShowForm and plays the user with act, called every 150 ms with the editor (Nothing until
+    ''' it is open) and the open forms; after 30 seconds every form is closed.
+    ''' </summary>
+    Private Shared Sub ShowEditor(ByVal env As VelbeDor.cEnvironment, ByVal act As Action(Of Form, List(Of Form)))
+        Dim ticks As Integer
+        Dim driver As New System.Windows.Forms.Timer With {.Interval = 150}
+        AddHandler driver.Tick,
+            Sub()
+                ticks += 1
+                Dim forms = Application.OpenForms.Cast(Of Form)().ToList()
+                If ticks > 200 Then
+                    driver.Stop()
+                    For Each f In forms : f.Close() : Next
+                Else
+                    act(forms.FirstOrDefault(Function(f) f.GetType().FullName = "VelbeDor.frmMain"), forms)
+                End If
+            End Sub
+        Try
+            Using owner As New Form()
+                owner.Show()
+                driver.Start()
+                env.ShowForm(owner, 2)
+                driver.Stop()
+            End Using
+        Finally
+            driver.Dispose()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Clicks the button through BeginInvoke, so the tick returns before the dialog it opens runs
+    ''' its own loop.
+    ''' </summary>
+    Private Shared Sub Click(ByVal form As Form, ByVal button As Button)
+        form.BeginInvoke(New MethodInvoker(AddressOf button.PerformClick))
+    End Sub
+
+    Private Shared Sub Click(ByVal form As Form, ByVal buttonName As String)
+        Click(form, CType(form.Controls.Find(buttonName, True)(0), Button))
+    End Sub
+
+    Private Shared Sub DeleteUser(ByVal user As String)
+        Dim userDir = Path.Combine(Application.StartupPath, "Users", user)
+        If Directory.Exists(userDir) Then Directory.Delete(userDir, True)
+    End Sub
 
     <Fact>
     Public Sub ShowForm_AddsSchemeAndSavesSchemesXmlAndSchemeFile()
@@ -18,48 +66,30 @@ Public Class VelbeDorTests
         Dim listed As New List(Of String)
         Dim tabShown As String = Nothing
         Dim stage As Integer
-        Dim ticks As Integer
-        Dim driver As New System.Windows.Forms.Timer With {.Interval = 150}
-
-        ' Plays the user: waits for the editor, clicks "Add new scheme", types the name into the
-        ' input box, then presses the colour tab's OK. Each click goes through BeginInvoke so the
-        ' tick returns before the dialog it opens runs its own loop.
-        AddHandler driver.Tick,
-            Sub()
-                ticks += 1
-                Dim forms = Application.OpenForms.Cast(Of Form)().ToList()
-                Dim editor = forms.FirstOrDefault(Function(f) f.GetType().FullName = "VelbeDor.frmMain")
-                Dim ask = forms.FirstOrDefault(Function(f) f.Text = "Save Scheme As")
-                If ticks > 200 Then
-                    driver.Stop()
-                    For Each f In forms : f.Close() : Next
-                ElseIf stage = 0 AndAlso editor IsNot Nothing AndAlso editor.Visible Then
-                    tabShown = CType(editor.Controls.Find("SSTab1", True)(0), TabControl).SelectedTab.Text
-                    For Each item In CType(editor.Controls.Find("cboScheme", True)(0), ComboBox).Items
-                        listed.Add(item.ToString())
-                    Next
-                    stage = 1
-                    Dim add = CType(editor.Controls.Find("cmdAddNewScheme", True)(0), Button)
-                    editor.BeginInvoke(New MethodInvoker(AddressOf add.PerformClick))
-                ElseIf stage = 1 AndAlso ask IsNot Nothing AndAlso ask.Visible Then
-                    ask.Controls.OfType(Of TextBox)().First().Text = scheme
-                    stage = 2
-                    ask.BeginInvoke(New MethodInvoker(AddressOf CType(ask.AcceptButton, Button).PerformClick))
-                ElseIf stage = 2 AndAlso ask Is Nothing AndAlso editor IsNot Nothing Then
-                    stage = 3
-                    Dim ok = CType(editor.Controls.Find("cmdOKColor", True)(0), Button)
-                    editor.BeginInvoke(New MethodInvoker(AddressOf ok.PerformClick))
-                End If
-            End Sub
 
         Try
             env.GetAppSettings("ACME", user, "Local")
-            Using owner As New Form()
-                owner.Show()
-                driver.Start()
-                env.ShowForm(owner, 2)
-                driver.Stop()
-            End Using
+            ' Clicks "Add new scheme", types the name into the input box, then presses the colour
+            ' tab's OK.
+            ShowEditor(env,
+                Sub(editor, forms)
+                    Dim ask = forms.FirstOrDefault(Function(f) f.Text = "Save Scheme As")
+                    If stage = 0 AndAlso editor IsNot Nothing AndAlso editor.Visible Then
+                        tabShown = CType(editor.Controls.Find("SSTab1", True)(0), TabControl).SelectedTab.Text
+                        For Each item In CType(editor.Controls.Find("cboScheme", True)(0), ComboBox).Items
+                            listed.Add(item.ToString())
+                        Next
+                        stage = 1
+                        Click(editor, "cmdAddNewScheme")
+                    ElseIf stage = 1 AndAlso ask IsNot Nothing AndAlso ask.Visible Then
+                        ask.Controls.OfType(Of TextBox)().First().Text = scheme
+                        stage = 2
+                        Click(ask, CType(ask.AcceptButton, Button))
+                    ElseIf stage = 2 AndAlso ask Is Nothing AndAlso editor IsNot Nothing Then
+                        stage = 3
+                        Click(editor, "cmdOKColor")
+                    End If
+                End Sub)
 
             Assert.Equal("Color Schemes", tabShown)
             ' The built-in scheme file that GetAppSettings wrote is offered in the list.
@@ -76,11 +106,62 @@ Public Class VelbeDorTests
             Assert.EndsWith(scheme & ".DraderexESF", CStr(rows(0)("SchemeFile")))
             Assert.False(ErrorDialogTests.WaitFor(Function() Application.OpenForms.OfType(Of Draderex.Utils.GarreFenFrm)().Any(Function(f) f.Visible), 1000), "an error was shown")
         Finally
-            driver.Dispose()
             env.Dispose()
             If File.Exists(schemeFile) Then File.Delete(schemeFile)
-            Dim userDir = Path.Combine(Application.StartupPath, "Users", user)
-            If Directory.Exists(userDir) Then Directory.Delete(userDir, True)
+            DeleteUser(user)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ShowForm_DeletesTheUsersSchemeAndShowsTheFirstWithNoError()
+        ErrorDialogTests.UseMainForm()
+        Dim user As String = "j32" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim scheme As String = "Gone" & user
+        Dim schemeFile As String = Path.Combine(Application.StartupPath, scheme & ".DraderexESF")
+        Dim env As New VelbeDor.cEnvironment()
+        Dim first As String = Nothing
+        Dim shown As String = Nothing
+        Dim errorShown As Boolean
+        Dim stage As Integer
+
+        Try
+            env.GetAppSettings("ACME", user, "Local")
+            ' The user's own scheme: a scheme file beside the program, as the editor saves one.
+            File.Copy(Path.Combine(Application.StartupPath, "AmsDefault.DraderexESF"), schemeFile)
+            ' Picks that scheme, clicks Delete and answers Yes; once the file is gone, reads the
+            ' scheme shown and cancels the editor.
+            ShowEditor(env,
+                Sub(editor, forms)
+                    Dim ask = forms.FirstOrDefault(Function(f) f.Text = "Delete Scheme?")
+                    For Each shownError In forms.OfType(Of Draderex.Utils.GarreFenFrm)().Where(Function(f) f.Visible)
+                        errorShown = True
+                        shownError.Close()
+                    Next
+                    If editor Is Nothing OrElse Not editor.Visible Then Return
+                    Dim combo = CType(editor.Controls.Find("cboScheme", True)(0), ComboBox)
+                    If stage = 0 Then
+                        combo.SelectedIndex = combo.FindStringExact(scheme)
+                        stage = 1
+                        Click(editor, "cmdDelete")
+                    ElseIf stage = 1 AndAlso ask IsNot Nothing AndAlso ask.Visible Then
+                        stage = 2
+                        Click(ask, ask.Controls.OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Yes"))
+                    ElseIf stage = 2 AndAlso ask Is Nothing AndAlso Not File.Exists(schemeFile) Then
+                        first = combo.Items(0).ToString()
+                        shown = combo.Text
+                        stage = 3
+                        Click(editor, "cmdCancel")
+                    End If
+                End Sub)
+
+            Assert.Equal(3, stage)
+            Assert.False(errorShown, "an error was shown")
+            Assert.Equal(first, shown)
+            Assert.NotEqual(scheme, shown)
+        Finally
+            env.Dispose()
+            If File.Exists(schemeFile) Then File.Delete(schemeFile)
+            DeleteUser(user)
         End Try
     End Sub
 
