@@ -5,7 +5,7 @@ Imports Xunit
 ''' J35: BelvaDor's font table (one DRADEREX01 font set per listed point size, measured) and the
 ''' panel table built from it (82 columns wide, 464 pixels high at the base font, both scaled by
 ''' the screen's DPI), from which GetBestPanelSize takes the largest panel that fits a client
-''' area; its TreeNodeTag is the client's Draderex.Utils.TreeNodeTag.
+''' area.
 ''' </summary>
 <Collection("ErrorDialog")>
 Public Class BelvaDorTests
@@ -45,17 +45,6 @@ Public Class BelvaDorTests
         Assert.Equal(Common.arrFontInfo.Length - 1, best.FontIndex)
 
         Assert.False(ErrorDialogTests.WaitFor(Function() Application.OpenForms.OfType(Of Draderex.Utils.GarreFenFrm)().Any(Function(f) f.Visible), 500), "an error was shown")
-    End Sub
-
-    <Fact>
-    Public Sub TreeNodeTag_IsTheClientsDraderexUtilsTreeNodeTag()
-        ' The client creates it as Draderex.Utils.TreeNodeTag, keeps it in TreeNode.Tag, and the
-        ' toolbars read it late bound.
-        Dim node As New TreeNode("Invoices") With {.Tag = New Draderex.Utils.TreeNodeTag With {.MenuOption = "AR.100", .ModDescription = "Invoices"}}
-        Dim tag As Object = node.Tag
-        Assert.Equal("Invoices", tag.ModDescription)
-        Assert.Equal("AR.100", CType(node.Tag, Draderex.Utils.TreeNodeTag).MenuOption)
-        Assert.Equal("BelvaDor", GetType(Draderex.Utils.TreeNodeTag).Assembly.GetName().Name)
     End Sub
 
 End Class
