@@ -133,9 +133,9 @@ Partial Public Class mdiMain
     Private Sub CreateEmptyFavoritesAndFilesTabPages()
         Try
             mOutLookPagesLoaded = True
-            Dim sql As String = "Select OutPageID, OutPageIndex, OutPageText, TabPageIndex From MuClientOutPages Where UserName='" &
-                                cUtils.CleanSqlString(oConn.UserID.ToUpper) & "' Order By TabPageIndex, OutPageIndex"
-            Dim dt As DataTable = oAcntDb.GetDataTable(sql, False)
+            Dim da As New Pervasive.Data.SqlClient.PsqlDataAdapter("Select OutPageID, OutPageIndex, OutPageText, TabPageIndex From MuClientOutPages Where UserName=? Order By TabPageIndex, OutPageIndex", oAcntDb.Conn)
+            da.SelectCommand.Parameters.Add(New Pervasive.Data.SqlClient.PsqlParameter("UserName", oConn.UserID.ToUpper))
+            Dim dt As New DataTable : da.Fill(dt)
             If dt IsNot Nothing Then
                 For Each dr As DataRow In dt.Rows
                     Dim pageText As String = Convert.ToString(dr("OutPageText")).TrimEnd

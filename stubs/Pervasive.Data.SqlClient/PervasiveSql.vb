@@ -4,7 +4,8 @@
 ' time, LOCALTIMESTAMP) and "Now() - n" (n days before it), "UPDATE t a SET a.col = ..." (the alias taken
 ' off the SET targets, which PostgreSQL refuses), and the system catalogue tables X$File (Xf$Id, Xf$Name) and
 ' X$Field (Xe$Id, Xe$File, Xe$Name), read from pg_catalog for the current schema; their names are compared in
-' lower case, as PostgreSQL keeps unquoted names. Text inside '...' literals is left as it is. The result
+' lower case, as PostgreSQL keeps unquoted names. The positional parameter markers ? become the named
+' parameters (@name) of the command, in order. Text inside '...' literals is left as it is. The result
 ' columns take back the spelling the statement gives them (PostgreSQL hands them back in lower case).
 Namespace Pervasive.Data.SqlClient
 
@@ -19,6 +20,7 @@ Namespace Pervasive.Data.SqlClient
         Private Shared ReadOnly NameRegex As New Regex("(\bas\s+)?([A-Za-z_][\w$]*)", RegexOptions.IgnoreCase)
         Private Shared ReadOnly XFileRegex As New Regex("\bX\$File\b", RegexOptions.IgnoreCase)
         Private Shared ReadOnly XFieldRegex As New Regex("\bX\$Field\b", RegexOptions.IgnoreCase)
+        Private Shared ReadOnly MarkerRegex As New Regex("\?")
         Private Shared ReadOnly XNameLiteralRegex As New Regex("(\bX[fe]\$Name\s*=\s*)'((?:[^']|'')*)'", RegexOptions.IgnoreCase)
 
         Private Const XFileTable As String =
@@ -34,9 +36,11 @@ Namespace Pervasive.Data.SqlClient
         Private Sub New()
         End Sub
 
-        Friend Shared Function ToPostgreSql(sql As String) As String
+        ''' <param name="parameterNames">The names of the command's parameters, in the order of its ? markers.</param>
+        Friend Shared Function ToPostgreSql(sql As String, Optional parameterNames As IList(Of String) = Nothing) As String
             If sql Is Nothing Then Return Nothing
             Dim result As String = sql
+            Dim marker As Integer = 0
 
             Dim top As Match = TopRegex.Match(result)
             If top.Success Then
@@ -62,6 +66,12 @@ Namespace Pervasive.Data.SqlClient
                 End If
                 code = ConvertRegex.Replace(code, Function(m) "CAST(" & m.Groups(1).Value & If(m.Groups(2).Value.ToUpperInvariant() = "SQL_INTEGER", " AS INTEGER)", " AS VARCHAR)"))
                 code = NowRegex.Replace(code, Function(m) If(m.Groups(1).Success, "(LOCALTIMESTAMP " & m.Groups(1).Value & " " & m.Groups(2).Value & " * INTERVAL '1 day')", "LOCALTIMESTAMP"))
+                If parameterNames IsNot Nothing Then
+                    code = MarkerRegex.Replace(code, Function(m)
+                                                         marker += 1
+                                                         Return If(marker <= parameterNames.Count, "@" & parameterNames(marker - 1), m.Value)
+                                                     End Function)
+                End If
                 parts(i) = code
             Next
             result = String.Concat(parts)

@@ -1,7 +1,7 @@
 ' Stand-in for the Pervasive PSQL ADO.NET provider (Pervasive.Data.SqlClient, outside code): a PsqlCommand
 ' that runs on the Npgsql connection of its PsqlConnection, after turning the Pervasive-only SQL the client
-' sends into PostgreSQL (see PervasiveSql.ToPostgreSql), and a PsqlDataAdapter whose tables keep the column
-' names as the statement spells them.
+' sends into PostgreSQL (see PervasiveSql.ToPostgreSql), a PsqlParameter for its ? markers (an Npgsql parameter),
+' and a PsqlDataAdapter whose tables keep the column names as the statement spells them.
 Namespace Pervasive.Data.SqlClient
 
     Public Class PsqlCommand
@@ -140,7 +140,7 @@ Namespace Pervasive.Data.SqlClient
             End If
             mInner.Connection = mConnection.Inner
             If mInner.CommandType = CommandType.Text Then
-                mInner.CommandText = PervasiveSql.ToPostgreSql(mCommandText)
+                mInner.CommandText = PervasiveSql.ToPostgreSql(mCommandText, If(mInner.Parameters.Count = 0, Nothing, mInner.Parameters.Select(Function(p) p.ParameterName).ToList()))
             Else
                 mInner.CommandText = mCommandText
             End If
@@ -150,6 +150,15 @@ Namespace Pervasive.Data.SqlClient
         Protected Overrides Sub Dispose(disposing As Boolean)
             If disposing Then mInner.Dispose()
             MyBase.Dispose(disposing)
+        End Sub
+    End Class
+
+    ''' <summary>A parameter of a PsqlCommand; the command's ? markers take its parameters in order.</summary>
+    Public Class PsqlParameter
+        Inherits Npgsql.NpgsqlParameter
+
+        Public Sub New(parameterName As String, value As Object)
+            MyBase.New(parameterName, value)
         End Sub
     End Class
 
