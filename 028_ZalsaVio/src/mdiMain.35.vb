@@ -21,8 +21,8 @@ Partial Public Class mdiMain
     ''' Sets up what the pieces of this form expect before the first connection: the UI thread's
     ''' synchronization context (channel and tunnel events are posted to it), the connection
     ''' object, the server command dispatchers of both channels, the timers, the mail lock, the
-    ''' tabbed MDI area, the toolbars and outlook bars, the power events and the child forms'
-    ''' full-screen, float and dock calls.
+    ''' tabbed MDI area, the toolbars and outlook bars, the starting menu font, the power events and
+    ''' the child forms' full-screen, float and dock calls.
     ''' </summary>
     Private Sub mdiMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
@@ -67,6 +67,9 @@ Partial Public Class mdiMain
             AddOutlookBarControls()
             InitializeToolbars()
             FavoritesPage.FavoritesContainer = AmsFavorites
+            ' The menus, tabs and status bar start in the font nearest the standard grid font's share
+            ' of the screen; a size the user has saved replaces it at sign-on (LoadSchemes).
+            cUtils.MenuFontIndex = Common.GetFontIndexBasedOnPercentScreenHeight(Common.StdGridCharPctOfScreen)
 
             AddHandler SystemEvents.PowerModeChanged, AddressOf SystemEvents_PowerModeChanged
 

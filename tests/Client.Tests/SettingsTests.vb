@@ -299,4 +299,31 @@ Public Class SettingsSignOnTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub NewUsersMenuFontIsInsideTheSizesTabsRangeAtEachSignOn()
+        Dim user = "NU" & New Random().Next(100000, 999999)
+        Dim folder = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Users", user)
+        Try
+            Using s As New ClientSession()
+                File.AppendAllLines(Path.Combine(s.DataFolder, "users.txt"), {ClientSession.Company & "," & user & ",newpw1"})
+                Dim fontSize As String = Nothing
+                For Each signOn In {1, 2}
+                    s.StartClient(ClientSession.SignOnArguments("newpw1", user))
+                    s.WaitSignedOn()
+                    ' The stored size, a share of the screen's height, is one the Sizes tab offers (1 % to 3.6 %).
+                    Dim stored = CSng(s.Query("mdiMain.UserSettingsSavedInDb.SizeOfMenuToolbarStatusBar"))
+                    Assert.InRange(stored, 0.01F, 0.036F)
+                    ' The status bar is laid out in the menu font, the same at each sign-on.
+                    Assert.NotEqual("0", s.Query("mdiMain.StatusBarMdiMain1.CharWidth"))
+                    If fontSize Is Nothing Then fontSize = s.Query("mdiMain.MainMenuStrip.Font.Size")
+                    Assert.Equal(fontSize, s.Query("mdiMain.MainMenuStrip.Font.Size"))
+                    s.Click("mdiMain.tsmiFileExit")
+                    Assert.True(s.ClientEnded(30000))
+                Next
+            End Using
+        Finally
+            If Directory.Exists(folder) Then Directory.Delete(folder, True)
+        End Try
+    End Sub
+
 End Class
