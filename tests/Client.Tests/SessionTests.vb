@@ -103,6 +103,37 @@ Public Class SessionTests
     End Sub
 
     <Fact>
+    Public Sub ConnectionManagerCreatesADesktopIconForTheProfile()
+        Dim profile = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Users", "Default.DraderexCNF")
+        Dim icon = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), "Default.lnk")
+        File.Delete(icon)
+        Try
+            Using s As New ClientSession()
+                s.SignOn()
+                s.Click("mdiMain.tsmiConnectionsManage")
+                s.WaitForForm("Connect")
+                s.Click("Connect.cmdAddNew")
+                s.WaitForForm("ConnectOptions")
+                s.SetText("ConnectOptions.txtIPAddress", ClientSession.Address)
+                s.SetText("ConnectOptions.txtCompany", ClientSession.Company)
+                s.SetText("ConnectOptions.txtUserID", ClientSession.User)
+                s.Probe("set ConnectOptions.chkCreateIcon.Checked True")
+                s.Click("ConnectOptions.cmdSaveAsDefault")
+                ClientSession.WaitFor(Function() Not s.FormOpen("ConnectOptions") OrElse s.FormOpen("GarreFenFrm"), "the profile to be saved")
+                Assert.False(s.FormOpen("GarreFenFrm"), "An error dialog is open.")
+                Assert.True(File.Exists(profile))
+                ' A shell link whose target is the profile.
+                Dim link = File.ReadAllBytes(icon)
+                Assert.Equal(&H4C, link(0))
+                Assert.Contains("\Users\Default.DraderexCNF" & vbNullChar, Text.Encoding.Default.GetString(link))
+            End Using
+        Finally
+            File.Delete(icon)
+            File.Delete(profile)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MenuTreeOptionRunsOnDoubleClick()
         Using s As New ClientSession()
             s.SignOn()
