@@ -57,19 +57,24 @@ Public Class SessionTests
         End Using
     End Sub
 
+    ''' <summary>Connections > Manage, Add New Connection, and this server, company and user filled in.</summary>
+    Private Shared Sub AddConnection(ByVal s As ClientSession)
+        s.Click("mdiMain.tsmiConnectionsManage")
+        s.WaitForForm("Connect")
+        s.Click("Connect.cmdAddNew")
+        s.WaitForForm("ConnectOptions")
+        s.SetText("ConnectOptions.txtIPAddress", ClientSession.Address)
+        s.SetText("ConnectOptions.txtCompany", ClientSession.Company)
+        s.SetText("ConnectOptions.txtUserID", ClientSession.User)
+    End Sub
+
     <Fact>
     Public Sub ConnectionManagerProfileReconnectsAndStartsTheClient()
         Dim profile = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Users", "Default.DraderexCNF")
         File.Delete(profile)
         Using s As New ClientSession()
             s.SignOn()
-            s.Click("mdiMain.tsmiConnectionsManage")
-            s.WaitForForm("Connect")
-            s.Click("Connect.cmdAddNew")
-            s.WaitForForm("ConnectOptions")
-            s.SetText("ConnectOptions.txtIPAddress", ClientSession.Address)
-            s.SetText("ConnectOptions.txtCompany", ClientSession.Company)
-            s.SetText("ConnectOptions.txtUserID", ClientSession.User)
+            AddConnection(s)
             s.Click("ConnectOptions.cmdSaveAsDefault")
             ClientSession.WaitFor(Function() File.Exists(profile) AndAlso Not s.FormOpen("ConnectOptions"), "the profile to be saved")
             s.Click("Connect.cmdOK")
@@ -110,13 +115,7 @@ Public Class SessionTests
         Try
             Using s As New ClientSession()
                 s.SignOn()
-                s.Click("mdiMain.tsmiConnectionsManage")
-                s.WaitForForm("Connect")
-                s.Click("Connect.cmdAddNew")
-                s.WaitForForm("ConnectOptions")
-                s.SetText("ConnectOptions.txtIPAddress", ClientSession.Address)
-                s.SetText("ConnectOptions.txtCompany", ClientSession.Company)
-                s.SetText("ConnectOptions.txtUserID", ClientSession.User)
+                AddConnection(s)
                 s.Probe("set ConnectOptions.chkCreateIcon.Checked True")
                 s.Click("ConnectOptions.cmdSaveAsDefault")
                 ClientSession.WaitFor(Function() Not s.FormOpen("ConnectOptions") OrElse s.FormOpen("GarreFenFrm"), "the profile to be saved")
