@@ -57,19 +57,24 @@ Public Class SessionTests
         End Using
     End Sub
 
+    ''' <summary>Connections > Manage, Add New Connection, and this server, company and user filled in.</summary>
+    Private Shared Sub AddConnection(ByVal s As ClientSession)
+        s.Click("mdiMain.tsmiConnectionsManage")
+        s.WaitForForm("Connect")
+        s.Click("Connect.cmdAddNew")
+        s.WaitForForm("ConnectOptions")
+        s.SetText("ConnectOptions.txtIPAddress", ClientSession.Address)
+        s.SetText("ConnectOptions.txtCompany", ClientSession.Company)
+        s.SetText("ConnectOptions.txtUserID", ClientSession.User)
+    End Sub
+
     <Fact>
     Public Sub ConnectionManagerProfileReconnectsAndStartsTheClient()
         Dim profile = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Users", "Default.DraderexCNF")
         File.Delete(profile)
         Using s As New ClientSession()
             s.SignOn()
-            s.Click("mdiMain.tsmiConnectionsManage")
-            s.WaitForForm("Connect")
-            s.Click("Connect.cmdAddNew")
-            s.WaitForForm("ConnectOptions")
-            s.SetText("ConnectOptions.txtIPAddress", ClientSession.Address)
-            s.SetText("ConnectOptions.txtCompany", ClientSession.Company)
-            s.SetText("ConnectOptions.txtUserID", ClientSession.User)
+            AddConnection(s)
             s.Click("ConnectOptions.cmdSaveAsDefault")
             ClientSession.WaitFor(Function() File.Exists(profile) AndAlso Not s.FormOpen("ConnectOptions"), "the profile to be saved")
             s.Click("Connect.cmdOK")
@@ -100,6 +105,31 @@ Public Class SessionTests
             s.WaitSignedOn()
         End Using
         File.Delete(profile)
+    End Sub
+
+    <Fact>
+    Public Sub ConnectionManagerCreatesADesktopIconForTheProfile()
+        Dim profile = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Users", "Default.DraderexCNF")
+        Dim icon = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), "Default.lnk")
+        File.Delete(icon)
+        Try
+            Using s As New ClientSession()
+                s.SignOn()
+                AddConnection(s)
+                s.Probe("set ConnectOptions.chkCreateIcon.Checked True")
+                s.Click("ConnectOptions.cmdSaveAsDefault")
+                ClientSession.WaitFor(Function() Not s.FormOpen("ConnectOptions") OrElse s.FormOpen("GarreFenFrm"), "the profile to be saved")
+                Assert.False(s.FormOpen("GarreFenFrm"), "An error dialog is open.")
+                Assert.True(File.Exists(profile))
+                ' A shell link whose target is the profile.
+                Dim link = File.ReadAllBytes(icon)
+                Assert.Equal(&H4C, link(0))
+                Assert.Contains("\Users\Default.DraderexCNF" & vbNullChar, Text.Encoding.Default.GetString(link))
+            End Using
+        Finally
+            File.Delete(icon)
+            File.Delete(profile)
+        End Try
     End Sub
 
     <Fact>
