@@ -8,7 +8,9 @@
 ' company database (tables Customer and CustOrder, made from ScreenModule.sql of the data folder):
 '   Enter   looks the customer number up: a bad or unknown number gets FIELDERR and SCREENMSG; a
 '           customer gets its fields (SCREENWRITE) and its orders in grid 1 (DEFINEGRID, PUTROWS of
-'           the first page; NeedRowsRet gets the rows asked for);
+'           the first page; NeedRowsRet gets the rows asked for; a NeedRowsRet with a column and
+'           an order, a click on a grid heading, reads the orders again sorted by that column and
+'           replaces the grid's rows, then SCREENREAD: the client locked the screen till then);
 '   F5      BROWSE OPEN for a file to attach; BrowseRet's file name is shown;
 '   F6      SCREENLOCK; ScreenLockRet tells whether the user cancelled;
 '   F8      EXIT.
@@ -89,7 +91,11 @@ Public Class ScreenModuleService
             Case "SCREENRET"
                 ScreenReturned(fields)
             Case "NEEDROWSRET"
-                SendRows(Field(fields, 1), CInt(Val(Field(fields, 2))), CInt(Val(Field(fields, 3))), False)
+                If Field(fields, 5).Length > 0 Then
+                    SortRows(Field(fields, 1), CInt(Val(Field(fields, 3))), CInt(Val(Field(fields, 4))), Field(fields, 5))
+                Else
+                    SendRows(Field(fields, 1), CInt(Val(Field(fields, 2))), CInt(Val(Field(fields, 3))), False)
+                End If
             Case "BROWSERET"
                 Dim chosen = Field(fields, 1)
                 m_Records.Send("SCREENMSG", If(chosen.Length = 0, "No file was chosen.", "File chosen: " & chosen))
@@ -159,17 +165,7 @@ Public Class ScreenModuleService
                         End If
                     End Using
                 End Using
-                If customer IsNot Nothing Then
-                    Using command As New Npgsql.NpgsqlCommand("SELECT OrderNo, OrderDate, Amount, Status FROM CustOrder WHERE CustNo = @no ORDER BY OrderNo", connection)
-                        command.Parameters.AddWithValue("no", customerNo)
-                        Using reader = command.ExecuteReader()
-                            While reader.Read()
-                                orders.Add({reader.GetString(0), reader.GetDateTime(1).ToString("MMddyy"),
-                                            reader.GetDecimal(2).ToString("0.00", Globalization.CultureInfo.InvariantCulture), reader.GetString(3)})
-                            End While
-                        End Using
-                    End Using
-                End If
+                If customer IsNot Nothing Then orders = ReadOrders(connection, customerNo, "OrderNo")
             End Using
         Catch ex As Exception
             TunnelServer.Log("Screen channel {0}: the database cannot be read: {1}", m_Channel.Number, ex.Message)
@@ -189,6 +185,43 @@ Public Class ScreenModuleService
         DefineOrdersGrid()
         SendRows("GRID_1", 1, Math.Min(PageRows, orders.Count), True)
         m_Records.Send("SCREENMSG", customer(0) & ": " & orders.Count & " orders.")
+        ReadScreen("1", "1")
+    End Sub
+
+    ''' <summary>The customer's orders as the grid shows them, in this ORDER BY.</summary>
+    Private Shared Function ReadOrders(ByVal connection As Npgsql.NpgsqlConnection, ByVal customerNo As String, ByVal orderBy As String) As List(Of String())
+        Dim orders As New List(Of String())
+        Using command As New Npgsql.NpgsqlCommand("SELECT OrderNo, OrderDate, Amount, Status FROM CustOrder WHERE CustNo = @no ORDER BY " & orderBy, connection)
+            command.Parameters.AddWithValue("no", customerNo)
+            Using reader = command.ExecuteReader()
+                While reader.Read()
+                    orders.Add({reader.GetString(0), reader.GetDateTime(1).ToString("MMddyy"),
+                                reader.GetDecimal(2).ToString("0.00", Globalization.CultureInfo.InvariantCulture), reader.GetString(3)})
+                End While
+            End Using
+        End Using
+        Return orders
+    End Function
+
+    ''' <summary>The grid's columns by their field numbers less 41 (DefineOrdersGrid numbers them 41-44).</summary>
+    Private Shared ReadOnly OrderColumns As String() = {"OrderNo", "OrderDate", "Amount", "Status"}
+
+    ''' <summary>A heading click: the orders sorted by that column, A ascending, D descending (R, no
+    ''' order: by order number), rows 1..last of them in place of the grid's, then SCREENREAD.</summary>
+    Private Sub SortRows(ByVal grid As String, ByVal last As Integer, ByVal column As Integer, ByVal order As String)
+        Dim index = column - 41
+        Dim orderBy = If(index >= 0 AndAlso index < OrderColumns.Length AndAlso order <> "R", OrderColumns(index) & If(order = "D", " DESC", "") & ", ", "") & "OrderNo"
+        Try
+            Using connection = OpenCompanyDatabase()
+                m_Orders = ReadOrders(connection, m_CustomerNo, orderBy)
+            End Using
+        Catch ex As Exception
+            TunnelServer.Log("Screen channel {0}: the database cannot be read: {1}", m_Channel.Number, ex.Message)
+            m_Records.Send("SCREENMSG", "The customer file cannot be read now.")
+            ReadScreen("1", "1")
+            Return
+        End Try
+        SendRows(grid, 1, last, True)
         ReadScreen("1", "1")
     End Sub
 

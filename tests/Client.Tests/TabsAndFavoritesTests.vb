@@ -89,6 +89,32 @@ Public Class ScreenTabsTests
     End Sub
 
     <Fact>
+    Public Sub GridHeadingClickGetsTheRowsSortedByTheServerAndLeavesTheScreenUsable()
+        OpenFromTree("Aged Trial Balance", "AR.AGING")
+        Dim screen = "mdiMain.CrntClientForServerProcess.DraderexFormPropertyExtention"
+        Dim panel = screen & ".Form.PanelCtl.Controls"
+        Dim fields = screen & ".FieldAndGridsByPosition"
+        Dim named = Function(list As String, name As String) list & "(" & Enumerable.Range(0, CInt(m_Session.Query(list & ".Count"))).First(Function(c) m_Session.Query(list & "(" & c & ").Name") = name) & ")"
+        Dim grid = named(fields, "GRID_1"), customerNumber = named(fields, "CUSTNO")
+        Dim orders = Function() String.Join(",", m_Session.Probe("rows " & grid & " ORDER").Split(New String() {" | "}, StringSplitOptions.None))
+        Dim usable = Function() m_Session.Query(screen & ".ScreenIsLocked") = "False" AndAlso m_Session.Query(customerNumber & ".Enabled") = "True"
+        m_Session.SetText(customerNumber, "1001")
+        m_Session.Click(named(panel, "FKEY0"))
+        ClientSession.WaitFor(Function() orders().StartsWith("SO01001,SO01002,") AndAlso usable(), "customer 1001's orders")
+
+        ' A click on the Date heading: the server sends the orders by date; again: the other way.
+        Dim dateCol = Enumerable.Range(0, CInt(m_Session.Query(grid & ".Cols.Count"))).First(Function(c) m_Session.Query(grid & ".Cols(" & c & ").Name") = "DATE")
+        Dim heading = (CInt(m_Session.Query(grid & ".Cols(" & dateCol & ").Left")) + CInt(m_Session.Query(grid & ".Cols(" & dateCol & ").Width")) \ 2) & " " & (CInt(m_Session.Query(grid & ".Rows(0).Height")) \ 2)
+        Dim byDate = {12, 24, 1, 13, 25, 2, 14, 3, 15, 4, 16, 5, 17, 6, 18, 7, 19, 8, 20, 9, 21, 10, 22, 11, 23}.Select(Function(n) "SO01" & n.ToString("000")).ToList()
+        m_Session.Probe("mouse " & grid & " " & heading)
+        ClientSession.WaitFor(Function() orders() = String.Join(",", byDate) AndAlso usable(), "the orders by date")
+        byDate.Reverse()
+        m_Session.Probe("mouse " & grid & " " & heading)
+        ClientSession.WaitFor(Function() orders() = String.Join(",", byDate) AndAlso usable(), "the orders by date, latest first")
+        CloseActiveScreen()
+    End Sub
+
+    <Fact>
     Public Sub PlusOptionOnTheCommandBarStartsASecondInstance()
         OpenFromTree("Sales by Customer", "AR.SALES")
         m_Session.TypeCommand("+AR.SALES")
