@@ -187,7 +187,7 @@ Public Class SessionTests
     End Sub
 
     <Fact>
-    Public Sub InactiveSessionLocksWarnsOfTheAutoLogoffAndEndsAtIt()
+    Public Sub InactiveSessionLocksWarnsOfTheAutoLogoffEndsAtItAndFileExitThenEndsTheProgram()
         Using s As New ClientSession()
             s.SignOn()
             ' Locked after 3 seconds without input; the log-off, at 70, is counted down for 60 seconds.
@@ -199,6 +199,10 @@ Public Class SessionTests
             Assert.True(s.ServerLogged("received ExitRet"))
             Assert.Equal("False", s.Query("mdiMain.UserSignedIn"))
             Assert.DoesNotContain("Client Error", s.ClientLog())
+            s.Click("Connect.cmdCancel")
+            ClientSession.WaitFor(Function() Not s.FormOpen("Connect"), "the connection manager to close")
+            s.Click("mdiMain.tsmiFileExit")
+            Assert.True(s.ClientEnded(30000))
         End Using
     End Sub
 

@@ -14,11 +14,18 @@
 ' gets its WM_TIMER in that loop. Mono's WinForms marks a timer busy for its whole Tick handler and
 ' fires no tick of it until the handler returns; when the window's thread is idle while a modal
 ' dialog shows, the busy mark of the open forms' timers is cleared.
+' On Windows a message loop also ends once its form's window is gone (the auto log-off disposes the
+' lock dialog from a tick within the dialog's loop; Application.Exit then destroys the main window).
+' Mono's loop waits for a WM_QUIT, which is lost when it is posted to the window just destroyed, so
+' the client never left the lock dialog's loop and File > Exit left it running; when the window's
+' thread is idle in a loop whose form has no window, the loop is ended as for a form that closes.
 Friend Module ModalDialogs
 
     Private ReadOnly s_Watched As New HashSet(Of Form)
     Private ReadOnly s_DisabledByShowDialog As FieldInfo = GetType(Form).GetField("disabled_by_showdialog", BindingFlags.NonPublic Or BindingFlags.Instance)
     Private ReadOnly s_TimerBusy As FieldInfo = GetType(System.Windows.Forms.Timer).GetField("Busy", BindingFlags.NonPublic Or BindingFlags.Instance)
+    Private ReadOnly s_LoopThread As Type = GetType(Form).Assembly.GetType("System.Windows.Forms.Application+MWFThread")
+    Private ReadOnly s_Closing As FieldInfo = GetType(Form).GetField("closing", BindingFlags.NonPublic Or BindingFlags.Instance)
 
     Public Sub Watch()
         If s_DisabledByShowDialog IsNot Nothing Then AddHandler Application.Idle, AddressOf OnIdle
@@ -36,6 +43,7 @@ Friend Module ModalDialogs
         For Each dialog In s_Watched.ToList()
             OnHandleDestroyed(dialog, EventArgs.Empty)
         Next
+        EndLoopOfDestroyedForm()
         If s_TimerBusy Is Nothing OrElse Not s_Watched.Any(Function(f) f.Modal) Then Return
         For Each owner In s_Watched
             For Each field In TimerFields(owner.GetType())
@@ -60,6 +68,19 @@ Friend Module ModalDialogs
         s_TimerFields(formType) = found
         Return found
     End Function
+
+    ''' <summary>Ends the loop the thread runs when that loop's form has lost its window: a form of
+    ''' the host's own, never shown and marked closing, takes its place, and the message posted to it
+    ''' has the loop look at its form again and end as for a form that closes.</summary>
+    Private Sub EndLoopOfDestroyedForm()
+        Dim current = s_LoopThread.GetProperty("Current", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Static).GetValue(Nothing, Nothing)
+        Dim context = DirectCast(current.GetType().GetProperty("Context", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(current, Nothing), ApplicationContext)
+        If context Is Nothing OrElse context.MainForm Is Nothing OrElse context.MainForm.IsHandleCreated Then Return
+        Dim standIn As New Form
+        s_Closing.SetValue(standIn, True)
+        context.MainForm = standIn
+        If standIn.Handle <> IntPtr.Zero Then standIn.BeginInvoke(New MethodInvoker(Sub() standIn.Text = ""))
+    End Sub
 
     Private Sub OnHandleDestroyed(ByVal sender As Object, ByVal e As EventArgs)
         Dim dialog = DirectCast(sender, Form)
