@@ -238,6 +238,7 @@ Public Class SettingsTests
         Dim saved = Path.Combine(m_Folder, "saved.arf")
         MainToolbarButton("tsbSave")
         m_Session.ChooseFile(saved)
+        ClientSession.WaitFor(Function() File.Exists(saved) AndAlso New FileInfo(saved).Length = New FileInfo(report).Length, "the saved report")
         Assert.Equal(File.ReadAllBytes(report), File.ReadAllBytes(saved))
 
         Dim printouts = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
