@@ -2,8 +2,8 @@
 ' on the window's thread. A path names an open form by its type (the newest one) and then members,
 ' fields or properties of any access, e.g. "mdiMain.StatusBarMdiMain1.AmsCompany"; "Name(2)"
 ' reads the default indexer of Name.
-'   forms                 the visible forms and the dialogs whose modal loop runs on (a dialog hidden
-'                         ends its loop once the messages queued before go): "Type:Text" joined by " | "
+'   forms                 the visible forms and the dialogs whose modal loop runs on (a dialog closed or
+'                         hidden ends its loop once the messages queued before go): "Type:Text" joined by " | "
 '   get <path>            the value's text
 '   set <path> <text>     sets a field or property (the text converted to its type)
 '   click <path>          PerformClick on a button or menu item, without waiting for it
@@ -62,7 +62,13 @@ Friend Module ClientProbe
         Select Case parts(0)
             Case "forms"
                 Return CStr(ui.Invoke(New Func(Of String)(
-                    Function() String.Join(" | ", Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible OrElse f.Modal).Select(Function(f) f.GetType().Name & ":" & f.Text)))))
+                    Function()
+                        ' A dialog that has closed leaves the open forms while its loop runs on.
+                        Dim shown = Application.OpenForms.Cast(Of Form)().ToList()
+                        Dim looping = ModalDialogs.LoopContext()
+                        If looping IsNot Nothing AndAlso looping.MainForm IsNot Nothing AndAlso Not shown.Contains(looping.MainForm) Then shown.Add(looping.MainForm)
+                        Return String.Join(" | ", shown.Where(Function(f) f.Visible OrElse f.Modal).Select(Function(f) f.GetType().Name & ":" & f.Text))
+                    End Function)))
             Case "get"
                 Return CStr(ui.Invoke(New Func(Of String)(Function() Text(Resolve(parts(1))))))
             Case "set"

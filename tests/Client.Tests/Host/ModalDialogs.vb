@@ -73,14 +73,20 @@ Friend Module ModalDialogs
     ''' the host's own, never shown and marked closing, takes its place, and the message posted to it
     ''' has the loop look at its form again and end as for a form that closes.</summary>
     Private Sub EndLoopOfDestroyedForm()
-        Dim current = s_LoopThread.GetProperty("Current", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Static).GetValue(Nothing, Nothing)
-        Dim context = DirectCast(current.GetType().GetProperty("Context", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(current, Nothing), ApplicationContext)
+        Dim context = LoopContext()
         If context Is Nothing OrElse context.MainForm Is Nothing OrElse context.MainForm.IsHandleCreated Then Return
         Dim standIn As New Form
         s_Closing.SetValue(standIn, True)
         context.MainForm = standIn
         If standIn.Handle <> IntPtr.Zero Then standIn.BeginInvoke(New MethodInvoker(Sub() standIn.Text = ""))
     End Sub
+
+    ''' <summary>The context of the innermost message loop the window's thread runs: its form is the dialog
+    ''' whose loop runs on after the dialog has closed, until the messages queued before have gone.</summary>
+    Public Function LoopContext() As ApplicationContext
+        Dim current = s_LoopThread.GetProperty("Current", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Static).GetValue(Nothing, Nothing)
+        Return DirectCast(current.GetType().GetProperty("Context", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(current, Nothing), ApplicationContext)
+    End Function
 
     Private Sub OnHandleDestroyed(ByVal sender As Object, ByVal e As EventArgs)
         Dim dialog = DirectCast(sender, Form)
