@@ -69,7 +69,7 @@ Public Class AgentProxyServer
             Dim cmdMsg As New AgentMsg(AgentMsg.MT_COMMAND, strCommand)
             Dim reply As New AgentMsg
             Try
-                cmdMsg.Write(connection, AGENT_TIMEOUT)
+                cmdMsg.Write(connection, 0)
                 reply.Read(connection, AGENT_TIMEOUT)
                 If reply.Type = AgentMsg.MT_STATUS AndAlso Not reply.GoodStatus Then
                     Throw New AgentCoreException(reply.StringData, "AgentProxyServer.SendAgentCommand")
@@ -94,6 +94,8 @@ Public Class AgentProxyServer
         End Try
         Dim connection As New AMSTCPClient(s)
         connection.DataAvailableNotification = False
+        ' Requests go through the writer thread, which starts once the connection's stream is open.
+        connection.AsynchronousWrite = True
         connection.StartThread("AgentProxyServer connection")
         Dim oldConnection As AMSTCPClient
         SyncLock mobjLock
