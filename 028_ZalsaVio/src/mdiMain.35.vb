@@ -136,10 +136,9 @@ Partial Public Class mdiMain
     Private Sub CreateEmptyFavoritesAndFilesTabPages()
         Try
             mOutLookPagesLoaded = True
-            Dim da As New Pervasive.Data.SqlClient.PsqlDataAdapter("Select OutPageID, OutPageIndex, OutPageText, TabPageIndex From MuClientOutPages Where UserName=? Order By TabPageIndex, OutPageIndex", oAcntDb.Conn)
-            da.SelectCommand.Parameters.Add(New Pervasive.Data.SqlClient.PsqlParameter("UserName", oConn.UserID.ToUpper))
-            Dim dt As New DataTable : da.Fill(dt)
-            If dt IsNot Nothing Then
+            Using da As New Pervasive.Data.SqlClient.PsqlDataAdapter("Select OutPageID, OutPageIndex, OutPageText, TabPageIndex From MuClientOutPages Where UserName=? Order By TabPageIndex, OutPageIndex", oAcntDb.Conn), dt As New DataTable
+                da.SelectCommand.Parameters.Add(New Pervasive.Data.SqlClient.PsqlParameter("UserName", oConn.UserID.ToUpper))
+                da.Fill(dt)
                 For Each dr As DataRow In dt.Rows
                     Dim pageText As String = Convert.ToString(dr("OutPageText")).TrimEnd
                     Dim pageGuid As String = Convert.ToString(dr("OutPageID")).TrimEnd
@@ -172,8 +171,7 @@ Partial Public Class mdiMain
                             End If
                     End Select
                 Next
-                dt.Dispose()
-            End If
+            End Using
             If String.IsNullOrEmpty(C1OutPageFavorites.OutPageGuid) Then
                 C1OutPageFavorites.OutPageGuid = System.Guid.NewGuid.ToString
                 AddPageToDatabase(C1OutPageFavorites)
