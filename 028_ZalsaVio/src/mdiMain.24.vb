@@ -313,6 +313,7 @@ Partial Public Class mdiMain
         If TypeOf f.Controls(0) Is DeliveryGrid Then
           Dim g As DeliveryGrid = CType(f.Controls(0), DeliveryGrid)
           With g
+            .Dock = DockStyle.Fill
             .oConn = Me.oConn
             .MenuTreeNodes = tvMenu.Nodes
             ' The page caption doubles as the grid name.
