@@ -19,6 +19,9 @@ Public Module CubeMain
         tsMain.Items.AddRange(New ToolStripItem() {TelvaRenMDIChildForm.mtbbMainSave, TelvaRenMDIChildForm.mtbbMainCopy, TelvaRenMDIChildForm.mtbbMainPrint})
 
         Dim frm As New CubeForm With {.MdiParent = host}
+        ' The host window is cube.exe's own: File > Exit (or Close) of its cube ends the program,
+        ' once the cube's close has done with its parent.
+        AddHandler frm.FormClosed, Sub() host.BeginInvoke(New MethodInvoker(AddressOf host.Close))
         AddHandler TelvaRenMDIChildForm.mtbbMainSave.Click, Sub() frm.SaveFile()
         AddHandler TelvaRenMDIChildForm.mtbbMainCopy.Click, Sub() frm.CopyFile()
         AddHandler TelvaRenMDIChildForm.mtbbMainPrint.Click, Sub() frm.PrintFile()

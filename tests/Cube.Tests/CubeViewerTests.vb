@@ -5,7 +5,7 @@ Imports TelvaRen
 ''' <summary>
 ''' J30 through the cube viewer's start, cube.exe (005 CubeMain): the sample cube given on the
 ''' command line opens in CubeForm and shows its grid; a changed view saved and opened again shows
-''' the same layout; its Send To Excel button opens the grid in Excel.
+''' the same layout; its Send To Excel button opens the grid in Excel; File > Exit ends the program.
 ''' </summary>
 Public Class CubeViewerTests
     <Fact>
@@ -18,7 +18,10 @@ Public Class CubeViewerTests
         Assert.Equal(String.Join(vbTab, "Total by COLUMNS", N(3000), N(87), N(3950), N(101), N(6950), N(188)), lines.Last())
         Assert.True(frm.RebarBandChild.Visible)
         Assert.False(TelvaRenMDIChildForm.mtbbMainSave.Enabled)
-        frm.MdiParent.Close()
+        ' File > Exit, the File menu's last item, closes the cube and with it the program's window.
+        Dim host As Form = frm.MdiParent
+        frm.Menu.MenuItems(0).MenuItems.Cast(Of MenuItem)().Last().PerformClick()
+        Assert.True(WaitFor(Function() host.IsDisposed, 5000))
     End Sub
 
     <Fact>
