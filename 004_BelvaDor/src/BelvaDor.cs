@@ -292,7 +292,8 @@ namespace BelvaDor
                         }
                         else
                         {
-                            arrTempFonts[i] = arrFontInfo[i];
+                            arrTempFonts[i] = arrFontInfo[mPanelSizeTable.Item(i).FontIndex];
+                            mPanelSizeTable.Item(i).FontIndex = i;
                             i = i + 1;
                         }
                     } while (i < mPanelSizeTable.Count);
