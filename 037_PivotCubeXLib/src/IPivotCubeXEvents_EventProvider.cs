@@ -89,7 +89,7 @@ namespace PivotCubeXLib {
             lock (this) {
                 // count is taken before removal and bounds the loop. That holds because the loop
                 // breaks right after RemoveAt, so the shifted list is never walked.
-                int count = m_aEventSinkHelpers.Count;
+                int count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
                 int index = 0;
                 if (0 < count) {
                     do  {
@@ -146,7 +146,7 @@ namespace PivotCubeXLib {
         /// </summary>
         public void remove_MapCalcMeasureSetVar(IPivotCubeXEvents_MapCalcMeasureSetVarEventHandler handler) {
             lock (this) {
-                int count = m_aEventSinkHelpers.Count;
+                int count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
                 int index = 0;
                 if (0 < count) {
                     do  {
@@ -193,7 +193,7 @@ namespace PivotCubeXLib {
         /// </summary>
         public void remove_MapCalcMeasureGetFunction(IPivotCubeXEvents_MapCalcMeasureGetFunctionEventHandler handler) {
             lock (this) {
-                int count = m_aEventSinkHelpers.Count;
+                int count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
                 int index = 0;
                 if (0 < count) {
                     do  {
@@ -240,7 +240,7 @@ namespace PivotCubeXLib {
         /// </summary>
         public void remove_OnToolbarDropDown(IPivotCubeXEvents_OnToolbarDropDownEventHandler handler) {
             lock (this) {
-                int count = m_aEventSinkHelpers.Count;
+                int count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
                 int index = 0;
                 if (0 < count) {
                     do  {
@@ -287,7 +287,7 @@ namespace PivotCubeXLib {
         /// </summary>
         public void remove_OnSeriesClick(IPivotCubeXEvents_OnSeriesClickEventHandler handler) {
             lock (this) {
-                int count = m_aEventSinkHelpers.Count;
+                int count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
                 int index = 0;
                 if (0 < count) {
                     do  {
@@ -334,7 +334,7 @@ namespace PivotCubeXLib {
         /// </summary>
         public void remove_OnFocusedCell(IPivotCubeXEvents_OnFocusedCellEventHandler handler) {
             lock (this) {
-                int count = m_aEventSinkHelpers.Count;
+                int count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
                 int index = 0;
                 if (0 < count) {
                     do  {
@@ -381,7 +381,7 @@ namespace PivotCubeXLib {
         /// </summary>
         public void remove_OnMapFilter(IPivotCubeXEvents_OnMapFilterEventHandler handler) {
             lock (this) {
-                int count = m_aEventSinkHelpers.Count;
+                int count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
                 int index = 0;
                 if (0 < count) {
                     do  {
@@ -428,7 +428,7 @@ namespace PivotCubeXLib {
         /// </summary>
         public void remove_OnMapChange(IPivotCubeXEvents_OnMapChangeEventHandler handler) {
             lock (this) {
-                int count = m_aEventSinkHelpers.Count;
+                int count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
                 int index = 0;
                 if (0 < count) {
                     do  {
@@ -475,7 +475,7 @@ namespace PivotCubeXLib {
         /// </summary>
         public void remove_OnDropDownChart(IPivotCubeXEvents_OnDropDownChartEventHandler handler) {
             lock (this) {
-                int count = m_aEventSinkHelpers.Count;
+                int count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
                 int index = 0;
                 if (0 < count) {
                     do  {
@@ -522,7 +522,7 @@ namespace PivotCubeXLib {
         /// </summary>
         public void remove_OnGetCellValue(IPivotCubeXEvents_OnGetCellValueEventHandler handler) {
             lock (this) {
-                int count = m_aEventSinkHelpers.Count;
+                int count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
                 int index = 0;
                 if (0 < count) {
                     do  {
@@ -569,7 +569,7 @@ namespace PivotCubeXLib {
         /// </summary>
         public void remove_OnCustomWrapData(IPivotCubeXEvents_OnCustomWrapDataEventHandler handler) {
             lock (this) {
-                int count = m_aEventSinkHelpers.Count;
+                int count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
                 int index = 0;
                 if (0 < count) {
                     do  {
@@ -616,7 +616,7 @@ namespace PivotCubeXLib {
         /// </summary>
         public void remove_OnPaint(IPivotCubeXEvents_OnPaintEventHandler handler) {
             lock (this) {
-                int count = m_aEventSinkHelpers.Count;
+                int count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
                 int index = 0;
                 if (0 < count) {
                     do  {
@@ -663,7 +663,7 @@ namespace PivotCubeXLib {
         /// </summary>
         public void remove_OnKeyPress(IPivotCubeXEvents_OnKeyPressEventHandler handler) {
             lock (this) {
-                int count = m_aEventSinkHelpers.Count;
+                int count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
                 int index = 0;
                 if (0 < count) {
                     do  {
@@ -710,7 +710,7 @@ namespace PivotCubeXLib {
         /// </summary>
         public void remove_OnDeactivate(IPivotCubeXEvents_OnDeactivateEventHandler handler) {
             lock (this) {
-                int count = m_aEventSinkHelpers.Count;
+                int count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
                 int index = 0;
                 if (0 < count) {
                     do  {
@@ -757,7 +757,7 @@ namespace PivotCubeXLib {
         /// </summary>
         public void remove_OnDestroy(IPivotCubeXEvents_OnDestroyEventHandler handler) {
             lock (this) {
-                int count = m_aEventSinkHelpers.Count;
+                int count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
                 int index = 0;
                 if (0 < count) {
                     do  {
@@ -804,7 +804,7 @@ namespace PivotCubeXLib {
         /// </summary>
         public void remove_OnDblClick(IPivotCubeXEvents_OnDblClickEventHandler handler) {
             lock (this) {
-                int count = m_aEventSinkHelpers.Count;
+                int count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
                 int index = 0;
                 if (0 < count) {
                     do  {
@@ -851,7 +851,7 @@ namespace PivotCubeXLib {
         /// </summary>
         public void remove_OnCreate(IPivotCubeXEvents_OnCreateEventHandler handler) {
             lock (this) {
-                int count = m_aEventSinkHelpers.Count;
+                int count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
                 int index = 0;
                 if (0 < count) {
                     do  {
@@ -898,7 +898,7 @@ namespace PivotCubeXLib {
         /// </summary>
         public void remove_OnClick(IPivotCubeXEvents_OnClickEventHandler handler) {
             lock (this) {
-                int count = m_aEventSinkHelpers.Count;
+                int count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
                 int index = 0;
                 if (0 < count) {
                     do  {
@@ -945,7 +945,7 @@ namespace PivotCubeXLib {
         /// </summary>
         public void remove_OnActivate(IPivotCubeXEvents_OnActivateEventHandler handler) {
             lock (this) {
-                int count = m_aEventSinkHelpers.Count;
+                int count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
                 int index = 0;
                 if (0 < count) {
                     do  {
