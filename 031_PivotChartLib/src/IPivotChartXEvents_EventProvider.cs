@@ -58,7 +58,7 @@ namespace PivotChartLib
       {
         // The count is read before the removal, so a value of one means the list has just been
         // emptied.
-        Int32 count = m_aEventSinkHelpers.Count;
+        Int32 count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
         for (Int32 i = 0; i < count; i++)
         {
           IPivotChartXEvents_SinkHelper helper = (IPivotChartXEvents_SinkHelper) m_aEventSinkHelpers[i];
@@ -117,7 +117,7 @@ namespace PivotChartLib
       Monitor.Enter(this);
       try
       {
-        Int32 count = m_aEventSinkHelpers.Count;
+        Int32 count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
         for (Int32 i = 0; i < count; i++)
         {
           IPivotChartXEvents_SinkHelper helper = (IPivotChartXEvents_SinkHelper) m_aEventSinkHelpers[i];
@@ -169,7 +169,7 @@ namespace PivotChartLib
       Monitor.Enter(this);
       try
       {
-        Int32 count = m_aEventSinkHelpers.Count;
+        Int32 count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
         for (Int32 i = 0; i < count; i++)
         {
           IPivotChartXEvents_SinkHelper helper = (IPivotChartXEvents_SinkHelper) m_aEventSinkHelpers[i];
@@ -221,7 +221,7 @@ namespace PivotChartLib
       Monitor.Enter(this);
       try
       {
-        Int32 count = m_aEventSinkHelpers.Count;
+        Int32 count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
         for (Int32 i = 0; i < count; i++)
         {
           IPivotChartXEvents_SinkHelper helper = (IPivotChartXEvents_SinkHelper) m_aEventSinkHelpers[i];
@@ -273,7 +273,7 @@ namespace PivotChartLib
       Monitor.Enter(this);
       try
       {
-        Int32 count = m_aEventSinkHelpers.Count;
+        Int32 count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
         for (Int32 i = 0; i < count; i++)
         {
           IPivotChartXEvents_SinkHelper helper = (IPivotChartXEvents_SinkHelper) m_aEventSinkHelpers[i];
@@ -325,7 +325,7 @@ namespace PivotChartLib
       Monitor.Enter(this);
       try
       {
-        Int32 count = m_aEventSinkHelpers.Count;
+        Int32 count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
         for (Int32 i = 0; i < count; i++)
         {
           IPivotChartXEvents_SinkHelper helper = (IPivotChartXEvents_SinkHelper) m_aEventSinkHelpers[i];
@@ -377,7 +377,7 @@ namespace PivotChartLib
       Monitor.Enter(this);
       try
       {
-        Int32 count = m_aEventSinkHelpers.Count;
+        Int32 count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
         for (Int32 i = 0; i < count; i++)
         {
           IPivotChartXEvents_SinkHelper helper = (IPivotChartXEvents_SinkHelper) m_aEventSinkHelpers[i];
@@ -429,7 +429,7 @@ namespace PivotChartLib
       Monitor.Enter(this);
       try
       {
-        Int32 count = m_aEventSinkHelpers.Count;
+        Int32 count = (m_aEventSinkHelpers == null) ? 0 : m_aEventSinkHelpers.Count;
         for (Int32 i = 0; i < count; i++)
         {
           IPivotChartXEvents_SinkHelper helper = (IPivotChartXEvents_SinkHelper) m_aEventSinkHelpers[i];
