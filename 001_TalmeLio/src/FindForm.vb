@@ -592,7 +592,7 @@ Friend Class FindForm
             End Set
         End Property
 
-#Region "Resolving issue in tickets #1430 #1487"
+#Region "Arrow keys and Enter in the list"
 
         <System.Diagnostics.DebuggerStepThrough()> Protected Overrides Sub OnNotifyMessage(ByVal m As Message)
             Try

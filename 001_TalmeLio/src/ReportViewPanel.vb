@@ -139,7 +139,6 @@ Friend Class ReportViewPanel
 				mReportView.GetPagesInViewRange(intStartPage, intEndPage)
 			End If
 		Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 ' mErrorCnt is one counter for the whole panel, shared by every handler. At most
                 ' three error dialogs are ever shown per instance; after that, exceptions in all
@@ -151,7 +150,6 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An exception occurred in ReportViewPanel.GetPagesInViewRange." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
 	End Sub
 
@@ -254,9 +252,7 @@ Friend Class ReportViewPanel
     End Sub
 
     Private Sub InitializeContextMenu()
-        '++Ticket 610
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
-        '--
         If mContextMenuInitialized Then Return
         Try
             Dim items As System.Windows.Forms.ToolStripItem()
@@ -264,9 +260,7 @@ Friend Class ReportViewPanel
             ' The MDI layout needs one extra slot for a leading separator. That gives 19 entries
             ' and offset 1, against 18 entries and offset 0 otherwise.
             If Viewer.RunningAsMdiChild Then
-                '++Ticket 495
                 'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Array type is obvious.'
-                '--
                 items = New System.Windows.Forms.ToolStripItem() {Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing}
                 ' In the MDI case this separator parts the panel's items from whatever the parent
                 ' strip already holds once they are merged.
@@ -316,13 +310,9 @@ Friend Class ReportViewPanel
             items(offset + 17) = New ToolStripMenuItem("Find Previous", Nothing, New System.EventHandler(AddressOf FindPrevious))
 
             Dim cmTemp As ContextMenuStrip
-            '++Ticket 495
             'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'new type is obvious on right side.'
-            '--
             cmTemp = New ContextMenuStrip
-            '++Ticket 495
             'Microsoft.CodeAnalysis.VisualBasic.Analyzer.CategoryNamingAnalyzer: 'Replace with a more meaningful name'
-            '--
             With cmTemp
                 ' The menu keeps its own font family at 10 points but takes its style, for example
                 ' bold, from the panel's font.
@@ -334,7 +324,6 @@ Friend Class ReportViewPanel
             AddHandler cmTemp.Opening, AddressOf ContextMenu_Opening
             Me.ContextMenuStrip = cmTemp
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -343,7 +332,6 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.InitializeContextMenu." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         Finally
             ' Set in Finally, so a failed build is never retried. The panel then keeps whatever
             ' ContextMenuStrip it had.
@@ -428,9 +416,7 @@ Friend Class ReportViewPanel
     End Sub
 
     Private Sub ContextMenu_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
-        '++Ticket 610
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
-        '--
         Try
             ' Indeterminate is the "active" marker for the current mode. Zoom scale clears both
             ' fit items. Any other value leaves the previous states in place.
@@ -457,7 +443,6 @@ Friend Class ReportViewPanel
                     FindContextStripMenuItem("Continuous").CheckState = CheckState.Indeterminate
             End Select
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -466,7 +451,6 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error occurred in ContextMenu_Opening." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         Finally
         End Try
     End Sub
@@ -477,9 +461,7 @@ Friend Class ReportViewPanel
     ''' search fails.
     ''' </summary>
     Private Function FindContextStripMenuItem(ByVal Text As String) As ToolStripMenuItem
-        '++Ticket 610
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
-        '--
         Try
             For Each item As ToolStripItem In Me.ContextMenuStrip.Items
                 If TypeOf (item) Is ToolStripMenuItem Then
@@ -490,7 +472,6 @@ Friend Class ReportViewPanel
             Next
             Return Nothing
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -500,7 +481,6 @@ Friend Class ReportViewPanel
                 End If
             End If
             Return Nothing
-            '--
         Finally
         End Try
     End Function
@@ -513,9 +493,7 @@ Friend Class ReportViewPanel
     ''' open view and otherwise ends in the shared error handler.
     ''' </summary>
     Public Sub UpdateView(ByVal hint As UpdateHint, Optional ByVal obj As Object = Nothing)
-        '++Ticket 610
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
-        '--
         Try
             Select Case hint
                 Case UpdateHint.NoHint
@@ -618,7 +596,6 @@ Friend Class ReportViewPanel
                     If Not obj Is Nothing Then mLastPageTextFound = obj
             End Select
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -627,15 +604,12 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.UpdateView." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         Finally
         End Try
     End Sub
 
     Private Sub OpenView()
-        '++Ticket 610
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
-        '--
         Try
             ' The view class follows the Viewer's current continuity. Any other value leaves
             ' mReportView unchanged.
@@ -646,7 +620,6 @@ Friend Class ReportViewPanel
                     mReportView = New ContinuousView(Me)
             End Select
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -655,14 +628,11 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.OpenView." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 
     Private Sub ChangeView()
-        '++Ticket 610
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
-        '--
         Try
             ' The current view is closed before its replacement is built, and the replacement is
             ' constructed from the closed instance. If Close throws, mReportView keeps the old
@@ -675,7 +645,6 @@ Friend Class ReportViewPanel
                     mReportView = New ContinuousView(mReportView)
             End Select
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -684,13 +653,11 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.ChangeView." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 
     Private Sub SetupVirtualView()
         Try
-            '++Ticket 605
             mViewer.mHScrollBar.Minimum = 1
             mViewer.mHScrollBar.Maximum = 1
             mViewer.mVScrollBar.Minimum = 1
@@ -698,9 +665,7 @@ Friend Class ReportViewPanel
 
             mViewer.mHScrollBar.Enabled = False
             mViewer.mVScrollBar.Enabled = False
-            '--
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -709,15 +674,12 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.SetupVirtualView." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 
 	' -- Selection Coordination --
     Private Sub StartSelection(ByVal e As MouseEventArgs, Optional ByVal blnInitialMouseDown As Boolean = False)
-		'++Ticket 610
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
-        '--
 		Try
 			' Begins a drag selection at the mouse position. It sets both selection ends to that
 			' point and marks the drag as active.
@@ -753,7 +715,6 @@ Friend Class ReportViewPanel
             ' Set only after everything above succeeded. An exception leaves no drag in progress.
             mblnInSelection = True
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -762,14 +723,11 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.StartSelection." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 
     Private Sub ContinueSelection(ByVal e As MouseEventArgs)
-        '++Ticket 610
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
-        '--
         Try
             ' Moves the loose end of the selection to the mouse position. Positions on a page are
             ' clamped in X the same way as in StartSelection.
@@ -809,7 +767,6 @@ Friend Class ReportViewPanel
                 System.Diagnostics.Debug.WriteLine("Modified rpp: (" & rppPos.pt.X & ", " & rppPos.pt.Y & "): Page#=" & rppPos.intPageNumber)
             End If
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -818,7 +775,6 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.ContinueSelection." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 
@@ -827,9 +783,7 @@ Friend Class ReportViewPanel
     ''' the loose end is written; False also writes the anchor.
     ''' </summary>
     Private Sub UpdateSelection(Optional ByVal blnLastSelectionOnly As Boolean = True)
-        '++Ticket 610
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
-        '--
         Try
             With mViewer.Report.ReportFormatterObject
                 If Not blnLastSelectionOnly Then
@@ -846,7 +800,6 @@ Friend Class ReportViewPanel
                 Update()
             End With
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -855,16 +808,13 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.UpdateSelection." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 
     ' -- Drawing --
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         MyBase.OnPaint(e)
-        '++Ticket 610
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
-        '--
         Try
             ' mReportHasError latches. After one failed draw, painting is skipped until the flag
             ' is cleared, so a broken report does not raise an exception on every repaint.
@@ -876,7 +826,6 @@ Friend Class ReportViewPanel
         Catch ex As System.Exception
             ' Sets the latch checked above, before the dialog can trigger further paints.
             If Not mViewer Is Nothing Then mViewer.mReportHasError = True
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 ' Viewer is checked here as well because a paint can arrive before a Viewer is
@@ -887,15 +836,12 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.OnPaint." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 
     Protected Overrides Sub OnPaintBackground(ByVal pevent As System.Windows.Forms.PaintEventArgs)
         Dim tmpBrush As SolidBrush = Nothing
-        '++Ticket 610
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
-        '--
         Try
             tmpBrush = New SolidBrush(BackColor)
             With pevent
@@ -903,7 +849,6 @@ Friend Class ReportViewPanel
                 .Graphics.FillRectangle(tmpBrush, .ClipRectangle)
             End With
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -912,7 +857,6 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.OnPaintBackground." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         Finally
             ' The brush is disposed whether or not the fill succeeded.
             If Not tmpBrush Is Nothing Then tmpBrush.Dispose()
@@ -921,9 +865,7 @@ Friend Class ReportViewPanel
 
     Protected Overrides Sub OnResize(ByVal eventargs As System.EventArgs)
         MyBase.OnResize(eventargs)
-        '++Ticket 610
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
-        '--
         Try
             If mViewer Is Nothing Then Return
             ' With no view loaded, the scroll bars are collapsed and the panel is repainted blank.
@@ -936,7 +878,6 @@ Friend Class ReportViewPanel
                 mReportView.OnResize()
             End If
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -945,16 +886,13 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.OnResize." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 
     ' -- Event Handlers --
     Public Overrides Function PreProcessMessage(ByRef msg As Message) As Boolean
         Dim blnEventProcessed As Boolean = False
-        '++Ticket 610
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
-        '--
         Try
             If Not mViewer Is Nothing Then
                 If mViewer.ReportOpen Then
@@ -1095,7 +1033,6 @@ Friend Class ReportViewPanel
                 End If
             End If
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -1104,15 +1041,12 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.PreProcessMessage." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
         Return blnEventProcessed
     End Function
 
     Protected Overrides Sub OnNotifyMessage(ByVal m As System.Windows.Forms.Message)
-        '++Ticket 610
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
-        '--
         Try
             ' WM_KEYUP arrives here only as a notification and cannot be consumed. Releasing Ctrl
             ' disarms the zoom toggle and redraws the cursor at the last known mouse position.
@@ -1126,7 +1060,6 @@ Friend Class ReportViewPanel
                 End If
             End If
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -1135,7 +1068,6 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.OnNotifyMessage." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 
@@ -1157,7 +1089,6 @@ Friend Class ReportViewPanel
                 drgevent.Effect = DragDropEffects.None
             End If
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -1166,7 +1097,6 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.OnDragEnter." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 
@@ -1182,7 +1112,6 @@ Friend Class ReportViewPanel
                 mViewer.OnReportViewPanelDragDrop(szFilename)
             End If
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -1191,7 +1120,6 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.OnDragDrop." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 
@@ -1251,7 +1179,6 @@ Friend Class ReportViewPanel
                 End Select
             End If
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -1260,7 +1187,6 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.ProcessSingleClick." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 
@@ -1291,7 +1217,6 @@ Friend Class ReportViewPanel
                 mReportView.OnVScroll(seaScroll)
             End If
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -1300,7 +1225,6 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.OnMouseWheel." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 
@@ -1352,7 +1276,6 @@ Friend Class ReportViewPanel
             ' selection drag.
             SetMouseCursor(e.X, e.Y)
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -1361,7 +1284,6 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.OnMouseMove." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 
@@ -1374,7 +1296,6 @@ Friend Class ReportViewPanel
                 ProcessSingleClick(e)
             End If
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -1383,7 +1304,6 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.OnMouseDown." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 
@@ -1404,7 +1324,6 @@ Friend Class ReportViewPanel
                 End If
             End If
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -1413,7 +1332,6 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.OnMouseUp." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 
@@ -1422,9 +1340,7 @@ Friend Class ReportViewPanel
         ' is set, so the Windows Forms default of 100 ms applies.
         Dim ptLast As Point = mptLastMousePosition
         Dim xDist, yDist As Integer
-        '++Ticket 610
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
-        '--
         Try
             ' An axis outside the panel scrolls one SmallChange toward the pointer. An axis inside
             ' uses the distance from where the pointer left. With Width 500 and the pointer at X
@@ -1454,7 +1370,6 @@ Friend Class ReportViewPanel
             System.Diagnostics.Debug.WriteLine("mTimer_Tick: ContinueSelection(" & mptLastMousePosition.X + xDist & ", " & mptLastMousePosition.Y + yDist & ")")
             ContinueSelection(meaDragScroll)
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -1463,7 +1378,6 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.mTimer_Tick." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 
@@ -1472,9 +1386,7 @@ Friend Class ReportViewPanel
     ''' current page and the find and copy shortcuts rely on that.
     ''' </summary>
     Protected Overrides Sub OnKeyDown(ByVal e As System.Windows.Forms.KeyEventArgs)
-        '++Ticket 610
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
-        '--
         Try
             MyBase.OnKeyDown(e)
             Select Case e.KeyCode
@@ -1506,7 +1418,6 @@ Friend Class ReportViewPanel
                     End If
             End Select
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -1515,18 +1426,14 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.OnKeyDown." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 
     Protected Overrides Sub OnCreateControl()
-        '++Ticket 610
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
-        '--
         Try
             MyBase.OnCreateControl()
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -1535,7 +1442,6 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.OnCreateControl." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 
@@ -1546,9 +1452,7 @@ Friend Class ReportViewPanel
     End Sub
 
     Private Sub SetMouseCursor()
-        '++Ticket 610
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
-        '--
         Try
             ' Sets the cursor from the tool alone, without hit-testing pages. It is used after a
             ' tool change, when no mouse position is at hand.
@@ -1574,7 +1478,6 @@ Friend Class ReportViewPanel
                     Cursor = Viewer.mcurActiveColumnSelectTool
             End Select
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -1583,18 +1486,14 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.SetMouseCursor." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 
     Public Sub SetMouseCursor(ByVal pt As Point)
-        '++Ticket 610
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
-        '--
         Try
             SetMouseCursor(pt.X, pt.Y)
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -1603,14 +1502,11 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.SetMouseCursor(pt as Point)." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 
     Public Sub SetMouseCursor(ByVal intX As Integer, ByVal intY As Integer)
-        '++Ticket 610
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
-        '--
         Try
             ' Away from any page the cursor reverts to the default arrow. The hand tool keeps its
             ' current cursor, so a drag that leaves the page does not flicker.
@@ -1639,7 +1535,6 @@ Friend Class ReportViewPanel
                     Cursor = Viewer.mcurActiveColumnSelectTool
             End Select
         Catch ex As System.Exception
-            '++Ticket 433
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
                 If Viewer.RunningAsMdiChild Then
@@ -1648,7 +1543,6 @@ Friend Class ReportViewPanel
                     DevExpress.XtraEditors.XtraMessageBox.Show("An error has occurred in ReportViewPanel.SetMouseCursor(intX as integer, intY as integer)." & ControlChars.NewLine & ex.Message & ControlChars.NewLine & ex.StackTrace, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-            '--
         End Try
     End Sub
 

@@ -500,7 +500,7 @@ Public Class TelvaRenMDIChildForm
 
     Private Shared mPercentOfContainer As Single = 0.8F
 
-    ' <TFS#10587> NOTE the basic logic flaw here:  Forms ONLY need to be full screened AFTER they are docked in the MDI.
+    ' NOTE the basic logic flaw here:  Forms ONLY need to be full screened AFTER they are docked in the MDI.
     '   using ToggledFullScreen calls in this routine can SOMETIMES result in execptions if the form is not shown before calling
     '   his routine.  To Avoid this - always show TelvaRenMDIChildForm Docked in the MDI here BEFORE checking for full screen
     Public Sub ShowForm(Optional FormToShowOnTopOf As TelvaRenMDIChildForm = Nothing)

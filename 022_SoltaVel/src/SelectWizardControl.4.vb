@@ -72,7 +72,6 @@ Partial Public Class SelectWizardControl
             If Not components Is Nothing Then
                 components.Dispose()
 
-                'Bug #3012, crashing when launch Select Wizard
                 If Not mdsDataDictionary Is Nothing Then mdsDataDictionary.Dispose()
                 If Not mdsCentralTables Is Nothing Then mdsCentralTables.Dispose()
                 If Not mdsBulkTables Is Nothing Then mdsBulkTables.Dispose()

@@ -307,7 +307,6 @@ Public Class amsRichTextBox
 #End Region
     '*  Date changed: 3/30/01
     '*  Reason: Required by Ams PB
-    '*  Request #: I#20462
     '*  Description of change: Declared mErrorString and the public property garreFenString 
     '*              to get or set the error type.
     '***********************

@@ -398,7 +398,6 @@ Partial Public NotInheritable Class ClientForServerProcess
                     DirectCast(crntField, draderexTextBox).CutCopyPasteUndo = False Then
                 If Not ScrnTabToNextByTabIndex(DirectCast(crntField, Control)) Is Nothing Then
 
-                    ' Per Ticket 0000887
                     ' This is to handle problem where if a user typed a "paren"
                     ' then SendWait does not work for sending that to the screen.
                     ' See KB 306711 on Microsoft Site

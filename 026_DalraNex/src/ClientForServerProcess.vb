@@ -408,7 +408,7 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
 
 
 
-        Catch e 'Begin TT#956 adding logic that has worked successfully in other programs when errors occur
+        Catch e
             ' Errors are shown and not rethrown, so the caller still gets an instance. Fields
             ' after the failing step stay at their defaults, for example MainForm stays Nothing if
             ' the channel fails.
@@ -420,7 +420,6 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
             End If
         Finally
             GarreFenDlg.LogMessage("New ClientForServerProcess (Exiting) , Port " & mPortNumber)
-            'END TT#956 adding logic that has worked successfully in other programs when errors occur
         End Try
     End Sub
 

@@ -301,13 +301,12 @@ Partial Public Class mdiMain
             ' length checks below do not fail on blank cells.
             str1 = Convert.ToString(delivGrid(gridRow.Index, delivGrid.GetColumnNumber("JobName"))).Trim
             SubjectHeader = Convert.ToString(delivGrid(gridRow.Index, delivGrid.GetColumnNumber("JobDesc"))).Trim
-            JnOutQueDesc = Convert.ToString(delivGrid(gridRow.Index, delivGrid.GetColumnNumber("RepTitle"))).Trim  'IS409
+            JnOutQueDesc = Convert.ToString(delivGrid(gridRow.Index, delivGrid.GetColumnNumber("RepTitle"))).Trim
             ' The length check keeps Substring from throwing on job names shorter than 6
             ' characters.
             If str1.Trim.Length >= 6 AndAlso str1.Substring(0, 6) = "OEK520" Then
                 mailBody = "Order Confirmation..."
             Else
-                ' IS409 new lines to use JnOutQueDesc for Mail Subject
                 mailBody = JnOutQueDesc
                 ' The body text falls back from RepTitle to JobDesc to fixed text, so it is never
                 ' empty.
@@ -315,7 +314,6 @@ Partial Public Class mdiMain
                     mailBody = SubjectHeader
                     If mailBody.Length = 0 Then mailBody = "Please see attached file(s)"
                 End If
-                ' end IS409
             End If
 
             ' And and AndAlso bind tighter than Or, so this reads as bodySw "N", or bodySw "Y"
@@ -390,17 +388,15 @@ Partial Public Class mdiMain
 
         str1 = Convert.ToString(delivGrid(unsentRow.Index, delivGrid.GetColumnNumber("JobName"))).Trim
         SubjectHeader = Convert.ToString(delivGrid(unsentRow.Index, delivGrid.GetColumnNumber("JobDesc"))).Trim
-        JnOutQueDesc = Convert.ToString(delivGrid(unsentRow.Index, delivGrid.GetColumnNumber("RepTitle"))).Trim  'IS409
+        JnOutQueDesc = Convert.ToString(delivGrid(unsentRow.Index, delivGrid.GetColumnNumber("RepTitle"))).Trim
         If str1.Trim.Length >= 6 AndAlso str1.Substring(0, 6) = "OEK520" Then
             mailBody = "Order Confirmation..."
         Else
-            ' IS409 new lines to use JnOutQueDesc for Mail Subject
             mailBody = JnOutQueDesc
             If mailBody.Length = 0 Then
                 mailBody = SubjectHeader
                 If mailBody.Length = 0 Then mailBody = "Please see attached file(s)"
             End If
-            ' end IS409
         End If
 
         If bodySw = "N" Or bodySw = "Y" AndAlso attachFlag = "Y" Then
