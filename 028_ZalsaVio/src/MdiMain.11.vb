@@ -293,18 +293,18 @@ Partial Public Class mdiMain
             Dim mailTo As String
             bodySw = rowInfo.BodySw
             attachFlag = rowInfo.AttachFlag
-            Dim str1 As String
+            Dim JobName As String
             Dim SubjectHeader As String
             Dim JnOutQueDesc As String
 
             ' Convert.ToString turns Nothing or DBNull into an empty string, so Trim and the
             ' length checks below do not fail on blank cells.
-            str1 = Convert.ToString(delivGrid(gridRow.Index, delivGrid.GetColumnNumber("JobName"))).Trim
+            JobName = Convert.ToString(delivGrid(gridRow.Index, delivGrid.GetColumnNumber("JobName"))).Trim
             SubjectHeader = Convert.ToString(delivGrid(gridRow.Index, delivGrid.GetColumnNumber("JobDesc"))).Trim
             JnOutQueDesc = Convert.ToString(delivGrid(gridRow.Index, delivGrid.GetColumnNumber("RepTitle"))).Trim
             ' The length check keeps Substring from throwing on job names shorter than 6
             ' characters.
-            If str1.Trim.Length >= 6 AndAlso str1.Substring(0, 6) = "OEK520" Then
+            If JobName.Trim.Length >= 6 AndAlso JobName.Substring(0, 6) = "OEK520" Then
                 mailBody = "Order Confirmation..."
             Else
                 mailBody = JnOutQueDesc
@@ -382,14 +382,14 @@ Partial Public Class mdiMain
         bodySw = rowInfo.BodySw
         attachFlag = rowInfo.AttachFlag
 
-        Dim str1 As String
+        Dim JobName As String
         Dim SubjectHeader As String
         Dim JnOutQueDesc As String
 
-        str1 = Convert.ToString(delivGrid(unsentRow.Index, delivGrid.GetColumnNumber("JobName"))).Trim
+        JobName = Convert.ToString(delivGrid(unsentRow.Index, delivGrid.GetColumnNumber("JobName"))).Trim
         SubjectHeader = Convert.ToString(delivGrid(unsentRow.Index, delivGrid.GetColumnNumber("JobDesc"))).Trim
         JnOutQueDesc = Convert.ToString(delivGrid(unsentRow.Index, delivGrid.GetColumnNumber("RepTitle"))).Trim
-        If str1.Trim.Length >= 6 AndAlso str1.Substring(0, 6) = "OEK520" Then
+        If JobName.Trim.Length >= 6 AndAlso JobName.Substring(0, 6) = "OEK520" Then
             mailBody = "Order Confirmation..."
         Else
             mailBody = JnOutQueDesc
