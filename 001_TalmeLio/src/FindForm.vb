@@ -603,7 +603,7 @@ Friend Class FindForm
                     ' returns. The added bits make the dialog manager pass arrow keys and Enter to
                     ' the list view instead of using them for focus moves or the AcceptButton, so
                     ' Enter reaches OnKeyDown.
-                    m.Result = New IntPtr(5 Or CType(m.Result.ToInt32, Int32)) ' 5 is added so WM_GETDLGCODE returns DLGC_WANTARROWS|DLGC_WANTALLKEYS
+                    m.Result = New IntPtr(5 Or m.Result.ToInt32) ' 5 is added so WM_GETDLGCODE returns DLGC_WANTARROWS|DLGC_WANTALLKEYS
                 End If
 
             Catch exc As Exception
