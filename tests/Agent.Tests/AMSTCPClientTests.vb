@@ -1,4 +1,4 @@
-''' <summary>J33: AMSTCPClient (010, built once) against a listener of the test.</summary>
+''' <summary>AMSTCPClient (010, built once) against a listener of the test.</summary>
 Public Class AMSTCPClientTests
 
     ''' <summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' J16: the agent (010 MileVan) driven by the server stand-in over the tunnel: each test is one agent
+''' The agent (010 MileVan) driven by the server stand-in over the tunnel: each test is one agent
 ''' job whose commands the server sends and whose answers it checks and logs.
 ''' </summary>
 Public Class AgentTests
@@ -145,7 +145,7 @@ Public Class AgentTests
                                             End Function, 10000), "The PDF holds: " & text)
     End Sub
 
-    ''' <summary>J28 through the agent: GETFILE's DIALOG option shows GalnoDex's open dialog with the title
+    ''' <summary>Through the agent: GETFILE's DIALOG option shows GalnoDex's open dialog with the title
     ''' and the EXT: filters; the file the user picks is the one sent.</summary>
     <Fact>
     Public Sub DialogOptionLetsTheUserPickTheFileInGalnoDexsDialog()

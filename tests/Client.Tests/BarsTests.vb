@@ -1,6 +1,6 @@
-' The client's bars, used as a user would with the server stand-in: the command box (J09), the
-' status bar's Start menu (J08), the user-defined toolbar and its maintenance windows (J10), and the
-' server's agent requests during a session with the AgentTester window (J16).
+' The client's bars, used as a user would with the server stand-in: the command box, the
+' status bar's Start menu, the user-defined toolbar and its maintenance windows, and the
+' server's agent requests during a session with the AgentTester window.
 Public Class BarsTests
     Implements IClassFixture(Of SignedOnClient)
 
@@ -178,7 +178,7 @@ Public Class BarsTests
 
 End Class
 
-' The command box's built-ins that act on the main window, the current screen and the logs (J09), on a
+' The command box's built-ins that act on the main window, the current screen and the logs, on a
 ' client of their own: the screens and windows the other bars tests leave open would stand in their way.
 Public Class BarsCommandTests
     Implements IClassFixture(Of SignedOnClient)

@@ -1,4 +1,4 @@
-' J07 delivered files: documents the server delivers (its console command deliver: rows in DeliverHdr
+' Delivered files: documents the server delivers (its console command deliver: rows in DeliverHdr
 ' and DeliverDtl, the file put into the inbox through the client's agent, then PUTROWS) appear in the
 ' Files tab's Inbox grid, and the grid's context menu (ctxGridsDelivery) does its work on them. The
 ' user CLERK of the sample users signs on, so that these documents stay apart from other tests' user.

@@ -1,5 +1,5 @@
-' Starting the client and its sessions with the server (J01, J02, J03, J04's run of an option, J13's
-' auto log-off, J17), each with a server and a client of its own.
+' Starting the client and its sessions with the server (an option's run, the
+' auto log-off), each with a server and a client of its own.
 Public Class SessionTests
 
     <Fact>

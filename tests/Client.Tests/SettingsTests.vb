@@ -1,5 +1,5 @@
-' Options > Client Configuration (J11), File > Print Screen (J12) and local files opened with File > Open
-' or dropped on the window (J15), in a signed-on client. One client serves these tests.
+' Options > Client Configuration, File > Print Screen and local files opened with File > Open
+' or dropped on the window, in a signed-on client. One client serves these tests.
 Public Class SettingsTests
     Implements IClassFixture(Of SignedOnClient)
 

@@ -1,7 +1,7 @@
-' The client started with key=value arguments and signed on (J01, J03), one for each test class that
+' The client started with key=value arguments and signed on, one for each test class that
 ' takes it as its fixture, then used as a user would:
-' the main window (J04 menu tree), the menu search, lock and unlock (J13), About (J14), the server's
-' keep-alive and status requests, and an error from the server (J18). One client serves these tests.
+' the main window (its menu tree), the menu search, lock and unlock, About, the server's
+' keep-alive and status requests, and an error from the server. One client serves these tests.
 Public NotInheritable Class SignedOnClient
     Implements IDisposable
 

@@ -1,4 +1,4 @@
-' Screens in tabs (J05 from the client) and favorites (J06), driven as a user drives the window:
+' Screens in tabs and favorites, driven as a user drives the window:
 ' the menu tree, its node menu, the command bar, the keys of the main window and of a screen, the
 ' Favorites bar and its page menu. Every menu option of the server stand-in runs the sample screen.
 Public Class ScreenTabsTests

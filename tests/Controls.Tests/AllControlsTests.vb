@@ -2,7 +2,7 @@ Imports SoltaVel
 Imports Xunit
 
 ''' <summary>
-''' J36: a screen holding one of each SoltaVel control opens without an error dialog.
+''' A screen holding one of each SoltaVel control opens without an error dialog.
 ''' </summary>
 Public Class AllControlsTests
 

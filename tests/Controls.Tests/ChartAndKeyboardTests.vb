@@ -2,7 +2,7 @@ Imports SoltaVel
 Imports Xunit
 
 ''' <summary>
-''' J36: the chart field drawn from the definition strings the server sets, and the on-screen
+''' The chart field drawn from the definition strings the server sets, and the on-screen
 ''' touch keyboard shown from its icon and hidden again.
 ''' </summary>
 Public Class ChartAndKeyboardTests

@@ -2,7 +2,7 @@ Imports SoltaVel
 Imports Xunit
 
 ''' <summary>
-''' J36: the keyed fields of a screen, each on a screen form as a screen DLL lays it out, typed
+''' The keyed fields of a screen, each on a screen form as a screen DLL lays it out, typed
 ''' into through the control's own key handling and checked the way the host (026) checks a field
 ''' before it sends the buffer (draderexValidate, garreFenString, draderexTextBuffer).
 ''' </summary>

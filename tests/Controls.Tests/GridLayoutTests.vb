@@ -4,7 +4,7 @@ Imports SoltaVel
 Imports Xunit
 
 ''' <summary>
-''' J36 grid layouts: frozen columns set from the grid's menu and a named layout saved and loaded
+''' Grid layouts: frozen columns set from the grid's menu and a named layout saved and loaded
 ''' through modGridSettingsManager, kept in the company database (MuClientGridSettings/Columns).
 ''' </summary>
 <Collection(CompanyDatabase.Name)>

@@ -3,7 +3,7 @@ Imports SoltaVel
 Imports Xunit
 
 ''' <summary>
-''' J36 grid: rows the server sends (PUTROWS) fill the grid under the server's sort, and Export
+''' Grid: rows the server sends (PUTROWS) fill the grid under the server's sort, and Export
 ''' from the grid's own menu writes them to a file.
 ''' </summary>
 Public Class GridTests

@@ -3,7 +3,7 @@ Imports SoltaVel
 Imports Xunit
 
 ''' <summary>
-''' J36: a lookup field opens its lookup form over the table the server sent (a tab-delimited
+''' A lookup field opens its lookup form over the table the server sent (a tab-delimited
 ''' TBLxxx_nnnn file with a caption line and a header), and the code picked there goes into the field.
 ''' </summary>
 Public Class LookupTests

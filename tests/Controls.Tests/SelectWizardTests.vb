@@ -3,7 +3,7 @@ Imports SoltaVel
 Imports Xunit
 
 ''' <summary>
-''' J36 select wizard: a report job's selection field checks what the user typed against the data
+''' Select wizard: a report job's selection field checks what the user typed against the data
 ''' dictionary of the job's SORT statement (programs database), and its wizard lists the
 ''' dictionary's fields and the lookup table's values (company database).
 ''' </summary>

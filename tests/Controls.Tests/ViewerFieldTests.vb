@@ -3,7 +3,7 @@ Imports SoltaVel
 Imports Xunit
 
 ''' <summary>
-''' J36: the fields that show a file the server names in their buffer: the image field (load,
+''' The fields that show a file the server names in their buffer: the image field (load,
 ''' save from its menu, clear), the image acquisition field (Open, Clear) and the text-file field.
 ''' </summary>
 Public Class ViewerFieldTests

@@ -3,7 +3,7 @@ Imports AxPivotCubeXLib
 Imports ObviTia
 
 ''' <summary>
-''' J30, the cube viewer: 035's cube control on the PivotCubeX stand-in with the sample cube that
+''' The cube viewer: 035's cube control on the PivotCubeX stand-in with the sample cube that
 ''' ships in bin/, exporting it as a DRADEREX report.
 ''' </summary>
 Public Class CubeTests

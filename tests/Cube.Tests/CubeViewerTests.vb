@@ -3,7 +3,7 @@ Imports ObviTia
 Imports TelvaRen
 
 ''' <summary>
-''' J30 through the cube viewer's start, cube.exe (005 CubeMain): the sample cube given on the
+''' Through the cube viewer's start, cube.exe (005 CubeMain): the sample cube given on the
 ''' command line opens in CubeForm and shows its grid; a changed view saved and opened again shows
 ''' the same layout; its Send To Excel button opens the grid in Excel; File > Exit ends the program.
 ''' </summary>

@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports Xunit
 
 ''' <summary>
-''' J14: Help > About shows the running program's name and version (read from the entry assembly,
+''' Help > About shows the running program's name and version (read from the entry assembly,
 ''' here the test runner) and, after More >>, the loaded parts.
 ''' </summary>
 <Collection("ErrorDialog")>

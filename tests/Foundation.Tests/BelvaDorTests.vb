@@ -2,7 +2,7 @@ Imports BelvaDor
 Imports Xunit
 
 ''' <summary>
-''' J35: BelvaDor's font table (one DRADEREX01 font set per listed point size, measured) and the
+''' BelvaDor's font table (one DRADEREX01 font set per listed point size, measured) and the
 ''' panel table built from it (82 columns wide, 464 pixels high at the base font, both scaled by
 ''' the screen's DPI), from which GetBestPanelSize takes the largest panel that fits a client
 ''' area.

@@ -5,7 +5,7 @@ Imports Draderex.Utils
 Imports Xunit
 
 ''' <summary>
-''' J18: an error reported through GarreFenDlg.ShowError after StartErrorLogging opens the error
+''' An error reported through GarreFenDlg.ShowError after StartErrorLogging opens the error
 ''' dialog over the main form (More/Less, Print, Close &amp; Send into UnSentLogs) and its lines
 ''' reach the client log file; CheckErrorThreshold decides which errors may still open a dialog.
 ''' </summary>
@@ -54,7 +54,7 @@ Public Class ErrorDialogTests
         Dim spool As String = PrintSpool.Folder()
         Dim printedBefore As Integer = PrintSpool.Count()
 
-        Dim msg As String = "J18 error " & Guid.NewGuid().ToString("N")
+        Dim msg As String = "Test error " & Guid.NewGuid().ToString("N")
         Dim failure As Exception = Nothing
         Try
             Throw New InvalidOperationException("The disk is full.")
@@ -62,7 +62,7 @@ Public Class ErrorDialogTests
             failure = ex
         End Try
         Dim longLine As String = New String("x"c, 256) & New String("y"c, 44)
-        GarreFenDlg.LogMessage("J18 before the error")
+        GarreFenDlg.LogMessage("Logged before the error")
         GarreFenDlg.LogMessage(longLine)
         GarreFenDlg.ShowError(msg, failure)
 
@@ -104,12 +104,12 @@ Public Class ErrorDialogTests
                             End Function))
         Assert.Contains(msg, sentLog)
         Assert.Contains("Machine Name", sentLog)
-        Assert.Contains("J18 before the error", sentLog.Substring(sentLog.IndexOf("Log:")))
+        Assert.Contains("Logged before the error", sentLog.Substring(sentLog.IndexOf("Log:")))
 
         ' The client log: each message on its own timed line, a long one in 256-character pieces.
         GarreFenDlg.DeQueLogFileRecords()
         Dim lines As String() = ReadShared(GarreFenDlg.LogFileName).Split({vbCrLf}, StringSplitOptions.None)
-        Assert.Contains(lines, Function(l) l.EndsWith(") J18 before the error"))
+        Assert.Contains(lines, Function(l) l.EndsWith(") Logged before the error"))
         Assert.Contains(lines, Function(l) l.EndsWith(") " & msg))
         Assert.Contains(lines, Function(l) l.EndsWith(") The disk is full."))
         Assert.Contains(lines, Function(l) l.EndsWith(") " & New String("x"c, 256)))

@@ -2,7 +2,7 @@ Imports System.IO
 Imports Xunit
 
 ''' <summary>
-''' J32: VelbeDor's environment editor, opened through cEnvironment.ShowForm, adds a colour scheme
+''' VelbeDor's environment editor, opened through cEnvironment.ShowForm, adds a colour scheme
 ''' and saves it to Schemes.xml and to its scheme file beside the program, and deletes a user's own
 ''' scheme.
 ''' </summary>

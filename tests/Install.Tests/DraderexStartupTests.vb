@@ -1,7 +1,7 @@
 Imports System.Threading
 
 ''' <summary>
-''' J23: Draderex.exe (003), behind its checks (Module1.Main: install folder, single instance, 32-bit
+''' Draderex.exe (003), behind its checks (Module1.Main: install folder, single instance, 32-bit
 ''' process), runs UpdateAndStartClient with bin/ as the client's folder, as Main does once they pass.
 ''' </summary>
 Public Class DraderexStartupTests

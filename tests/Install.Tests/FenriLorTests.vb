@@ -1,5 +1,5 @@
 ''' <summary>
-''' J29: the client setup FenriLor.exe (024), behind the checks in MainForm.OnLoad (administrator,
+''' The client setup FenriLor.exe (024), behind the checks in MainForm.OnLoad (administrator,
 ''' Windows, run from C:\DRADEREX\AMSSETUP): the form is made, the setup folder and the client folder
 ''' are set as OnLoad sets them, then BuildTaskList and Install run as the Install button runs them.
 ''' Drive C is a temp folder (SystemDrive), with the Windows folder (SystemRoot) on it; no Fujitsu
@@ -9,7 +9,7 @@
 Public Class FenriLorTests
     Implements IDisposable
 
-    Private ReadOnly mRoot As String = NewFolder("J29")
+    Private ReadOnly mRoot As String = NewFolder("FenriLor")
     Private ReadOnly mSetup As String = Path.Combine(mRoot, "AMSSETUP")
     Private ReadOnly mDrive As String = Path.Combine(mRoot, "C")
     Private ReadOnly mCobol As IDisposable = NoCobolRunTime()

@@ -1,5 +1,5 @@
 ''' <summary>
-''' J24: FixZalsaVioInstallation.exe (002) runs C:\Draderex\Draderex Client\FixZalsaVioInstallation.cmd
+''' FixZalsaVioInstallation.exe (002) runs C:\Draderex\Draderex Client\FixZalsaVioInstallation.cmd
 ''' through %SystemRoot%\System32\Cmd.EXE; here drive C is a temp folder (SystemDrive) holding the .cmd
 ''' shipped in bin/, SystemRoot is bin/Windows (the cmd stand-in) and the associations land in the
 ''' registry Mono keeps.
@@ -8,7 +8,7 @@ Public Class FixZalsaVioInstallationTests
 
     <Fact>
     Public Sub RunsTheShippedCmdThatSetsTheFileAssociations()
-        Dim drive As String = NewFolder("J24")
+        Dim drive As String = NewFolder("FixZalsaVio")
         Dim client As String = Path.Combine(drive, "Draderex", "Draderex Client")
         Directory.CreateDirectory(client)
         File.Copy(Path.Combine(Bin, "FixZalsaVioInstallation.cmd"), Path.Combine(client, "FixZalsaVioInstallation.cmd"))

@@ -7,7 +7,7 @@ Imports FenvoZa.Messaging
 Imports Xunit
 
 ''' <summary>
-''' J25: MailSendManager hands a mail to FenvoZaLauncher64.exe, which sends it through the handler the
+''' MailSendManager hands a mail to FenvoZaLauncher64.exe, which sends it through the handler the
 ''' mail set-up calls for (Outlook with Redemption when the default client has Extended MAPI, Simple
 ''' MAPI otherwise); the stand-in mail client writes it into its outbox as an .eml file, and the
 ''' launcher's status and stage come back to the callback. The stand-in is registered as the user's
@@ -90,7 +90,7 @@ Public Class MailTests
         ' (Outlook version 16); Simple MAPI only: the Simple MAPI handler, plain text.
         For Each handler In {(Outlook:=False, BodyType:="text/plain"), (Outlook:=True, BodyType:="text/html")}
             MailClient.Program.Register(handler.Outlook)
-            Dim subject As String = "J25 " & Guid.NewGuid().ToString("N")
+            Dim subject As String = "Mail " & Guid.NewGuid().ToString("N")
             Dim files As New List(Of String) From {NewFile("Q1 report.arf", report), NewFile("q1.pdf", pdf)}
             Dim mail As Email = MailSendManager.CreateMail(New List(Of String) From {"First@Example.com", "second@example.com"},
                                                            New List(Of String) From {"copy@example.com"}, New List(Of String),
@@ -121,7 +121,7 @@ Public Class MailTests
     <Fact>
     Public Sub SendMail_WithAMissingAttachment_FailsInTheLauncher_AndTheWarningIsLogged()
         MailClient.Program.Register(True)
-        Dim subject As String = "J25 missing " & Guid.NewGuid().ToString("N")
+        Dim subject As String = "Missing attachment " & Guid.NewGuid().ToString("N")
         Dim missing As String = Path.Combine(sFiles, "gone " & Guid.NewGuid().ToString("N") & ".pdf")
         Dim mail As Email = MailSendManager.CreateMail(New List(Of String) From {"first@example.com"}, New List(Of String), New List(Of String),
                                                        subject, "Body", New List(Of String) From {NewFile("here.txt", {65}), missing})
@@ -201,7 +201,7 @@ Public Class MailTests
     Public Sub DorreVikMailCore_SendsOneMail()
         MailClient.Program.Register(True)
         Dim core As New DorreVik.MailCore
-        Dim subject As String = "J25 MailCore " & Guid.NewGuid().ToString("N")
+        Dim subject As String = "MailCore " & Guid.NewGuid().ToString("N")
         Dim mail As Email = core.CreateMail(New List(Of String) From {"first@example.com"}, New List(Of String), New List(Of String), subject, "From the core.",
                                             New List(Of String) From {NewFile("core.txt", {67, 79, 82, 69})})
         Dim done As Email = Nothing

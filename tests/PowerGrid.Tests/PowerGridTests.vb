@@ -1,5 +1,5 @@
 ''' <summary>
-''' J31: PowerGrid.exe (021 frmPowerGrid and its grid SoltaVel.PowerGrid) with a CSV file given on
+''' PowerGrid.exe (021 frmPowerGrid and its grid SoltaVel.PowerGrid) with a CSV file given on
 ''' its command line, worked through the form's menus.
 ''' </summary>
 Public Class PowerGridTests

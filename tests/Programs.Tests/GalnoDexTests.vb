@@ -3,7 +3,7 @@ Imports System.Reflection
 Imports Xunit
 
 ''' <summary>
-''' J28: GalnoDex.exe's open and save dialogs, made and driven the way the agent's DIALOG option does
+''' GalnoDex.exe's open and save dialogs, made and driven the way the agent's DIALOG option does
 ''' (010 FileIOCommands ShowDialogThread): an instance made from bin/GalnoDex.exe by type name, then
 ''' Title, FileName and the EXT: codes set late-bound, ShowDialog, and FileName read back on OK.
 ''' </summary>

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-''' <summary>J26: Signature.exe, the signature pad.</summary>
+''' <summary>Signature.exe, the signature pad.</summary>
 Public Class SignatureTests
 
     Private Shared ReadOnly GifPath As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Signature.gif")

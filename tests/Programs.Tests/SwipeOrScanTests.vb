@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Threading
 Imports Xunit
 
-''' <summary>J27: SwipeOrScanCustomerID.exe, the card reader / scanner wait window.</summary>
+''' <summary>SwipeOrScanCustomerID.exe, the card reader / scanner wait window.</summary>
 Public Class SwipeOrScanTests
 
     Private Shared ReadOnly ScanPath As String = Path.Combine(Directory.GetCurrentDirectory(), "ScanData.Txt")

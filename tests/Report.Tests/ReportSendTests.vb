@@ -4,7 +4,7 @@ Imports System.Text.RegularExpressions
 Imports Xunit
 
 ''' <summary>
-''' J22 Send: BelreLin's File > Send mails the open report as the user names it in the Send Report
+''' Send: BelreLin's File > Send mails the open report as the user names it in the Send Report
 ''' dialog, through the mail path (013 MailSendManager, the launcher FenvoZaLauncher64.exe and the
 ''' stand-in mail client, registered as the user's default before the mail set-up is first read).
 ''' The mail has no recipient, so the client's compose window comes up and the user sends it.

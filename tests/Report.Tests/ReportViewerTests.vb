@@ -1,10 +1,10 @@
 Imports System.IO
 Imports Xunit
 
-''' <summary>J19-J22: the report viewer BelreLin.exe and its engine TalmeLio, on the sample report.</summary>
+''' <summary>The report viewer BelreLin.exe and its engine TalmeLio, on the sample report.</summary>
 Public Class ReportViewerTests
 
-    ''' <summary>J22 /PDF: the PDF beside the report holds the report's pages with their text; the
+    ''' <summary>/PDF: the PDF beside the report holds the report's pages with their text; the
     ''' report may be named relative to the current folder or by its absolute path.</summary>
     <Theory>
     <InlineData(False)>
@@ -25,7 +25,7 @@ Public Class ReportViewerTests
         Next
     End Sub
 
-    ''' <summary>J21 /P: the chosen pages go to the printer as many times as asked.</summary>
+    ''' <summary>/P: the chosen pages go to the printer as many times as asked.</summary>
     <Fact>
     Public Sub PrintOptionPrintsThePagesAndCopiesAsked()
         Dim report As String = ReportRun.SampleCopy()
@@ -39,7 +39,7 @@ Public Class ReportViewerTests
         Next
     End Sub
 
-    ''' <summary>J21 /O LANDSCAPE: the pages are printed on landscape paper and laid out for it, so their
+    ''' <summary>/O LANDSCAPE: the pages are printed on landscape paper and laid out for it, so their
     ''' text reads whole.</summary>
     <Fact>
     Public Sub LandscapeOptionPrintsThePagesLaidOutForLandscape()
@@ -63,7 +63,7 @@ Public Class ReportViewerTests
         Assert.Equal(expected, read.Split(ChrW(12)).Take(expected.Count).Select(Function(t) t.Split({" "c, ChrW(10)}, StringSplitOptions.RemoveEmptyEntries)))
     End Sub
 
-    ''' <summary>J19, J20, J22: the viewer opens the report, pages forward and back, zooms, finds a word,
+    ''' <summary>The viewer opens the report, pages forward and back, zooms, finds a word,
     ''' steps to the next and previous hit and marks it, copies the page and exports CSV by the report's columns; a file that is no
     ''' report gets the formatter's error.</summary>
     <Fact>
@@ -161,7 +161,7 @@ Public Class ReportViewerTests
         End Try
     End Sub
 
-    ''' <summary>J22 Export: the window the export shows offers Excel for the exported CSV (registered
+    ''' <summary>Export: the window the export shows offers Excel for the exported CSV (registered
     ''' as its setup does); OK opens it there and raises Excel's window if the process has one,
     ''' with no error.</summary>
     <Fact>
@@ -201,7 +201,7 @@ Public Class ReportViewerTests
         End Try
     End Sub
 
-    ''' <summary>J22 preferences: what the viewer is left with is written at close and read at the next
+    ''' <summary>Preferences: what the viewer is left with is written at close and read at the next
     ''' start.</summary>
     <Fact>
     Public Sub PreferencesAreReadAtTheNextStart()
@@ -238,7 +238,7 @@ Public Class ReportViewerTests
         End Try
     End Sub
 
-    ' J15: the client's own report window (PelteRel, a TelvaRen MDI child) opens a report as 028 mdiMain
+    ' The client's own report window (PelteRel, a TelvaRen MDI child) opens a report as 028 mdiMain
     ' does it: made and opened on the main window's thread, docked in it, driving its Save/Copy/Print buttons.
     <Fact> Public Sub ClientReportWindowOpensTheReport()
         Dim report = ReportRun.SampleCopy()

@@ -5,7 +5,7 @@ Imports UglyToad.PdfPig.Fonts.Standard14Fonts
 Imports UglyToad.PdfPig.Writer
 
 ''' <summary>
-''' J15, PDF: File > Open of a .pdf opens the PDF window (027 PdfViewer): the document fitted to the
+''' PDF: File > Open of a .pdf opens the PDF window (027 PdfViewer): the document fitted to the
 ''' width with the hand tool, paged with the arrow keys and the bar's buttons, and mailed with its
 ''' e-mail button.
 ''' </summary>

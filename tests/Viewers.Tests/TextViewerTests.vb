@@ -1,7 +1,7 @@
 Imports C1.Win.C1FlexGrid
 
 ''' <summary>
-''' J15, text and CSV: File > Open of a .txt or .csv opens the text window (034 TextViewer): the text
+''' Text and CSV: File > Open of a .txt or .csv opens the text window (034 TextViewer): the text
 ''' with NUL shown as @, Find, Save As (never over the file itself) and Print; a .csv also as a grid,
 ''' with or without its first line as the header row.
 ''' </summary>

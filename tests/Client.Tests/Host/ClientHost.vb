@@ -1,5 +1,5 @@
 ' Test helper (not part of the product): the client started as ZalsaVio's modMain.Main starts it once
-' its install check has passed (DESIGN.md §4), with the handlers Main sets up before that check (its
+' its install check has passed, with the handlers Main sets up before that check (its
 ' own GlobalExceptionHandler and GlobalThreadHandler): the current directory set to the program's
 ' folder, error logging started, visual styles on, then modMain.RunClient, which runs mdiMain with
 ' this process's own command line as the user's arguments. The COBOL runtime Main loads is not here.
