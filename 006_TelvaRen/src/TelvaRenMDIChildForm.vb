@@ -414,7 +414,7 @@ Public Class TelvaRenMDIChildForm
         End Try
     End Sub
 
-    ' v550 GAP43 - I no longer understand why this was necessary.
+    ' I no longer understand why this was necessary.
     ' Our utility developed for THAT error dialog does not show errors
     ' occurring in TerminalServer/Citrix/LogMeIn environments.  This
     ' routine was developed to TRY to patch this hole...
