@@ -164,16 +164,16 @@ namespace PivotCubeXLib
         /// MapCalcMeasureSetVar interface implementation. 
         /// This method will invoke all registered MapCalcMeasureSetVar delegates
         /// </summary>
-        public void MapCalcMeasureSetVar(int nPos, int nUseRow, int nUserCol, string sExpression, ref double dblVal)
+        public void MapCalcMeasureSetVar(int measureIndex, int col, int row, string varName, ref double value)
         {
-            // dblVal is passed by reference through every handler in turn, so each handler sees
+            // value is passed by reference through every handler in turn, so each handler sees
             // the value left by the one before, and the source reads whatever the last one wrote;
             // with no handler the source's own value comes back unchanged.
             if ((this.m_MapCalcMeasureSetVarDelegate != null))
             {
                 // The return in each method sits after the only statement and has no effect;
                 // methods with no handler fall through to the same end.
-                this.m_MapCalcMeasureSetVarDelegate(nPos, nUseRow, nUserCol, sExpression, ref dblVal);
+                this.m_MapCalcMeasureSetVarDelegate(measureIndex, col, row, varName, ref value);
                 return;
             }
         }
@@ -182,14 +182,14 @@ namespace PivotCubeXLib
         /// MapCalcMeasureGetFunction interface implementation. 
         /// This method will invoke all registered MapCalcMeasureGetFunction delegates
         /// </summary>
-        public void MapCalcMeasureGetFunction(int nPos, int nType, int nSubType, string sFun, int nParam, 
-                object vVal, ref double dblVal)
+        public void MapCalcMeasureGetFunction(int measureIndex, int col, int row, string functionName, int paramCount, 
+                object @params, ref double value)
         {
-            // As with MapCalcMeasureSetVar, dblVal is the result handed back to the source; with
+            // As with MapCalcMeasureSetVar, value is the result handed back to the source; with
             // several handlers the last one to assign it decides the value.
             if ((this.m_MapCalcMeasureGetFunctionDelegate != null))
             {
-                this.m_MapCalcMeasureGetFunctionDelegate(nPos, nType, nSubType, sFun, nParam, vVal, ref dblVal);
+                this.m_MapCalcMeasureGetFunctionDelegate(measureIndex, col, row, functionName, paramCount, @params, ref value);
                 return;
             }
         }
@@ -198,14 +198,14 @@ namespace PivotCubeXLib
         /// OnToolbarDropDown interface implementation. 
         /// This method will invoke all registered OnToolbarDropDown delegates
         /// </summary>
-        public void OnToolbarDropDown(TxToolBarType toolbarType, int nRow, int nCol, object sender, 
-                ref bool bHandled)
+        public void OnToolbarDropDown(TxToolBarType toolbarType, int left, int top, object data, 
+                ref bool apply)
         {
-            // bHandled goes back to the source through ref; a later handler can overwrite what an
+            // apply goes back to the source through ref; a later handler can overwrite what an
             // earlier one set, so handlers that set it should not assume they run last.
             if ((this.m_OnToolbarDropDownDelegate != null))
             {
-                this.m_OnToolbarDropDownDelegate(toolbarType, nRow, nCol, sender, ref bHandled);
+                this.m_OnToolbarDropDownDelegate(toolbarType, left, top, data, ref apply);
                 return;
             }
         }
@@ -214,14 +214,14 @@ namespace PivotCubeXLib
         /// OnSeriesClick interface implementation. 
         /// This method will invoke all registered OnSeriesClick delegates
         /// </summary>
-        public void OnSeriesClick(int iRow, int iSeries, double dblX, double dblValue, string lpcLegend, 
-                ref int pHand, IChart pChart)
+        public void OnSeriesClick(int x, int y, double xValue, double yValue, string mark, 
+                ref int color, IChart chart)
         {
-            // pHand is returned to the source through ref and keeps whatever the last handler left
+            // color is returned to the source through ref and keeps whatever the last handler left
             // in it.
             if ((this.m_OnSeriesClickDelegate != null))
             {
-                this.m_OnSeriesClickDelegate(iRow, iSeries, dblX, dblValue, lpcLegend, ref pHand, pChart);
+                this.m_OnSeriesClickDelegate(x, y, xValue, yValue, mark, ref color, chart);
                 return;
             }
         }
@@ -230,13 +230,13 @@ namespace PivotCubeXLib
         /// OnFocusedCell interface implementation. 
         /// This method will invoke all registered OnFocusedCell delegates
         /// </summary>
-        public void OnFocusedCell(int nRow1, int nCol1, int nRow2, int nCol2)
+        public void OnFocusedCell(int col, int row, int measure, int view)
         {
-            // The two row and column pairs are passed on as received; this method does not order
-            // them or check their range.
+            // The column, row, measure and view are passed on as received; this method does not
+            // check their range.
             if ((this.m_OnFocusedCellDelegate != null))
             {
-                this.m_OnFocusedCellDelegate(nRow1, nCol1, nRow2, nCol2);
+                this.m_OnFocusedCellDelegate(col, row, measure, view);
                 return;
             }
         }
@@ -245,11 +245,11 @@ namespace PivotCubeXLib
         /// OnMapFilter interface implementation. 
         /// This method will invoke all registered OnMapFilter delegates
         /// </summary>
-        public void OnMapFilter(int iType, object vVal)
+        public void OnMapFilter(int dimension, object data)
         {
             if ((this.m_OnMapFilterDelegate != null))
             {
-                this.m_OnMapFilterDelegate(iType, vVal);
+                this.m_OnMapFilterDelegate(dimension, data);
                 return;
             }
         }
@@ -271,13 +271,13 @@ namespace PivotCubeXLib
         /// OnDropDownChart interface implementation. 
         /// This method will invoke all registered OnDropDownChart delegates
         /// </summary>
-        public void OnDropDownChart(zCube.ICell pCell1, zCube.ICell pCell2, int iSeed, int iSeries, ref bool lRet)
+        public void OnDropDownChart(zCube.ICell column, zCube.ICell row, int measure, int view, ref bool allow)
         {
-            // lRet is passed back through ref and, with several handlers, holds the last handler's
+            // allow is passed back through ref and, with several handlers, holds the last handler's
             // assignment.
             if ((this.m_OnDropDownChartDelegate != null))
             {
-                this.m_OnDropDownChartDelegate(pCell1, pCell2, iSeed, iSeries, ref lRet);
+                this.m_OnDropDownChartDelegate(column, row, measure, view, ref allow);
                 return;
             }
         }
@@ -286,18 +286,18 @@ namespace PivotCubeXLib
         /// OnGetCellValue interface implementation. 
         /// This method will invoke all registered OnGetCellValue delegates
         /// </summary>
-        public void OnGetCellValue(int nRow, int nCol, int nLastRow, int nLastCol, bool bTable, bool bFilter, 
-                bool bTotal, ref double dblValue, ref string sValue, ICellDrawing pDrawing)
+        public void OnGetCellValue(int rowIndex, int columnIndex, int measureIndex, int viewIndex, bool focused, bool selected, 
+                bool sorted, ref double value, ref string cellString, ICellDrawing cell)
         {
-            // Both dblValue and sValue are returned to the source by reference, so a handler can
+            // Both value and cellString are returned to the source by reference, so a handler can
             // replace the numeric and the text value of the cell; if no handler is attached, the
             // source's own values are left as they were.
             if ((this.m_OnGetCellValueDelegate != null))
             {
                 // Handlers receive the values already changed by earlier handlers in the chain,
                 // not the source's original values.
-                this.m_OnGetCellValueDelegate(nRow, nCol, nLastRow, nLastCol, bTable, bFilter, bTotal, ref dblValue, 
-                    ref sValue, pDrawing);
+                this.m_OnGetCellValueDelegate(rowIndex, columnIndex, measureIndex, viewIndex, focused, selected, sorted, ref value, 
+                    ref cellString, cell);
                 return;
             }
         }
@@ -306,13 +306,13 @@ namespace PivotCubeXLib
         /// OnCustomWrapData interface implementation. 
         /// This method will invoke all registered OnCustomWrapData delegates
         /// </summary>
-        public void OnCustomWrapData(string bsFieldName, object vMemo, ref int lDataType, ref string sValue)
+        public void OnCustomWrapData(string aliasName, object value, ref int iD, ref string name)
         {
-            // lDataType and sValue are returned through ref; with no handler they reach the source
+            // iD and name are returned through ref; with no handler they reach the source
             // unchanged.
             if ((this.m_OnCustomWrapDataDelegate != null))
             {
-                this.m_OnCustomWrapDataDelegate(bsFieldName, vMemo, ref lDataType, ref sValue);
+                this.m_OnCustomWrapDataDelegate(aliasName, value, ref iD, ref name);
                 return;
             }
         }
@@ -336,13 +336,13 @@ namespace PivotCubeXLib
         /// OnKeyPress interface implementation. 
         /// This method will invoke all registered OnKeyPress delegates
         /// </summary>
-        public void OnKeyPress(ref short nChar)
+        public void OnKeyPress(ref short key)
         {
-            // nChar is passed by reference, so a handler can change the key code before the source
+            // key is passed by reference, so a handler can change the key code before the source
             // acts on it; with several handlers the source sees the last value written.
             if ((this.m_OnKeyPressDelegate != null))
             {
-                this.m_OnKeyPressDelegate(ref nChar);
+                this.m_OnKeyPressDelegate(ref key);
                 return;
             }
         }
