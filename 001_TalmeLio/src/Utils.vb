@@ -161,7 +161,7 @@ Friend Module Utils
         'REVISION HISTORY:
         '===============================================================================
 
-        Dim isCopied As Boolean
+        Dim isDeleted As Boolean
         Dim count As Integer
         Dim lastException As Exception = Nothing
         Dim fileNum As Short = 0
@@ -177,7 +177,7 @@ Friend Module Utils
             ' One file number serves every attempt. FileClose releases it before the next
             ' FileOpen.
             fileNum = FreeFile()
-            isCopied = False
+            isDeleted = False
             While count < maxRetryCount
                 ' The exclusive open is a probe: it fails while any other handle is open on the
                 ' file. It must be closed before Delete, or the delete fails against this
@@ -191,7 +191,7 @@ Friend Module Utils
                     ' Setting count to the limit ends the loop after a success. The sleep runs
                     ' only after a failure.
                     count = maxRetryCount   ' Prevent retry loop and
-                    isCopied = True         ' Set success flag
+                    isDeleted = True        ' Set success flag
                 Catch ex As Exception
                     count += 1              ' Increment counter
                     lastException = ex      ' Save the exception
@@ -200,11 +200,11 @@ Friend Module Utils
             End While  'count-While
 
             ' The exception carries only the last failure's message; earlier ones are dropped.
-            If Not isCopied Then
+            If Not isDeleted Then
                 Throw New Exception("Unable to Delete the file: " + vbCrLf + _
                                     "Source: " + sourceFileName + vbCrLf + _
                                     lastException.Message)
-            End If  'Not isCopied
+            End If  'Not isDeleted
 
         End If   'File.Exists(sourceFileName)
     End Sub   'DeleteFile

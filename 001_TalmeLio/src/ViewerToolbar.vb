@@ -71,25 +71,25 @@ Partial Public NotInheritable Class ViewerToolbar
     ' mode.
     mtbbHandTool.CheckState = CheckState.Indeterminate
 
-    Dim liTemp As Integer = Draderex.Utils.cUtils.IconHeight
+    Dim liIconSize As Integer = Draderex.Utils.cUtils.IconHeight
 
     ' Zero means no size is set; fall back to 1.5% of the shorter side of the working area, e.g.
     ' 1920x1040 gives 15.6, rounded to 16.
-    If liTemp = 0 Then
-      Dim liLargestWidth As Integer
+    If liIconSize = 0 Then
+      Dim liShorterSide As Integer
       Dim rWorkingArea As Rectangle = Screen.PrimaryScreen.WorkingArea
       Dim sWorkingAreaSize As Size = rWorkingArea.Size
 
       If sWorkingAreaSize.Width > sWorkingAreaSize.Height Then
-        liLargestWidth = sWorkingAreaSize.Height
+        liShorterSide = sWorkingAreaSize.Height
       Else
-        liLargestWidth = sWorkingAreaSize.Width
+        liShorterSide = sWorkingAreaSize.Width
       End If
 
-      liTemp = CType(liLargestWidth * 0.015, Integer)
+      liIconSize = CType(liShorterSide * 0.015, Integer)
     End If
 
-    Me.ImageScalingSize = New Size(liTemp, liTemp)
+    Me.ImageScalingSize = New Size(liIconSize, liIconSize)
   End Sub
 
   Public Sub SetPageScale(ByVal ps As Viewer.PageScaleType)

@@ -81,12 +81,12 @@ Public Class ZoomComboBox
 
     Private Sub InitializeZoomChoices()
 
-        Dim intZoom As Single
+        Dim sngZoom As Single
 
         Dim items As ComboBox.ObjectCollection = Me.Items
 
-        For Each intZoom In msngZoomValues
-            items.Add(intZoom.ToString & "%")
+        For Each sngZoom In msngZoomValues
+            items.Add(sngZoom.ToString & "%")
         Next
         items = Nothing
 

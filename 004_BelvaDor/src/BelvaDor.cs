@@ -317,19 +317,19 @@ namespace BelvaDor
                 // The table is built on first use. This depends on BuildFonts having already
                 // filled arrFontInfo and draderexFontCharSize.
                 if (PanelSizeTable == null) BuildPanelSizesTable();
-                PanelSize tnpPanelSize = null;
+                PanelSize fittingPanelSize = null;
                 foreach (PanelSize panelSize in PanelSizeTable)
                 {
-                    tnpPanelSize = panelSize;
+                    fittingPanelSize = panelSize;
                     // The table runs from the largest font to the smallest, so the first panel
                     // that fits is the largest one that fits. If none fits, the loop ends and the
                     // last entry (the smallest) is returned. An empty table gives null.
-                    if (!(tnpPanelSize.PanelWidth > CurrentClientSizeWdith || tnpPanelSize.PanelHeight > CurrentClientSizeHeight))   // the first panel that fits within the client area
+                    if (!(fittingPanelSize.PanelWidth > CurrentClientSizeWdith || fittingPanelSize.PanelHeight > CurrentClientSizeHeight))   // the first panel that fits within the client area
                     {
                         break;
                     }
                 }
-                return tnpPanelSize;
+                return fittingPanelSize;
             }
             catch (Exception ex)
             {

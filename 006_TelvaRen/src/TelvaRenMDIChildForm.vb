@@ -694,7 +694,7 @@ Public Class TelvaRenMDIChildForm
     ''' Minimize.
     ''' </summary>
     Private Sub mContextMenu_Popup(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles mContextMenu.Opening
-        Dim noTopForm As Boolean
+        Dim isFullScreen As Boolean
         Dim enableMaxV As Boolean
         Dim enableMinV As Boolean
         Dim NoMdiParent As Boolean
@@ -709,13 +709,13 @@ Public Class TelvaRenMDIChildForm
             NoMdiParent = mTopLevelForm.MdiParent Is Nothing
             ' A form counts as full screen only when it floats and has no border, the same test
             ' that ToggleFullScreenMode uses.
-            noTopForm = (NoMdiParent AndAlso mTopLevelForm.FormBorderStyle = Windows.Forms.FormBorderStyle.None)
+            isFullScreen = (NoMdiParent AndAlso mTopLevelForm.FormBorderStyle = Windows.Forms.FormBorderStyle.None)
             enableMaxV = (NoMdiParent AndAlso mTopLevelForm.WindowState <> FormWindowState.Maximized)
-            enableMinV = NoMdiParent AndAlso Not noTopForm
+            enableMinV = NoMdiParent AndAlso Not isFullScreen
             ctxSnapIn.Enabled = NoMdiParent
             ctxSnapOut.Enabled = Not NoMdiParent
-            ctxFullScreen.Enabled = Not noTopForm
-            ctxRestore.Enabled = noTopForm Or (NoMdiParent And mTopLevelForm.WindowState = FormWindowState.Maximized)
+            ctxFullScreen.Enabled = Not isFullScreen
+            ctxRestore.Enabled = isFullScreen Or (NoMdiParent And mTopLevelForm.WindowState = FormWindowState.Maximized)
             ctxMaximize.Enabled = enableMaxV
             ctxMaximize.Visible = enableMaxV
             ctxMinimize.Visible = enableMinV

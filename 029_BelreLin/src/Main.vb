@@ -74,12 +74,12 @@ Module Main
 
                             Try
                                 .Open(lReportPathName, lCommandLine)
-                                Dim lpathname As TalmeLio.AMSUserProfileDirectory
-                                lpathname = New TalmeLio.AMSUserProfileDirectory()
+                                Dim lProfileDirectory As TalmeLio.AMSUserProfileDirectory
+                                lProfileDirectory = New TalmeLio.AMSUserProfileDirectory()
                                 Dim lPreferencesPathName As String
                                 ' Preferences are loaded after the report opens and before
                                 ' SetColors runs.
-                                lPreferencesPathName = lpathname.GetUserProfilePathName("AMSRVPreferences.INI")
+                                lPreferencesPathName = lProfileDirectory.GetUserProfilePathName("AMSRVPreferences.INI")
                                 If Not lPreferencesPathName.Equals(System.String.Empty) Then
                                     TalmeLio.Viewer.AMSRVPreferences.ReadINIFile(lPreferencesPathName, True)
                                 End If

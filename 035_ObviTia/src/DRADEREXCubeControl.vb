@@ -133,7 +133,7 @@ Public Class DRADEREXCubeControl
         Dim intBlankRows As Integer
         ' Starting above intLinesPerPage makes the first data row print the page headings.
         Dim intLineNo As Integer = 50 + 1
-        Dim intLastOutputRow As Integer
+        Dim intLastOutputCol As Integer
         Dim strDRADEREXReport As String
         Dim blnEmpty As Boolean
         Dim blnShowGrid As Boolean
@@ -311,7 +311,7 @@ Public Class DRADEREXCubeControl
                 End If
 
                 ' Set up box drawing parameters with innocuous default values
-                intLastOutputRow = intLastDataCol
+                intLastOutputCol = intLastDataCol
 
                 sw.Write("01")  ' Leave space for carriage control character
                 For intCell = 0 To intLastDataCol
@@ -325,7 +325,7 @@ Public Class DRADEREXCubeControl
                         ' Only deal with the lowest visible level
                         ' (even if a non-visible one has a later sort sequence)
                         If intCell < intLastRowLevel Then
-                            If strDRADEREXReport <> "" Then intLastOutputRow = intCell
+                            If strDRADEREXReport <> "" Then intLastOutputCol = intCell
                         End If
                     End If
                 Next intCell
@@ -333,16 +333,16 @@ Public Class DRADEREXCubeControl
                 ' Draw the box on our output - maximum size just goes over blank rows
                 ' if we are on the last column, DRAWBOX doesn't get you past the end of the
                 ' grid - DRAWLINE is used instead
-                If intLastOutputRow < intLastDataCol Then
+                If intLastOutputCol < intLastDataCol Then
                     sw.Write("00`DRAWBOX   ")
                     sw.Write("T")
-                    sw.Write(Format(intColIndexes(intLastOutputRow), "000"))
+                    sw.Write(Format(intColIndexes(intLastOutputCol), "000"))
                     sw.Write(Format(intLineNo, "000"))
                     sw.Write(Format(intRepColWidth, "000"))
                     sw.Write(Format(intLineNo, "000"))
                     sw.Write("1313  ")
                     sw.Write("00`SHADE     ")
-                    sw.Write(Format(intColIndexes(intLastOutputRow), "000"))
+                    sw.Write(Format(intColIndexes(intLastOutputCol), "000"))
                     sw.Write(Format(intLineNo, "000"))
                     sw.Write(Format(intRepColWidth, "000"))
                     sw.Write(Format(intLineNo, "000"))
