@@ -1160,53 +1160,53 @@ Public Class AMSReport
                     If Tmp > val Then
                         val = val + 1
                     End If
-                    intIPos_X = CInt(val)
+                    intIPos_X = val
 
                     Tmp = intIPos_Y * FY
                     val = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(Tmp)))
                     If Tmp > val Then
                         val = val + 1
                     End If
-                    intIPos_Y = CInt(val)
+                    intIPos_Y = val
 
                     Tmp = rectClipBox.Width * FX
                     val = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(Tmp)))
                     If Tmp > val Then
                         val = val + 1
                     End If
-                    rectClipBox.Width = CInt(val)
+                    rectClipBox.Width = val
                     Tmp = rectClipBox.Height * FY
                     val = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(Tmp)))
                     If Tmp > val Then
                         val = val + 1
                     End If
-                    rectClipBox.Height = CInt(val)
+                    rectClipBox.Height = val
 
                     Tmp = intAIX_Left * FX
                     val = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(Tmp)))
                     If Tmp > val Then
                         val = val + 1
                     End If
-                    intAIX_Left = CInt(val)
+                    intAIX_Left = val
                     Tmp = intAIY_Top * FY
                     val = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(Tmp)))
                     If Tmp > val Then
                         val = val + 1
                     End If
-                    intAIY_Top = CInt(val)
+                    intAIY_Top = val
 
                     Tmp = intIWidth * FX
                     val = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(Tmp)))
                     If Tmp > val Then
                         val = val + 1
                     End If
-                    intIWidth = CInt(val)
+                    intIWidth = val
                     Tmp = intIHeight * FY
                     val = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(Tmp)))
                     If Tmp > val Then
                         val = val + 1
                     End If
-                    intIHeight = CInt(val)
+                    intIHeight = val
                 End If
             End With
 

@@ -44,7 +44,7 @@ Class DeviceCaps
 
     Public ReadOnly Property VerticalSizeInInches() As Double
         Get
-            Return CType(VerticalSizeInMillimeters * 0.03937, Double)
+            Return VerticalSizeInMillimeters * 0.03937
         End Get
     End Property
 

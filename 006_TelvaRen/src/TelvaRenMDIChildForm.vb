@@ -321,7 +321,7 @@ Public Class TelvaRenMDIChildForm
     ''' </summary>
     Protected Overrides Sub OnResize(ByVal e As System.EventArgs)
         MyBase.OnResize(e)
-        Select Case CType(Me.WindowState, FormWindowState)
+        Select Case Me.WindowState
             Case FormWindowState.Normal
                 GarreFenDlg.LogMessage(Me.Text & " resized to bounds=" & Me.Bounds.ToString())
                 mPriorNonMinimizedWindowState = Me.WindowState

@@ -60,21 +60,21 @@ namespace AxPivotCubeXLib
             parent.RaiseOnMapCalcMeasureSetVar(parent, e);
             // With no handler attached the field still holds the incoming value, so the component
             // gets back what it sent.
-            value = (double)e.value;
+            value = e.value;
         }
 
         public virtual void MapCalcMeasureGetFunction(int measureIndex, int col, int row, string functionName, int paramCount, object @params, ref double value)
         {
             IPivotCubeXEvents_MapCalcMeasureGetFunctionEvent e = new IPivotCubeXEvents_MapCalcMeasureGetFunctionEvent(measureIndex, col, row, functionName, paramCount, @params, value);
             parent.RaiseOnMapCalcMeasureGetFunction(parent, e);
-            value = (double)e.value;
+            value = e.value;
         }
 
         public virtual void OnToolbarDropDown(PivotCubeXLib.TxToolBarType toolbarType, int left, int top, object data, ref bool apply)
         {
             IPivotCubeXEvents_OnToolbarDropDownEvent e = new IPivotCubeXEvents_OnToolbarDropDownEvent(toolbarType, left, top, data, apply);
             parent.RaiseOnOnToolbarDropDown(parent, e);
-            apply = (bool)e.apply;
+            apply = e.apply;
         }
 
         /// <summary>
@@ -84,7 +84,7 @@ namespace AxPivotCubeXLib
         {
             IPivotCubeXEvents_OnSeriesClickEvent e = new IPivotCubeXEvents_OnSeriesClickEvent(x, y, xValue, yValue, mark, color, chart);
             parent.RaiseOnOnSeriesClick(parent, e);
-            color = (int)e.color;
+            color = e.color;
         }
 
         /// <summary>
@@ -116,7 +116,7 @@ namespace AxPivotCubeXLib
         {
             IPivotCubeXEvents_OnDropDownChartEvent e = new IPivotCubeXEvents_OnDropDownChartEvent(column, row, measure, view, allow);
             parent.RaiseOnOnDropDownChart(parent, e);
-            allow = (bool)e.allow;
+            allow = e.allow;
         }
 
         /// <summary>
@@ -127,8 +127,8 @@ namespace AxPivotCubeXLib
         {
             IPivotCubeXEvents_OnGetCellValueEvent e = new IPivotCubeXEvents_OnGetCellValueEvent(rowIndex, columnIndex, measureIndex, viewIndex, focused, selected, sorted, value, cellString, cell);
             parent.RaiseOnOnGetCellValue(parent, e);
-            value = (double)e.value;
-            cellString = (string)e.cellString;
+            value = e.value;
+            cellString = e.cellString;
         }
 
         /// <summary>
@@ -139,8 +139,8 @@ namespace AxPivotCubeXLib
         {
             IPivotCubeXEvents_OnCustomWrapDataEvent e = new IPivotCubeXEvents_OnCustomWrapDataEvent(aliasName, value, iD, name);
             parent.RaiseOnOnCustomWrapData(parent, e);
-            iD = (int)e.iD;
-            name = (string)e.name;
+            iD = e.iD;
+            name = e.name;
         }
 
         public virtual void OnPaint()
@@ -157,7 +157,7 @@ namespace AxPivotCubeXLib
         {
             IPivotCubeXEvents_OnKeyPressEvent e = new IPivotCubeXEvents_OnKeyPressEvent(key);
             parent.RaiseOnOnKeyPress(parent, e);
-            key = (short)e.key;
+            key = e.key;
         }
 
         public virtual void OnDeactivate()
