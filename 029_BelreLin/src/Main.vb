@@ -14,11 +14,7 @@ Module Main
 
     Public Function GetVersion() As String
 
-        Dim lVersion As String
-
-        lVersion = Application.ProductVersion
-
-        Return lVersion
+        Return Application.ProductVersion
 
     End Function
 
