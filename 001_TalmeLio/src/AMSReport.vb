@@ -464,7 +464,7 @@ Public Class AMSReport
 
                 ' Two-call size query. The first call passes no buffer and is expected to fail
                 ' with ERROR_INSUFFICIENT_BUFFER; any other failure throws.
-                If Not w32Printer.GetPrinterInfo2(2, Nothing, 0, intDRIVER_INFO_2_bytes) And Win32API.GetLastError <> 122 Then 'ERROR_INSUFFICIENT_BUFFER
+                If Not w32Printer.GetPrinterInfo2(2, Nothing, 0, intDRIVER_INFO_2_bytes) And Win32API.GetLastError <> Win32API.ERROR_INSUFFICIENT_BUFFER Then
                     Throw New RVException(GetExceptionString("Win32Printer.GetPrinterInfo2() failed."), -1, "AMSReport.CreatePrinterDC")
                 End If
                 ' A VB array bound is the last index, so bytes \ 4 gives one extra element. For
@@ -1077,7 +1077,7 @@ Public Class AMSReport
 
                     'Retrieve the DEVMODE for this printer, and change it's orientation to LANDSCAPE.
                     ReDim pbytDEVMODE(0 To cbBytesNeeded - 1)
-                    cbBytesNeeded = Win32Printer.DocumentProperties(IntPtr.Zero, w32Printer.Handle, PrinterSettings.PrinterName, pbytDEVMODE, pbytDEVMODE, 2)
+                    cbBytesNeeded = Win32Printer.DocumentProperties(IntPtr.Zero, w32Printer.Handle, PrinterSettings.PrinterName, pbytDEVMODE, pbytDEVMODE, Win32Printer.DM_OUT_BUFFER)
                     If cbBytesNeeded = Nothing Then
                         Throw New RVException(GetExceptionString("DocumentProperties() failed."), -1, "AMSReport.ComputeMinimumMargins")
                     End If
@@ -1088,7 +1088,7 @@ Public Class AMSReport
                     pbytDEVMODE(43) = 0
                     pbytDEVMODE(44) = 2
                     pbytDEVMODE(45) = 0
-                    cbBytesNeeded = Win32Printer.DocumentProperties(IntPtr.Zero, w32Printer.Handle, PrinterSettings.PrinterName, pbytDEVMODE, pbytDEVMODE, 10)
+                    cbBytesNeeded = Win32Printer.DocumentProperties(IntPtr.Zero, w32Printer.Handle, PrinterSettings.PrinterName, pbytDEVMODE, pbytDEVMODE, Win32Printer.DM_IN_BUFFER Or Win32Printer.DM_OUT_BUFFER)
                     If cbBytesNeeded = Nothing Then
                         Throw New RVException(GetExceptionString("DocumentProperties() failed."), -1, "AMSReport.ComputeMinimumMargins")
                     End If

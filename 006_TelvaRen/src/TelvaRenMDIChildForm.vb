@@ -767,7 +767,7 @@ Public Class TelvaRenMDIChildForm
                     ElseIf e.Alt Then
                         ' The message is posted rather than sent, so the main window closes only
                         ' after this handler returns.
-                        If mMdiMainForm IsNot Nothing Then Win32.PostMessage(mMdiMainForm.Handle, &H10, 0, 0) 'WM_CLOSE
+                        If mMdiMainForm IsNot Nothing Then Win32.PostMessage(mMdiMainForm.Handle, Win32.WM_CLOSE, 0, 0)
                     End If
                 Case Keys.Enter
                     ' Enter in a multiline text box is marked handled so the base OnKeyDown is

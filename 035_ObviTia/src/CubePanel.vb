@@ -37,11 +37,10 @@ Partial Public Class CubePanel
 		WParam = msg.WParam.ToInt32
 
 		Select Case WParam
-			' Ctrl+L closes the full-screen view only while ShowingFullScreen is set; 131072
-			' is the Control modifier bit.
+			' Ctrl+L closes the full-screen view only while ShowingFullScreen is set.
 			Case System.Windows.Forms.Keys.L
 				'CTRL_L (close the maximized pivottable view of the cube control)
-				If (Control.ModifierKeys And 131072) = 131072 And mblnShowingFullScreen Then
+				If (Control.ModifierKeys And System.Windows.Forms.Keys.Control) = System.Windows.Forms.Keys.Control And mblnShowingFullScreen Then
 					'self close 
 					Me.mCubeControl.FullScreenFormObject.Close()
 					blnIgnoreKeyStroke = True
