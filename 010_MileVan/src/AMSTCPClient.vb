@@ -325,7 +325,7 @@ Public Class AMSTCPClient
 
 
     ''' <summary>
-    ''' Added due to a premature socket closing issue (Bug 104). If an open connection fails then try opening a Socket on this port
+    ''' Added due to a premature socket closing issue. If an open connection fails then try opening a Socket on this port
     ''' </summary>
     ''' <value></value>
     ''' <remarks></remarks>
@@ -617,7 +617,7 @@ Public Class AMSTCPClient
     Public Sub WriteData(ByVal bytes() As Byte, Optional ByVal intTimeout As Integer = 0)
         Try
             '*******************************************************
-            'BUG FIX 20050907.001 - do not continue if no data 
+            'Do not continue if no data 
             If IsNothing(bytes) Then Exit Sub
             If bytes.Length = 0 Then Exit Sub
             '*******************************************************
@@ -668,7 +668,7 @@ Public Class AMSTCPClient
                 ' updated for writes that completed.
                 mNetworkStream.EndWrite(iasyncResult)
 
-                'BUG FIX 20050907.002 - only add to the TotalBytesSent if not raising an AMS exception
+                'Only add to the TotalBytesSent if not raising an AMS exception
                 ' This is handled by the ACF, but makes it too difficult to unit test or re-use the
                 ' MileVan.
                 '*****************************************
