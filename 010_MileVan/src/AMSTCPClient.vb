@@ -471,7 +471,7 @@ Public Class AMSTCPClient
 
             If intNoOfBytes <= mInputByteQueue.Count Then Return True
 
-            Dim dtm20070704_1207 = cUtils.GetDateTime
+            Dim dtmLastCheck = cUtils.GetDateTime
             Dim waitHandleArray(0 To 1) As WaitHandle
             waitHandleArray(WAITING_FOR_DATA_INDEX) = mareWaitingForData
             waitHandleArray(THREAD_TERMINATED_INDEX) = mareThreadTerminated
@@ -500,10 +500,10 @@ Public Class AMSTCPClient
                 If intTimeout <> -1 Then
                     'if a timeout was specified then see if we need to wait any longer
                     'otherwise "loop"
-                    Dim dtm3 = cUtils.GetDateTime
-                    Dim tspan = dtm3.Subtract(dtm20070704_1207)
+                    Dim dtmNow = cUtils.GetDateTime
+                    Dim tspan = dtmNow.Subtract(dtmLastCheck)
                     intTimeout -= CInt(tspan.TotalMilliseconds)
-                    dtm20070704_1207 = dtm3
+                    dtmLastCheck = dtmNow
 
                     If intTimeout <= 0 Then Return False
                 End If
