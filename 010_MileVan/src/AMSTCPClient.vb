@@ -995,7 +995,7 @@ Public Class AMSTCPClient
                 mEventQueueManagerThread.AddEvent(AddressOf OnWaitingToRetryConnectionWaitCallback, Me)
 
                 ' The result is not acted on. The wait only spaces out the attempts.
-                If WaitForEvent(Nothing, mintRetryConnectionInterval) = 258 Then
+                If WaitForEvent(Nothing, mintRetryConnectionInterval) = WaitHandle.WaitTimeout Then
 
                 End If
             End Try

@@ -26,10 +26,10 @@ Public NotInheritable Class AgentMsg
 #Region " AgentMsg Attributes "
 
     ''' <summary>
-    ''' Holds the same values as the public MT_ constants and must stay in step with them.
+    ''' Holds the public MT_ constants.
     ''' MT_UNDEFINED is left out, so the Type setter rejects it.
     ''' </summary>
-    Private Shared mbytMsgTypes() As Byte = {&H43, &H53, &H44, &H45}
+    Private Shared mbytMsgTypes() As Byte = {MT_COMMAND, MT_STATUS, MT_DATA, MT_DATA_END}
 #End Region 'AgentMsg Attributes
 
 #Region " AgentMsg Constructors "

@@ -128,10 +128,10 @@ Friend NotInheritable Class GetFileCommand
             If intBytesRead < MAX_STREAM_BUFFER_SIZE Then
                 ReDim Preserve bytData(intBytesRead - 1)
             End If
-            Return New AgentMsg(68, bytData)
+            Return New AgentMsg(AgentMsg.MT_DATA, bytData)
         Else
             mblnDataEndSent = True
-            Return New AgentMsg(69)
+            Return New AgentMsg(AgentMsg.MT_DATA_END)
         End If
     End Function
 
@@ -166,7 +166,7 @@ Friend NotInheritable Class GetFileCommand
         If mblnEOF And mintCRLFAvailableBytes = 0 Then
             If Not mblnDataEndSent Then
                 mblnDataEndSent = True
-                Return New AgentMsg(69)
+                Return New AgentMsg(AgentMsg.MT_DATA_END)
             End If
         End If
 
@@ -176,14 +176,14 @@ Friend NotInheritable Class GetFileCommand
         If intIndex > 0 Then
             ReDim Preserve ReadData(intIndex - 1)
             Array.Copy(mbytCRLF, 0, ReadData, 0, intIndex)
-            agtmsg = New AgentMsg(68, ReadData)
+            agtmsg = New AgentMsg(AgentMsg.MT_DATA, ReadData)
         ElseIf intIndex = 0 Then
-            agtmsg = New AgentMsg(68)
+            agtmsg = New AgentMsg(AgentMsg.MT_DATA)
         Else
             If mlngFileLength = mFileStream.Position Then
                 ReDim Preserve ReadData(mintCRLFAvailableBytes - 1)
                 Array.Copy(mbytCRLF, 0, ReadData, 0, mintCRLFAvailableBytes)
-                agtmsg = New AgentMsg(68, ReadData)
+                agtmsg = New AgentMsg(AgentMsg.MT_DATA, ReadData)
                 mblnEOF = True
                 mintCRLFAvailableBytes = 0
                 Return agtmsg

@@ -20,7 +20,7 @@ Friend NotInheritable Class HostnameCommand
     End Sub
 
     Public Overrides Function GetNextMsg() As AgentMsg
-        Return New AgentMsg(68, strHostName)
+        Return New AgentMsg(AgentMsg.MT_DATA, strHostName)
     End Function
 
 

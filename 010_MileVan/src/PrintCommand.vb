@@ -106,11 +106,11 @@ Friend NotInheritable Class PrintCommand
     Public Overrides Sub PutNextMsg(ByVal msg As AgentMsg)
         With mWin32Printer
             Select Case msg.Type
-                Case 68, 69
+                Case AgentMsg.MT_DATA, AgentMsg.MT_DATA_END
                     If Not IsNothing(msg.Data) Then
                         .Write(msg.Data, msg.Data.Length)
                     End If
-                Case 83
+                Case AgentMsg.MT_STATUS
             End Select
         End With
     End Sub

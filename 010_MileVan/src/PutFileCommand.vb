@@ -6,7 +6,7 @@ Imports C1.C1Zip
 Imports System.Security.AccessControl
 
 ''' <summary>
-''' Receives one file as a run of DATA messages (type 68) ended by a type 69 message. It writes the
+''' Receives one file as a run of DATA messages (AgentMsg.MT_DATA) ended by an AgentMsg.MT_DATA_END message. It writes the
 ''' file to the destination, or to a temp file that is then copied to the device, and it can unzip a
 ''' single-entry zip first.
 ''' </summary>
@@ -166,7 +166,7 @@ Friend NotInheritable Class PutFileCommand
     End Function
 
     Private Sub PutNextStreamMsg(ByVal msg As AgentMsg)
-        If msg.Type = 68 Then
+        If msg.Type = AgentMsg.MT_DATA Then
             ' Write this chunk to the file stream.
             Dim abData As Byte() = msg.Data
             ' Only a missing payload is rejected. A zero-length array is accepted and writes
@@ -178,7 +178,7 @@ Friend NotInheritable Class PutFileCommand
                     "PutFileCommand.PutNextCRLFMsg")
             End If
             mFileStream.Write(abData, 0, abData.Length)
-        ElseIf msg.Type = 69 Then
+        ElseIf msg.Type = AgentMsg.MT_DATA_END Then
             ' The name is taken before the stream is released, because mFileStream is set to
             ' Nothing below.
             Dim strFilename As String = mFileStream.Name
@@ -267,7 +267,7 @@ Friend NotInheritable Class PutFileCommand
     End Sub
 
     Private Sub PutNextCRLFMsg(ByVal msg As AgentMsg)
-        If msg.Type = 68 Then
+        If msg.Type = AgentMsg.MT_DATA Then
             ' Write this chunk to the file stream AND throw on a CR-LF.
             Dim abData As Byte() = msg.Data
             If Not abData Is Nothing Then
@@ -277,7 +277,7 @@ Friend NotInheritable Class PutFileCommand
             ' example, messages "a" and "b" produce "a\r\nb\r\n".
             Dim abCRLF() As Byte = System.Text.Encoding.ASCII.GetBytes(vbCrLf)
             mFileStream.Write(abCRLF, 0, abCRLF.Length)
-        ElseIf msg.Type = 69 Then
+        ElseIf msg.Type = AgentMsg.MT_DATA_END Then
             Dim strFilename As String = mFileStream.Name
             ' Done receiving all bytes of the file; close the file stream.
             mFileStream.Flush()

@@ -33,6 +33,6 @@ Friend NotInheritable Class VersionCommand
         ' a DATA message to be sent back to the
         ' server indicating this agent command has completed.
         Dim v As Version = Me.GetType.Assembly.GetName.Version
-        Return New AgentMsg(CByte(68), v.ToString)
+        Return New AgentMsg(AgentMsg.MT_DATA, v.ToString)
     End Function
 End Class
