@@ -224,7 +224,7 @@ Public Class AMSTCPClient
         End Set
     End Property
 
-    <DefaultValue(60000),
+    <DefaultValue(DEFAULT_RETRY_INTERVAL),
     Browsable(True),
     Description("The interval (ms) between connection attempts.")>
     Public Property RetryConnectionInterval() As Integer
@@ -236,7 +236,7 @@ Public Class AMSTCPClient
         End Set
     End Property
 
-    <DefaultValue(-1),
+    <DefaultValue(MAX_ATTEMPTS_INFINITE),
     Browsable(True),
     Description("The maximum number of connection attempts at the specifed interval.")>
     Public Property MaxAttempts() As Integer
