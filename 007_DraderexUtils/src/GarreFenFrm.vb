@@ -392,7 +392,7 @@ Partial Public Class GarreFenFrm
         Dim logToSend As String = "Failed to read log file!"
         Dim logReader As StreamReader
         Dim logFilestream As FileStream
-        Dim writeFileStream As FileStream
+        Dim logReadStream As FileStream
         Dim unsent_name As String = ""
         Dim oLogWriter As StreamWriter
         Dim mercuryHeader As String
@@ -456,8 +456,8 @@ Partial Public Class GarreFenFrm
                 ' ReadWrite sharing lets this read the log while the logger still holds it
                 ' open for writing. If the read fails, logToSend keeps its placeholder text
                 ' and the file is still written.
-                writeFileStream = New FileStream(mLogFileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
-                logReader = New StreamReader(writeFileStream)
+                logReadStream = New FileStream(mLogFileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+                logReader = New StreamReader(logReadStream)
                 logToSend = logReader.ReadToEnd()
 
             Catch ex As Exception
@@ -880,9 +880,9 @@ Partial Public Class GarreFenFrm
     Private Function GetComputerInfo() As String
         Dim Win32 As Win32
         Dim WindowObject As WindowStuff
-        Dim ThreeTwo As Boolean
+        Dim runningUnderWow64 As Boolean
         Dim dotNetInstalled As String
-        Dim bHaveNetworkFramework As FrameworkVersion
+        Dim frameworkVersionChecker As FrameworkVersion
 
         Dim sb As StringBuilder
         Dim aryScreens() As System.Windows.Forms.Screen
@@ -897,9 +897,9 @@ Partial Public Class GarreFenFrm
             ' True for a 32-bit process on 64-bit Windows. The WOW64 line is printed only in
             ' that case.
             If SixtyFourBit.IsWow64() Then
-                ThreeTwo = True
+                runningUnderWow64 = True
             Else
-                ThreeTwo = False
+                runningUnderWow64 = False
             End If
 
             dotNetInstalled = ""
@@ -908,35 +908,35 @@ Partial Public Class GarreFenFrm
             ' keeps the versions found so far and the report goes on. The 4.0 client value
             ' gets a leading "c" and the full value an "f".
             Try
-                bHaveNetworkFramework = New FrameworkVersion
+                frameworkVersionChecker = New FrameworkVersion
 
                 Dim framework As String
 
-                framework = bHaveNetworkFramework.Netfx20Installed()
+                framework = frameworkVersionChecker.Netfx20Installed()
                 If framework.Length > 0 Then
                     If dotNetInstalled.Length > 0 Then dotNetInstalled &= ", "
                     dotNetInstalled &= framework
                 End If
 
-                framework = bHaveNetworkFramework.Netfx30Installed()
+                framework = frameworkVersionChecker.Netfx30Installed()
                 If framework.Length > 0 Then
                     If dotNetInstalled.Length > 0 Then dotNetInstalled &= ", "
                     dotNetInstalled &= framework
                 End If
 
-                framework = bHaveNetworkFramework.Netfx35Installed()
+                framework = frameworkVersionChecker.Netfx35Installed()
                 If framework.Length > 0 Then
                     If dotNetInstalled.Length > 0 Then dotNetInstalled &= ", "
                     dotNetInstalled &= framework
                 End If
 
-                framework = bHaveNetworkFramework.Netfx40ClientInstalled()
+                framework = frameworkVersionChecker.Netfx40ClientInstalled()
                 If framework.Length > 0 Then
                     If dotNetInstalled.Length > 0 Then dotNetInstalled &= ", "
                     dotNetInstalled &= "c" & framework
                 End If
 
-                framework = bHaveNetworkFramework.Netfx40FullInstalled()
+                framework = frameworkVersionChecker.Netfx40FullInstalled()
                 If framework.Length > 0 Then
                     If dotNetInstalled.Length > 0 Then dotNetInstalled &= ", "
                     dotNetInstalled &= "f" & framework
@@ -968,7 +968,7 @@ Partial Public Class GarreFenFrm
 
             sb.Append("Operating System           : " & Win32.OperatingSystem & vbNewLine)
 
-            If ThreeTwo Then sb.Append("WOW64                      : " & ThreeTwo.ToString() & vbNewLine)
+            If runningUnderWow64 Then sb.Append("WOW64                      : " & runningUnderWow64.ToString() & vbNewLine)
 
             sb.Append("Os Version                 : " & Win32.OSVersion & vbNewLine)
             sb.Append("Service Pack               : " & Win32.ServicePack & vbNewLine)
