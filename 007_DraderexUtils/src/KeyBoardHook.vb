@@ -551,9 +551,9 @@ Public Class KeyBoardHook
                         If mLogToFile Then
                             LogMessageToFile("Deque Key: " & Chr(KeyInfo.HookWindowMessage.WParam.ToInt32))
                         End If
-                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(Keys.ShiftKey), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.ShiftKey)
 
                         If mLogToFile Then
                             LogMessageToFile("Deque Shift key Up")
@@ -564,9 +564,9 @@ Public Class KeyBoardHook
                     ElseIf KeyInfo.KeyChords = KeyInfo.KeyChordsEnum.ControlKey Then
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.ControlKey)
 
-                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(Keys.ControlKey), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.ControlKey)
 
                         If mLogToFile Then
                             LogMessageToFile("Deque Control key Up")
@@ -576,9 +576,9 @@ Public Class KeyBoardHook
 
                     ElseIf KeyInfo.KeyChords = KeyInfo.KeyChordsEnum.AltKey Then
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.Alt)
-                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(Keys.Alt), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.Alt)
 
                         If mLogToFile Then
                             LogMessageToFile("Deque Alt key Up")
@@ -589,10 +589,10 @@ Public Class KeyBoardHook
                     ElseIf KeyInfo.KeyChords = KeyInfo.KeyChordsEnum.ShiftKeyAndControlKey Then
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.ShiftKey)
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.ControlKey)
-                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(Keys.ControlKey), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(Keys.ShiftKey), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.ControlKey)
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.ShiftKey)
 
                         If mLogToFile Then
                             LogMessageToFile("Deque Shift and Control key Up")
@@ -602,10 +602,10 @@ Public Class KeyBoardHook
                     ElseIf KeyInfo.KeyChords = KeyInfo.KeyChordsEnum.ShiftKeyAndAltKey Then
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.ShiftKey)
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.Alt)
-                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(Keys.Alt), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(Keys.ShiftKey), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.Alt)
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.ShiftKey)
 
                         If mLogToFile Then
                             LogMessageToFile("Deque Shift and Alt key Up")
@@ -617,11 +617,11 @@ Public Class KeyBoardHook
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.ShiftKey)
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.ControlKey)
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.Alt)
-                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(Keys.Alt), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(Keys.ControlKey), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(Keys.ShiftKey), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.Alt)
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.ControlKey)
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.ShiftKey)
 
                         If mLogToFile Then
                             LogMessageToFile("Deque Shift and Control and Alt key Up")
@@ -632,10 +632,10 @@ Public Class KeyBoardHook
                     ElseIf KeyInfo.KeyChords = KeyInfo.KeyChordsEnum.ControlKeyAndAltKey Then
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.ControlKey)
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.Alt)
-                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(Keys.Alt), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(Keys.ControlKey), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.Alt)
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.ControlKey)
 
                         If mLogToFile Then
                             LogMessageToFile("Deque Control and Alt key Up")
@@ -653,8 +653,8 @@ Public Class KeyBoardHook
 
                     ElseIf i > 0 And KeyInfo.HookWindowMessage.WParam = KeyBoardHookMessages.VK_RETURN Then
 
-                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
                         'We are done, this is the trigger to exit the fastkey lookups.
                         If mLogToFile Then
                             LogMessageToFile("Dequeued - Exiting on Enter key")
@@ -668,8 +668,8 @@ Public Class KeyBoardHook
                     ElseIf KeyInfo.HookWindowMessage.WParam.ToInt32 >= KeyBoardHookMessages.VK_F1 And KeyInfo.HookWindowMessage.WParam.ToInt32 <= KeyBoardHookMessages.VK_F12 Then
 
                         'We are done, this is the trigger to exit the fastkey lookups.
-                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
                         If mLogToFile Then
                             LogMessageToFile("Dequeued - Exiting on Fkey: " & Chr(KeyInfo.HookWindowMessage.WParam.ToInt32))
                         End If
@@ -681,9 +681,9 @@ Public Class KeyBoardHook
                         ' we have down arrow key, this means that we are in a grid we need
                         ' to exit the search and return  the active row
                         '
-                        SendKeyboardKey(NativeInput.KEYEVENTF.EXTENDEDKEY, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.EXTENDEDKEY, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
 
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
                         If mLogToFile Then
                             LogMessageToFile("Dequeued - Exiting on Down Arrow: " & Chr(KeyInfo.HookWindowMessage.WParam.ToInt32))
                         End If
@@ -695,9 +695,9 @@ Public Class KeyBoardHook
                         ' we have up arrow key, this means that we are in a grid we need
                         ' to exit the search and return  the active row
                         '
-                        SendKeyboardKey(NativeInput.KEYEVENTF.EXTENDEDKEY, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.EXTENDEDKEY, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
 
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
                         If mLogToFile Then
                             LogMessageToFile("Dequeued - Exiting on Up Arrow: " & Chr(KeyInfo.HookWindowMessage.WParam.ToInt32))
                         End If
@@ -705,8 +705,8 @@ Public Class KeyBoardHook
                         ' exit this function, we have entered the trigger Function key to end the process.
                         Exit For
                     Else
-                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(CType(KeyInfo.HookWindowMessage.WParam, IntPtr)), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
                         mDeQueuedCount += 1
                     End If
 
