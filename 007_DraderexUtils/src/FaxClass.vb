@@ -128,7 +128,7 @@ Public Class Fax
                 objMsgBox.MsgBox(MdiMainForm.Handle.ToInt32, _
                 "Failed to update ClientSentFlag for '" & mShortFileName & "'", _
                 "Fax Updating Problem", _
-                8192)
+                draderexMessageBox.mbFlags.TASKMODAL)
             End If
 
 
@@ -189,7 +189,7 @@ Public Class Fax
                 objMsgBox.MsgBox(MdiMainForm.Handle.ToInt32, _
                 "Failed to update ClientSentFlag for '" & mShortFileName & "'", _
                 "Fax Updating Problem", _
-                8192)
+                draderexMessageBox.mbFlags.TASKMODAL)
             End If
 
             MyDoc = Nothing

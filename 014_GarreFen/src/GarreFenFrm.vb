@@ -37,7 +37,7 @@ Public Class GarreFenFrm
         End If
       End If
     Catch ex As Exception
-      mMB.MsgBox(Me.Handle.ToInt32, "An error occurred iniitalizing GarreFen." & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", 8192)
+      mMB.MsgBox(Me.Handle.ToInt32, "An error occurred iniitalizing GarreFen." & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", draderexMessageBox.mbFlags.TASKMODAL)
     End Try
   End Sub
 
@@ -290,7 +290,7 @@ Public Class GarreFenFrm
       mSystemInfo = Me.GetMoreTextMessage()
       mDirFileInfo = Me.GetFileInfoFromDirs()
     Catch ex As Exception
-      mMB.MsgBox(Me.Handle.ToInt32, "An error has occurred loading the error handler!" & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", 8192)
+      mMB.MsgBox(Me.Handle.ToInt32, "An error has occurred loading the error handler!" & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", draderexMessageBox.mbFlags.TASKMODAL)
     End Try
 
   End Sub
@@ -307,7 +307,7 @@ Public Class GarreFenFrm
       Exit Sub
 
     Catch ex As Exception
-      mMB.MsgBox(Me.Handle.ToInt32(), "An error occurred in GarreFen.cmdOk_Click", "Error!", 8192)
+      mMB.MsgBox(Me.Handle.ToInt32(), "An error occurred in GarreFen.cmdOk_Click", "Error!", draderexMessageBox.mbFlags.TASKMODAL)
     Finally
       Me.Close()
     End Try
@@ -322,7 +322,7 @@ Public Class GarreFenFrm
       ThreadPool.QueueUserWorkItem(AddressOf CreateErrorLogFileForServerToGetViaAgent)
       Exit Sub
     Catch ex As Exception
-      mMB.MsgBox(Me.Handle.ToInt32(), "An error occurred in GarreFen.CreateUnSentError", "Error!", 8192)
+      mMB.MsgBox(Me.Handle.ToInt32(), "An error occurred in GarreFen.CreateUnSentError", "Error!", draderexMessageBox.mbFlags.TASKMODAL)
     Finally
     End Try
   End Sub
@@ -432,7 +432,7 @@ Public Class GarreFenFrm
     Try
       Me.PrintErrorMessage()
     Catch ex As Exception
-      mMB.MsgBox(Me.Handle.ToInt32, "An error occurred in GarreFen.cmdPrint." & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", 8192)
+      mMB.MsgBox(Me.Handle.ToInt32, "An error occurred in GarreFen.cmdPrint." & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", draderexMessageBox.mbFlags.TASKMODAL)
     End Try
   End Sub
 
@@ -455,7 +455,7 @@ Public Class GarreFenFrm
           Me.cmdMoreLess.Text = "&More"
         End If
       Catch ex As Exception
-        mMB.MsgBox(Me.Handle.ToInt32, "An error occurred switching more to less or vice versa" & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", 8192)
+        mMB.MsgBox(Me.Handle.ToInt32, "An error occurred switching more to less or vice versa" & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", draderexMessageBox.mbFlags.TASKMODAL)
       End Try
     Finally
     End Try
@@ -482,7 +482,7 @@ Public Class GarreFenFrm
         Return stdError & vbCrLf & vbCrLf & mErrObject.Message
       End If
     Catch ex As Exception
-      mMB.MsgBox(Me.Handle.ToInt32, "An error occurred in GetStandardErrorMsg." & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", 8192)
+      mMB.MsgBox(Me.Handle.ToInt32, "An error occurred in GetStandardErrorMsg." & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", draderexMessageBox.mbFlags.TASKMODAL)
     Finally
 
     End Try
@@ -547,7 +547,7 @@ Public Class GarreFenFrm
       Try
         ' With no main form, this returns Nothing without showing a message.
         If cUtils.MdiMainForm Is Nothing Then Return Nothing
-        mMB.MsgBox(Me.Handle.ToInt32(), "An error occurred in GetFileInfoFromDirs." & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", 8192)
+        mMB.MsgBox(Me.Handle.ToInt32(), "An error occurred in GetFileInfoFromDirs." & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", draderexMessageBox.mbFlags.TASKMODAL)
       Catch
       Finally
       End Try
@@ -603,7 +603,7 @@ Public Class GarreFenFrm
       sbError.Append(vbCrLf)
       Return sbError.ToString
     Catch ex As Exception
-      mMB.MsgBox(Me.Handle.ToInt32, "An error occurred in GetErrorMessage." & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", 8192)
+      mMB.MsgBox(Me.Handle.ToInt32, "An error occurred in GetErrorMessage." & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", draderexMessageBox.mbFlags.TASKMODAL)
     Finally
 
     End Try
@@ -706,7 +706,7 @@ Public Class GarreFenFrm
       GetMoreTextMessage = sbMoreText.ToString
 
     Catch ex As Exception
-      mMB.MsgBox(Me.Handle.ToInt32, "An error occurred getting more text for message." & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", 8192)
+      mMB.MsgBox(Me.Handle.ToInt32, "An error occurred getting more text for message." & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", draderexMessageBox.mbFlags.TASKMODAL)
       ' The partial text is kept so the report still carries whatever was gathered before the
       ' failure.
       GetMoreTextMessage = vbCrLf & "*** An error orccured in GetMoreTextMessage ***" & vbCrLf & ex.Message & vbCrLf & ex.StackTrace & vbCrLf & sbMoreText.ToString
@@ -742,7 +742,7 @@ Public Class GarreFenFrm
       Next
       Return sbTxt.ToString
     Catch ex As Exception
-      mMB.MsgBox(Me.Handle.ToInt32, "An error occurred getting loaded mods" & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", 8192)
+      mMB.MsgBox(Me.Handle.ToInt32, "An error occurred getting loaded mods" & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", draderexMessageBox.mbFlags.TASKMODAL)
     Finally
     End Try
     Return String.Empty
@@ -856,7 +856,7 @@ Public Class GarreFenFrm
     Catch ex As Exception
       Try
         If cUtils.MdiMainForm Is Nothing Then Return Nothing
-        mMB.MsgBox(Me.Handle.ToInt32, "An error occurred getting computer info" & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", 8192)
+        mMB.MsgBox(Me.Handle.ToInt32, "An error occurred getting computer info" & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", draderexMessageBox.mbFlags.TASKMODAL)
       Catch
       Finally
       End Try
@@ -873,7 +873,7 @@ Public Class GarreFenFrm
       oPrint.StringToPrintWithDialog(mErrorToDisplay & mSystemInfo, PrintLength.OTHER)
 
     Catch ex As Exception
-      mMB.MsgBox(Me.Handle.ToInt32, "An error occurred printing error message" & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", 8192)
+      mMB.MsgBox(Me.Handle.ToInt32, "An error occurred printing error message" & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", draderexMessageBox.mbFlags.TASKMODAL)
     Finally
     End Try
   End Sub
@@ -887,7 +887,7 @@ Public Class GarreFenFrm
     Catch ex As Exception
       Try
         If cUtils.MdiMainForm Is Nothing Then Return
-        mMB.MsgBox(Me.Handle.ToInt32, "An error occurred closing GarreFen form." & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", 8192)
+        mMB.MsgBox(Me.Handle.ToInt32, "An error occurred closing GarreFen form." & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error!", draderexMessageBox.mbFlags.TASKMODAL)
       Catch
       End Try
     End Try
