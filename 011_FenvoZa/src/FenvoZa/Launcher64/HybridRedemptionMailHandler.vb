@@ -590,16 +590,16 @@ Namespace FenvoZa.Launcher64
         Private Function GetOutlookVersion() As Integer
 
             ' Reads the current Outlook ProgID from HKEY_CLASSES_ROOT.
-            Dim Klucz As RegistryKey, Klucz2 As RegistryKey
+            Dim classesRootKey As RegistryKey, curVerKey As RegistryKey
             Dim OutlookCurrClass As String
             Dim OutlookPureName As String
 
-            Klucz = Registry.ClassesRoot
-            Klucz2 = Klucz.OpenSubKey("Outlook.Application\CurVer")
+            classesRootKey = Registry.ClassesRoot
+            curVerKey = classesRootKey.OpenSubKey("Outlook.Application\CurVer")
             ' Without a registered version the result is 0 (the function returns a number), so
             ' the plain body is used.
-            If Klucz2 Is Nothing Then Return 0
-            OutlookCurrClass = Klucz2.GetValue("") ' Get current Outlook version in registry
+            If curVerKey Is Nothing Then Return 0
+            OutlookCurrClass = curVerKey.GetValue("") ' Get current Outlook version in registry
             If OutlookCurrClass Is Nothing Then Return 0
             If OutlookCurrClass.Length = 0 Then Return 0
             OutlookPureName = OutlookCurrClass.Replace("Outlook.Application.", "")
