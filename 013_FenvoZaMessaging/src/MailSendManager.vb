@@ -758,7 +758,7 @@ Public Module MailSendManager
   Private Function CreateEmailTransportFile(ByVal pathToEmailFile As String, ByVal theEmail As Email) As String
 
     Dim uniqueTransportFileName As String = "email_transport_" & Guid.NewGuid().ToString() & ".txt"
-    Dim pathAndTransportFileName As String = Convert.ToString(pathToEmailFile & Convert.ToString("\")) & uniqueTransportFileName
+    Dim pathAndTransportFileName As String = pathToEmailFile & "\" & uniqueTransportFileName
 
     ' This is bullet = [.95]
     Dim multiItemToken As String = "•"
@@ -813,7 +813,7 @@ Public Module MailSendManager
           strRecipientData = strRecipientData & theEmail.To(j).Address.ToLower & multiItemToken
         End If
       Next
-      transportContent.Append(Convert.ToString("Recipients:") & strRecipientData & Environment.NewLine)
+      transportContent.Append("Recipients:" & strRecipientData & Environment.NewLine)
     End If
     strRecipientDataCC = String.Empty
     If theEmail.CC.Count > 0 Then
@@ -824,7 +824,7 @@ Public Module MailSendManager
           strRecipientDataCC = strRecipientDataCC & theEmail.CC(j).Address.ToLower & multiItemToken
         End If
       Next
-      transportContent.Append(Convert.ToString("fccRecip:") & strRecipientDataCC & Environment.NewLine)
+      transportContent.Append("fccRecip:" & strRecipientDataCC & Environment.NewLine)
     End If
     strRecipientDataBCC = String.Empty
     If theEmail.Bcc.Count > 0 Then
@@ -835,7 +835,7 @@ Public Module MailSendManager
           strRecipientDataBCC = strRecipientDataBCC & theEmail.Bcc(j).Address.ToLower & multiItemToken
         End If
       Next
-      transportContent.Append(Convert.ToString("bccRecip:") & strRecipientDataBCC & Environment.NewLine)
+      transportContent.Append("bccRecip:" & strRecipientDataBCC & Environment.NewLine)
     End If
 
     '-- Let's set up the subject line and if there is one entered, set it ....
@@ -858,7 +858,7 @@ Public Module MailSendManager
           strAttachmentFiles &= theEmail.Attachments(i).FilePathName & multiItemToken
         End If
       Next
-      transportContent.Append(Convert.ToString("Attachments:") & strAttachmentFiles & Environment.NewLine)
+      transportContent.Append("Attachments:" & strAttachmentFiles & Environment.NewLine)
     End If
 
     '-- Writing the transfer file ....

@@ -27,7 +27,7 @@ Class Launcher
             emailFilePath = args(0)
 
             If (Not File.Exists(emailFilePath)) Then
-                Throw New Exception(Convert.ToString(myAppName & Convert.ToString(" - Send Mail Failed due to missing email transport file. " & Environment.NewLine & "File: ")) & emailFilePath & " is specified, but does not exist.")
+                Throw New Exception(myAppName & " - Send Mail Failed due to missing email transport file. " & Environment.NewLine & "File: " & emailFilePath & " is specified, but does not exist.")
             End If
 
             ' This must run before anything reads myMailSendType, myMailHandlerType, myLogFilePath
@@ -105,7 +105,7 @@ Class Launcher
     ''' </summary>
     Private Shared Function GenerateTestEmailTransportFile(pathToEmailFile As String, pathToAttachmentFile As String) As String
         Dim fileName As String = "email_transport_test.txt"
-        Dim emailFilePath As String = Convert.ToString(pathToEmailFile & Convert.ToString("\")) & fileName
+        Dim emailFilePath As String = pathToEmailFile & "\" & fileName
 
         Dim theStringBuilder = New System.Text.StringBuilder()
 
@@ -131,7 +131,7 @@ Class Launcher
 
         Dim fileName As String = "email_attachment_test.txt"
 
-        Dim attachmentFilePath As String = Convert.ToString(pathToAttachmentFile & Convert.ToString("\")) & fileName
+        Dim attachmentFilePath As String = pathToAttachmentFile & "\" & fileName
 
         Dim theStringBuilder = New System.Text.StringBuilder()
 
@@ -255,14 +255,14 @@ Class Launcher
                 ' Enum.TryParse is case-sensitive on the value even though the key is not, and it
                 ' also accepts numeric text.
                 If Not System.Enum.TryParse(Of MailSendType)(sendTypeValue, myMailSendType) Then
-                    Throw New Exception(Convert.ToString(myAppName & Convert.ToString(" - Send Mail Failed due to an invalid MailSendType. " & Environment.NewLine & "Provided Value: ")) & sendTypeValue)
+                    Throw New Exception(myAppName & " - Send Mail Failed due to an invalid MailSendType. " & Environment.NewLine & "Provided Value: " & sendTypeValue)
                 End If
             End If
 
             If lowerCaseValue.StartsWith("mailhandlertype:") Then
                 Dim handlerTypeValue As String = TrimDescriptor("MailHandlerType:", theValue)
                 If Not System.Enum.TryParse(Of MailHandlerType)(handlerTypeValue, myMailHandlerType) Then
-                    Throw New Exception(Convert.ToString(myAppName & Convert.ToString(" - Send Mail Failed due to an invalid MailHandlerType. " & Environment.NewLine & "Provided Value: ")) & handlerTypeValue)
+                    Throw New Exception(myAppName & " - Send Mail Failed due to an invalid MailHandlerType. " & Environment.NewLine & "Provided Value: " & handlerTypeValue)
                 End If
             End If
 
@@ -272,7 +272,7 @@ Class Launcher
                 ' This is thrown while no logger exists, so Main can only show it in a message
                 ' box.
                 If String.IsNullOrEmpty(myLogFilePath) Then
-                    Throw New Exception(Convert.ToString(myAppName & Convert.ToString(" - Send Mail Failed due to an invalid Log File Path. " & Environment.NewLine & "Provided Value: ")) & myLogFilePath)
+                    Throw New Exception(myAppName & " - Send Mail Failed due to an invalid Log File Path. " & Environment.NewLine & "Provided Value: " & myLogFilePath)
                 End If
             End If
         Next
