@@ -13,9 +13,9 @@ Public Class ChannelManagerManager
     ''' </summary>
     Private m_ChannelManagers As Dictionary(Of Byte, Object)
 
-    Friend Sub New(ByVal tunnelMgr__1 As TunnelManager)
+    Friend Sub New(ByVal newTunnelMgr As TunnelManager)
         ChannelManagers = New Dictionary(Of Byte, Object)
-        TunnelMgr = tunnelMgr__1
+        TunnelMgr = newTunnelMgr
         NextChannelNumberToUse = 1
 
     End Sub

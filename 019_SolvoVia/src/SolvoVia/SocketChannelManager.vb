@@ -319,11 +319,11 @@ Namespace SolvoVia
         ''' <summary>
         ''' Creates an instance of the ChannelManager.SolvoVia class, and starts its operation.
         ''' </summary>
-        ''' <param name="channelNumber__1">The channel number to be assigned to this ChannelManager</param>
-        ''' <param name="serverPort__2">The serverPort on the remote server</param>
-        ''' <param name="tunnelMgr__3">A reference to the Tunnel Manager class.</param>
+        ''' <param name="newChannelNumber">The channel number to be assigned to this ChannelManager</param>
+        ''' <param name="newServerPort">The serverPort on the remote server</param>
+        ''' <param name="newTunnelMgr">A reference to the Tunnel Manager class.</param>
         ''' <param name="channelManagerManager">A refeence to the Channel Manager Manager that manages all channels.</param>
-        Friend Sub New(ByVal channelNumber__1 As Byte, ByVal serverPort__2 As Integer, ByVal channelManagerManager As ChannelManagerManager, ByVal tunnelMgr__3 As TunnelManager)
+        Friend Sub New(ByVal newChannelNumber As Byte, ByVal newServerPort As Integer, ByVal channelManagerManager As ChannelManagerManager, ByVal newTunnelMgr As TunnelManager)
             'By storing references to the parameters, any modifications to the original object is reflected in these stored parameters.
             Try
 
@@ -331,9 +331,9 @@ Namespace SolvoVia
                 ' Each instance serves one local connection as one channel. It listens on
                 ' loopback, accepts a single local program, asks the tunnel for CreateChannel, and
                 ' starts moving data only after CreateChannelReply arrives.
-                Me.ChannelNumber = channelNumber__1
-                Me.ServerPort = serverPort__2
-                Me.TunnelMgr = tunnelMgr__3
+                Me.ChannelNumber = newChannelNumber
+                Me.ServerPort = newServerPort
+                Me.TunnelMgr = newTunnelMgr
                 Me.ChannelMgrMgr = channelManagerManager
 
                 'These two array lists contains objects used to make a resource (send/receive semiphor) that is used to lock the object so that only one thread at a time can handle the resource.

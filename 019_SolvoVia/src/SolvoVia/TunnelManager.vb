@@ -342,7 +342,7 @@ Public Class TunnelManager
     ''' Exceptions are reported through OnErrorOccurred, not thrown. The connect runs on a
     ''' thread-pool thread, so this returns before it completes.
     ''' </summary>
-    Public Sub BeginConnectToServer(tunnelRemoteIpAddress__1 As String, tunnelRemotePort__2 As Integer)
+    Public Sub BeginConnectToServer(remoteIpAddress As String, remotePort As Integer)
         ''
         ''{
         ''
@@ -366,8 +366,8 @@ Public Class TunnelManager
             ''---------------------------------------------------------------
             ''   Initialize Tunnel
             ''---------------------------------------------------------------
-            TunnelRemoteIpAddress = tunnelRemoteIpAddress__1
-            TunnelRemotePort = tunnelRemotePort__2
+            TunnelRemoteIpAddress = remoteIpAddress
+            TunnelRemotePort = remotePort
             SessionEstablishedWithServer = False
             SessionRequestError = False
 
