@@ -57,7 +57,7 @@ Partial Friend Class frmMain
                 Return
 
             End If
-            Dim mCrntScheme As cEnvironment
+            Dim selectedScheme As cEnvironment
             'If the scheme is not the DRADEREX Scheme then continue processing
             If XtraMessageBox.Show("Deleting the Scheme '" & mCurrentSchemeName & "' may affect other Companies who use this Scheme on this workstation. " & vbCrLf & _
                                     "This Scheme will be replaced with the DRADEREXDefault Scheme. You may need to sign out of other companies that use this scheme and back on for these changes to take place." & vbCrLf & _
@@ -68,9 +68,9 @@ Partial Friend Class frmMain
             ' Steps run in this order: the XML index entry, the in-memory list, the file on disk,
             ' the combo item, and last the schemes XML. An exception partway through leaves the
             ' earlier steps done and SchemesXmlFile unwritten.
-            mCrntScheme = cboScheme.SelectedItem
-            EnvParent.DeleteSchemeFileFromXml(mCrntScheme.UserName, mCrntScheme.CompanyName, mCrntSchemeFile)
-            mESFiles.Remove(mCrntScheme)
+            selectedScheme = cboScheme.SelectedItem
+            EnvParent.DeleteSchemeFileFromXml(selectedScheme.UserName, selectedScheme.CompanyName, mCrntSchemeFile)
+            mESFiles.Remove(selectedScheme)
             If System.IO.File.Exists(mCrntSchemeFile) Then
                 System.IO.File.Delete(mCrntSchemeFile)
             End If
