@@ -825,7 +825,7 @@ Partial Public MustInherit Class AssistorTextBox
             ' Focus-only mode hides the assistor; always-shown mode keeps it visible but greyed
             ' and disabled.
             If mblnShowAssistorOnFocusOnly Then
-                'Disable while the control has focus.  See VBBAM-241
+                'Disable while the control has focus.
                 HideAssistor()
             Else
                 'We don't ever hide the control so show it to be disabled.

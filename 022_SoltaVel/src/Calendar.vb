@@ -78,7 +78,7 @@ Partial Public Class Calendar
             Dim strFormattedDate As String
 
             With MonthCalendar1
-                'aims to fix bug 98750 where the mask '_M:D:Y' causes
+                'aims to fix the case where the mask '_M:D:Y' causes
                 'an invalid cast exception in the next 'If IsDate' statement
                 If IsDate(AssistorTextBox.Text) Then
                     strFormattedDate = AssistorTextBox.Text

@@ -308,7 +308,7 @@ Public Class amsCheckbox
     Private mLength As Integer
 
     '
-    ' is the Field Read Only? ?--Radar 17748
+    ' is the Field Read Only?
     '
     Public Property amsReadonly() As Boolean
         Get
@@ -437,7 +437,7 @@ Public Class amsCheckbox
     End Sub
 
     '
-    ' This property is removed to avoid possible bugs - Radar #4!
+    ' This property is removed to avoid possible bugs.
     '
     <ComponentModel.Browsable(False), ComponentModel.DefaultValue(False)> Shadows Property CausesValidation() As Boolean
         Set(ByVal Value As Boolean)
