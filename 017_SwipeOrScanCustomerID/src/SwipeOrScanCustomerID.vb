@@ -7,7 +7,7 @@ Public Class SwipeOrScanCustomerID
     Const MinLength As Integer = 32
     Const OutputFileName As String = "ScanData.Txt"
 
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub SwipeOrScanCustomerID_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         Dim bounds As Rectangle = My.Computer.Screen.Bounds
 
@@ -20,7 +20,7 @@ Public Class SwipeOrScanCustomerID
 
     End Sub
 
-    Private Sub Form1_Resize(sender As Object, e As EventArgs) Handles Me.Resize
+    Private Sub SwipeOrScanCustomerID_Resize(sender As Object, e As EventArgs) Handles Me.Resize
 
         Try
             Dim RemainingHeight As Integer
@@ -53,7 +53,7 @@ Public Class SwipeOrScanCustomerID
 
     End Sub
 
-    Private Sub Form1_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub SwipeOrScanCustomerID_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
 
         If e.KeyCode = Keys.Escape Then
             Me.Close()
@@ -61,7 +61,7 @@ Public Class SwipeOrScanCustomerID
     End Sub
 
 
-    Private Sub Form1_KeyPress(sender As Object, e As KeyPressEventArgs) Handles Me.KeyPress
+    Private Sub SwipeOrScanCustomerID_KeyPress(sender As Object, e As KeyPressEventArgs) Handles Me.KeyPress
 
         'Do not propagate key presses out of this form.
         e.Handled = True

@@ -80,9 +80,9 @@ Partial Public NotInheritable Class ClientForServerProcess
         Dim BufferCtlAyHgt As Integer
         Dim DltaY As Integer = 0
         Dim FormPosOnScreen As Integer
-        Dim FormPosOnScreen1 As Integer
+        Dim KeyboardOverlap As Integer
         Dim MainFrmPosOnScreen As Integer
-        Dim MainFrmPosOnScreen1 As Integer
+        Dim NewFormTop As Integer
 
         Try
             If mClosing OrElse (Frm Is Nothing OrElse
@@ -102,15 +102,15 @@ Partial Public NotInheritable Class ClientForServerProcess
                     DltaY = MainFrmPosOnScreen - FormPosOnScreen
                     ' Overlap is the keyboard height minus the gap below the child, e.g. 200 - 100
                     ' = 100 pixels to move the form up.
-                    FormPosOnScreen1 = mKeyboard.Height - DltaY
-                    If FormPosOnScreen1 > 0 Then
-                        MainFrmPosOnScreen1 = Frm.Top - FormPosOnScreen1
+                    KeyboardOverlap = mKeyboard.Height - DltaY
+                    If KeyboardOverlap > 0 Then
+                        NewFormTop = Frm.Top - KeyboardOverlap
                         ' The form is never moved above the top edge, so some overlap can remain
                         ' when the form is near the top.
-                        If MainFrmPosOnScreen1 < 0 Then
-                            MainFrmPosOnScreen1 = 0
+                        If NewFormTop < 0 Then
+                            NewFormTop = 0
                         End If
-                        Frm.Top = MainFrmPosOnScreen1
+                        Frm.Top = NewFormTop
                         If Frm.Top < 0 Then
                             Frm.Top = 0
                         End If

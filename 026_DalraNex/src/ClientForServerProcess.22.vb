@@ -253,7 +253,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             Dim mySt As System.Diagnostics.StackTrace
             Dim thisFrame As System.Diagnostics.StackFrame
             Dim filename As String, source As String
-            Dim lineno As Integer
+            Dim frameIndex As Integer
 
             source = ""
             ' Frame 0 is this method. Frames 1 to 4 are its callers, giving at most four
@@ -261,9 +261,9 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' out.
             mySt = New System.Diagnostics.StackTrace(True)
             'We wont include the initial stack frames. These are the ones that send value, need rows, press PF3 etc.
-            For lineno = 1 To mySt.FrameCount - 1
-                If lineno > 4 Then Exit For
-                thisFrame = mySt.GetFrame(lineno)
+            For frameIndex = 1 To mySt.FrameCount - 1
+                If frameIndex > 4 Then Exit For
+                thisFrame = mySt.GetFrame(frameIndex)
                 filename = thisFrame.GetFileName()
                 If Not filename Is Nothing Then
                     If source.Length > 0 Then
@@ -274,7 +274,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                               ":" & thisFrame.GetMethod.Name & ":" & _
                               CStr(thisFrame.GetFileLineNumber())
                 End If
-            Next lineno
+            Next frameIndex
 
             ' This is the re-entrancy gate. A send already in progress blocks every control except
             ' a progress bar.
@@ -325,8 +325,8 @@ Partial Public NotInheritable Class ClientForServerProcess
 
             'If the sort on a grid is in progress we can ignore any other control changes
             If TypeOf bufferCtl Is SoltaVel.draderexGrid Then
-                Dim abc As SoltaVel.draderexGrid = DirectCast(bufferCtl, SoltaVel.draderexGrid)
-                If abc.RowSel < abc.Rows.Fixed Then Exit Sub
+                Dim changedGrid As SoltaVel.draderexGrid = DirectCast(bufferCtl, SoltaVel.draderexGrid)
+                If changedGrid.RowSel < changedGrid.Rows.Fixed Then Exit Sub
             End If
 
             ' This and the Populating check exit before mControlThatCausedSendToServer is set, so
