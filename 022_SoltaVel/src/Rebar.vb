@@ -788,9 +788,9 @@ Public Class Rebar
             Get
                 Return mChild
             End Get
-            Set(ByVal intHWndChild As Control)
+            Set(ByVal value As Control)
                 Try
-                    mChild = intHWndChild
+                    mChild = value
                     ' Assigning Nothing keeps the previous hwndChild, sizes and ID.
                     If Not mChild Is Nothing Then
                         mrbbi.hwndChild = (mChild.Handle).ToInt32()
