@@ -211,7 +211,6 @@ Partial Public NotInheritable Class ClientForServerProcess
     ''' <remarks></remarks>
     Private Function GetPropertyNamesVals(ByVal ctl As Control, ByVal propertyString As String, ByVal propPosition As Integer) As String
         Try
-            Dim tmpCaptionPropertyString As String
             Dim propertyList(0, 1) As Object
             Select Case True
                 Case TypeOf (ctl) Is draderexGrid
@@ -222,8 +221,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                     propertyList(0, 0) = propertyTblLookupTB(propPosition, 0)
                     propertyList(0, 1) = propertyTblLookupTB(propPosition, 1)
             End Select
-            tmpCaptionPropertyString = propertyList(0, 0) & Chr(28) & propertyString & Chr(28)
-            Return tmpCaptionPropertyString
+            Return propertyList(0, 0) & Chr(28) & propertyString & Chr(28)
         Catch ex As Exception
             If mAmsFormPropertyExtention IsNot Nothing Then
                 Draderex.Utils.GarreFenDlg.ShowError("An error occurred Getting Property Names and Vals", ex, Me.MenuOption, Me.mAmsFormPropertyExtention.ScreenName)

@@ -228,9 +228,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             If pProperty.Substring(1, 1) = ":" Then
                 Return pProperty
             Else
-                Dim x As New cUtils
-                Dim strFQFilename As String = x.FixPath(Me.Environ.DataSourcePath) & pProperty
-                Return strFQFilename
+                Dim pathUtils As New cUtils
+                Return pathUtils.FixPath(Me.Environ.DataSourcePath) & pProperty
             End If
 
         Catch ex As Exception
