@@ -251,7 +251,7 @@ Public Class draderexProgressBar
                             ' At the original height the button keeps its current font; a new Font
                             ' is built only when the vertical scale differs from 1.
                             If dblScaleY <> 1 Then
-                                mbtnCancel.Font = New Drawing.Font(mbtnCancel.Font.FontFamily, CType(sngFontScale, Single), mbtnCancel.Font.Style, Drawing.GraphicsUnit.Point)
+                                mbtnCancel.Font = New Drawing.Font(mbtnCancel.Font.FontFamily, sngFontScale, mbtnCancel.Font.Style, Drawing.GraphicsUnit.Point)
                             End If
                             .Visible = True
                             .Enabled = True
@@ -279,7 +279,7 @@ Public Class draderexProgressBar
                             .Top = padding
                             .Height = mPanel.ClientSize.Height - (padding * 2)
                             If dblScaleY <> 1 Then
-                                mbtnCancel.Font = New Drawing.Font(mbtnCancel.Font.FontFamily, CType(sngFontScale, Single), mbtnCancel.Font.Style, Drawing.GraphicsUnit.Point)
+                                mbtnCancel.Font = New Drawing.Font(mbtnCancel.Font.FontFamily, sngFontScale, mbtnCancel.Font.Style, Drawing.GraphicsUnit.Point)
                             End If
                             .Visible = True
                             .Enabled = True
@@ -315,7 +315,7 @@ Public Class draderexProgressBar
                             .Top = mProgressBar.Bottom + padding
                             .Height = CInt((mPanel.ClientSize.Height / 2) - (padding * 1.5))
                             If dblScaleY <> 1 Then
-                                mbtnCancel.Font = New Drawing.Font(mbtnCancel.Font.FontFamily, CType(sngFontScale, Single), mbtnCancel.Font.Style, Drawing.GraphicsUnit.Point)
+                                mbtnCancel.Font = New Drawing.Font(mbtnCancel.Font.FontFamily, sngFontScale, mbtnCancel.Font.Style, Drawing.GraphicsUnit.Point)
                             End If
                             .Visible = True
                         End With
@@ -330,7 +330,7 @@ Public Class draderexProgressBar
                     .Left = CInt((mPanel.ClientSize.Width - .Width) / 2)
                     .Top = CInt((mPanel.ClientSize.Height - .Height) / 2)
                     If dblScaleY <> 1 Then
-                        mbtnCancel.Font = New Drawing.Font(mbtnCancel.Font.FontFamily, CType(sngFontScale, Single), mbtnCancel.Font.Style, Drawing.GraphicsUnit.Point)
+                        mbtnCancel.Font = New Drawing.Font(mbtnCancel.Font.FontFamily, sngFontScale, mbtnCancel.Font.Style, Drawing.GraphicsUnit.Point)
                     End If
                     .Visible = True
                     mProgressBar.Visible = False
