@@ -390,9 +390,9 @@ Partial Public Class draderexGrid
 
         Try
             For i = CrntCol + 1 To Me.Cols.Count - 1
-                If TypeOf (CType(Me.Cols(i), C1.Win.C1FlexGrid.Column).UserData) Is DraderexGridColumn Then
-                    If Not CType(CType(Me.Cols(i), C1.Win.C1FlexGrid.Column).UserData, DraderexGridColumn).draderexFieldType = Main.draderexFieldTypes.ftDisplay Then
-                        If CType(Me.Cols(i), C1.Win.C1FlexGrid.Column).Visible Then
+                If TypeOf (Me.Cols(i).UserData) Is DraderexGridColumn Then
+                    If Not CType(Me.Cols(i).UserData, DraderexGridColumn).draderexFieldType = Main.draderexFieldTypes.ftDisplay Then
+                        If Me.Cols(i).Visible Then
                             Me.Col = i
                             Found = True
                             Exit For
@@ -404,9 +404,9 @@ Partial Public Class draderexGrid
             If Not Found Then
                 'Start at first column and look for another visible keyable column
                 For i = 0 To CrntCol
-                    If TypeOf (CType(Me.Cols(i), C1.Win.C1FlexGrid.Column).UserData) Is DraderexGridColumn Then
-                        If Not CType(CType(Me.Cols(i), C1.Win.C1FlexGrid.Column).UserData, DraderexGridColumn).draderexFieldType = Main.draderexFieldTypes.ftDisplay Then
-                            If CType(Me.Cols(i), C1.Win.C1FlexGrid.Column).Visible Then
+                    If TypeOf (Me.Cols(i).UserData) Is DraderexGridColumn Then
+                        If Not CType(Me.Cols(i).UserData, DraderexGridColumn).draderexFieldType = Main.draderexFieldTypes.ftDisplay Then
+                            If Me.Cols(i).Visible Then
                                 Me.Col = i
                                 Found = True
                                 Exit For
@@ -434,9 +434,9 @@ Partial Public Class draderexGrid
 
         Try
             For i = CrntCol - 1 To Me.Cols.Fixed Step -1
-                If TypeOf (CType(Me.Cols(i), C1.Win.C1FlexGrid.Column).UserData) Is DraderexGridColumn Then
-                    If Not CType(CType(Me.Cols(i), C1.Win.C1FlexGrid.Column).UserData, DraderexGridColumn).draderexFieldType = Main.draderexFieldTypes.ftDisplay Then
-                        If CType(Me.Cols(i), C1.Win.C1FlexGrid.Column).Visible Then
+                If TypeOf (Me.Cols(i).UserData) Is DraderexGridColumn Then
+                    If Not CType(Me.Cols(i).UserData, DraderexGridColumn).draderexFieldType = Main.draderexFieldTypes.ftDisplay Then
+                        If Me.Cols(i).Visible Then
                             Me.Col = i
                             Found = True
                             Exit For
@@ -448,9 +448,9 @@ Partial Public Class draderexGrid
             If Not Found Then
                 'Start at last column and look for another visible keyable column
                 For i = Me.Cols.Count - 1 To 0 Step -1
-                    If TypeOf (CType(Me.Cols(i), C1.Win.C1FlexGrid.Column).UserData) Is DraderexGridColumn Then
-                        If Not CType(CType(Me.Cols(i), C1.Win.C1FlexGrid.Column).UserData, DraderexGridColumn).draderexFieldType = Main.draderexFieldTypes.ftDisplay Then
-                            If CType(Me.Cols(i), C1.Win.C1FlexGrid.Column).Visible Then
+                    If TypeOf (Me.Cols(i).UserData) Is DraderexGridColumn Then
+                        If Not CType(Me.Cols(i).UserData, DraderexGridColumn).draderexFieldType = Main.draderexFieldTypes.ftDisplay Then
+                            If Me.Cols(i).Visible Then
                                 Me.Col = i
                                 Found = True
                                 Exit For
@@ -474,8 +474,8 @@ Partial Public Class draderexGrid
                 ' Focus goes to the first row and column past both the fixed and the frozen ones.
                 Me.Row = Me.Rows.Fixed + Me.Rows.Frozen
                 Me.Col = Me.Cols.Fixed + Me.Cols.Frozen
-                If TypeOf (CType(Me.Cols(Me.Col), C1.Win.C1FlexGrid.Column).UserData) Is DraderexGridColumn Then
-                    If CType(CType(Me.Cols(Me.Col), C1.Win.C1FlexGrid.Column).UserData, DraderexGridColumn).draderexFieldType = Main.draderexFieldTypes.ftDisplay Then
+                If TypeOf (Me.Cols(Me.Col).UserData) Is DraderexGridColumn Then
+                    If CType(Me.Cols(Me.Col).UserData, DraderexGridColumn).draderexFieldType = Main.draderexFieldTypes.ftDisplay Then
                         GotoNextKeyableColumn(Me.Col)
                     End If
                 Else
