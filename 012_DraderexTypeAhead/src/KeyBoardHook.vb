@@ -370,7 +370,7 @@ Public Class KeyBoardHook
                             'it pressed the down/up arrow key twice.. that would not occur on a regular form, so we have decided to BLOCK any Arrow keys
                             'entered by the user on forms with no editable fields
                             If Not mFormHasKeyableFields And TypeOf cUtils.MdiMainForm.ActiveControl Is Form And mFormIsDraderexFormBase Then
-                                If .WParam.ToInt32 = 40 Or .WParam.ToInt32 = 38 Or (.WParam.ToInt32) = 39 Or .WParam.ToInt32 = 37 Then
+                                If .WParam.ToInt32 = Keys.Down Or .WParam.ToInt32 = Keys.Up Or (.WParam.ToInt32) = Keys.Right Or .WParam.ToInt32 = Keys.Left Then
                                     If mLogToFile Then LogMessageToFile("Enque Arrow Key: " & .WParam.ToInt32)
                                     e.consumed = True
                                     ki.Consumed = False
@@ -576,14 +576,14 @@ Public Class KeyBoardHook
                         If mLogToFile Then LogMessageToFile("Dequeued - Exiting on Enter key")
                         mDeQueuedCount += 1
                         Exit For
-                    ElseIf ki.HookWindowMessage.WParam.ToInt32 >= 112 And ki.HookWindowMessage.WParam.ToInt32 <= 123 Then 'This condition must be before the next one, if they 
+                    ElseIf ki.HookWindowMessage.WParam.ToInt32 >= Keys.F1 And ki.HookWindowMessage.WParam.ToInt32 <= Keys.F12 Then 'This condition must be before the next one, if they 
                         'pressed a FKey like F2, F4, or F5, etc, then we want them to appear on the other form
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, ki.HookWindowMessage.WParam)
                         SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, ki.HookWindowMessage.WParam)
                         If mLogToFile Then LogMessageToFile("Dequeued - Exiting on Fkey: " & Chr(ki.HookWindowMessage.WParam.ToInt32))
                         mDeQueuedCount += 1
                         Exit For
-                    ElseIf ki.HookWindowMessage.WParam.ToInt32 = 40 AndAlso
+                    ElseIf ki.HookWindowMessage.WParam.ToInt32 = Keys.Down AndAlso
                         Not mActiveControl Is Nothing AndAlso
                         mActiveControl.GetType.Name = "draderexGrid" Then ' An Arrow Key, see if we are in a grid, the grid expects an extended key
                         SendKeyboardKey(NativeInput.KEYEVENTF.EXTENDEDKEY, ki.HookWindowMessage.WParam)
@@ -591,7 +591,7 @@ Public Class KeyBoardHook
                         If mLogToFile Then LogMessageToFile("Dequeued - Exiting on Down Arrow: " & Chr(ki.HookWindowMessage.WParam.ToInt32))
                         mDeQueuedCount += 1
                         Exit For
-                    ElseIf ki.HookWindowMessage.WParam.ToInt32 = 38 AndAlso
+                    ElseIf ki.HookWindowMessage.WParam.ToInt32 = Keys.Up AndAlso
                         Not mActiveControl Is Nothing AndAlso
                         mActiveControl.GetType.Name = "draderexGrid" Then ' An Arrow Key, see if we are in a grid, the grid expects an extended key
                         SendKeyboardKey(NativeInput.KEYEVENTF.EXTENDEDKEY, ki.HookWindowMessage.WParam)

@@ -558,9 +558,9 @@ Partial Public Class SelectWizardControl
         Dim t, t2, t3 As Integer
         Try
 
-            t = If(fgSelect(RowToCheck, 1) Is Nothing OrElse fgSelect(RowToCheck, 1).ToString.Length <= 0, 0, 1)
-            t2 = If(fgSelect(RowToCheck, 2) Is Nothing OrElse fgSelect(RowToCheck, 2).ToString.Length <= 0, 0, 1)
-            t3 = If(fgSelect(RowToCheck, 3) Is Nothing OrElse fgSelect(RowToCheck, 3).ToString.Length <= 0, 0, 1)
+            t = If(fgSelect(RowToCheck, GridCols.Fields) Is Nothing OrElse fgSelect(RowToCheck, GridCols.Fields).ToString.Length <= 0, 0, 1)
+            t2 = If(fgSelect(RowToCheck, GridCols.Operators) Is Nothing OrElse fgSelect(RowToCheck, GridCols.Operators).ToString.Length <= 0, 0, 1)
+            t3 = If(fgSelect(RowToCheck, GridCols.Values) Is Nothing OrElse fgSelect(RowToCheck, GridCols.Values).ToString.Length <= 0, 0, 1)
             ' Each flag is 0 or 1, so this is nonzero when any cell has content, and If treats a
             ' nonzero value as True.
             ty = t Or t2 Or t3

@@ -321,11 +321,11 @@ Partial Public NotInheritable Class ClientForServerProcess
 
     Private Function GetRows(ByVal RowsDelimited As String) As String()
         Try
-            ' One trailing Chr(30) is dropped so the split yields no empty last row. For example,
+            ' One trailing ROW_SEP is dropped so the split yields no empty last row. For example,
             ' "A{1C}1{1E}B{1C}2{1E}" gives two rows. On an exception the error is shown and
             ' Nothing is returned, which makes the caller fail at Rows.Length.
-            If RowsDelimited.EndsWith(Chr(30)) Then RowsDelimited = RowsDelimited.Substring(0, RowsDelimited.Length - 1)
-            Return RowsDelimited.Split(Chr(30))
+            If RowsDelimited.EndsWith(ROW_SEP) Then RowsDelimited = RowsDelimited.Substring(0, RowsDelimited.Length - 1)
+            Return RowsDelimited.Split(ROW_SEP)
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in GetRows.", ex)
         Finally
@@ -335,10 +335,10 @@ Partial Public NotInheritable Class ClientForServerProcess
 
     Private Function GetColumns(ByVal ColumnsDelimited As String) As String()
         Try
-            ' Same rule as GetRows for a trailing Chr(28), so a row "Filter{1C}*.txt{1C}" still
+            ' Same rule as GetRows for a trailing FIELD_SEP, so a row "Filter{1C}*.txt{1C}" still
             ' gives exactly a name and a value.
-            If ColumnsDelimited.EndsWith(Chr(28)) Then ColumnsDelimited = ColumnsDelimited.Substring(0, ColumnsDelimited.Length - 1)
-            Return ColumnsDelimited.Split(Chr(28))
+            If ColumnsDelimited.EndsWith(FIELD_SEP) Then ColumnsDelimited = ColumnsDelimited.Substring(0, ColumnsDelimited.Length - 1)
+            Return ColumnsDelimited.Split(FIELD_SEP)
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in GetColumns.", ex)
         Finally
