@@ -36,8 +36,8 @@ Public Class ActiveXRegistration
         Get
             Return mblnIgnoreError
         End Get
-        Set(ByVal strIgnore As Boolean)
-            mblnIgnoreError = strIgnore
+        Set(ByVal Value As Boolean)
+            mblnIgnoreError = Value
         End Set
     End Property
 #End Region

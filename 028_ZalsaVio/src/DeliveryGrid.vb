@@ -1718,17 +1718,17 @@ Public Class DeliveryGrid
             If mCurRow <> mHitTest.Row Then
                 If mHitTest.Row >= Me.Rows.Fixed And mHitTest.Column >= Me.Cols.Fixed Then
                     mOutPut = ""
-                    Dim tmptmp As String
+                    Dim rowType As String
 
                     mOutPut &= "Function: "
-                    tmptmp = Convert.ToString(Me(mHitTest.Row, GetColumnNumber("Type"))).TrimEnd
+                    rowType = Convert.ToString(Me(mHitTest.Row, GetColumnNumber("Type"))).TrimEnd
                     ' Type values other than I, E and F add no value or line break after
                     ' "Function: ", so the FileName line follows on the same line.
-                    If tmptmp = "I" Then
+                    If rowType = "I" Then
                         mOutPut &= "I - Inbox" & vbCrLf
-                    ElseIf tmptmp = "E" Then
+                    ElseIf rowType = "E" Then
                         mOutPut &= "E - Email" & vbCrLf
-                    ElseIf tmptmp = "F" Then
+                    ElseIf rowType = "F" Then
                         mOutPut &= "F - Fax" & vbCrLf
                     End If
 
@@ -1837,14 +1837,14 @@ Public Class DeliveryGrid
             ' Clip is tab-separated text, so every value, the date included, reaches the target as
             ' text and is converted by that grid's column types. Both grids must share the column
             ' layout from DefineGrid.
-            Dim tmpVar As String = dataRange.Clip
+            Dim clipText As String = dataRange.Clip
 
             Dim ntr As C1.Win.C1FlexGrid.Row = MoveToGrid.Rows.Add
             CType(ntr, C1.Win.C1FlexGrid.Row).Style = CType(Rows(rowToMove.Index), C1.Win.C1FlexGrid.Row).Style
             MoveToGrid.Select(ntr.Index, MoveToGrid.Cols.Fixed, ntr.Index, MoveToGrid.Cols.Count - 1)
             ' Clip pastes into the current selection, which is why the new row's data columns are
             ' selected first.
-            MoveToGrid.Clip = tmpVar
+            MoveToGrid.Clip = clipText
 
             If Not MoveToGrid.sortColArgs Is Nothing Then
                 MoveToGrid.Sort(MoveToGrid.sortColArgs.Order, MoveToGrid.sortColArgs.Col)
@@ -1936,11 +1936,11 @@ Public Class DeliveryGrid
             End If
 
             Dim dataRange As C1.Win.C1FlexGrid.CellRange = GetCellRange(rowToMove.Index, Cols.Fixed, rowToMove.Index, Cols.Count - 1)
-            Dim tmpVar As String = dataRange.Clip
+            Dim clipText As String = dataRange.Clip
 
             Dim ntr As C1.Win.C1FlexGrid.Row = CopyToGrid.Rows.Add()
             CopyToGrid.Select(ntr.Index, CopyToGrid.Cols.Fixed, ntr.Index, CopyToGrid.Cols.Count - 1)
-            CopyToGrid.Clip = tmpVar
+            CopyToGrid.Clip = clipText
 
             If Not CopyToGrid.sortColArgs Is Nothing Then
                 CopyToGrid.Sort(CopyToGrid.sortColArgs.Order, CopyToGrid.sortColArgs.Col)

@@ -14,7 +14,7 @@ Public Class PrintScreenGetArea
     ''' <summary>
     ''' Timer.Interval is in milliseconds, so 5000 is five seconds without mouse activity.
     ''' </summary>
-    Private Const TimeoutSeconds As Integer = 5000
+    Private Const TimeoutMilliseconds As Integer = 5000
     Private mSelectedArea As Rectangle = New Rectangle
     Public Property SelectedArea() As Rectangle
         Get
@@ -123,7 +123,7 @@ Public Class PrintScreenGetArea
     ''' </summary>
     Private Sub ResetTimer()
         mTimeoutTimer.Stop()
-        mTimeoutTimer.Interval = TimeoutSeconds
+        mTimeoutTimer.Interval = TimeoutMilliseconds
         mTimeoutTimer.Start()
     End Sub
 

@@ -318,18 +318,18 @@ Partial Class frmZalsaVioSettings
     ''' On success mAddSchemeToList is set True for the following save.
     ''' </summary>
     Private Function GetSchemeName(Optional ByVal existingSchemeName As String = "") As String
-        Dim strBadScheme As Boolean
+        Dim badScheme As Boolean
         Dim sn As String
         Try
             If gTraceEnabled Then GarreFenDlg.LogMessage("In frmMain:GetSchemeName")
-            strBadScheme = True
-            Do While strBadScheme
+            badScheme = True
+            Do While badScheme
                 sn = InputBox("Scheme Name:", "Save Scheme As", existingSchemeName)
                 If sn = "" Then Return Nothing
                 If sn.ToUpper.StartsWith(DRADEREXKey) Then
                     XtraMessageBox.Show("User scheme names cannot begin with DRADEREX.  Please select another name.", "Bad Scheme Name!", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Else
-                    strBadScheme = False
+                    badScheme = False
                 End If
             Loop
             If SchemeExists(sn) Then Return ""

@@ -62,17 +62,17 @@ Public Class mdiHelper
             Dim szControl As Size = GetAggregateSizeControls()
             Dim szFrame As Size = GetFrameAndMenuSize()
             Dim MinMdiForm As Size
-            Dim i As Integer = 100 'Extra padding
+            Dim padding As Integer = 100
             If vScrollVisible Then
                 ' For example, 200 controls + 16 frame + 17 scroll bar + 100 padding = 333.
-                MinMdiForm.Width = szControl.Width + szFrame.Width + SystemInformation.VerticalScrollBarWidth + i
+                MinMdiForm.Width = szControl.Width + szFrame.Width + SystemInformation.VerticalScrollBarWidth + padding
             Else
-                MinMdiForm.Width = szControl.Width + szFrame.Width + i
+                MinMdiForm.Width = szControl.Width + szFrame.Width + padding
             End If
             If hScrollVisible Then
-                MinMdiForm.Height = szControl.Height + szFrame.Height + SystemInformation.HorizontalScrollBarHeight + i
+                MinMdiForm.Height = szControl.Height + szFrame.Height + SystemInformation.HorizontalScrollBarHeight + padding
             Else
-                MinMdiForm.Height = szControl.Height + szFrame.Height + i
+                MinMdiForm.Height = szControl.Height + szFrame.Height + padding
             End If
 
             Return MinMdiForm

@@ -173,13 +173,13 @@ leaveHere:
         Try
             If modMain.traceApp Then GarreFenDlg.LogMessage("In mdiMain:SignOnRet")
             Dim oOut As New ByteConvOut
-            Dim sIpAddress As String = ""
-            Dim STR64 As String = "unknown"
+            Dim versionInterfaces As String = ""
+            Dim cobolRuntimeVersion As String = "unknown"
             ' This is set before anything can fail, so the flag is already on if the send throws.
             Me.mWaitingForSignOn = True
             oOut.TraceEnabled = modMain.traceApp
             GarreFenDlg.LogMessage("SignOnRet")
-            sIpAddress = Me.mVersionInterfaces.VersionInterfaceToServer
+            versionInterfaces = Me.mVersionInterfaces.VersionInterfaceToServer
             If Me.oConn Is Nothing OrElse CType(Me.oConn, Draderex.Utils.Login).UserID Is Nothing OrElse CType(Me.oConn, Draderex.Utils.Login).UserID.Length = 0 Then
                 Throw New Exception("Connection object or user id is invalid! (SignonRet)")
             End If
@@ -203,12 +203,12 @@ leaveHere:
                 If frvStr.Length > 0 Then frvStr = frvStr & ","
                 frvStr &= "f" & frvLoc
             End If
-            STR64 = Draderex.Utils.FujitsuCobol.GetCobolRuntimeVersion
+            cobolRuntimeVersion = Draderex.Utils.FujitsuCobol.GetCobolRuntimeVersion
             ' This log line leaves out both passwords.
             GarreFenDlg.LogMessage("Sending SignonRet - Workstation IP: " & Me.TunnelMgr.TunnelLocalIpAddress & ", Server: " & Me.TunnelMgr.TunnelRemoteIpAddress & ", User: " & CType(Me.oConn, Draderex.Utils.Login).UserID & ", Company: " & CType(Me.oConn, Draderex.Utils.Login).Company & ", Abandon: " & Me.mTerminatePriorSession)
 
             ' The fields are positional, split by Chr(255), so adding or moving one shifts every
-            ' later field. STR64 stays "unknown" only if the runtime lookup throws, in which case
+            ' later field. cobolRuntimeVersion stays "unknown" only if the runtime lookup throws, in which case
             ' nothing is sent.
             Dim bites() As Byte = oOut.ProcessBytes("SignonRet" & Chr(255) & CType(Me.oConn, Draderex.Utils.Login).UserID & Chr(255) _
             & CType(Me.oConn, Draderex.Utils.Login).Password & Chr(255) _
@@ -216,11 +216,11 @@ leaveHere:
             & CType(Me.oConn, Draderex.Utils.Login).MacAddress & Chr(255) _
             & Me.oEnv.DataSourcePath & Chr(255) _
             & Me.oEnv.InboxPath & Chr(255) _
-            & sIpAddress & Chr(255) _
+            & versionInterfaces & Chr(255) _
             & Me.mTerminatePriorSession & Chr(255) _
             & CType(Me.oConn, Draderex.Utils.Login).NewPassword & Chr(255) _
             & frvStr & Chr(255) _
-            & STR64, "N")
+            & cobolRuntimeVersion, "N")
             ' The start time is stamped just before sending, so the timed event covers only the
             ' server's reply.
             Me.mSignonEvent.StartTime = cUtils.GetDateTime

@@ -641,12 +641,12 @@ Partial Public Class mdiMain
             Dim btsOut As New ByteConvOut
 
             ' The same null-terminated "Ready" bytes go to both the server and the delivery comm.
-            Dim sfinal2() As Byte = btsOut.ProcessBytes("Ready" & vbNullChar, "N")
+            Dim readyBytes() As Byte = btsOut.ProcessBytes("Ready" & vbNullChar, "N")
 
-            SendBytesToServer(sfinal2)
+            SendBytesToServer(readyBytes)
             '-- tell the deliver comm to notify the server that an UnSent error log was seen so
             '-- the error log can be deleted.
-            SendBytesToDeliveryComm(sfinal2)
+            SendBytesToDeliveryComm(readyBytes)
             GarreFenFrm.SendNotificationToServerOfErrorLog = AddressOf NotifyDeliveryOfErrorLog
             '-- devs running from a bin directory get debug mode turned on
             If UCase(appsPath.Directory).EndsWith("\BIN") Then

@@ -414,8 +414,8 @@ Partial Public Class mdiMain
             di = New DirectoryInfo(Me.appsPath.Directory)
             ' Matches two characters, then V, then at least two underscores before .dll. Such
             ' files are deleted once more than 365 days have passed since last access.
-            Dim fi0() As FileInfo = di.GetFiles("??V*_*_*.dll")
-            For Each fi As FileInfo In fi0
+            Dim runtimeDlls() As FileInfo = di.GetFiles("??V*_*_*.dll")
+            For Each fi As FileInfo In runtimeDlls
                 If cUtils.GetDateTime.Subtract(fi.LastAccessTime()).TotalDays > 365 Then
                     Try
                         File.Delete(fi.FullName)
@@ -451,21 +451,21 @@ Partial Public Class mdiMain
 
     Private Sub RemoveOldSessionLogs()
 
-        Dim lfi0() As IO.FileInfo
+        Dim logFiles() As IO.FileInfo
         Dim di As IO.DirectoryInfo
 
         Try
             di = New DirectoryInfo(Me.appsPath.Directory)
-            lfi0 = di.GetFiles("*.log")
+            logFiles = di.GetFiles("*.log")
 
-            For i As Integer = 0 To lfi0.Length - 1
+            For i As Integer = 0 To logFiles.Length - 1
                 ' Only logs whose names are longer than 9 characters, start with 8 digits and
                 ' contain an underscore qualify, e.g. 12345678_x.log. Age is counted in day
                 ' boundaries since creation, so > 6 means seven or more.
-                If lfi0(i).Name.Length > 9 AndAlso
-                   IsNumeric(lfi0(i).Name.Substring(0, 8)) AndAlso
-                   lfi0(i).Name.IndexOf("_") > -1 Then
-                    If DateDiff(DateInterval.Day, lfi0(i).CreationTime, cUtils.GetDateTime) > 6 Then lfi0(i).Delete()
+                If logFiles(i).Name.Length > 9 AndAlso
+                   IsNumeric(logFiles(i).Name.Substring(0, 8)) AndAlso
+                   logFiles(i).Name.IndexOf("_") > -1 Then
+                    If DateDiff(DateInterval.Day, logFiles(i).CreationTime, cUtils.GetDateTime) > 6 Then logFiles(i).Delete()
                 End If
             Next
 

@@ -142,10 +142,10 @@ Public Class ScreenUtils
 
                             ' if a textbox does not have a border, move it down a little
                             ' to more closely align the text with the other controls
-                            Dim nudgeleft As Integer = If(TypeOf c Is draderexTextBox AndAlso DirectCast(c, draderexTextBox).BorderRemovedAtRuntime, 3, 0)
+                            Dim nudgeDown As Integer = If(TypeOf c Is draderexTextBox AndAlso DirectCast(c, draderexTextBox).BorderRemovedAtRuntime, 3, 0)
 
                             c.SetBounds(CInt(draderexCtl.draderexOriginalDimensions.Left * WdthPct),
-                                        CInt((draderexCtl.draderexOriginalDimensions.Top + nudgeleft) * HghtPct), _
+                                        CInt((draderexCtl.draderexOriginalDimensions.Top + nudgeDown) * HghtPct), _
                                         CInt(draderexCtl.draderexOriginalDimensions.Width * WdthPct), _
                                         CInt(draderexCtl.draderexOriginalDimensions.Height * HghtPct))
                         Catch ex As Exception

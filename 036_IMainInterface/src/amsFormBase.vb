@@ -835,10 +835,10 @@ Public Class draderexFormBase
                 ' client height). A shorter form is stretched to it, and its width grows by the
                 ' same ratio to keep its shape: a host 500 tall with a 470 client gives 60, so a
                 ' 200 x 40 form becomes 300 x 60.
-                Dim workTitle As Integer = CInt((targetForm.Height - targetForm.ClientRectangle.Height) * 2)
-                If workHeight < workTitle Then
-                    workWidth = CInt(workWidth * (workTitle / workHeight))
-                    workHeight = workTitle
+                Dim workMinHeight As Integer = (targetForm.Height - targetForm.ClientRectangle.Height) * 2
+                If workHeight < workMinHeight Then
+                    workWidth = CInt(workWidth * (workMinHeight / workHeight))
+                    workHeight = workMinHeight
                 End If
                 Me.Size = New Drawing.Size(workWidth, workHeight)
             End If
