@@ -743,9 +743,7 @@ Module Module1
             End If
             If key IsNot Nothing Then
                 val = key.GetValue("RTS_CurrentVersion", 0)
-                Dim s As String
-                s = val
-                Select Case s
+                Select Case val
                     Case "V80L10"
                         Return "08.0"
                     Case "V90L20"

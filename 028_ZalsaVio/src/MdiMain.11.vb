@@ -422,9 +422,7 @@ Partial Public Class mdiMain
         Dim att1 As New Messaging.FileAttachment(fileNameW, rowInfo.SeqNo)
         attachments.Add(att1)
 
-        Dim myMail As Messaging.Email = MailSendManager.CreateMail(mailTo, mailBody, mailBody2, attachments)
-
-        Return myMail
+        Return MailSendManager.CreateMail(mailTo, mailBody, mailBody2, attachments)
 
     End Function
 

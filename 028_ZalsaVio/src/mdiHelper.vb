@@ -87,14 +87,10 @@ Public Class mdiHelper
     ''' <returns>size of MDI workspace</returns>
     Public Function GetActualMdiWorkingArea(ByVal vScrollVisible As Boolean, ByVal hScrollVisible As Boolean) As Size
         Try
-            Dim MdiWorkspace As Size
-
             ' The last control in the form's Controls collection is taken as the workspace, so
             ' this depends on the collection's order. With no controls, index -1 throws and an
             ' empty Size is returned.
-            MdiWorkspace = mMdiForm.Controls(mMdiForm.Controls.Count - 1).Size
-
-            Return MdiWorkspace
+            Return mMdiForm.Controls(mMdiForm.Controls.Count - 1).Size
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred getting actual mdi working area", ex)
         End Try

@@ -316,8 +316,7 @@ Partial Public Class mdiMain
     Public Function GetActiveDeliveryGrid() As DeliveryGrid
         ' Expects the selected page's first control to be a DeliveryGrid. DirectCast throws
         ' InvalidCastException for any other control.
-        Dim delivGrid As DeliveryGrid = DirectCast(Me.AmsFiles.SelectedPage.Controls(0), DeliveryGrid)
-        Return delivGrid
+        Return DirectCast(Me.AmsFiles.SelectedPage.Controls(0), DeliveryGrid)
     End Function
 
     Public Sub RunJobDelegate(ByVal grd As DeliveryGrid)

@@ -62,8 +62,7 @@ Namespace AMSREPORTFORMATTER
             text = text.Substring(Math.Min(start, text.Length)).TrimStart()
             If text.Length > TEXT_LENGTH Then text = text.Substring(0, TEXT_LENGTH)
             Dim record As String = Page.ToString("00000") & Math.Min(Line, 999).ToString("000") & text.PadRight(TEXT_LENGTH)
-            Dim bytes As Byte() = Encoding.ASCII.GetBytes(record)
-            Return bytes
+            Return Encoding.ASCII.GetBytes(record)
         End Function
     End Class
 
