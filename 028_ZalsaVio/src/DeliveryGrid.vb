@@ -1840,7 +1840,7 @@ Public Class DeliveryGrid
             Dim clipText As String = dataRange.Clip
 
             Dim ntr As C1.Win.C1FlexGrid.Row = MoveToGrid.Rows.Add
-            CType(ntr, C1.Win.C1FlexGrid.Row).Style = CType(Rows(rowToMove.Index), C1.Win.C1FlexGrid.Row).Style
+            ntr.Style = Rows(rowToMove.Index).Style
             MoveToGrid.Select(ntr.Index, MoveToGrid.Cols.Fixed, ntr.Index, MoveToGrid.Cols.Count - 1)
             ' Clip pastes into the current selection, which is why the new row's data columns are
             ' selected first.

@@ -262,10 +262,10 @@ Partial Public Class mdiMain
                                     ' with single quotes doubled. DeleteDate is written as
                                     ' yyyy-MM-dd, for example 2024-03-05.
                                     rowsAffected = Me.oPgmsDb.ExecuteNonQuery("Update DeliverDtl dt Set dt.ClientLoc='DELETED', dt.DeleteDate = '" & Format(cUtils.GetDateTime, "yyyy-MM-dd") & "'  Where dt.FileName= '" & rfi.FileName.ToUpper.Replace("'", "''") & "' AND SeqNo='" & (rfi.SeqNo & "").Replace("'", "''") _
-                                        & "' AND Via='" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "' and Acnt='" & CType(oConn, Draderex.Utils.Login).Company.ToUpper.Replace("'", "''") & "'")
+                                        & "' AND Via='" & oConn.UserID.ToUpper.Replace("'", "''") & "' and Acnt='" & oConn.Company.ToUpper.Replace("'", "''") & "'")
                                 Catch ex As Exception
                                     rowsAffected = Me.oPgmsDb.ExecuteNonQuery("Update DeliverDtl dt Set dt.ClientLoc='DELETED', dt.DeleteDate = '" & Format(cUtils.GetDateTime, "yyyy-MM-dd") & "'  Where dt.FileName= '" & rfi.FileName.ToUpper.Replace("'", "''") & "' AND SeqNo='" & (rfi.SeqNo & "").Replace("'", "''") _
-                                        & "' AND Via='" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "' and Acnt='" & CType(oConn, Draderex.Utils.Login).Company.ToUpper.Replace("'", "''") & "'")
+                                        & "' AND Via='" & oConn.UserID.ToUpper.Replace("'", "''") & "' and Acnt='" & oConn.Company.ToUpper.Replace("'", "''") & "'")
                                 End Try
 
                                 ' A result of -1 is treated as failure. Any other count, including
@@ -316,12 +316,12 @@ Partial Public Class mdiMain
                     Try
                         ' The page row is matched against the tab that is currently selected, not
                         ' against a fixed tab constant.
-                        Me.oAcntDb.ExecuteNonQuery("Delete From MuClientOutPages Where OutPageID='" & page.OutPageGuid & "' and UserName = '" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "' and TabPageIndex = " & Me.LeftPaneTabControl.SelectedIndex)
+                        Me.oAcntDb.ExecuteNonQuery("Delete From MuClientOutPages Where OutPageID='" & page.OutPageGuid & "' and UserName = '" & oConn.UserID.ToUpper.Replace("'", "''") & "' and TabPageIndex = " & Me.LeftPaneTabControl.SelectedIndex)
                     Catch ex As Exception
                         Try
-                            Me.oAcntDb.ExecuteNonQuery("Delete From MuClientOutPages Where OutPageID='" & page.OutPageGuid & "' and UserName = '" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "' and TabPageIndex = " & Me.LeftPaneTabControl.SelectedIndex)
+                            Me.oAcntDb.ExecuteNonQuery("Delete From MuClientOutPages Where OutPageID='" & page.OutPageGuid & "' and UserName = '" & oConn.UserID.ToUpper.Replace("'", "''") & "' and TabPageIndex = " & Me.LeftPaneTabControl.SelectedIndex)
                         Catch ex2 As Exception
-                            Throw New Exception("Data access error. SQL - Delete From MuClientOutPages Where OutPageID='" & page.OutPageGuid & "' and UserName = '" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper & "' and TabPageIndex = " & Me.LeftPaneTabControl.SelectedIndex, ex)
+                            Throw New Exception("Data access error. SQL - Delete From MuClientOutPages Where OutPageID='" & page.OutPageGuid & "' and UserName = '" & oConn.UserID.ToUpper & "' and TabPageIndex = " & Me.LeftPaneTabControl.SelectedIndex, ex)
                         End Try
                     End Try
                     If rowsAffected = -1 Then
@@ -356,9 +356,9 @@ Partial Public Class mdiMain
             Try
                 ' ClientLoc holds the page name in upper case, so both names are upper-cased here.
                 ' Only files listed in DeliverHdr for this user and company are moved.
-                rowsAffected = Me.oPgmsDb.ExecuteNonQuery("Update DeliverDtl dt Set dt.ClientLoc='" & cUtils.CleanSqlString(newName.ToUpper) & "' Where dt.ClientLoc ='" & cUtils.CleanSqlString(oldName.ToUpper) & "' and dt.FileName In(Select FileName from DeliverHdr where UserName='" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "' and Acnt='" & CType(oConn, Draderex.Utils.Login).Company.ToUpper.Replace("'", "''") & "')")
+                rowsAffected = Me.oPgmsDb.ExecuteNonQuery("Update DeliverDtl dt Set dt.ClientLoc='" & cUtils.CleanSqlString(newName.ToUpper) & "' Where dt.ClientLoc ='" & cUtils.CleanSqlString(oldName.ToUpper) & "' and dt.FileName In(Select FileName from DeliverHdr where UserName='" & oConn.UserID.ToUpper.Replace("'", "''") & "' and Acnt='" & oConn.Company.ToUpper.Replace("'", "''") & "')")
             Catch ex As Exception
-                rowsAffected = Me.oPgmsDb.ExecuteNonQuery("Update DeliverDtl dt Set dt.ClientLoc='" & cUtils.CleanSqlString(newName.ToUpper) & "' Where dt.ClientLoc ='" & cUtils.CleanSqlString(oldName.ToUpper) & "' and dt.FileName In(Select FileName from DeliverHdr where UserName='" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "' and Acnt='" & CType(oConn, Draderex.Utils.Login).Company.ToUpper.Replace("'", "''") & "')")
+                rowsAffected = Me.oPgmsDb.ExecuteNonQuery("Update DeliverDtl dt Set dt.ClientLoc='" & cUtils.CleanSqlString(newName.ToUpper) & "' Where dt.ClientLoc ='" & cUtils.CleanSqlString(oldName.ToUpper) & "' and dt.FileName In(Select FileName from DeliverHdr where UserName='" & oConn.UserID.ToUpper.Replace("'", "''") & "' and Acnt='" & oConn.Company.ToUpper.Replace("'", "''") & "')")
             End Try
             If rowsAffected = -1 Then
                 Throw New Exception("There was an error updating the file location.")
@@ -366,10 +366,10 @@ Partial Public Class mdiMain
             Try
                 ' OutPageText keeps the name's original case and is matched against the currently
                 ' selected tab.
-                rowsAffected = Me.oAcntDb.ExecuteNonQuery("Update MuClientOutPages Set OutPageText='" & cUtils.CleanSqlString(newName) & "' Where UserName='" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "' and OutPageText = '" & cUtils.CleanSqlString(oldName) & "' and TabPageIndex = " & Me.LeftPaneTabControl.SelectedIndex)
+                rowsAffected = Me.oAcntDb.ExecuteNonQuery("Update MuClientOutPages Set OutPageText='" & cUtils.CleanSqlString(newName) & "' Where UserName='" & oConn.UserID.ToUpper.Replace("'", "''") & "' and OutPageText = '" & cUtils.CleanSqlString(oldName) & "' and TabPageIndex = " & Me.LeftPaneTabControl.SelectedIndex)
 
             Catch ex As Exception
-                rowsAffected = Me.oAcntDb.ExecuteNonQuery("Update MuClientOutPages Set OutPageText='" & cUtils.CleanSqlString(newName) & "' Where UserName='" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "' and OutPageText = '" & cUtils.CleanSqlString(oldName) & "' and TabPageIndex = " & Me.LeftPaneTabControl.SelectedIndex)
+                rowsAffected = Me.oAcntDb.ExecuteNonQuery("Update MuClientOutPages Set OutPageText='" & cUtils.CleanSqlString(newName) & "' Where UserName='" & oConn.UserID.ToUpper.Replace("'", "''") & "' and OutPageText = '" & cUtils.CleanSqlString(oldName) & "' and TabPageIndex = " & Me.LeftPaneTabControl.SelectedIndex)
             End Try
             If rowsAffected = -1 Then
 
@@ -396,18 +396,18 @@ Partial Public Class mdiMain
                     ' The page's TabIndex is stored as its order. A failed insert is tried once
                     ' more, and a second failure is reported by ShowError.
                     rowsAffected = Me.oAcntDb.ExecuteNonQuery("Insert Into MuClientOutPages(OutPageIndex, OutPageText, TabPageIndex, UserName, OutPageID)  Values(" _
-                        & page.TabIndex & ", '" & cUtils.CleanSqlString(page.Text) & "'," & FILES_TAB_INDEX & ", '" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "','" & page.OutPageGuid & "')")
+                        & page.TabIndex & ", '" & cUtils.CleanSqlString(page.Text) & "'," & FILES_TAB_INDEX & ", '" & oConn.UserID.ToUpper.Replace("'", "''") & "','" & page.OutPageGuid & "')")
                 Catch ex As Exception
                     rowsAffected = Me.oAcntDb.ExecuteNonQuery("Insert Into MuClientOutPages(OutPageIndex, OutPageText, TabPageIndex, UserName, OutPageID)  Values(" _
-                        & page.TabIndex & ", '" & cUtils.CleanSqlString(page.Text) & "'," & FILES_TAB_INDEX & ", '" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "','" & page.OutPageGuid & "')")
+                        & page.TabIndex & ", '" & cUtils.CleanSqlString(page.Text) & "'," & FILES_TAB_INDEX & ", '" & oConn.UserID.ToUpper.Replace("'", "''") & "','" & page.OutPageGuid & "')")
                 End Try
             Else
                 Try
                     rowsAffected = Me.oAcntDb.ExecuteNonQuery("Insert Into MuClientOutPages(OutPageIndex, OutPageText, TabPageIndex, UserName, OutPageID)  Values(" _
-                        & page.TabIndex & ", '" & cUtils.CleanSqlString(page.Text) & "'," & FAVORITES_TAB_INDEX & ", '" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "','" & page.OutPageGuid & "')")
+                        & page.TabIndex & ", '" & cUtils.CleanSqlString(page.Text) & "'," & FAVORITES_TAB_INDEX & ", '" & oConn.UserID.ToUpper.Replace("'", "''") & "','" & page.OutPageGuid & "')")
                 Catch ex As Exception
                     rowsAffected = Me.oAcntDb.ExecuteNonQuery("Insert Into MuClientOutPages(OutPageIndex, OutPageText, TabPageIndex, UserName, OutPageID)  Values(" _
-                        & page.TabIndex & ", '" & cUtils.CleanSqlString(page.Text) & "'," & FAVORITES_TAB_INDEX & ", '" & CType(oConn, Draderex.Utils.Login).UserID.ToUpper.Replace("'", "''") & "','" & page.OutPageGuid & "')")
+                        & page.TabIndex & ", '" & cUtils.CleanSqlString(page.Text) & "'," & FAVORITES_TAB_INDEX & ", '" & oConn.UserID.ToUpper.Replace("'", "''") & "','" & page.OutPageGuid & "')")
                 End Try
 
             End If

@@ -233,7 +233,7 @@ Partial Public Class mdiMain
             End If
 
             If oConn Is Nothing = False Then
-                CType(oConn, Draderex.Utils.Login).MacAddress = Me.GetMacForLocalIp(TunnelMgr.TunnelLocalIpAddress)
+                oConn.MacAddress = Me.GetMacForLocalIp(TunnelMgr.TunnelLocalIpAddress)
                 GarreFenFrm.LastUsedLocalIp = TunnelMgr.TunnelLocalIpAddress
 
                 Call Me.GetConnectionInfoForThisConnection()
@@ -276,11 +276,11 @@ Partial Public Class mdiMain
 
             If pCommandParams(1) Is Nothing = False Then
                 mServerName = pCommandParams(1)
-                CType(oConn, Draderex.Utils.Login).ServerName = mServerName
-                oConn.InboxPath = appsPath.Directory + "\Users\" + CType(oConn, Draderex.Utils.Login).UserID + "\" + CType(oConn, Draderex.Utils.Login).ServerName + "\" + CType(oConn, Draderex.Utils.Login).Company + "\Inbox"
+                oConn.ServerName = mServerName
+                oConn.InboxPath = appsPath.Directory + "\Users\" + oConn.UserID + "\" + oConn.ServerName + "\" + oConn.Company + "\Inbox"
             End If
-            oEnv.DataSourcePath = appsPath.Directory + "\Users\" + CType(oConn, Draderex.Utils.Login).UserID + "\" + mServerName + "\" + CType(oConn, Draderex.Utils.Login).Company + "\DataSource"
-            oEnv.InboxPath = appsPath.Directory + "\Users\" + CType(oConn, Draderex.Utils.Login).UserID + "\" + mServerName + "\" + CType(oConn, Draderex.Utils.Login).Company + "\Inbox"
+            oEnv.DataSourcePath = appsPath.Directory + "\Users\" + oConn.UserID + "\" + mServerName + "\" + oConn.Company + "\DataSource"
+            oEnv.InboxPath = appsPath.Directory + "\Users\" + oConn.UserID + "\" + mServerName + "\" + oConn.Company + "\Inbox"
             oAgentProxyServer = New AgentProxyServer
             oAgentProxyServer.ServerIPAddress = "127.0.0.1"
 

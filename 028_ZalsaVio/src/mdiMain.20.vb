@@ -27,7 +27,7 @@ Partial Public Class mdiMain
             Me.mPasswordPromptFormForMenuOptsThatRequireAPassword = New Password(CmdParams)
             Me.mPasswordPromptFormForMenuOptsThatRequireAPassword.StartPosition = FormStartPosition.CenterParent
             If Me.oConn IsNot Nothing Then
-                If CType(Me.oConn, Draderex.Utils.Login).Company.Length > 0 Then Me.mPasswordPromptFormForMenuOptsThatRequireAPassword.Text = CType(Me.oConn, Draderex.Utils.Login).Company & " [Password Required]"
+                If Me.oConn.Company.Length > 0 Then Me.mPasswordPromptFormForMenuOptsThatRequireAPassword.Text = Me.oConn.Company & " [Password Required]"
             End If
 
             ErrorLogger("Showing Password Dialog...")
@@ -180,7 +180,7 @@ leaveHere:
             oOut.TraceEnabled = modMain.traceApp
             GarreFenDlg.LogMessage("SignOnRet")
             versionInterfaces = Me.mVersionInterfaces.VersionInterfaceToServer
-            If Me.oConn Is Nothing OrElse CType(Me.oConn, Draderex.Utils.Login).UserID Is Nothing OrElse CType(Me.oConn, Draderex.Utils.Login).UserID.Length = 0 Then
+            If Me.oConn Is Nothing OrElse Me.oConn.UserID Is Nothing OrElse Me.oConn.UserID.Length = 0 Then
                 Throw New Exception("Connection object or user id is invalid! (SignonRet)")
             End If
             Dim frv As New Draderex.Utils.FrameworkVersion
@@ -205,20 +205,20 @@ leaveHere:
             End If
             cobolRuntimeVersion = Draderex.Utils.FujitsuCobol.GetCobolRuntimeVersion
             ' This log line leaves out both passwords.
-            GarreFenDlg.LogMessage("Sending SignonRet - Workstation IP: " & Me.TunnelMgr.TunnelLocalIpAddress & ", Server: " & Me.TunnelMgr.TunnelRemoteIpAddress & ", User: " & CType(Me.oConn, Draderex.Utils.Login).UserID & ", Company: " & CType(Me.oConn, Draderex.Utils.Login).Company & ", Abandon: " & Me.mTerminatePriorSession)
+            GarreFenDlg.LogMessage("Sending SignonRet - Workstation IP: " & Me.TunnelMgr.TunnelLocalIpAddress & ", Server: " & Me.TunnelMgr.TunnelRemoteIpAddress & ", User: " & Me.oConn.UserID & ", Company: " & Me.oConn.Company & ", Abandon: " & Me.mTerminatePriorSession)
 
             ' The fields are positional, split by Chr(255), so adding or moving one shifts every
             ' later field. cobolRuntimeVersion stays "unknown" only if the runtime lookup throws, in which case
             ' nothing is sent.
-            Dim bites() As Byte = oOut.ProcessBytes("SignonRet" & Chr(255) & CType(Me.oConn, Draderex.Utils.Login).UserID & Chr(255) _
-            & CType(Me.oConn, Draderex.Utils.Login).Password & Chr(255) _
-            & CType(Me.oConn, Draderex.Utils.Login).Company & Chr(255) _
-            & CType(Me.oConn, Draderex.Utils.Login).MacAddress & Chr(255) _
+            Dim bites() As Byte = oOut.ProcessBytes("SignonRet" & Chr(255) & Me.oConn.UserID & Chr(255) _
+            & Me.oConn.Password & Chr(255) _
+            & Me.oConn.Company & Chr(255) _
+            & Me.oConn.MacAddress & Chr(255) _
             & Me.oEnv.DataSourcePath & Chr(255) _
             & Me.oEnv.InboxPath & Chr(255) _
             & versionInterfaces & Chr(255) _
             & Me.mTerminatePriorSession & Chr(255) _
-            & CType(Me.oConn, Draderex.Utils.Login).NewPassword & Chr(255) _
+            & Me.oConn.NewPassword & Chr(255) _
             & frvStr & Chr(255) _
             & cobolRuntimeVersion, "N")
             ' The start time is stamped just before sending, so the timed event covers only the

@@ -54,7 +54,7 @@ Partial Public Class mdiMain
             If Not UserSignedIn Then Exit Sub
             ' This cast requires oConn to be a Login. The id is uppercased, so rows are keyed the
             ' same way whatever case the user typed.
-            CurrentUserId = CType(oConn, Draderex.Utils.Login).UserID.ToUpper()
+            CurrentUserId = oConn.UserID.ToUpper()
 
             ' 05/06/13 use a string builder and insert a bunch of rows in one go
             ' to save server 
