@@ -683,10 +683,10 @@ Partial Public Class mdiMain
             ' option is blocked while this one is still starting.
             mRequestedAndRunningMenuOpts.Add(requestedAndRunningMenuOptsInfo)
 
-            ' The counter is wrapped in Chr(28) separators and put after the option name. It
+            ' The counter is wrapped in FIELD_SEP separators and put after the option name. It
             ' carries the same number stored in Token above. For counter 7 and "AB.CD X Y" the
-            ' first token becomes "AB.CD" & Chr(28) & "7" & Chr(28).
-            MenuOptPlusArgs(0) &= Chr(28) & CStr(mCrntClientForServerProcessCounter) & Chr(28)
+            ' first token becomes "AB.CD" & FIELD_SEP & "7" & FIELD_SEP.
+            MenuOptPlusArgs(0) &= FIELD_SEP & CStr(mCrntClientForServerProcessCounter) & FIELD_SEP
             ' The counter is incremented only after it has been used for both Token and the
             ' message, so each request gets a distinct number. It is never reset in this class.
             mCrntClientForServerProcessCounter += 1

@@ -352,8 +352,8 @@ Partial Public Class mdiMain
             Cursor = Cursors.WaitCursor
 
 
-            If cmdParams(1).EndsWith(ChrW(28) & ChrW(30)) Then
-                crntMenuName = cmdParams(1).Substring(0, cmdParams(1).IndexOf(ChrW(28)))
+            If cmdParams(1).EndsWith(FIELD_SEP & ROW_SEP) Then
+                crntMenuName = cmdParams(1).Substring(0, cmdParams(1).IndexOf(FIELD_SEP))
             Else
                 crntMenuName = cmdParams(1)
             End If
@@ -363,7 +363,7 @@ Partial Public Class mdiMain
 
             'first check if this Menu Option is already in or in the process of being built (this is possible if the user ran this process before quickly just before/during the login, etc.)
             '***************************************************************************************************
-            tempParams = cmdParams(1).Split(ChrW(28))
+            tempParams = cmdParams(1).Split(FIELD_SEP)
             Dim tempToken As Integer
             If tempParams.Length >= 3 Then
                 If tempParams(1) = "" Then

@@ -68,10 +68,10 @@ Partial Public Class mdiMain
             Dim Lines() As String
             Draderex.Utils.GarreFenDlg.LogMessage("Done - " & mCurrentMenuOption)
 
-            ' The menu row is split on Chr(28). Field 0 is the menu option and field 1 is an
-            ' integer key for the lookup. For example "OPT" & Chr(28) & "5" & Chr(28) & "X" finds
+            ' The menu row is split on FIELD_SEP. Field 0 is the menu option and field 1 is an
+            ' integer key for the lookup. For example "OPT" & FIELD_SEP & "5" & FIELD_SEP & "X" finds
             ' ("OPT", 5). Fewer than 3 fields ends the command with a message and changes nothing.
-            Lines = mCurrentMenuOption.Split(Chr(28))
+            Lines = mCurrentMenuOption.Split(FIELD_SEP)
             Dim currentMenuOptionAndMod As RequestedAndRunningMenuOptsInfo
             If Lines.Length >= 3 Then
                 currentMenuOptionAndMod = Me.mRequestedAndRunningMenuOpts(Lines(0), Convert.ToInt32(Lines(1)))
@@ -238,14 +238,14 @@ leaveHere:
 
     Private Sub MenuOptionSysStop(ByVal pcommands() As String)
         Try
-            ' pcommands(2) holds the same Chr(28) row as the Done command. An empty row is
+            ' pcommands(2) holds the same FIELD_SEP row as the Done command. An empty row is
             ' rejected.
             If pcommands(2).Length > 0 Then
                 GarreFenDlg.LogMessage("mdiMain:MenuOptionSysStop " & pcommands(2))
                 ' The user is told before the module is shut down. The message box blocks until
                 ' they acknowledge it.
                 XtraMessageBox.Show(Me, "Menu option " & pcommands(2) & " is being terminated by the server.", "Server is killing one of your selections", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                Dim Lines() As String = pcommands(2).Split(Chr(28))
+                Dim Lines() As String = pcommands(2).Split(FIELD_SEP)
                 ' Running is cleared only for a three-field row, and an unknown option or key is
                 ' skipped. The shutdown below gets field 0 and field 2 as an integer.
                 If Lines.Length = 3 Then

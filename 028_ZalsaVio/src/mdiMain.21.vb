@@ -53,9 +53,9 @@ Partial Public Class mdiMain
                     Exit Sub
                 End If
                 lErrCode = pCommandParams(1)
-                ' The message may carry a menu row joined by Chr(28). When it has three or more
+                ' The message may carry a menu row joined by FIELD_SEP. When it has three or more
                 ' fields, they are menu option, token and port number in that order.
-                lArr = pCommandParams(2).Split(Chr(28))
+                lArr = pCommandParams(2).Split(FIELD_SEP)
                 If lArr.Length >= 3 Then
                     ' A numeric token finds the request by option and token. Otherwise a numeric
                     ' port finds it by port and option, and the token becomes -1. If no request is
@@ -100,7 +100,7 @@ Partial Public Class mdiMain
                         lClientForServerProcess = mcolClientForServerProcesss.Item(lReqAndRunMenuOpts.MenuOption, lReqAndRunMenuOpts.Token)
                     End If
                 End If
-                ' The full field is kept, including any Chr(28) menu row fields.
+                ' The full field is kept, including any FIELD_SEP menu row fields.
                 lErrMessage = pCommandParams(2)
                 ' For example, message "Disk full" with code "ERROR" becomes "Disk full" + CRLF +
                 ' "(ERROR)".

@@ -285,7 +285,7 @@ Partial Public Class mdiMain
             'If the MenuTree is not showing in the Tree on the left when this form is loaded 
             'then tbcMenus_SelectedIndexChanged(sender... does not set the DockStyle to DockStyle.Fill.
             'This line added so the dock style will be set correctly 2/6/2015
-            If LeftPaneTabControl.SelectedIndex <> 0 Then tbcMenus_SelectedIndexChanged(Nothing, Nothing)
+            If LeftPaneTabControl.SelectedIndex <> MENU_TAB_INDEX Then tbcMenus_SelectedIndexChanged(Nothing, Nothing)
 
         Catch ex As Exception
             ShowError("Client Error in mdiMain:LoadSchemes", ex)

@@ -329,7 +329,7 @@ Partial Public Class mdiMain
             mFileProcs.Clear()
             ClearFilePagesGrids()
             ClearFavoritesPages()
-            Me.LeftPaneTabControl.SelectedIndex = 0
+            Me.LeftPaneTabControl.SelectedIndex = MENU_TAB_INDEX
             ' Resets the left pane to 15% of the window, for example 180 pixels on a
             ' 1200-pixel-wide window.
             Me.LeftPaneTabControl.Width = Me.Width * 0.15

@@ -40,8 +40,8 @@ Partial Public Class mdiMain
     End Property
 
     Private Sub LeftPaneTabControl_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles LeftPaneTabControl.MouseWheel
-        ' The wheel event is forwarded only while the Favorites tab (index 1) is selected.
-        If Me.LeftPaneTabControl.SelectedIndex = 1 Then AmsFavorites.FavoritesPage_MouseWheel(sender, e)
+        ' The wheel event is forwarded only while the Favorites tab (FAVORITES_TAB_INDEX) is selected.
+        If Me.LeftPaneTabControl.SelectedIndex = FAVORITES_TAB_INDEX Then AmsFavorites.FavoritesPage_MouseWheel(sender, e)
     End Sub
     Private Sub tbcMenus_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles LeftPaneTabControl.VisibleChanged
         Dim treeViewButton As ToolStripButton = CType(Me.tsMain.Items(GetButtonIndex("TreeView")), ToolStripButton)
@@ -69,10 +69,10 @@ Partial Public Class mdiMain
     Public Sub FindinMenuTree(mnuOption As String)
         Try
             ' Showing a hidden pane raises VisibleChanged, which reselects the mCrntNode of before the
-            ' search; the pane already showing (as it is for the Files tab) raises nothing. Tab 0 is
+            ' search; the pane already showing (as it is for the Files tab) raises nothing. The MENU_TAB_INDEX tab is
             ' the menu tree the highlighting works on.
             Me.LeftPaneTabControl.Visible = True
-            Me.LeftPaneTabControl.SelectedIndex = 0
+            Me.LeftPaneTabControl.SelectedIndex = MENU_TAB_INDEX
             If mFlatMenu = False Then
                 ' The order matters: HighlightMenuOptNode sets mCrntNode to the option, and
                 ' HighlightParentNode then moves it up to the option's category.
