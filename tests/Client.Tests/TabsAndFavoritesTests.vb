@@ -97,7 +97,9 @@ Public Class ScreenTabsTests
         Dim named = Function(list As String, name As String) list & "(" & Enumerable.Range(0, CInt(m_Session.Query(list & ".Count"))).First(Function(c) m_Session.Query(list & "(" & c & ").Name") = name) & ")"
         Dim grid = named(fields, "GRID_1"), customerNumber = named(fields, "CUSTNO")
         Dim orders = Function() String.Join(",", m_Session.Probe("rows " & grid & " ORDER").Split(New String() {" | "}, StringSplitOptions.None))
-        Dim usable = Function() m_Session.Query(screen & ".ScreenIsLocked") = "False" AndAlso m_Session.Query(customerNumber & ".Enabled") = "True"
+        ' The screen unlocks before its read of the server's answer ends; a sort asked for before that end is dropped.
+        Dim usable = Function() m_Session.Query(screen & ".ScreenIsLocked") = "False" AndAlso m_Session.Query(customerNumber & ".Enabled") = "True" AndAlso
+                                m_Session.Query("mdiMain.CrntClientForServerProcess.mControlThatCausedSendToServer") = "null"
         m_Session.SetText(customerNumber, "1001")
         m_Session.Click(named(panel, "FKEY0"))
         ClientSession.WaitFor(Function() orders().StartsWith("SO01001,SO01002,") AndAlso usable(), "customer 1001's orders")
