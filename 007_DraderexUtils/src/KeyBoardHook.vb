@@ -676,7 +676,7 @@ Public Class KeyBoardHook
                         mDeQueuedCount += 1
                         Exit For
 
-                    ElseIf KeyInfo.HookWindowMessage.WParam.ToInt32 = 40 AndAlso mActiveControl IsNot Nothing AndAlso mActiveControl.GetType.Name = "draderexGrid" Then
+                    ElseIf KeyInfo.HookWindowMessage.WParam.ToInt32 = Keys.Down AndAlso mActiveControl IsNot Nothing AndAlso mActiveControl.GetType.Name = "draderexGrid" Then
                         '
                         ' we have down arrow key, this means that we are in a grid we need
                         ' to exit the search and return  the active row
@@ -690,7 +690,7 @@ Public Class KeyBoardHook
                         mDeQueuedCount += 1
                         ' exit this function, we have entered the trigger Function key to end the process.
                         Exit For
-                    ElseIf KeyInfo.HookWindowMessage.WParam.ToInt32 = 38 AndAlso mActiveControl IsNot Nothing AndAlso mActiveControl.GetType.Name = "draderexGrid" Then
+                    ElseIf KeyInfo.HookWindowMessage.WParam.ToInt32 = Keys.Up AndAlso mActiveControl IsNot Nothing AndAlso mActiveControl.GetType.Name = "draderexGrid" Then
                         '
                         ' we have up arrow key, this means that we are in a grid we need
                         ' to exit the search and return  the active row
