@@ -168,6 +168,12 @@ Public Class AMSReport
         Dim intCheckHeight As Integer = 700
         Try
             Dim ps As PaperSize
+            mPsLetter = Nothing
+            mPsLegal = Nothing
+            mPsLedger = Nothing
+            mPsTabloid = Nothing
+            mPsUSStandardFanfold = Nothing
+            mPsCheck = Nothing
             ' If a printer lists one kind more than once, the last entry wins. Kinds the printer
             ' lacks are not assigned here.
             For Each ps In PrinterSettings.PaperSizes
@@ -494,7 +500,7 @@ Public Class AMSReport
             'Create a printer device context to pass to the engine.
             hPrinterDC = CreatePrinterDC()
 
-            If Not IsNothing(hPrinterDC) Then
+            If Not hPrinterDC.Equals(IntPtr.Zero) Then
                 ' The printer DC exists only for this call and is destroyed in Finally. The engine
                 ' gets just its value and must not use it afterwards.
                 With mReportFormatter
@@ -803,8 +809,8 @@ Public Class AMSReport
     End Sub
 
     Public Sub SaveAs(ByVal strSaveAsFileName As String)
-        ' Open sets DocumentName, and Close clears it; this is what marks an open report.
-        If DocumentName = Nothing Then
+        ' Open sets DocumentName and the open flag, and Close clears both; these mark an open report.
+        If Not mblnReportOpen OrElse DocumentName = Nothing Then
             Throw New RVException("Can't save a report where the report file hasn't first been opened.", Me.GetType.Name & ".OpenReport")
         End If
 
@@ -856,7 +862,7 @@ Public Class AMSReport
         ExportReportToCommon(strExportFileName, ReportFormatter.FormatOperation.FO_EXPORT_TO_CSV, intFirstPageNumber, intLastPageNumber)
     End Sub
     Private Sub ExportReportToCommon(ByVal strExportFileName As String, ByVal fo As ReportFormatter.FormatOperation, ByVal intFirstPageNumber As Integer, ByVal intLastPageNumber As Integer)
-        If DocumentName = Nothing Then
+        If Not mblnReportOpen OrElse DocumentName = Nothing Then
             Throw New RVException("Can't export a report where the report file hasn't first been opened.", Me.GetType.Name & ".OpenReport")
         End If
 
@@ -1103,7 +1109,7 @@ Public Class AMSReport
 
                         'Reset the printer, so that it takes on the settings in the DEVMODE structure.
                         intResult = Win32GDI.ResetPrinterDC(hPrinterDC, pbytDEVMODE)
-                        If intResult.Equals(IntPtr.Zero) Then
+                        If intResult = 0 Then
                             Throw New RVException(GetExceptionString("Win32GDI.ResetPrinterDC() failed."), -1, "AMSReport.ComputeMinimumMargins")
                         End If
 
