@@ -216,36 +216,49 @@ Public Class ApplicationStarterForm
     End Sub
     Private Sub RunExcelOnThread()
         Dim oWorkbooks As Excel.Workbooks
+        Dim xlApp As Excel.Application
 
-        mxlApp = New Excel.ApplicationClass()
+        Try
+            xlApp = New Excel.ApplicationClass()
+            mxlApp = xlApp
 
-        'If a .txt file was exported, then the Excel Text Import wizard will appear automatically.
-        'If a .csv file was exported, then the Excel Text Import wizard will not appear unless it is called directly.
+            'If a .txt file was exported, then the Excel Text Import wizard will appear automatically.
+            'If a .csv file was exported, then the Excel Text Import wizard will not appear unless it is called directly.
 
-        'Because the text import wizard was not called directly for .txt files above, 
-        'the Workbook.Open will bring the text import wizard up.  While the Workbook.Open will not bring the 
-        'wizard up for the .xls.
+            'Because the text import wizard was not called directly for .txt files above, 
+            'the Workbook.Open will bring the text import wizard up.  While the Workbook.Open will not bring the 
+            'wizard up for the .xls.
 
-        oWorkbooks = mxlApp.Workbooks
-        With oWorkbooks
-            ' Only .txt goes through Open, where the import wizard appears; CSV and any other
-            ' type go through OpenText.
-            If mExportedFileType = ExportFileType.TXT Then
-                .Open(mstrExportedFileName)
-            Else
-                .OpenText(mstrExportedFileName)
+            oWorkbooks = xlApp.Workbooks
+            With oWorkbooks
+                ' Only .txt goes through Open, where the import wizard appears; CSV and any other
+                ' type go through OpenText.
+                If mExportedFileType = ExportFileType.TXT Then
+                    .Open(mstrExportedFileName)
+                Else
+                    .OpenText(mstrExportedFileName)
+                End If
+            End With
+
+            With xlApp
+                .Visible = True
+                .WindowState = Excel.XlWindowState.xlMaximized
+
+                If mExportedFileType = ExportFileType.TXT Then
+                    .Columns("A:A").Select()
+                    .Dialogs(422).Show()
+                End If
+            End With
+        Catch ex As Exception
+            GarreFenDlg.LogMessage("ApplicationStarterForm.RunExcelOnThread: " & ex.Message)
+            ' Excel started but could not open the file: it is quit, so no hidden Excel keeps running.
+            If Not xlApp Is Nothing Then
+                Try
+                    xlApp.Quit()
+                Catch exQuit As Exception
+                End Try
             End If
-        End With
-
-        With mxlApp
-            .Visible = True
-            .WindowState = Excel.XlWindowState.xlMaximized
-
-            If mExportedFileType = ExportFileType.TXT Then
-                .Columns("A:A").Select()
-                .Dialogs(422).Show()
-            End If
-        End With
+        End Try
 
     End Sub
 
@@ -371,6 +384,8 @@ Public Class ApplicationStarterForm
             DevExpress.XtraEditors.XtraMessageBox.Show(ex.Message, "Application Startup Error", MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
             If Not appWord Is Nothing Then
                 appWord.Documents.Close()
+                appWord.Quit()
+                appWord = Nothing
             End If
         Finally
             If Not appWord Is Nothing Then

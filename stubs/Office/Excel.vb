@@ -54,6 +54,12 @@ Namespace Excel
                 Return New Dialog(index)
             End Get
         End Property
+
+        ''' <summary>Ends the program: its workbooks close and its window goes; it stays listed in Running.</summary>
+        Public Sub Quit()
+            mWorkbooks.Clear()
+            Visible = False
+        End Sub
     End Class
 
     <ProgId("Excel.Application")>

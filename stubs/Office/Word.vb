@@ -65,6 +65,10 @@ Namespace Word
                 Return mSelection
             End Get
         End Property
+        ''' <summary>Ends the program: its documents close.</summary>
+        Public Sub Quit()
+            mDocuments.Close()
+        End Sub
     End Class
 
     Public Class Documents
