@@ -181,6 +181,7 @@ Public Class CommandLine
             intPosArg_Beg = -1
             intEndArgCntr = -1
             For intCnt = 1 To mstrCmdLineArgs.Length - 1
+                If intCnt > mstrCmdLineArgs.Length - 1 Then Exit For
                 ' Start and end are tracked separately. An argument that both opens and closes
                 ' with a double quote sets both to the same index, and the equal case below
                 ' then just resets them.
@@ -207,6 +208,7 @@ Public Class CommandLine
                 If intEndArgCntr > intPosArg_Beg Then
                     ' The elements from start to end are joined with single spaces, whatever
                     ' spacing the original text had.
+                    strComposite = String.Empty
                     For intCntr4 = intPosArg_Beg To intEndArgCntr
                         If mstrCmdLineArgs(intCntr4).Length > 0 Then
                             strComposite = strComposite & mstrCmdLineArgs(intCntr4)
@@ -235,6 +237,7 @@ Public Class CommandLine
                     'Readjust size of argument array
                     ReDim Preserve mstrCmdLineArgs(intUBound)
                     ' These are reset so another quoted group further on can be detected.
+                    intCnt = intPosArg_Beg
                     intPosArg_Beg = -1
                     intEndArgCntr = -1
                 ElseIf intEndArgCntr = intPosArg_Beg Then
@@ -574,8 +577,8 @@ Public Class CommandLine
                             End If
                         Else
                             Throw New CommandLineException( _
-                                "Argument expected following /PE option.", _
-                                CommandLineErrors.CME_PAGE_END_ARGUMENT_EXPECTED, _
+                                "Argument expected following /PB option.", _
+                                CommandLineErrors.CME_PAGE_BEGIN_ARGUMENT_EXPECTED, _
                                 "CommandLine.ParseOptions")
                         End If
                     Case "/PE"
@@ -586,14 +589,14 @@ Public Class CommandLine
                                 mintEndPage = CInt(mstrCmdLineArgs(intCntr + 1))
                             Else
                                 Throw New CommandLineException( _
-                                    "# of copies argument expected following /C option.", _
-                                    CommandLineErrors.CME_NO_OF_COPIES_ARGUMENT_EXPECTED, _
+                                    "Argument expected following /PE option.", _
+                                    CommandLineErrors.CME_PAGE_END_ARGUMENT_EXPECTED, _
                                     "CommandLine.ParseOptions")
                             End If
                         Else
                             Throw New CommandLineException( _
-                                "# of copies argument expected following /C option.", _
-                                CommandLineErrors.CME_NO_OF_COPIES_ARGUMENT_EXPECTED, _
+                                "Argument expected following /PE option.", _
+                                CommandLineErrors.CME_PAGE_END_ARGUMENT_EXPECTED, _
                                 "CommandLine.ParseOptions")
                         End If
                     ' Any element in option position that is not listed throws, including a
