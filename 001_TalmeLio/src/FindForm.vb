@@ -103,9 +103,11 @@ Friend Class FindForm
 
                 Next
 
-                ' Select the first item in the list.
+                ' Select the first item in the list if no current row was selected.
 
-                mlvFind.Items(0).Selected = True
+                If mlvFind.SelectedItems.Count = 0 Then
+                    mlvFind.Items(0).Selected = True
+                End If
 
             End If
 
@@ -211,7 +213,7 @@ Friend Class FindForm
                 mtxtFind.Focus()
                 mtxtFind.SelectAll()
             Catch excFocus As Exception
-                Draderex.Utils.GarreFenDlg.ShowError("An error occurred in FindForm.mbtnFindAll_Click.", exc)
+                Draderex.Utils.GarreFenDlg.ShowError("An error occurred in FindForm.mbtnFindAll_Click.", excFocus)
             End Try
         End Try
     End Sub
@@ -552,7 +554,7 @@ Friend Class FindForm
             If mblnSetFocusToFindText Then
                 With mtxtFind
                     .Focus()
-                    If Text.Length > 0 Then
+                    If .Text.Length > 0 Then
                         .SelectAll()
                     End If
                 End With
