@@ -55,7 +55,7 @@ Public Class FixMarginsForm
             hIcon = LoadIconA(IntPtr.Zero, lpIcon)
             If hIcon.Equals(IntPtr.Zero) Then
                 ' Problem.
-                ercd = GetLastError()
+                ercd = CUInt(System.Runtime.InteropServices.Marshal.GetLastWin32Error())
             Else
                 mIcon = Icon.FromHandle(hIcon)
             End If
@@ -76,11 +76,11 @@ Public Class FixMarginsForm
 
             ' The icon is centred in the gap left of the label: with the label at 36 and a
             ' 32-pixel icon, X = 36 \ 2 - 32 \ 2 = 2.
-            pntIcon.X = mlblStatement.Left \ 2
-            pntIcon.X = pntIcon.X - mIcon.Width \ 2
-            pntIcon.Y = mlblStatement.Top
-
             If Not mIcon Is Nothing Then
+                pntIcon.X = mlblStatement.Left \ 2
+                pntIcon.X = pntIcon.X - mIcon.Width \ 2
+                pntIcon.Y = mlblStatement.Top
+
                 e.Graphics.DrawIcon(mIcon, pntIcon.X, pntIcon.Y)
             End If
 
