@@ -42,6 +42,11 @@ Friend Class PageOfPagesTextBox
     End Class
 
     Public Sub New()
+        MyBase.New()
+
+        'This call is required by the Component Designer.
+        InitializeComponent()
+
         mblnIgnoreCharMsg = False
         mintPageNumber = 0
         mintTotalNumberOfPages = 0
