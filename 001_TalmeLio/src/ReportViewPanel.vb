@@ -208,18 +208,22 @@ Friend Class ReportViewPanel
 	' (ReportViewPanel Content Menu Callbacks)
 
 	Private Sub FirstPageSelect(ByVal sender As Object, ByVal e As System.EventArgs)
+		If mReportView Is Nothing Then Return
 		mReportView.GotoFirstPage()
 	End Sub
 
 	Private Sub PreviousPageSelect(ByVal sender As Object, ByVal e As System.EventArgs)
+		If mReportView Is Nothing Then Return
 		mReportView.GotoPreviousPage()
 	End Sub
 
 	Private Sub NextPageSelect(ByVal sender As Object, ByVal e As System.EventArgs)
+		If mReportView Is Nothing Then Return
 		mReportView.GotoNextPage()
 	End Sub
 
 	Private Sub LastPageSelect(ByVal sender As Object, ByVal e As System.EventArgs)
+		If mReportView Is Nothing Then Return
 		mReportView.GotoLastPage()
 	End Sub
 
@@ -1203,6 +1207,7 @@ Friend Class ReportViewPanel
                     Me.Viewer.ZoomOut()
                 End If
             Else
+                If mReportView Is Nothing Then Return
                 ' Each wheel event scrolls one SmallChange. With Value 120 and SmallChange 20,
                 ' scrolling up passes 100 and scrolling down passes 140.
                 If e.Delta > 0 Then
