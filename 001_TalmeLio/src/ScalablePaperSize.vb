@@ -135,15 +135,15 @@ Friend NotInheritable Class ScalablePaperSize
 		' m is overwritten in place, so pass unscaled margins; a second call would scale them
 		' again. Margins are in hundredths of an inch, and each one becomes screen pixels per
 		' physical inch, times inches, times the scale. For example, 1920 px over 16 in with a
-		' margin of 100 at scale 1 gives 120 px. In landscape the axes swap, so left and right use
-		' the vertical extent.
+		' margin of 100 at scale 1 gives 120 px. Left and right always use the horizontal extent,
+		' matching the page width.
 		Dim scr As Screen = Screen.FromControl(mViewer)
 		With m
 			If blnLandscapeOrientation Then
-				.Left = CInt(scr.Bounds.Height * (m.Left / 100) / Viewer.ScreenInformation.VerticalSizeInInches * msngScalePercentage)
-				.Top = CInt(scr.Bounds.Width * (m.Top / 100) / Viewer.ScreenInformation.HorizontalSizeInInches * msngScalePercentage)
-				.Right = CInt(scr.Bounds.Height * (m.Right / 100) / Viewer.ScreenInformation.VerticalSizeInInches * msngScalePercentage)
-				.Bottom = CInt(scr.Bounds.Width * (m.Bottom / 100) / Viewer.ScreenInformation.HorizontalSizeInInches * msngScalePercentage)
+				.Left = CInt(scr.Bounds.Width * (m.Left / 100) / Viewer.ScreenInformation.HorizontalSizeInInches * msngScalePercentage)
+				.Top = CInt(scr.Bounds.Height * (m.Top / 100) / Viewer.ScreenInformation.VerticalSizeInInches * msngScalePercentage)
+				.Right = CInt(scr.Bounds.Width * (m.Right / 100) / Viewer.ScreenInformation.HorizontalSizeInInches * msngScalePercentage)
+				.Bottom = CInt(scr.Bounds.Height * (m.Bottom / 100) / Viewer.ScreenInformation.VerticalSizeInInches * msngScalePercentage)
 			Else
 				.Left = CInt(scr.Bounds.Width * (m.Left / 100) / Viewer.ScreenInformation.HorizontalSizeInInches * msngScalePercentage)
 				.Top = CInt(scr.Bounds.Height * (m.Top / 100) / Viewer.ScreenInformation.VerticalSizeInInches * msngScalePercentage)
