@@ -9,7 +9,7 @@ Friend NotInheritable Class ScreenInformation
 	''' Creates an instance of a screen information object
 	''' </summary>
 	Public Sub New()
-		Dim frmForm As New Form
+		Dim frmForm As Form = Nothing
 		Dim g As Graphics = Nothing
 		Dim caps As DeviceCaps
 
