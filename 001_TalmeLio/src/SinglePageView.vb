@@ -512,7 +512,9 @@ Friend Class SinglePageView
                             OnPageNumberChange(Me.mintCurrentViewablePage)
 
                             ' Disposed and cleared so the next drag builds a fresh indicator.
+                            Dim fntVScroll As System.Drawing.Font = mbtnVScroll.Font
                             mbtnVScroll.Dispose()
+                            fntVScroll.Dispose()
                             mbtnVScroll = Nothing
                         End If
 
