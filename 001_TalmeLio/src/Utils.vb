@@ -92,6 +92,7 @@ Friend Module Utils
 
             ' Zip File.
             strZipPathName = ZipFile(strPathName)
+            If strZipPathName Is Nothing Then Exit Sub
 
             GarreFenDlg.LogMessage("TalmeLio Utils.ZipAndEMailReportFile()")
 
@@ -450,9 +451,10 @@ Friend Module Utils
                 Throw New RVException("Failed to zip file.", -1, "Utils.ZipFile")
             End If
         Catch ex As Exception
-            ' Errors stop here: they are shown, not rethrown, and the computed zip path is still
-            ' returned.
+            ' Errors stop here: they are shown, not rethrown, and Nothing is returned in place of
+            ' the zip path.
             GarreFenDlg.ShowError("TalmeLio.Utils - Zip Error", ex)
+            strZipPathName = Nothing
         Finally
 
             ' Make sure to clean up the process
