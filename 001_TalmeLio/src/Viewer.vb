@@ -294,6 +294,7 @@ Public Class Viewer
                     If ex.Message.Contains("Access is denied") Then
                         System.Threading.Thread.Sleep(100)
                         mReport.Open(strFileName, cl)
+                        Exit For
                     Else
                         Throw ex
                     End If
@@ -325,7 +326,14 @@ Public Class Viewer
             mReportViewPanel.Focus()
 
         Catch ioex As System.IO.IOException
-            ' An I/O error during the open is ignored.
+            ' An I/O error during the open discards the half-opened report and is passed on.
+            If Not mReport Is Nothing Then
+                mReport.Dispose()
+                mReport = Nothing
+            End If
+            EnableLowerLeftControls(False)
+            DisableScrollBars()
+            Throw
         Catch ExceptionVariable As Exception
 
             ' The half-opened report is discarded and navigation is disabled before rethrowing, so
@@ -475,7 +483,7 @@ Public Class Viewer
 	''' FenvoZa.Messaging.MailSendManager object.</remarks>
     Public Sub SendReport()
         Dim result As DialogResult
-        Dim fm As SendForm
+        Dim fm As SendForm = Nothing
         Dim FileName, strPath, zipname As String
 
         Try
@@ -504,6 +512,8 @@ Public Class Viewer
                 If fm.mchkZip.Checked Then
                     zipname = Utils.ZipFile(strPath, Nothing)
                     Utils.DeleteFile(strPath, 10, 0.25D)
+                    ' ZipFile has shown its error and returned Nothing; there is no zip to mail.
+                    If zipname Is Nothing Then Exit Sub
                     strPath = zipname
                 End If
 
@@ -515,6 +525,7 @@ Public Class Viewer
                 ' nothing is sent and the method ends.
                 If FenvoZa.Messaging.MailSendManager.RunawayState Then
                     FenvoZa.Messaging.MailSendManager.ShowRunawayMessage("TalmeLio Viewer.SendReport()")
+                    File.Delete(strPath)
                     Exit Sub
                 End If
 
@@ -535,6 +546,10 @@ Public Class Viewer
                 Throw ex
             End If
 
+        Finally
+            If Not fm Is Nothing Then
+                fm.Dispose()
+            End If
         End Try
 
 
