@@ -56,7 +56,7 @@ Public NotInheritable Class Win32Printer
 
     Private Structure PRINTER_DEFAULTS
         Public pDatatype As String
-        Public pDevMode As Integer
+        Public pDevMode As IntPtr
         Public intAccessMask As Integer
     End Structure
 
@@ -106,7 +106,7 @@ Public NotInheritable Class Win32Printer
 
         Dim printerDefaults As PRINTER_DEFAULTS
         ' No DEVMODE is passed, so the printer's own defaults apply.
-        printerDefaults.pDevMode = 0
+        printerDefaults.pDevMode = IntPtr.Zero
         ' Asks only for printing access, not for administering the printer.
         printerDefaults.intAccessMask = PRINTER_ACCESS_USE
 
