@@ -147,11 +147,12 @@ Public Class ZoomComboBox
             Return sngScalePercentage
         Catch ex As Exception
 
-            ' Selects the text so the user can retype it; exceptions other than parse errors, such
+            ' Selects the text so the user can retype it; parse errors and other exceptions, such
             ' as the percent-sign error, are rethrown.
             Me.Select(0, Me.Text.Length)
 
             If TypeOf ex Is FormatException Or TypeOf ex Is OverflowException Then
+                Throw
             Else
                 Throw ex
             End If
@@ -191,7 +192,9 @@ Public Class ZoomComboBox
             If intLocation = strText.Length - 1 Then
                 strScaleValue = strText.Substring(0, strText.Length - 1)
                 ' Remembers the last non-empty text so an emptied box falls back to it.
-                mZoomPercentSelected = strScaleValue
+                If strScaleValue.Length > 0 Then
+                    mZoomPercentSelected = strScaleValue
+                End If
             Else
                 Throw New RVException("Percent sign must occur at end of integral value (e.g., 63%, 100%)", _
                             -1, "ZoomComboBox.GetZoomPercentageString")
