@@ -93,7 +93,6 @@ Partial Class ZoomToForm
         '
         'ZoomComboBox1
         '
-        ZoomComboBox1.Items.AddRange(New Object() {"800%", "600%", "400%", "300%", "200%", "150%", "125%", "100%", "87.5%", "75%", "62.5%", "50%", "37.5%", "25%", "12.5%", "8.33%", "800%", "600%", "400%", "300%", "200%", "150%", "125%", "100%", "87.5%", "75%", "62.5%", "50%", "37.5%", "25%", "12.5%", "8.33%"})
         ZoomComboBox1.Name = "ZoomComboBox1"
         ZoomComboBox1.Size = New System.Drawing.Size(121, 25)
         '
