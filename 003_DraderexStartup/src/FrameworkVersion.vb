@@ -22,10 +22,10 @@ Public Class FrameworkVersion
     Private Const NET_FX_20_SPx_REG_KEY_VALUE As String = "SP"
     Private Const NET_FX_20_REG_KEY_VALUE As String = "Install"
 
-    Private Const NET_FX_30_CORE_REG_KEY_NAME As String = "Software\Microsoft\NET Framework Setup\NDP\v3.0\Setup\InstallSuccess"
-    Private Const NET_FX_30_COMMUNICATION_REG_KEY_NAME As String = "Software\Microsoft\NET Framework Setup\NDP\v3.0\Setup\Windows Communication Foundation\InstallSuccess"
-    Private Const NET_FX_30_PRESENTATION_REG_KEY_NAME As String = "Software\Microsoft\NET Framework Setup\NDP\v3.0\Setup\Windows Presentation Foundation\InstallSuccess"
-    Private Const NET_FX_30_WORKFLOW_REG_KEY_NAME As String = "Software\Microsoft\NET Framework Setup\NDP\v3.0\Setup\Windows Workflow Foundation\InstallSuccess"
+    Private Const NET_FX_30_CORE_REG_KEY_NAME As String = "Software\Microsoft\NET Framework Setup\NDP\v3.0\Setup"
+    Private Const NET_FX_30_COMMUNICATION_REG_KEY_NAME As String = "Software\Microsoft\NET Framework Setup\NDP\v3.0\Setup\Windows Communication Foundation"
+    Private Const NET_FX_30_PRESENTATION_REG_KEY_NAME As String = "Software\Microsoft\NET Framework Setup\NDP\v3.0\Setup\Windows Presentation Foundation"
+    Private Const NET_FX_30_WORKFLOW_REG_KEY_NAME As String = "Software\Microsoft\NET Framework Setup\NDP\v3.0\Setup\Windows Workflow Foundation"
 
     Private Const NET_FX_40_CORE_REG_KEY_NAME_Client As String = "SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Client"
     Private Const NET_FX_40_CORE_REG_KEY_NAME_Full As String = "SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full"
@@ -70,7 +70,7 @@ Public Class FrameworkVersion
         objRegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(NET_FX_30_CORE_REG_KEY_NAME, False)
         If Not objRegistryKey Is Nothing Then
             Dim nInstallStatus As Integer
-            nInstallStatus = CInt(objRegistryKey.GetValue(NET_FX_30_CORE_REG_KEY_NAME, 0))
+            nInstallStatus = CInt(objRegistryKey.GetValue("InstallSuccess", 0))
             objRegistryKey.Close()
             Return nInstallStatus = 1
         End If
@@ -80,7 +80,7 @@ Public Class FrameworkVersion
         objRegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(NET_FX_30_COMMUNICATION_REG_KEY_NAME, False)
         If Not objRegistryKey Is Nothing Then
             Dim nInstallStatus As Integer
-            nInstallStatus = CInt(objRegistryKey.GetValue(NET_FX_30_COMMUNICATION_REG_KEY_NAME, 0))
+            nInstallStatus = CInt(objRegistryKey.GetValue("InstallSuccess", 0))
             objRegistryKey.Close()
             Return nInstallStatus = 1
         End If
@@ -90,7 +90,7 @@ Public Class FrameworkVersion
         objRegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(NET_FX_30_PRESENTATION_REG_KEY_NAME, False)
         If Not objRegistryKey Is Nothing Then
             Dim nInstallStatus As Integer
-            nInstallStatus = CInt(objRegistryKey.GetValue(NET_FX_30_PRESENTATION_REG_KEY_NAME, 0))
+            nInstallStatus = CInt(objRegistryKey.GetValue("InstallSuccess", 0))
             objRegistryKey.Close()
             Return nInstallStatus = 1
         End If
@@ -100,7 +100,7 @@ Public Class FrameworkVersion
         objRegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(NET_FX_30_WORKFLOW_REG_KEY_NAME, False)
         If Not objRegistryKey Is Nothing Then
             Dim nInstallStatus As Integer
-            nInstallStatus = CInt(objRegistryKey.GetValue(NET_FX_30_WORKFLOW_REG_KEY_NAME, 0))
+            nInstallStatus = CInt(objRegistryKey.GetValue("InstallSuccess", 0))
             objRegistryKey.Close()
             Return nInstallStatus = 1
         End If
@@ -113,6 +113,7 @@ Public Class FrameworkVersion
             ' GetValue has no default here, so a missing value comes back as Nothing and CInt
             ' turns it into 0. That sends the check on to the Full key.
             nInstallStatus = CInt(objRegistryKey.GetValue("Install"))
+            objRegistryKey.Close()
         End If
         ' Full is read only when Client gave 0, meaning its key or value was missing. Any other
         ' Client value, even one that is not 1, skips Full.
@@ -120,6 +121,7 @@ Public Class FrameworkVersion
             objRegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(NET_FX_40_CORE_REG_KEY_NAME_Full, False)
             If Not objRegistryKey Is Nothing Then
                 nInstallStatus = CInt(objRegistryKey.GetValue("Install"))
+                objRegistryKey.Close()
             End If
         End If
         If nInstallStatus = 1 Then
@@ -262,6 +264,14 @@ Public Class Identity
             ' the last of the six marshalled bytes.
             ntAuthority.Value(5) = SECURITY_NT_AUTHORITY
 
+            Dim pAuthority As IntPtr = System.Runtime.InteropServices.Marshal.AllocHGlobal(6)
+            System.Runtime.InteropServices.Marshal.Copy(ntAuthority.Value, 0, pAuthority, 6)
+            AllocateAndInitializeSid(pAuthority, CByte(2), SECURITY_BUILTIN_DOMAIN_RID, DOMAIN_ALIAS_RID_ADMINS, 0, 0, 0, 0, 0, 0, psid)
+            System.Runtime.InteropServices.Marshal.FreeHGlobal(pAuthority)
+
+            Dim objIdentity As System.Security.Principal.WindowsIdentity = System.Security.Principal.WindowsIdentity.GetCurrent()
+            hToken = objIdentity.Token
+
 
             ' CheckTokenMembership needs an impersonation token, so the token is duplicated at the
             ' SecurityImpersonation level first.
@@ -272,6 +282,7 @@ Public Class Identity
                 ' administrator.
                 Return bRetVal
             End If
+            GC.KeepAlive(objIdentity)
 
 
             If CheckTokenMembership(psidToken, psid, bIsMember) = False Then
