@@ -109,7 +109,7 @@ Public Class FormDecoration
             ' The parent is identified as an MDI client by its type name. A 200 pixel high
             ' strip of it is repainted, together with its children.
             If Not mControl.Parent Is Nothing AndAlso mControl.Parent.GetType().Name() = "MdiClient" Then
-                mControl.Parent.Invalidate(New Region(New Rectangle(mControl.Parent.Left, mControl.Parent.Top, mControl.Parent.Width, 200)), True)
+                mControl.Parent.Invalidate(New Rectangle(0, 0, mControl.Parent.Width, 200), True)
             End If
         Catch ex As Exception
             GarreFenDlg.ShowError("An error has occurred in FormDecoration.UpdateSystemMenu.", ex)
@@ -142,8 +142,8 @@ Public Class FormDecoration
             dwFlags = IIf(blnEnable, Win32.MFS_ENABLED, Win32.MFS_GRAYED)
 
             ' SetMenuItemInfo is called only when the state differs from the wanted flag.
-            If mi.fState <> dwFlags Then
-                mi.fState = dwFlags
+            If (mi.fState And Win32.MFS_GRAYED) <> dwFlags Then
+                mi.fState = (mi.fState And Not Win32.MFS_GRAYED) Or dwFlags
 
                 If Not Win32.SetMenuItemInfo(hMenu, intMenuItem, False, mi) Then
                     Return (False)
