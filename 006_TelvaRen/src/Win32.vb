@@ -272,7 +272,7 @@ Friend Module Win32
 
             If (strErrorSource Is Nothing) Then Exit Sub
 
-            Dim intErrorCode As Integer = GetLastError()
+            Dim intErrorCode As Integer = Marshal.GetLastWin32Error()
 
             If (intErrorCode = 0) Then Exit Sub
 
@@ -298,18 +298,21 @@ Friend Module Win32
                 ' leaves placeholders such as %1 unexpanded, since no argument array is
                 ' passed. ALLOCATE_BUFFER makes the system allocate the text block, which must
                 ' later be released with LocalFree. A zero result means no text was produced.
+                Dim ptrBuffer As IntPtr = Marshal.AllocHGlobal(IntPtr.Size)
                 intSize = FormatMessage(FORMAT_MESSAGE_FROM_SYSTEM Or _
                                         FORMAT_MESSAGE_IGNORE_INSERTS Or _
                                         FORMAT_MESSAGE_ALLOCATE_BUFFER, _
-                                        IntPtr.Zero, intErrorCode, LANG_USER_DEFAULT, Nothing, 0, 0)
+                                        IntPtr.Zero, intErrorCode, LANG_USER_DEFAULT, ptrBuffer, 0, 0)
+                Dim ptrText As IntPtr = Marshal.ReadIntPtr(ptrBuffer)
+                Marshal.FreeHGlobal(ptrBuffer)
 
                 If (intSize = 0) Then
                     Return String.Empty
                 End If
 
-                strMessage = Marshal.PtrToStringAuto(Nothing, intSize)
+                strMessage = Marshal.PtrToStringAnsi(ptrText, intSize)
 
-                Dim ptrLocal As IntPtr = LocalFree(Nothing)
+                Dim ptrLocal As IntPtr = LocalFree(ptrText)
 
                 If (Not ptrLocal.Equals(IntPtr.Zero)) Then
 
@@ -333,7 +336,7 @@ Friend Module Win32
         Public Shared Function FormatErrorMessage() As String
 
             Try
-                Dim intErrorCode As Integer = GetLastError()
+                Dim intErrorCode As Integer = Marshal.GetLastWin32Error()
                 Return FormatErrorMessage(intErrorCode)
 
 
@@ -634,7 +637,7 @@ Friend Module Win32
 
     Declare Function GetWindow Lib "user32" (ByVal hwnd As IntPtr, ByVal wCmd As Integer) As IntPtr
 
-    Declare Function RedrawWindow Lib "user32" (ByVal hwnd As IntPtr, ByVal lprcUpdate As W32RECT, ByVal hrgnUpdate As IntPtr, ByVal fuRedraw As Integer) As Boolean
+    Declare Function RedrawWindow Lib "user32" (ByVal hwnd As IntPtr, ByRef lprcUpdate As W32RECT, ByVal hrgnUpdate As IntPtr, ByVal fuRedraw As Integer) As Boolean
 
     ''' <summary>
     ''' Same RedrawWindow entry point, with the rectangle passed as a handle so IntPtr.Zero can
