@@ -131,9 +131,10 @@ Partial Public Class WindowStuff
 
     Public Function GetSystemUpTime() As TimeSpan
         ' The first NextValue only primes the counter. The second returns the elapsed seconds.
-        Dim pc As System.Diagnostics.PerformanceCounter = New System.Diagnostics.PerformanceCounter("System", "System Up Time")
+        Using pc As System.Diagnostics.PerformanceCounter = New System.Diagnostics.PerformanceCounter("System", "System Up Time")
         pc.NextValue()
         Return TimeSpan.FromSeconds(pc.NextValue())
+        End Using
     End Function
 
     ''' <summary>
@@ -144,12 +145,13 @@ Partial Public Class WindowStuff
         Try
             ' For Windows 8 and later versions
             Dim root As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser
-            Dim key As Microsoft.Win32.RegistryKey = root.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\ImmersiveShell")
+            Using key As Microsoft.Win32.RegistryKey = root.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\ImmersiveShell")
             Dim i As Integer = CType(key.GetValue("TabletMode"), Integer)
             ' The tablet mode value is 1 when tablet mode is on
             If i = 1 Then
                 Return True
             End If
+            End Using
         Catch ex As Exception
             ' Not in Windows 8 or higher
         End Try
@@ -165,7 +167,7 @@ Partial Public Class WindowStuff
             Dim regKey As RegistryKey = Registry.LocalMachine
             ' Registry64 reads the real key instead of the WOW6432Node copy a 32-bit process is
             ' redirected to.
-            Dim is64 As Boolean = SixtyFourBit.IsWow64()
+            Dim is64 As Boolean = Environment.Is64BitOperatingSystem
 
             If is64 Then
                 regKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
@@ -173,8 +175,9 @@ Partial Public Class WindowStuff
                 regKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32)
             End If
 
+            Using regKey
             ' If OEMInformation is absent, oems is Nothing and the catch returns "".
-            Dim oems As RegistryKey = regKey.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\OEMInformation")
+            Using oems As RegistryKey = regKey.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\OEMInformation")
 
             Dim manufacturer As String = CType(oems.GetValue("Manufacturer"), String)
             ' Only with a manufacturer is a model added: "A" and "B" give "A, B", and "A" alone
@@ -187,6 +190,8 @@ Partial Public Class WindowStuff
                 End If
             End If
             Return info
+            End Using
+            End Using
         Catch ex As Exception
             Return ""
         End Try
@@ -259,11 +264,12 @@ Partial Public Class WindowStuff
             Return ""
         End If
         outlook = CType(key.GetValue(""), String)
+        key.Close()
         If outlook Is Nothing OrElse outlook.Length = 0 Then
             Return ""
         End If
 
-        If SixtyFourBit.IsWow64() Then
+        If Environment.Is64BitOperatingSystem Then
             type = "- assumed to be x86"
         Else
             type = "- must be x86"
@@ -300,6 +306,7 @@ Partial Public Class WindowStuff
             Return outlook & " " & type
         End If
         Bitness = regKey.GetValue("Bitness")
+        regKey.Close()
 
         If Bitness Is Nothing OrElse Bitness.Length = 0 Then
             Return outlook & " " & type
