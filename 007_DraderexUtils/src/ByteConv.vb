@@ -101,12 +101,14 @@ Public Class ByteConv
                 commandRecLen = BitConverter.ToInt16(pBytes, x)
 
                 If commandRecLen > pRecLen Then Throw New Exception("ByteConv.ProcessBytes - commandRecLen exceeds overall record length of " & pRecLen & " . Bytes being processed: " & cUtils.ConvertNullsToString(asciiEncoding.GetString(pBytes)))
+                If commandRecLen <= 0 Then Throw New Exception("ByteConv.ProcessBytes - commandRecLen of " & commandRecLen & " is not positive. Bytes being processed: " & cUtils.ConvertNullsToString(asciiEncoding.GetString(pBytes)))
 
                 ProcessRecord(pBytes, commandRecLen - 2, x + 2)
                 x += commandRecLen
 
             Loop
 
+            retVal = True
             Return retVal
 
         Catch ex As ArgumentOutOfRangeException
