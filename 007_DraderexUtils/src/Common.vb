@@ -359,11 +359,13 @@ Public Class Common
                 Dim FontIndex As Integer = 0
                 Const FontTestText As String = "MMMMMMMMMMMMMMMMMMMMMMMMMMMMMMMMMMMMMMMM" ': 40 wide
                 Dim LastFontHeight As Integer = 9999
+                Dim unkeptFnt As Font = Nothing
                 ' Decimal steps of 0.05 from 40.75 down to 1.5 give 786 sizes. A size is kept only
                 ' when the height of "M" falls below 99% of the last kept height, so each FontInfo
                 ' has its own height and the list runs largest first.
                 For LblFontSize = 40.75 To 1.5 Step -0.05
                     msr.Control.Font = New Font(DraderexLegacyFontName, Convert.ToSingle(LblFontSize), FontStyle.Regular, GraphicsUnit.Point, 0)
+                    If unkeptFnt IsNot Nothing Then unkeptFnt.Dispose()
                     Dim sz As Size = msr.Measure("M")
                     ' If Windows substitutes another family for the requested name, Font.Name
                     ' differs and the build is abandoned.
@@ -382,6 +384,9 @@ Public Class Common
                         Dim fi As New FontInfo(FontIndex, msr.Control.Font, charSz, pw, ph, chgFctrW, chgFctrH)
                         FontInfoList.Add(fi)
                         FontIndex += 1
+                        unkeptFnt = Nothing
+                    Else
+                        unkeptFnt = msr.Control.Font
                     End If
                 Next LblFontSize
 
@@ -398,15 +403,15 @@ Public Class Common
                 If IO.File.Exists("GridCtl.txt") Then
                     Dim s As String = IO.File.ReadAllText("GridCtl.txt")
                     Dim strs() As String = s.Split(Convert.ToChar(","))
-                    ' The file needs exactly four comma-separated values. The first sets both min
-                    ' and min auto, the second standard and the third max, and the fourth is not
-                    ' read. CSng parses with the current culture. A value it cannot parse throws
+                    ' The file needs exactly four comma-separated values. The first sets min, the
+                    ' second min auto, the third standard and the fourth max. CSng parses with the
+                    ' current culture. A value it cannot parse throws
                     ' into the outer Catch, so BuildFonts returns False.
                     If strs.Length = 4 Then
                         MinVal = CInt(LesserOf * CSng(strs(0)))
-                        MinAutoVal = CInt(LesserOf * CSng(strs(0)))
-                        StdVal = CInt(LesserOf * CSng(strs(1)))
-                        MaxVal = CInt(LesserOf * CSng(strs(2)))
+                        MinAutoVal = CInt(LesserOf * CSng(strs(1)))
+                        StdVal = CInt(LesserOf * CSng(strs(2)))
+                        MaxVal = CInt(LesserOf * CSng(strs(3)))
                     End If
                 End If
                 Dim MinStdDiff As Integer = 999
@@ -415,6 +420,7 @@ Public Class Common
                 Dim sz1 As Size
                 FontIndex = 0
                 Dim lastFnt As Font = Nothing
+                Dim keptLast As Boolean = False
                 LastFontHeight = 9999
                 ' Grid sizes are recorded one step late. When the height drops, the entry kept is
                 ' lastFnt, the smallest point size that still gave the previous height. The first
@@ -435,6 +441,7 @@ Public Class Common
                                 charSz.Width = charSz.Width / FontTestText.Length
                                 Dim fi As New GridFontInfo(FontIndex, lastFnt, charSz)
                                 GridFontList.Add(fi)
+                                keptLast = True
                                 ' Ties keep the larger font because the comparison is strict and
                                 ' sizes run largest first. Starting differences of 999 exclude
                                 ' heights 999 or more away. If no font is in range, both indexes
@@ -454,6 +461,8 @@ Public Class Common
                         End If
                         LastFontHeight = sz.Height
                     End If
+                    If lastFnt IsNot Nothing AndAlso Not keptLast Then lastFnt.Dispose()
+                    keptLast = False
                     sz1 = sz
                     lastFnt = msr.Control.Font
                 Next LblFontSize
@@ -519,14 +528,14 @@ Public Class Common
         Return If(s.Height < s.Width, s.Height, s.Width)
     End Function
     Public Shared Function GetScreenBoundsFormIsOn(ByVal Frm As System.Windows.Forms.Form) As System.Drawing.Rectangle
-        Dim p As Point = Frm.PointToScreen(New Point(CInt(Frm.Top + Frm.Height / 2), CInt(Frm.Left + Frm.Width / 2)))
+        Dim p As Point = New Point(CInt(Frm.Left + Frm.Width / 2), CInt(Frm.Top + Frm.Height / 2))
         Return Screen.GetBounds(p)
     End Function
     ''' <summary>
     ''' Same point as GetScreenBoundsFormIsOn, but the working area excludes taskbars.
     ''' </summary>
     Public Shared Function GetScreenWorkingAreaFormIsOn(ByVal Frm As System.Windows.Forms.Form) As System.Drawing.Rectangle
-        Dim p As Point = Frm.PointToScreen(New Point(CInt(Frm.Top + Frm.Height / 2), CInt(Frm.Left + Frm.Width / 2)))
+        Dim p As Point = New Point(CInt(Frm.Left + Frm.Width / 2), CInt(Frm.Top + Frm.Height / 2))
         Return Screen.GetWorkingArea(p)
     End Function
     ''' <summary>
