@@ -14,7 +14,7 @@ Public Class Connections
 
 
     Public Function Add(ByVal value As Object) As Integer Implements IList.Add
-        Me.arr.Add(value)
+        Return Me.arr.Add(value)
     End Function
 
     Public Sub Clear() Implements IList.Clear
