@@ -180,6 +180,7 @@ Public Class DataPervasive
     End Sub
 
     Private Sub OpenDb()
+        CloseDb()
         PervasiveChannel = TunnelMgr.CreateSockChannel(mDbPort)
         GarreFenDlg.LogMessage(String.Format("In DataPervasive:OpenConn. Server database port {0}. Local port is {1}", mDbPort, PervasiveChannel.ListeningOnPort.ToString()))
         Try
