@@ -37,7 +37,7 @@ Public Class DraderexMessage
             Return mNumButtonsToShow
         End Get
         Set(ByVal Value As Integer)
-            If Value < 0 Or Value > 5 Then
+            If Value < 1 Or Value > 5 Then
                 Throw New Exception("Value must be 1 to 5 buttons.")
             End If
             mNumButtonsToShow = Value
@@ -184,7 +184,7 @@ Public Class DraderexMessage
                 Button3.Anchor = AnchorStyles.Top Or AnchorStyles.Right
                 Button4.Anchor = AnchorStyles.Top Or AnchorStyles.Right
                 Button5.Anchor = AnchorStyles.Top Or AnchorStyles.Right
-                t = Me.Top + ButtonSpacing
+                t = ButtonSpacing
                 For i = 1 To mNumButtonsToShow
                     For Each R In Me.Controls
                         If TypeOf R Is Button Then
