@@ -25,6 +25,7 @@ Public Class Encryption
             Return ascii.GetString(buf)
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in Utils.Encryption", ex)
+            Throw
         Finally
             If mTraceEnabled Then GarreFenDlg.LogMessage("Leave Encryption:EncryptString")
         End Try
@@ -44,6 +45,7 @@ Public Class Encryption
             Return ascii.GetString(inBytes)
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in Utils.Encryption (overrides)", ex)
+            Throw
         Finally
             If mTraceEnabled Then GarreFenDlg.LogMessage("Leave Encryption:EncryptString")
         End Try
