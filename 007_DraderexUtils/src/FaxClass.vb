@@ -80,11 +80,13 @@ Public Class Fax
         Dim faxServer As Object
         Dim faxDoc As Object
         Dim temporaryTextFile As String
+        Dim connected As Boolean = False
 
         Try
             faxServer = CreateObject("FaxComEx.FaxServer")
             faxDoc = CreateObject("FaxComEx.FaxDocument")
             faxServer.Connect("")
+            connected = True
 
             ' A missing file is raised here and rewrapped below with the general fax message. It
             ' has no inner exception, so it never matches the specific cases.
@@ -111,7 +113,7 @@ Public Class Fax
             faxServer = Nothing
             faxDoc = Nothing
 
-            ' The copy is deleted only after ConnectedSubmit and the disconnect return.
+            ' On success the copy is deleted after ConnectedSubmit and the disconnect return.
             If Not temporaryTextFile Is Nothing Then
                 File.Delete(temporaryTextFile)
             End If
@@ -143,6 +145,13 @@ Public Class Fax
                 Throw New Exception("There was a problem attempting to send your Fax. Make sure you have a Fax Driver setup. Check with your system administrator." & vbNewLine & "Fax #: " & mFaxNumber & vbNewLine & "Recipient: " & mRecipient & vbNewLine & "File: " & mFileName, Ex)
             End If
 
+        Finally
+            If connected AndAlso faxServer IsNot Nothing Then
+                faxServer.disconnect()
+            End If
+            If Not temporaryTextFile Is Nothing AndAlso File.Exists(temporaryTextFile) Then
+                File.Delete(temporaryTextFile)
+            End If
         End Try
     End Sub
 
@@ -269,10 +278,10 @@ Public Class Status
             Status = Port.GetStatus
 
             ReceiveStatus = Status.Receive
-            If Not ReceiveStatus Then Return False
+            If ReceiveStatus = 0 Then Return False
 
             SendStatus = Status.Send
-            If Not SendStatus Then Return False
+            If SendStatus = 0 Then Return False
 
             PortStatus = True
         Catch ex As Exception
