@@ -3,8 +3,8 @@ Public Class FujitsuCobol
   ''' Returns "0" when the key is missing. On error it shows the dialog and returns an empty string.
   ''' </summary>
   Public Shared Function GetCobolRuntimeVersion() As String
+    Dim regkey As Microsoft.Win32.RegistryKey = Nothing
     Try
-      Dim regkey As Microsoft.Win32.RegistryKey
       Dim RuntimeVersion As String
 
       regkey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Fujitsu\Cobol")
@@ -24,6 +24,7 @@ Public Class FujitsuCobol
     Catch ex As Exception
       GarreFenDlg.ShowError("An error occurred in GetCobolRuntimeVersion.", ex)
     Finally
+      If (regkey IsNot Nothing) Then regkey.Close()
     End Try
 
     Return String.Empty
