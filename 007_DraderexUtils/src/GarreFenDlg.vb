@@ -99,6 +99,7 @@ Partial Public Class GarreFenDlg
         Catch errExc As Exception
             LogMessage("An error occurred in ErrorToServerOnly." & ControlChars.CrLf & errExc.Message)
         Finally
+            frmGarreFenFrm.Dispose()
         End Try
     End Sub
 
@@ -255,7 +256,7 @@ Partial Public Class GarreFenDlg
                 CrntMdiForm.BeginInvoke(mShowErrorMarshaler, args)
             Else
                 'This is a control, but there is no MDI form to marshal.  Show it anyway.
-                ShowErrorWithoutMDI(errorString, errorObject, "", "")
+                ShowErrorWithoutMDI(errorString, errorObject, CurrentMenuOption, "")
             End If
         Catch errExc As Exception
             DevExpress.XtraEditors.XtraMessageBox.Show("An exception occurred in ShowError3." & ControlChars.CrLf & _
@@ -323,7 +324,7 @@ Partial Public Class GarreFenDlg
                 CrntMdiForm.BeginInvoke(mShowErrorMarshaler, args)
             Else
                 'This is a control, but there is no MDI form to marshal.  Show it anyway.
-                ShowErrorWithoutMDI(errorString, errorObject, "", "")
+                ShowErrorWithoutMDI(errorString, errorObject, CurrentMenuOption, CurrentScreen)
             End If
         Catch errExc As Exception
             DevExpress.XtraEditors.XtraMessageBox.Show("An exception occurred in ShowError4." & ControlChars.CrLf & _
@@ -453,6 +454,7 @@ Partial Public Class GarreFenDlg
                 ' ShowDialog blocks this thread until the user closes the form, and this form
                 ' is never placed in mErrorQue.
                 .ShowDialog()
+                .Dispose()
             End With
         Catch errExc As Exception
             LogMessage("An exception occurred in ShowError." & ControlChars.CrLf & errExc.Message)
@@ -473,16 +475,18 @@ Partial Public Class GarreFenDlg
 
             If mErrorQue.Count > 0 Then
                 ' Worked example with forms A, B and C queued and A on screen: closing A
-                ' removes A from the queue and shows B, and B also leaves the queue when it is
-                ' shown. Closing B then shows C. From the second form on, the form on screen
-                ' is no longer in the queue, which is why mQueuedAndShown is cleared above.
+                ' removes A from the queue and shows B, which stays at the head of the queue
+                ' while it is on screen. Closing B then shows C in the same way. The form on
+                ' screen is always the queue head, so mQueuedAndShown is set again below.
                 If Not (MdiMainForm Is Nothing) Then
-                    Dim frmGarreFen As GarreFenFrm = CType(mErrorQue.Dequeue(), GarreFenFrm)
+                    Dim frmGarreFen As GarreFenFrm = CType(mErrorQue.Peek(), GarreFenFrm)
                     ' With a main form present, it is passed as the owner of the next dialog.
+                    mQueuedAndShown = True
                     frmGarreFen.Show(MdiMainForm)
                 Else
                     ' show it
-                    Dim frmGarreFen As GarreFenFrm = CType(mErrorQue.Dequeue(), GarreFenFrm)
+                    Dim frmGarreFen As GarreFenFrm = CType(mErrorQue.Peek(), GarreFenFrm)
+                    mQueuedAndShown = True
                     frmGarreFen.Show()
                 End If
             End If
