@@ -264,7 +264,7 @@ Partial Public Class GarreFenFrm
             ' to be covered by other WINDOWs.
             Dim mdiMain As Form = cUtils.MdiMainForm
             If mdiMain IsNot Nothing Then
-                If Me.WindowState = FormWindowState.Minimized Then
+                If mdiMain.WindowState = FormWindowState.Minimized Then
                     mdiMain.WindowState = FormWindowState.Maximized
                 End If
                 ' Keeps the dialog above the main form. The Closing handler removes it again.
@@ -310,10 +310,9 @@ Partial Public Class GarreFenFrm
                         Else
                             If Not isAnotherException Then
                                 If tmpSplit2(reverseIdx).Length > 0 Then
-                                    ' Each kept line loses its last two characters, so
-                                    ' non-empty lines are expected to be at least two
-                                    ' characters long.
-                                    mExtendedServerError &= tmpSplit2(reverseIdx).Substring(0, tmpSplit2(reverseIdx).Length - 2) & vbCrLf
+                                    ' Each kept line loses its last two characters; a
+                                    ' shorter line becomes empty.
+                                    mExtendedServerError &= tmpSplit2(reverseIdx).Substring(0, Math.Max(0, tmpSplit2(reverseIdx).Length - 2)) & vbCrLf
                                 End If
                             End If
                         End If
@@ -401,8 +400,8 @@ Partial Public Class GarreFenFrm
             ' Counts across all instances for the life of the process. It counts before any
             ' other check, so skipped and failed logs count too. On the 101st call the
             ' application exits instead of writing.
-            mTotalErrorCount += 1
-            If mTotalErrorCount > 100 Then
+            Dim errorCount As Integer = Interlocked.Increment(mTotalErrorCount)
+            If errorCount > 100 Then
                 Application.Exit()
                 Return
             End If
@@ -613,9 +612,8 @@ Partial Public Class GarreFenFrm
 
             'get updates dir, just for server info since the dir gets deleted once draderex client starts
             di = New DirectoryInfo(appDir.Directory & "\Updates")
-            ' If the Updates folder is absent, GetFiles throws and the Catch returns what was
-            ' built so far. FilesUpdated.txt is then left out.
-            aryFI = di.GetFiles()
+            ' If the Updates folder is absent, its section is left empty.
+            aryFI = If(di.Exists, di.GetFiles(), New FileInfo() {})
 
             For Each fi As FileInfo In aryFI
                 Dim oFileVersionInfo As FileVersionInfo = FileVersionInfo.GetVersionInfo(fi.FullName)
@@ -844,9 +842,9 @@ Partial Public Class GarreFenFrm
             For Each currentAssembly As System.Reflection.Assembly In currentDomain.GetAssemblies()
                 Try
 
-                    ' Dynamic assemblies have no file location, so only name and version are
-                    ' listed for them.
-                    If currentAssembly.IsDynamic Then
+                    ' Dynamic assemblies and those loaded from memory have no file location, so
+                    ' only name and version are listed for them.
+                    If currentAssembly.IsDynamic OrElse String.IsNullOrEmpty(currentAssembly.Location) Then
                         alMods.Add(currentAssembly.GetName().Name.PadRight(35) & currentAssembly.GetName().Version.ToString() & vbNewLine)
                     Else
                         alMods.Add(currentAssembly.GetName().Name.PadRight(35) & currentAssembly.GetName().Version.ToString().PadRight(20) & File.GetLastWriteTime(currentAssembly.Location).ToString() & vbNewLine)
