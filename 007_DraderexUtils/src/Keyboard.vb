@@ -18,7 +18,7 @@ Public Structure KeyboardBytes
 ''' this size.
 ''' </summary>
 <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=256, _
-    ArraySubType:=System.Runtime.InteropServices.UnmanagedType.AsAny)> _
+    ArraySubType:=System.Runtime.InteropServices.UnmanagedType.U1)> _
 Public kbByte() As Byte
 End Structure
 Private Shared kbArray As KeyboardBytes
