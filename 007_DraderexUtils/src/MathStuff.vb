@@ -49,8 +49,9 @@ Friend Class MathStuff
         Dim digit As Integer
         If number < 0 Then Throw New ArgumentException("The value to be converted must be positive")
         If base < 2 Or base > 36 Then Throw New ArgumentException("Base must be in range 2-36")
-        ' Zero skips the loop and returns an empty string. For example, 31 in base 16 gives
+        ' Zero returns "0" without entering the loop. For example, 31 in base 16 gives
         ' remainders 15 then 1, so "1F".
+        If number = 0 Then Return "0"
         While number <> 0
             digit = CInt(number Mod base)
             number \= base
