@@ -1,11 +1,12 @@
 Public Class Menus
   Public Shared Function GetMenuItemIndex(ByVal menu As Menu, _
                                           ByVal menuItemText As String) As Integer
+    GetMenuItemIndex = -1
     Try
       Dim mnuItem As MenuItem
 
       ' Returns the first match, compared without regard to case. If nothing matches, or on an
-      ' error, it returns 0, the same value as a match at index 0.
+      ' error, it returns -1.
       For Each mnuItem In menu.MenuItems
         If (mnuItem.Text.ToUpper = menuItemText.ToUpper) Then
           GetMenuItemIndex = mnuItem.Index
@@ -19,6 +20,7 @@ Public Class Menus
 
   Public Shared Function GetToolStripMenuItemIndex(ByVal Menu As ContextMenuStrip, _
                                               ByVal MenuItemText As String) As Integer
+    GetToolStripMenuItemIndex = -1
     Try
       Dim idx, ixLast As Integer
       Dim MenuItem As ToolStripItem
@@ -31,7 +33,7 @@ Public Class Menus
           If MenuItem.Text.ToUpper = MenuItemText.ToUpper Then
             GetToolStripMenuItemIndex = idx
             ' Exit Try leaves the loop with the index already set. If nothing matches, the
-            ' function returns 0.
+            ' function returns -1.
             Exit Try
           End If
         End If
