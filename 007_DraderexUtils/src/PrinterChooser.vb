@@ -51,6 +51,11 @@ Public Class PrinterChooser
         Me.Close()
     End Sub
 
+    Private Sub PrinterChooser_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+        ' Any close other than OK counts as a cancel.
+        If Me.DialogResult <> System.Windows.Forms.DialogResult.OK Then mPrinterName = Nothing
+    End Sub
+
     Private Sub lstPrinters_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lstPrinters.SelectedIndexChanged
         mPrinterName = lstPrinters.SelectedItem.ToString
     End Sub
