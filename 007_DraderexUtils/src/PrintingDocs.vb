@@ -11,6 +11,7 @@ Public Class PrintingDocs
     Private printFont As Font
     Private streamToPrint As StreamReader
     Private streamToWrite As StreamWriter
+    Private pageNumber As Integer
 
     Public Sub PrintDocument(ByVal documentToPrint As String, Optional ByVal fontSize As Short = 10)
         Try
@@ -37,6 +38,7 @@ Public Class PrintingDocs
         Try
             ' Open the file created.
             streamToPrint = New StreamReader(documentToPrint)
+            pageNumber = 0
             Try
                 printFont = New Font("Arial", fontSize)
                 Dim pd As New PrintDocument()
@@ -50,7 +52,7 @@ Public Class PrintingDocs
                     .AllowPrintToFile = True
                     .Document = pd
                     .ShowHelp = True
-                    .AllowSelection = True
+                    .AllowSelection = False
                     .AllowSomePages = True
 
                     'This is for margins
@@ -152,6 +154,20 @@ Public Class PrintingDocs
         ' Calculate the number of lines per page.
         linesPerPage = ev.MarginBounds.Height / printFont.GetHeight(ev.Graphics)
 
+        ' With a page range picked in the print dialog, the pages before it are read but not
+        ' drawn, and its last page ends the print.
+        Dim settings As PrinterSettings = CType(sender, PrintDocument).PrinterSettings
+        If settings.PrintRange = PrintRange.SomePages Then
+            pageNumber += 1
+            While pageNumber < settings.FromPage AndAlso streamToPrint.Peek() >= 0
+                For count = 1 To CInt(Math.Ceiling(linesPerPage))
+                    streamToPrint.ReadLine()
+                Next
+                pageNumber += 1
+            End While
+            count = 0
+        End If
+
         ' Print each line of the file.
         While count < linesPerPage
             line = streamToPrint.ReadLine()
@@ -166,10 +182,10 @@ Public Class PrintingDocs
         End While
 
         ' If more lines exist, print another page.
-        If (Not line Is Nothing) Then
-            ' A line that is not Nothing means the page filled before the end of the file was
-            ' reached.
-            ev.HasMorePages = True
+        If (Not line Is Nothing AndAlso streamToPrint.Peek() >= 0) Then
+            ' A line that is not Nothing, with more text still to read, means the page filled
+            ' before the end of the file was reached.
+            ev.HasMorePages = Not (settings.PrintRange = PrintRange.SomePages AndAlso pageNumber >= settings.ToPage)
         Else
             ev.HasMorePages = False
         End If
