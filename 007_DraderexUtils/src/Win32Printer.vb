@@ -25,7 +25,7 @@ Public NotInheritable Class Win32Printer
     ''' </summary>
     Private Structure PRINTER_DEFAULTS
         Public pDatatype As String
-        Public pDevMode As Integer
+        Public pDevMode As IntPtr
         Public intAccessMask As Integer
     End Structure
 
@@ -36,14 +36,14 @@ Public NotInheritable Class Win32Printer
     ''' <param name="phPrinter">当该函数返回时是一个打印机对象的句柄指针</param>
     ''' <param name="pDefault">打开打印机时的默认属性设置，可以为空</param>
     ''' <returns>TRUE表示成功，否则返回FALSE</returns>
-    Private Declare Function OpenPrinter Lib "winspool.drv" Alias "OpenPrinterA" (ByVal pPrinterName As String, ByRef phPrinter As Integer, ByRef pDefault As PRINTER_DEFAULTS) As Integer
+    Private Declare Function OpenPrinter Lib "winspool.drv" Alias "OpenPrinterA" (ByVal pPrinterName As String, ByRef phPrinter As IntPtr, ByRef pDefault As PRINTER_DEFAULTS) As Integer
 
     ''' <summary>
     ''' ClosePrinter
     ''' </summary>
     ''' <param name="hPrinter">打印机对象的句柄</param>
     ''' <returns>true表示成功，否则返回false</returns>
-    Private Declare Function ClosePrinter Lib "winspool.drv" (ByVal hPrinter As Integer) As Integer
+    Private Declare Function ClosePrinter Lib "winspool.drv" (ByVal hPrinter As IntPtr) As Integer
 
     ''' <summary>
     ''' WritePrinter
@@ -53,7 +53,7 @@ Public NotInheritable Class Win32Printer
     ''' <param name="cbBuf">这个数据流的长度</param>
     ''' <param name="pcWritten">返回时指示成功写入了多少字节</param>
     ''' <returns>如果返回值TRUE表示写入成功，否则失败</returns>
-    Private Declare Function WritePrinter Lib "winspool.drv" (ByVal hPrinter As Integer, ByVal pBuf() As Byte, ByVal cbBuf As Integer, ByRef pcWritten As Integer) As Integer
+    Private Declare Function WritePrinter Lib "winspool.drv" (ByVal hPrinter As IntPtr, ByVal pBuf() As Byte, ByVal cbBuf As Integer, ByRef pcWritten As Integer) As Integer
 
     ''' <summary>
     ''' 启动一个文档打印
@@ -62,33 +62,33 @@ Public NotInheritable Class Win32Printer
     ''' <param name="Level">所传入的pDocInfo的版本号</param>
     ''' <param name="pDocInfo">打印文档数据结构</param>
     ''' <returns>如果返回jobid则表示成功，&lt;=0都表示失败</returns>
-    Private Declare Function StartDocPrinter Lib "winspool.drv" Alias "StartDocPrinterA" (ByVal hPrinter As Integer, ByVal Level As Integer, ByRef pDocInfo As DOC_INFO_1) As Integer
+    Private Declare Function StartDocPrinter Lib "winspool.drv" Alias "StartDocPrinterA" (ByVal hPrinter As IntPtr, ByVal Level As Integer, ByRef pDocInfo As DOC_INFO_1) As Integer
 
     ''' <summary>
     ''' 结束打印文档，将文档最后的结尾写到打印机上
     ''' </summary>
     ''' <param name="hPrinter">打印机对象的句柄</param>
     ''' <returns>true表示成功，否则表示失败</returns>
-    Private Declare Function EndDocPrinter Lib "winspool.drv" (ByVal hPrinter As Integer) As Integer
+    Private Declare Function EndDocPrinter Lib "winspool.drv" (ByVal hPrinter As IntPtr) As Integer
 
     ''' <summary>
     ''' 打印一个页面开始
     ''' </summary>
     ''' <param name="hPrinter">打印机对象的句柄</param>
     ''' <returns>true表示成功，否则表示失败</returns>
-    Private Declare Function StartPagePrinter Lib "winspool.drv" (ByVal hPrinter As Integer) As Integer
+    Private Declare Function StartPagePrinter Lib "winspool.drv" (ByVal hPrinter As IntPtr) As Integer
 
     ''' <summary>
     ''' 结束打印一个页面
     ''' </summary>
     ''' <param name="hPrinter">打印机对象的句柄</param>
     ''' <returns>true表示成功，否则表示失败</returns>
-    Private Declare Function EndPagePrinter Lib "winspool.drv" (ByVal hPrinter As Integer) As Boolean
+    Private Declare Function EndPagePrinter Lib "winspool.drv" (ByVal hPrinter As IntPtr) As Boolean
 
     ''' <summary>
     ''' 0 means no printer is open.
     ''' </summary>
-    Private mhPrinter As Integer = 0
+    Private mhPrinter As IntPtr = IntPtr.Zero
     ''' <summary>
     ''' 0 means no document has been started.
     ''' </summary>
@@ -101,7 +101,7 @@ Public NotInheritable Class Win32Printer
     ''' </summary>
     Public ReadOnly Property hPrinter() As IntPtr
         Get
-            hPrinter = New IntPtr(mhPrinter)
+            hPrinter = mhPrinter
         End Get
     End Property
 
@@ -114,14 +114,14 @@ Public NotInheritable Class Win32Printer
     ''' printer.
     ''' </summary>
     Public Sub Open(ByVal strPrinterName As String)
-        If mhPrinter <> 0 Then
+        If mhPrinter <> IntPtr.Zero Then
             Throw New PrinterException("Printer device is already open.", "Win32Printer.Open")
         End If
         ' 设置以写的方式打开打印机
 
         Dim pd As PRINTER_DEFAULTS
         ' Zero passes no device mode; pDatatype stays Nothing.
-        pd.pDevMode = 0
+        pd.pDevMode = IntPtr.Zero
         pd.intAccessMask = PRINTER_ACCESS_USE
 
         ' A failed open raises no exception and only shows a message box, so the caller cannot
@@ -171,6 +171,11 @@ Public NotInheritable Class Win32Printer
             ' Loops until the count reaches zero. For example, with 100 bytes and 60 written, the
             ' next call passes 40 as the count.
             intBytesToWrite -= intBytesWritten
+            If intBytesToWrite > 0 AndAlso intBytesWritten > 0 Then
+                Dim remaining(intBytesToWrite - 1) As Byte
+                Array.Copy(bytes, intBytesWritten, remaining, 0, intBytesToWrite)
+                bytes = remaining
+            End If
         Loop
     End Sub
 
@@ -203,7 +208,7 @@ Public NotInheritable Class Win32Printer
     End Sub
 
     Public Sub Close()
-        If mhPrinter = 0 Then
+        If mhPrinter = IntPtr.Zero Then
             Exit Sub
         End If
 
@@ -212,7 +217,7 @@ Public NotInheritable Class Win32Printer
         End If
 
         ' Zero marks the instance as closed, which allows Open to be called again.
-        mhPrinter = 0
+        mhPrinter = IntPtr.Zero
     End Sub
 
     Public Sub Dispose() Implements System.IDisposable.Dispose
