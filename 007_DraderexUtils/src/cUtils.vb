@@ -736,8 +736,10 @@ Public Class cUtils
         ' Blocks the calling thread until the started process exits. True is returned whenever
         ' no exception escapes.
         p = Process.Start(fileName)
-        p.WaitForExit()
-        p.Close()
+        If p IsNot Nothing Then
+            p.WaitForExit()
+            p.Close()
+        End If
         Return True
 
     End Function
@@ -1125,8 +1127,8 @@ Public Class cUtils
                 Return FileName
             End If
 
-            ' iii. there's a slash but no period in the path
-            If iLastDot = -1 And iLastSlash > -1 Then
+            ' iii. there's a slash but no period after it in the path
+            If iLastDot < iLastSlash Then
                 Return FileName.Substring(iLastSlash + 1)
             End If
 
@@ -1254,15 +1256,15 @@ Public Class cUtils
                 Return SQLStringToFix
             End If
 
-            For j = 0 To SQLStringToFix.Length - 1
+            Do While j < SQLStringToFix.Length
                 i = SQLStringToFix.IndexOf(""""c, j)
                 If i > -1 Then
                     SQLStringToFix = SQLStringToFix.Insert(i, """")
-                    j = i + 1
+                    j = i + 2
                 Else
-                    Exit For
+                    Exit Do
                 End If
-            Next
+            Loop
 
             Return SQLStringToFix
 
@@ -1290,6 +1292,8 @@ Public Class cUtils
                         If source.Substring(i + 1, 1) <> "&"c Then
                             s = s & "&&"
                         End If
+                    Else
+                        s = s & "&&"
                     End If
                 Else
                     s = s & CStr(ch)
@@ -1422,7 +1426,7 @@ Public Class cUtils
             Dim itm As ToolStripItem
 
             ' The index counts every item, separators included, and the Text match is exact
-            ' and case-sensitive. No match returns 0, the same as a match at index 0.
+            ' and case-sensitive. No match returns -1.
             For i = 0 To menu.Items.Count - 1
                 itm = menu.Items.Item(i)
                 If TypeOf itm Is ToolStripMenuItem Then
@@ -1431,6 +1435,7 @@ Public Class cUtils
                     End If
                 End If
             Next
+            Return -1
 
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in FindMenuItemOrdinal.", ex)
@@ -1554,7 +1559,7 @@ Public Class cUtils
             ' Quotes are stripped from the path before it is wrapped. Shell waits for regsvr32
             ' to finish with its window hidden, /s suppresses its dialogs, and its exit code
             ' does not reach the caller.
-            Shell("regsvr32 /s """"""" & Replace(FileToRegister, """", "") & """""", AppWinStyle.Hide, True)
+            Shell("regsvr32 /s """ & Replace(FileToRegister, """", "") & """", AppWinStyle.Hide, True)
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in RegisterCOM.", ex)
         Finally
@@ -1568,7 +1573,7 @@ Public Class cUtils
         ' unregister a COM object
 
         Try
-            Shell("regsvr32 /u /s """"""" & Replace(FileToUnRegister, """", "") & """""", AppWinStyle.Hide, True)
+            Shell("regsvr32 /u /s """ & Replace(FileToUnRegister, """", "") & """", AppWinStyle.Hide, True)
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in UnRegisterCOM.", ex)
         Finally

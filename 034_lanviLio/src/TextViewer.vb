@@ -272,7 +272,7 @@ Public Class TextViewer
                     tsmiFind.Enabled = True 'This enables finding
                     ' The Find item is looked up by its caption in the merged context menu, so
                     ' this text has to match that item's caption.
-                    ContextMenuStrip.Items(cUtils.FindMenuItemOrdinal("Find...", ContextMenuStrip)).Enabled = True
+                    ContextMenuStrip.Items(cUtils.FindMenuItemOrdinal("&Find...", ContextMenuStrip)).Enabled = True
                     tsbFind.Enabled = True
 
                 Case "&Grid View"
@@ -298,7 +298,7 @@ Public Class TextViewer
                         ctx2ViewAsGridViewHeader.Checked = False
                         ctx2ViewAsTextView.Checked = False
                         tsmiFind.Enabled = False 'This prevents finding when in grid view
-                        ContextMenuStrip.Items(cUtils.FindMenuItemOrdinal("Find...", ContextMenuStrip)).Enabled = False
+                        ContextMenuStrip.Items(cUtils.FindMenuItemOrdinal("&Find...", ContextMenuStrip)).Enabled = False
                         tsbFind.Enabled = False
 
                     End With
@@ -324,7 +324,7 @@ Public Class TextViewer
                         ctx2ViewAsGridViewHeader.Checked = True
                         ctx2ViewAsTextView.Checked = False
                         tsmiFind.Enabled = False 'disable for grids
-                        ContextMenuStrip.Items(cUtils.FindMenuItemOrdinal("Find...", ContextMenuStrip)).Enabled = False 'disable for grids
+                        ContextMenuStrip.Items(cUtils.FindMenuItemOrdinal("&Find...", ContextMenuStrip)).Enabled = False 'disable for grids
                         tsbFind.Enabled = False
                     End With
             End Select
@@ -789,7 +789,7 @@ Public Class TextViewer
             ctx2ViewAsTextView.Checked = True
             ctx2ViewAsGridViewHeader.Checked = False
             tsmiFind.Enabled = True 'This enables finding
-            ContextMenuStrip.Items(cUtils.FindMenuItemOrdinal("Find...", ContextMenuStrip)).Enabled = True
+            ContextMenuStrip.Items(cUtils.FindMenuItemOrdinal("&Find...", ContextMenuStrip)).Enabled = True
             tsbFind.Enabled = True
 
             ActiveControl = rtbViewer
@@ -819,7 +819,7 @@ Public Class TextViewer
             ctx2ViewAsTextView.Checked = False
             ctx2ViewAsGridViewHeader.Checked = False
             tsmiFind.Enabled = False  'This disables find when in grid view
-            ContextMenuStrip.Items(cUtils.FindMenuItemOrdinal("Find...", ContextMenuStrip)).Enabled = False
+            ContextMenuStrip.Items(cUtils.FindMenuItemOrdinal("&Find...", ContextMenuStrip)).Enabled = False
             tsbFind.Enabled = False
 
             fgViewer.Rows.Fixed = 0
@@ -854,7 +854,7 @@ Public Class TextViewer
             ctx2ViewAsTextView.Checked = False
             ctx2ViewAsGridViewHeader.Checked = True
             tsmiFind.Enabled = False   'This disables find when in grid view
-            ContextMenuStrip.Items(cUtils.FindMenuItemOrdinal("Find...", ContextMenuStrip)).Enabled = False
+            ContextMenuStrip.Items(cUtils.FindMenuItemOrdinal("&Find...", ContextMenuStrip)).Enabled = False
             tsbFind.Enabled = False
             ' Selects the first data cell only when at least one row and one column lie outside
             ' the fixed area. A file holding just one header line selects nothing.
