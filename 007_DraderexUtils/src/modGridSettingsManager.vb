@@ -61,16 +61,20 @@ Public Module modGridSettingsManager
 
             Dim RecId As String
 
-            Dim Rows As DataTable = cUtils.AcntDB.GetDataTable("Select * from MuClientGridSettings Where UserID='" & cUtils.CleanSqlString(cUtils.Connection.UserID.ToUpper) & "' AND Description='" & cUtils.CleanSqlString(Description) & "' AND MenuOption='" & cUtils.CleanSqlString(MenuOption) & "' And " & ScreenSearch & " AND GridNumber=" & CInt(GridNumber) & " Order by Screen", False)
+            Dim Rows As DataTable = cUtils.AcntDB.GetDataTable("Select * from MuClientGridSettings Where UserID='" & cUtils.CleanSqlString(cUtils.Connection.UserID.ToUpper) & "' AND Description='" & cUtils.CleanSqlStringAndRemoveSemicolon(Description) & "' AND MenuOption='" & cUtils.CleanSqlString(MenuOption) & "' And " & ScreenSearch & " AND GridNumber=" & CInt(GridNumber) & " Order by Screen", False)
 
             ' A grid with no saved layout returns Nothing, and nothing is cached for its key.
             If Rows Is Nothing OrElse Rows.Rows.Count = 0 Then Return Nothing
 
             Dim Gs As New GridSettings
 
-            ' Each row overwrites the same Gs, so the last row in Screen order wins, and RecId
-            ' ends as that row's id for the column query below.
+            ' Each row overwrites the same Gs, except that a SEARCH10 row never replaces the
+            ' screen's own row, and RecId ends as the kept row's id for the column query below.
             For Each row As DataRow In Rows.Rows
+                If Rows.Rows.Count = 2 AndAlso Gs.Screen IsNot Nothing AndAlso CStr(row("MenuOption")).Trim = "SYV100" AndAlso CStr(row("Screen")).Trim = "SEARCH10" Then
+                    RemoveGridLayoutSettings("SYV100", "SEARCH10", CStr(CInt(row("GridNumber"))), CStr(row("Description")).Trim)
+                    Continue For
+                End If
                 RecId = CStr(row("RecID")).Trim()
                 Gs.RecId = RecId
                 Gs.MenuOption = CStr(row("MenuOption")).Trim
@@ -269,9 +273,8 @@ Public Module modGridSettingsManager
                     UpdtDbTimer.Enabled = True
                     RestartTimerAfterUpdate = False
                 End If
+                mDataBaseUpdateInProgress = False
             End SyncLock
-
-            mDataBaseUpdateInProgress = False
 
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in FlushCacheToDb.", ex)
@@ -312,7 +315,7 @@ Public Module modGridSettingsManager
         Dim RecId As String = ""
 
         Try
-            Rows = cUtils.AcntDB.GetDataTable("Select * from MuClientGridSettings Where UserID='" & cUtils.CleanSqlString(cUtils.Connection.UserID.ToUpper) & "' AND Description='" & cUtils.CleanSqlString(Gs.Description) & "' AND MenuOption='" & cUtils.CleanSqlString(Gs.MenuOption) & "' AND Screen='" & cUtils.CleanSqlString(Gs.Screen) & "' AND GridNumber=" & Gs.GridNumber, False)
+            Rows = cUtils.AcntDB.GetDataTable("Select * from MuClientGridSettings Where UserID='" & cUtils.CleanSqlString(cUtils.Connection.UserID.ToUpper) & "' AND Description='" & cUtils.CleanSqlStringAndRemoveSemicolon(Gs.Description) & "' AND MenuOption='" & cUtils.CleanSqlString(Gs.MenuOption) & "' AND Screen='" & cUtils.CleanSqlString(Gs.Screen) & "' AND GridNumber=" & Gs.GridNumber, False)
 
             Dim Sql As New StringBuilder
             If Not Rows Is Nothing Then
@@ -351,7 +354,7 @@ Public Module modGridSettingsManager
                 Sql.Append(")")
             End If
 
-            Sql.Append("VALUES('" & RecId & "','" & cUtils.CleanSqlString(cUtils.Connection.UserID.ToUpper) & "','" & cUtils.CleanSqlStringAndRemoveSemicolon(Gs.Description) & "','" & cUtils.CleanSqlString(Gs.MenuOption) & "','" & cUtils.CleanSqlString(Gs.Screen) & "'," & Gs.GridNumber & "," & Gs.FontSize & "," & Gs.FrozenColumns)
+            Sql.Append("VALUES('" & RecId & "','" & cUtils.CleanSqlString(cUtils.Connection.UserID.ToUpper) & "','" & cUtils.CleanSqlStringAndRemoveSemicolon(Gs.Description) & "','" & cUtils.CleanSqlString(Gs.MenuOption) & "','" & cUtils.CleanSqlString(Gs.Screen) & "'," & Gs.GridNumber & "," & Gs.FontSize.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & Gs.FrozenColumns)
 
             If TableContainsAutoAdjustGrid = TableContainsAutoAdjustGridEnum.DoesContain Then
                 Sql.Append(",'" & If(Gs.AutoAdjustGrid, "Y", "N") & "'")
@@ -395,7 +398,7 @@ Public Module modGridSettingsManager
         Dim RecId As String = ""
 
         Try
-            Rows = cUtils.AcntDB.GetDataTable("Select * from MuClientGridSettings Where UserID='" & cUtils.CleanSqlString(cUtils.Connection.UserID.ToUpper) & "' AND Description='" & cUtils.CleanSqlString(Gs.Description) & "' AND MenuOption='" & cUtils.CleanSqlString(Gs.MenuOption) & "' AND Screen='" & cUtils.CleanSqlString(Gs.Screen) & "' AND GridNumber=" & Gs.GridNumber, False)
+            Rows = cUtils.AcntDB.GetDataTable("Select * from MuClientGridSettings Where UserID='" & cUtils.CleanSqlString(cUtils.Connection.UserID.ToUpper) & "' AND Description='" & cUtils.CleanSqlStringAndRemoveSemicolon(Gs.Description) & "' AND MenuOption='" & cUtils.CleanSqlString(Gs.MenuOption) & "' AND Screen='" & cUtils.CleanSqlString(Gs.Screen) & "' AND GridNumber=" & Gs.GridNumber, False)
 
             If Not Rows Is Nothing Then
                 For Each row As DataRow In Rows.Rows
