@@ -671,6 +671,7 @@ Public Class ReportViewerForm
 
     Private Sub mViewer_OpenReportOnDragDrop(ByVal strFileName As String) Handles mViewer.OpenReportOnDragDrop
         Try
+            mReportHasError = False
             OpenReport(strFileName)
 
             If mReportHasError = False Then
