@@ -464,6 +464,7 @@ Public Class AMSTCPClient
             ' A timeout of 0 only polls the queue and never blocks. A byte count of 0 or less is
             ' always satisfied.
             If intNoOfBytes <= 0 Then Return True
+            If mInputByteQueue Is Nothing Then Throw New AMSCoreTerminateThreadException("AMSTCPClient.WaitForData")
             If intTimeout = 0 Then
                 If (intNoOfBytes <= mInputByteQueue.Count) Then Return True
                 Return False
@@ -528,7 +529,7 @@ Public Class AMSTCPClient
             ' Returns Nothing when nothing is requested or queued. A request larger than the queue
             ' returns everything queued.
             If intNoOfBytes <= 0 Then Exit Function
-            If mInputByteQueue.Count <= 0 Then Exit Function
+            If mInputByteQueue Is Nothing OrElse mInputByteQueue.Count <= 0 Then Exit Function
 
             If intNoOfBytes > mInputByteQueue.Count Then
                 Return mInputByteQueue.DequeueAll
@@ -1183,6 +1184,7 @@ Public Class AMSTCPClient
         Public Sub New(ByVal s As Socket)
             MyBase.New()
             Me.Client = s
+            Me.Active = True
             Me.Client.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.KeepAlive, 1)
         End Sub
 
@@ -1280,6 +1282,7 @@ Public Class AMSTCPClient
 
                     StopThread(5000)
 
+                    mareDataToSend.Close()
                     mareDataToSend = Nothing
                     mOutputByteQueue = Nothing
 
@@ -1314,6 +1317,9 @@ Public Class AMSTCPClient
                             iasyncResult = mAMSTCPClient.mAMSPrivateTCPClient.Socket.BeginSend(bytes, 0, bytes.Length, SocketFlags.None, AddressOf AsyncSendCallback, Nothing)
                         Catch ex As System.IO.IOException
                             mAMSTCPClient.mEventQueueManagerThread.AddEvent(AddressOf AMSTCPClient.OnNetworkFailureWaitCallback, mAMSTCPClient)
+                        Catch ex As SocketException
+                            mAMSTCPClient.mintNetworkFailureErrorCode = ex.ErrorCode
+                            mAMSTCPClient.mEventQueueManagerThread.AddEvent(AddressOf AMSTCPClient.OnNetworkFailureWaitCallback, mAMSTCPClient)
                         End Try
                     End If
 
@@ -1337,6 +1343,7 @@ Public Class AMSTCPClient
                 ' Exits when the callback completes after this thread has been disposed.
                 If mAMSTCPClient Is Nothing Then Exit Sub
                 intNoOfBytesSent = mAMSTCPClient.mAMSPrivateTCPClient.Socket.EndSend(ar)
+                mAMSTCPClient.mTotalBytesSent += intNoOfBytesSent
                 Dim dataSentEventState As New AMSTCPClient.DataSentEventData
                 dataSentEventState.mintNoOfBytesSent = intNoOfBytesSent
                 dataSentEventState.mAMSTCPClient = mAMSTCPClient
