@@ -41,7 +41,7 @@ Public Class DirectoryChooser
             End If
         End Get
         Set(ByVal Value As String)
-            If Not Value.Equals(mOldFolderPathName) Then
+            If Not Value.Equals(mFolderPathName) Then
                 mOldFolderPathName = mFolderPathName
                 If Value.Length = 2 Then
                     mFolderPathName = Value & "\"   ' If selected folder is the root folder, add a backslash to the end
@@ -81,13 +81,14 @@ Public Class DirectoryChooser
                     Dim node As TreeNode = tvFolders.Nodes.Add(strDriveName.Substring(0, 2))
                     node.ImageIndex = 1
                     If Not strFolderFolders Is Nothing Then
-                        If node.Text = strFolderFolders(0) Then
+                        If String.Equals(node.Text, strFolderFolders(0), StringComparison.OrdinalIgnoreCase) Then
                             ExpandFolderOneLevel(node, strDriveName, strFolderFolders, 0)
                         End If
                     End If
                 End If
             Next
-            mFolderContextMenu = New FolderContextMenu(tvFolders)
+            ' One menu serves every rebuild; disposing it would also dispose tvFolders.
+            If mFolderContextMenu Is Nothing Then mFolderContextMenu = New FolderContextMenu(tvFolders)
             tvFolders.ContextMenu = mFolderContextMenu
         Catch ex As Exception
             XtraMessageBox.Show(ex.ToString, "Folder Error", MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
@@ -127,7 +128,7 @@ Public Class DirectoryChooser
                 tvFolders.SelectedNode = node
                 Return
             Else
-                If node.Text = strFolderFolders(intIdx) Then
+                If String.Equals(node.Text, strFolderFolders(intIdx), StringComparison.OrdinalIgnoreCase) Then
                     blnInFolderPath = True
                 End If
             End If
@@ -141,7 +142,7 @@ Public Class DirectoryChooser
                 Dim nodeChild As TreeNode = nodes.Add(dirInfo.Name)
                 nodeChild.ImageIndex = 1
                 If blnInFolderPath Then
-                    If dirInfo.Name = strFolderFolders(intIdx + 1) Then
+                    If String.Equals(dirInfo.Name, strFolderFolders(intIdx + 1), StringComparison.OrdinalIgnoreCase) Then
                         ExpandFolderOneLevel(nodeChild, Path.Combine(strDirectory, dirInfo.Name), strFolderFolders, intIdx + 1)
                     End If
                 End If
@@ -214,5 +215,6 @@ Public Class DirectoryChooser
     Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
         mblnLoading = True
         UpdateSelectedFolder()
+        MyBase.OnLoad(e)
     End Sub
 End Class
