@@ -102,13 +102,13 @@ Friend MustInherit Class FileIOCommand
         'Reads the options
         ProcessOptions()
 
+        ' Zipped output cannot be combined with CRLF line handling. The check depends
+        ' on the option order only in that both flags must already be read.
+        If mblnZipOption AndAlso mstrFileTypeOption.Equals(FTO_CRLF) Then _
+            Throw New ZipCRLFException("FileIOCommand.ExecuteCommon")
+
         Try
             If mblnZipOption Then
-                ' Zipped output cannot be combined with CRLF line handling. The check depends
-                ' on the option order only in that both flags must already be read.
-                If mstrFileTypeOption.Equals(FTO_CRLF) Then _
-                    Throw New ZipCRLFException("FileIOCommand.ExecuteCommon")
-
                 ' Made once per command. KeepFiles = False means Delete in Dispose removes
                 ' every file added, under the Users folder beside the executable.
                 If mTempFileCollection Is Nothing Then
@@ -161,13 +161,13 @@ Friend MustInherit Class FileIOCommand
                             10000) = 1 Then
                         'Don't care.
                     End If
-                    Throw aex
 
                 Catch ex
                     GarreFenDlg.ShowError( _
                         "An exception occurred in Agent.ExecuteCommon's exception handler!")
                     'Swallows this exception
                 End Try
+                Throw aex
             End Try
         Else
             strPathName = Me.FileOrDirectoryNameToPathName(FILENAME_ARGUMENT_INDEX)
@@ -352,8 +352,8 @@ Friend MustInherit Class FileIOCommand
                 For intI = 0 To mstrFileExtensions.Length - 1
                     'Not 3 letters.  Checks for the wildcard chars.
                     If mstrFileExtensions(intI).Length <> 3 Then
-                        If Not mstrFileExtensions(intI).Substring(0, WILDCARD_FILE_TYPE.Length) _
-                                .Equals(WILDCARD_FILE_TYPE) Then
+                        If Not mstrFileExtensions(intI).StartsWith(WILDCARD_FILE_TYPE, _
+                                StringComparison.Ordinal) Then
                             Throw New InvalidCommandOptionException( _
                                 "FileExtensionOption.ParseExtensions", strOption)
                         End If
