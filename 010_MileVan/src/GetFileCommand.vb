@@ -216,8 +216,11 @@ Friend NotInheritable Class GetFileCommand
         Try
             Dim zip As New C1ZipFile
             zip.Create(strZipPathName)
-            zip.Entries.Add(strPathName, 0)
-            zip.Close()
+            Try
+                zip.Entries.Add(strPathName, 0)
+            Finally
+                zip.Close()
+            End Try
         Catch ex As Exception
             Throw New ZipException("GetFileCommand.ZipFile error=" + ex.Message)
         End Try
