@@ -27,6 +27,8 @@ Friend NotInheritable Class MakeDirectoryCommand
                     mMD.Rapi.Disconnect()
                 End If
                 Throw ex
+            Finally
+                mMD.Dispose()
             End Try
         Else
             Dim directoryinfo As DirectoryInfo
