@@ -12,7 +12,9 @@ Public Class MobileDevice : Implements IDisposable
 
     Public ReadOnly Property Rapi() As RAPI
         Get
-            SyncLock mRapi 'conduit has this
+            Dim r As RAPI = mRapi
+            If r Is Nothing Then Return Nothing
+            SyncLock r 'conduit has this
                 Return mRapi
             End SyncLock
         End Get
