@@ -75,6 +75,9 @@ Friend NotInheritable Class PrintCommand
             End If
 
             If Not PrinterName Is Nothing Then
+                If mstrArguments Is Nothing Then
+                    mstrArguments = New String(0) {}
+                End If
                 'copy manipulated printer name to 'expected' (mstrArguments(0)) printer name
                 '(this is probably for the benefit of the log file)
                 mstrArguments(0) = PrinterName
