@@ -234,8 +234,8 @@ Friend NotInheritable Class PrintExCommand
                 End Select
             Next
 
-            'Check for end of print job
-            If mIdx >= mCommands.Length - 1 Then
+            'Check for end of print job (a trailing empty row after the row separator is not a command)
+            If mIdx >= mCommands.Length OrElse (mIdx = mCommands.Length - 1 AndAlso mCommands(mIdx).Trim.Length = 0) Then
                 e.HasMorePages = False
             Else
                 e.HasMorePages = True
@@ -338,6 +338,10 @@ Friend NotInheritable Class PrintExCommand
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in PrintText.", ex)
         Finally
+            If Not myFormat Is Nothing Then
+                myFormat.Dispose()
+                myFormat = Nothing
+            End If
             If Not TheFont Is Nothing Then
                 TheFont.Dispose()
                 TheFont = Nothing
@@ -569,7 +573,9 @@ Friend NotInheritable Class PrintExCommand
             MyBrush = New Drawing.SolidBrush(ColorFromString(ColorName))
             Try
                 MyRect = New Drawing.RectangleF(X, Y, W, H)
-                g.DrawString(TextToPrint, TheFont, MyBrush, MyRect, StringFormatFromString(FormatFlags))
+                Using myFormat As Drawing.StringFormat = StringFormatFromString(FormatFlags)
+                    g.DrawString(TextToPrint, TheFont, MyBrush, MyRect, myFormat)
+                End Using
             Finally
                 If Not MyBrush Is Nothing Then
                     MyBrush.Dispose()
