@@ -144,7 +144,20 @@ Friend NotInheritable Class PutFileCommand
                 Else
                     ' CreateNew guaranteed the file did not exist before, so this deletes only
                     ' what this command wrote.
-                    File.Delete(mstrDestinationFileName)
+                    If mDoingMobileDevice Then
+                        mMD = New MobileDevice
+                        Try
+                            If mMD.IsDeviceAvailable AndAlso mMD.Rapi.DeviceFileExists(mstrDestinationFileName) Then
+                                mMD.Rapi.DeleteDeviceFile(mstrDestinationFileName)
+                            End If
+                        Finally
+                            If Not (mMD.Rapi Is Nothing) Then
+                                mMD.Rapi.Disconnect()
+                            End If
+                        End Try
+                    Else
+                        File.Delete(mstrDestinationFileName)
+                    End If
                 End If
             End If
         Catch ex As Exception
@@ -153,8 +166,9 @@ Friend NotInheritable Class PutFileCommand
 
     Public Overrides Sub PutNextMsg(ByVal msg As AgentMsg)
         ' Stream mode writes the bytes as sent. Otherwise each DATA message becomes one CR-LF
-        ' terminated line.
-        If mstrFileTypeOption = FTO_STREAM Then
+        ' terminated line. The end message always takes the stream path, which closes the file
+        ' and then unzips it or copies it to the device.
+        If mstrFileTypeOption = FTO_STREAM Or msg.Type = AgentMsg.MT_DATA_END Then
             PutNextStreamMsg(msg)
         Else
             PutNextCRLFMsg(msg)
@@ -209,6 +223,9 @@ Friend NotInheritable Class PutFileCommand
                         mMD.Rapi.CopyFileToDevice(mstrUnzippedFileName, mstrDestinationFileName, True)
                         mMD.Rapi.Disconnect()
                     Catch ex As Exception
+                        If Not (mMD.Rapi Is Nothing) Then
+                            mMD.Rapi.Disconnect()
+                        End If
                         Throw ex
                     End Try
                 Else
@@ -257,6 +274,9 @@ Friend NotInheritable Class PutFileCommand
                             File.Delete(mstrTempFile)
                         End If
                     Catch ex As Exception
+                        If Not (mMD.Rapi Is Nothing) Then
+                            mMD.Rapi.Disconnect()
+                        End If
                         Throw ex
                     End Try
                 End If
