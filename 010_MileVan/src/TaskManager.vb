@@ -185,12 +185,12 @@ Friend NotInheritable Class TaskManager
             With mhtClientTasks
                 SyncLock .SyncRoot
                     Try
-                        mhtClientTasks.Remove(ct)
                         ' Stopping and disposing is left to the disposal thread rather than done
                         ' by the caller of this callback. Errors are ignored, so a task that is
                         ' not in the table is dropped silently.
                         mClientTaskDisposalThread.AddDisposalClientTask( _
                             ct, .Item(ct))
+                        mhtClientTasks.Remove(ct)
                     Catch ex As Exception
                         ' Ignore errors thrown here
                     End Try
