@@ -44,6 +44,11 @@ Friend NotInheritable Class TypeDCommandProcessor
                     Case MsgType.DATA_END, MsgType.STATUS
                         eReadState = ReadState.PROCESSING_DATA_END_OR_STATUS_MESSAGE
                         mCommand.PutNextMsg(objAgentMsg)
+                        If objAgentMsg.Type = MsgType.STATUS Then
+                            If Not objAgentMsg.GoodStatus Then
+                                Throw New BadServerStatusException("TypeDCommandProcessor.ProcessCommand")
+                            End If
+                        End If
                         objAgentMsg.Dispose()
                         If objDataException Is Nothing Then
                             objAgentMsg = New AgentMsg(MsgType.STATUS)
@@ -59,11 +64,6 @@ Friend NotInheritable Class TypeDCommandProcessor
                             Exit Try
                         End Try
                         eReadState = ReadState.SENT_STATUS_MESSAGE
-                        If objAgentMsg.Type = MsgType.STATUS Then
-                            If Not objAgentMsg.GoodStatus Then
-                                Throw New BadServerStatusException("TypeDCommandProcessor.ProcessCommand")
-                            End If
-                        End If
                         blnDone = True
                     Case Else
                         Throw New MsgTypeException("TypeDCommandProcessor.ProcessCommand")
