@@ -10,15 +10,15 @@ Friend NotInheritable Class Win32Printer
     Private Declare Function OpenPrinter Lib "winspool.drv" _
         Alias "OpenPrinterA" _
         (ByVal pPrinterName As String, _
-        ByRef phPrinter As Integer, _
+        ByRef phPrinter As IntPtr, _
         ByRef pDefault As PRINTER_DEFAULTS) As Integer
 
 
     Private Declare Function ClosePrinter Lib "winspool.drv" _
-        (ByVal hPrinter As Integer) As Integer
+        (ByVal hPrinter As IntPtr) As Integer
 
     Private Declare Function WritePrinter Lib "winspool.drv" _
-        (ByVal hPrinter As Integer, _
+        (ByVal hPrinter As IntPtr, _
         ByVal pBuf As Byte(), _
         ByVal cbBuf As Integer, _
         ByRef pcWritten As Integer) As Integer
@@ -26,26 +26,26 @@ Friend NotInheritable Class Win32Printer
 
     Private Declare Function StartDocPrinter Lib "winspool.drv" _
         Alias "StartDocPrinterA" _
-        (ByVal hPrinter As Integer, _
+        (ByVal hPrinter As IntPtr, _
         ByVal Level As Integer, _
         ByRef pDocInfo As DOC_INFO_1) As Integer
 
     Private Declare Function EndDocPrinter Lib "winspool.drv" _
-        (ByVal hPrinter As Integer) As Integer
+        (ByVal hPrinter As IntPtr) As Integer
 
     Private Declare Function StartPagePrinter Lib "winspool.drv" _
-        (ByVal hPrinter As Integer) As Integer
+        (ByVal hPrinter As IntPtr) As Integer
 
     Private Declare Function EndPagePrinter Lib "winspool.drv" _
-        (ByVal hPrinter As Integer) As Boolean
+        (ByVal hPrinter As IntPtr) As Boolean
 
     Private Declare Function GetPrinterInfo2 Lib "winspool.drv" _
         Alias "GetPrinterA" _
-    (ByVal hPrinter As Integer, ByVal Level As Integer, ByVal pPrinter As Integer(), ByVal cbBuf As Integer, ByRef pcbNeeded As Integer) As Boolean
+    (ByVal hPrinter As IntPtr, ByVal Level As Integer, ByVal pPrinter As Integer(), ByVal cbBuf As Integer, ByRef pcbNeeded As Integer) As Boolean
 
     Private Structure PRINTER_DEFAULTS
         Dim pDatatype As String
-        Dim pDevMode As Integer
+        Dim pDevMode As IntPtr
         Dim intAccessMask As Integer
     End Structure
 
@@ -63,7 +63,7 @@ Friend NotInheritable Class Win32Printer
     ''' Zero or False means the handle, job or page is not active. EndPage, EndDoc and Close check
     ''' these and skip, so they can be called in any state.
     ''' </summary>
-    Private mhPrinter As Integer = 0
+    Private mhPrinter As IntPtr = IntPtr.Zero
     Private mintJobId As Integer = 0
     Private mblnPageStarted As Boolean = False
 
@@ -125,10 +125,10 @@ Friend NotInheritable Class Win32Printer
 
         ' A nonzero handle means a printer is already open. Reopening would overwrite it and lose
         ' the open handle.
-        If Not (mhPrinter = 0) Then _
+        If Not (mhPrinter = IntPtr.Zero) Then _
             Throw New PrinterException("Printer device is already open.", "Win32Printer.Open")
 
-        defaults.pDevMode = 0
+        defaults.pDevMode = IntPtr.Zero
         ' Only use access is requested, not administration.
         defaults.intAccessMask = PRINTER_ACCESS_USE
 
@@ -169,12 +169,20 @@ Friend NotInheritable Class Win32Printer
     Public Sub Write(ByVal bytes As Byte(), ByVal intBytesToWrite As Integer)
 
         Dim intBytesWritten As Integer
+        Dim bytesRemaining As Byte() = bytes
 
         While intBytesToWrite > 0
-            If (WritePrinter(mhPrinter, bytes, intBytesToWrite, intBytesWritten) = 0) Then _
+            If (WritePrinter(mhPrinter, bytesRemaining, intBytesToWrite, intBytesWritten) = 0) Then _
                 Throw New PrinterException("Failed to write to the printer device.  Error = " & Win32API.GetLastError, "Win32Printer.StartDocPrinter")
 
             intBytesToWrite -= intBytesWritten
+
+            ' Keep only the bytes not yet accepted, so the next call continues from there.
+            If intBytesToWrite > 0 Then
+                Dim bytesNext(intBytesToWrite - 1) As Byte
+                System.Array.Copy(bytesRemaining, intBytesWritten, bytesNext, 0, intBytesToWrite)
+                bytesRemaining = bytesNext
+            End If
 
         End While
 
@@ -210,13 +218,13 @@ Friend NotInheritable Class Win32Printer
     Public Sub Close()
 
         ' Don't try to close the printer if we're already closed.
-        If (mhPrinter = 0) Then Exit Sub
+        If (mhPrinter = IntPtr.Zero) Then Exit Sub
 
         If (ClosePrinter(mhPrinter) = 0) Then _
             Throw New PrinterException("Failed to close the printer device.  Error = " & Win32API.GetLastError, "Win32Printer.StartDocPrinter")
 
         ' The handle is cleared only after a successful close, so a failed Close can be retried.
-        mhPrinter = 0
+        mhPrinter = IntPtr.Zero
 
     End Sub
 
