@@ -21,7 +21,7 @@ Class Launcher
         Try
 
             If args.Length < 1 Then
-                Throw New System.Exception(myAppName & " - Send Mail Failed due to missing email transport file information - FenvoZaLauncher 64: " & Environment.NewLine & "Parameter Information:" & Environment.NewLine & "Email Transport File Path: " & args(0))
+                Throw New System.Exception(myAppName & " - Send Mail Failed due to missing email transport file information - FenvoZaLauncher 64: " & Environment.NewLine & "Parameter Information:" & Environment.NewLine & "Email Transport File Path: " & String.Empty)
             End If
 
             emailFilePath = args(0)
@@ -91,7 +91,7 @@ Class Launcher
                 End If
 
                 logger.AddException(New System.Exception("An unexpected error occurred in FenvoZa Launcher." & Environment.NewLine, actException))
-                logger.WriteLog(EmailSendStatus.Failure, EmailSendStage.OperationCancelled)
+                logger.WriteLog(theEmailSendStatus, theEmailSendStage)
 
             Catch ex As System.Exception
                 MessageBox.Show(ex.Message)
@@ -292,9 +292,9 @@ Class Launcher
         Dim values As New List(Of String)
 
         'Read line by line
-        Do
+        Do While Not theFileStreamReader.EndOfStream
             values.Add(theFileStreamReader.ReadLine())
-        Loop While Not theFileStreamReader.EndOfStream
+        Loop
 
         theFileStreamReader.Close()
         theFileStream.Close()
@@ -415,7 +415,7 @@ Class Launcher
 
             Return theEmail
         Catch ex As Exception
-            Throw New Exception("An exception was thrown while trying to create the mail message from the email transport file in FenvoZaLauncher 64." & Environment.NewLine & "Email Transport File Path - " & emailFilePath & Environment.NewLine & "Send Type - " & theMailSendType.ToString() & Environment.NewLine & "Handler Type - " & theMailHandlerType.ToString())
+            Throw New Exception("An exception was thrown while trying to create the mail message from the email transport file in FenvoZaLauncher 64." & Environment.NewLine & "Email Transport File Path - " & emailFilePath & Environment.NewLine & "Send Type - " & theMailSendType.ToString() & Environment.NewLine & "Handler Type - " & theMailHandlerType.ToString(), ex)
         End Try
     End Function
 
