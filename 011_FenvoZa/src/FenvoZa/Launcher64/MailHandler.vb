@@ -232,6 +232,7 @@ Public MustInherit Class MailHandler
         Dim form As Form = New Form()
         form.TopMost = True
         Dim result As DialogResult = MessageBox.Show(form, message, caption, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
+        form.Dispose()
 
         If result = DialogResult.Yes Then
             LogInformation(MapiInfo.DefaultMailClient & " Retry Message was show to user after an Exception occurred in the email " & activityDescription & " process. User Retried.")
@@ -256,6 +257,7 @@ Public MustInherit Class MailHandler
         Dim form As Form = New Form()
         form.TopMost = True
         Dim result As DialogResult = MessageBox.Show(form, message, caption, MessageBoxButtons.OKCancel, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1)
+        form.Dispose()
 
         If result = DialogResult.OK Then
             LogInformation(MapiInfo.DefaultMailClient & " had an open modal dialog that prevented " & activityDescription & " . User Retried.")
@@ -275,6 +277,7 @@ Public MustInherit Class MailHandler
         Dim form As Form = New Form()
         form.TopMost = True
         Dim result As DialogResult = MessageBox.Show(form, message, caption, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
+        form.Dispose()
 
         If result = DialogResult.Yes Then
             LogInformation(MapiInfo.DefaultMailClient & " became unresponsive during " & activityDescription & ". User Waited.")
@@ -298,6 +301,7 @@ Public MustInherit Class MailHandler
         Dim form As Form = New Form()
         form.TopMost = True
         Dim result As DialogResult = MessageBox.Show(form, message, caption, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
+        form.Dispose()
 
         If result = DialogResult.Yes Then
             LogInformation(MapiInfo.DefaultMailClient & " did not respond to the Application Start Request. User Waited.")
@@ -320,6 +324,7 @@ Public MustInherit Class MailHandler
         Dim form As Form = New Form()
         form.TopMost = True
         MessageBox.Show(form, message, caption, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        form.Dispose()
         LogInformation(MapiInfo.DefaultMailClient & "needs to be repaired.")
         LogCustomException(ex, MapiInfo.DefaultMailClient & "needs to be repaired.")
     End Sub
@@ -331,6 +336,7 @@ Public MustInherit Class MailHandler
         Dim form As Form = New Form()
         form.TopMost = True
         Dim result As DialogResult = MessageBox.Show(form, message, caption, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
+        form.Dispose()
 
         If result = DialogResult.Yes Then
             LogInformation(MapiInfo.DefaultMailClient & " was busy during " & activityDescription & " Request. User Waited.")
