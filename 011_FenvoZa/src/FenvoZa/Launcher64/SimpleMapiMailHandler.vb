@@ -250,18 +250,22 @@ Public Class SimpleMapiMailHandler
 
                 If _SendType = MailSendType.Modal Then
                     _SimpleMapi.SendMailModal(_SimpleMapi.Session, MailMessage.Subject, MailMessage.Body)
-                    ' Logon failure and user cancel are accepted along with success, so they
-                    ' complete the send step and logoff follows. Any other code raises for the
+                    ' Only success completes the send step and logoff follows. A user cancel ends
+                    ' the send as not sent, without a retry prompt. Any other code raises for the
                     ' retry path.
-                    If _SimpleMapi.Hresult = HRESULT.Success OrElse _SimpleMapi.Hresult = MapiMessages.MAPI_E_LOGON_FAILURE OrElse  _SimpleMapi.Hresult = MapiMessages.MAPI_E_USER_CANCEL Then
+                    If _SimpleMapi.Hresult = HRESULT.Success Then
                         '   OK
+                    ElseIf _SimpleMapi.Hresult = MapiMessages.MAPI_E_USER_CANCEL Then
+                        Return False
                     Else
                         Throw New COMException(MapiInfo.DefaultMailClient & " failed to send the requested email in Modal Mode. HRESULT = " & _SimpleMapi.Hresult.ToString, _SimpleMapi.Hresult)
                     End If
                 Else
                     _SimpleMapi.SendMailUnattended(_SimpleMapi.Session, MailMessage.Subject, MailMessage.Body)
-                    If _SimpleMapi.Hresult = HRESULT.Success OrElse _SimpleMapi.Hresult = MapiMessages.MAPI_E_LOGON_FAILURE OrElse  _SimpleMapi.Hresult = MapiMessages.MAPI_E_USER_CANCEL Then
+                    If _SimpleMapi.Hresult = HRESULT.Success Then
                         '   OK
+                    ElseIf _SimpleMapi.Hresult = MapiMessages.MAPI_E_USER_CANCEL Then
+                        Return False
                     Else
                         Throw New COMException(MapiInfo.DefaultMailClient & " failed to send the requested email in Unattended Mode. HRESULT = " & _SimpleMapi.Hresult.ToString, _SimpleMapi.Hresult)
                     End If
