@@ -294,9 +294,9 @@ Public Class KeyBoardHook
                     'Mask the lParam by the corresponding bit[30] and perform
                     '"And" to see if it is TRUE else FALSE
                     If ((.LParam.ToInt32 And &H40000000) = 0) Then
-                        ki.PreviouseKeyState = KeyInfo.PreviousKeyStateEnum.Down
-                    Else
                         ki.PreviouseKeyState = KeyInfo.PreviousKeyStateEnum.UP
+                    Else
+                        ki.PreviouseKeyState = KeyInfo.PreviousKeyStateEnum.Down
                     End If
 
                     'Mask the lParam by the corresponding bit[24] and perform 
@@ -327,11 +327,12 @@ Public Class KeyBoardHook
                                 End If
                             End If
                             ' Each combination test below can overwrite the chord set above it;
-                            ' the last matching test wins. An entry keeps CapsLock set even when a
-                            ' real Shift was also held, so it still replays without Shift.
+                            ' the last matching test wins. An entry with a real Shift held alone has
+                            ' CapsLock cleared, so it replays with Shift.
                             If GetAsyncKeyState(Keys.ShiftKey) And Not GetAsyncKeyState(Keys.ControlKey) And Not GetAsyncKeyState(Keys.Menu) Then
                                 If mLogToFile Then LogMessageToFile("Enque Shift Key is Down: " & Chr(ki.HookWindowMessage.WParam.ToInt32))
                                 ki.KeyChords = KeyInfo.KeyChordsEnum.ShiftKey
+                                ki.CapsLock = False
                             End If
                             If GetAsyncKeyState(Keys.ControlKey) And Not GetAsyncKeyState(Keys.ShiftKey) And Not GetAsyncKeyState(Keys.Menu) Then
                                 If mLogToFile Then LogMessageToFile("Enque Control Key is Down")
@@ -510,10 +511,10 @@ Public Class KeyBoardHook
                         bTossKey = False
                         mDeQueuedCount += 1
                     ElseIf ki.KeyChords = KeyInfo.KeyChordsEnum.AltKey Then
-                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.Alt)
+                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.Menu)
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, ki.HookWindowMessage.WParam)
                         SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, ki.HookWindowMessage.WParam)
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.Alt)
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.Menu)
                         If mLogToFile Then LogMessageToFile("Deque Alt key Up")
                         bTossKey = False
                         mDeQueuedCount += 1
@@ -533,10 +534,10 @@ Public Class KeyBoardHook
 
                     ElseIf ki.KeyChords = KeyInfo.KeyChordsEnum.ShiftKeyAndAltKey Then
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.ShiftKey)
-                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.Alt)
+                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.Menu)
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, ki.HookWindowMessage.WParam)
                         SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, ki.HookWindowMessage.WParam)
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.Alt)
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.Menu)
                         SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.ShiftKey)
                         If mLogToFile Then LogMessageToFile("Deque Shift and Alt key Up")
                         bTossKey = False
@@ -545,10 +546,10 @@ Public Class KeyBoardHook
                     ElseIf ki.KeyChords = KeyInfo.KeyChordsEnum.ShiftKeyAndControlKeyAndAltKey Then
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.ShiftKey)
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.ControlKey)
-                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.Alt)
+                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.Menu)
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, ki.HookWindowMessage.WParam)
                         SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, ki.HookWindowMessage.WParam)
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.Alt)
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.Menu)
                         SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.ControlKey)
                         SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.ShiftKey)
                         If mLogToFile Then LogMessageToFile("Deque Shift and Control and Alt key Up")
@@ -557,10 +558,10 @@ Public Class KeyBoardHook
 
                     ElseIf ki.KeyChords = KeyInfo.KeyChordsEnum.ControlKeyAndAltKey Then
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.ControlKey)
-                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.Alt)
+                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.Menu)
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, ki.HookWindowMessage.WParam)
                         SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, ki.HookWindowMessage.WParam)
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.Alt)
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.Menu)
                         SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.ControlKey)
                         If mLogToFile Then LogMessageToFile("Deque Control and Alt key Up")
                         bTossKey = False
