@@ -10,6 +10,7 @@ Public Class FormUserReturnMessageFormBase
   Private mDefaultMailClient As String
   Private mOperationStartTime As String
   Private mCustomMessageText As String
+  Private mDisplayTimerStoppedOnClose As Boolean
 
 #Region "public properties"
 
@@ -110,6 +111,24 @@ Public Class FormUserReturnMessageFormBase
     Me.TopMost = True
     Me.Activate()
   End Sub 'FormUserReturnMessageFormBase_Load
+
+  Private Sub FormUserReturnMessageFormBase_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
+    If maxDisplayTimer.Enabled Then
+      maxDisplayTimer.Stop()
+      mDisplayTimerStoppedOnClose = True
+    End If
+  End Sub 'FormUserReturnMessageFormBase_FormClosed
+
+  Private Sub FormUserReturnMessageFormBase_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.VisibleChanged
+    If Me.Visible AndAlso mDisplayTimerStoppedOnClose Then
+      mDisplayTimerStoppedOnClose = False
+      maxDisplayTimer.Start()
+    End If
+  End Sub 'FormUserReturnMessageFormBase_VisibleChanged
+
+  Private Sub FormUserReturnMessageFormBase_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
+    maxDisplayTimer.Dispose()
+  End Sub 'FormUserReturnMessageFormBase_Disposed
 
 #End Region
 
