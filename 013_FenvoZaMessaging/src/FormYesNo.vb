@@ -42,6 +42,7 @@ Public Class FormYesNo
 #Region " Variables "
 
     Private WithEvents maxDisplayTimer As New Timer
+    Private mDisplayTimerStoppedOnClose As Boolean
 
 #End Region
 
@@ -123,6 +124,27 @@ Public Class FormYesNo
         Me.BringToFront()
         Me.TopMost = True
         Me.Activate()
+
+    End Sub
+
+    ''' <summary>
+    ''' Ends the countdown once the prompt has closed; it starts again if the prompt is shown again.
+    ''' </summary>
+    Private Sub FormYesNo_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
+
+        If maxDisplayTimer.Enabled Then
+            maxDisplayTimer.Stop()
+            mDisplayTimerStoppedOnClose = True
+        End If
+
+    End Sub
+
+    Private Sub FormYesNo_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.VisibleChanged
+
+        If Me.Visible AndAlso mDisplayTimerStoppedOnClose Then
+            mDisplayTimerStoppedOnClose = False
+            maxDisplayTimer.Start()
+        End If
 
     End Sub
 
