@@ -469,6 +469,7 @@ Public Module MailSendManager
       SyncLock Draderex.Utils.cUtils.ProcsToKillIfNecessary
         Draderex.Utils.cUtils.ProcsToKillIfNecessary.Remove(_mailSendProcess)
       End SyncLock
+      _mailSendProcess.Dispose()
 
     Catch execEx As Exception
       ' We don't have any interaction with the user at this level.
@@ -477,7 +478,11 @@ Public Module MailSendManager
 
       ' Reading the log comes before the safe attachments are removed and before the callback is
       ' queued, so the callback sees the status parsed from the log.
-      ProcessIncomingLogData()
+      Try
+        ProcessIncomingLogData()
+      Catch logEx As Exception
+        GarreFenDlg.LogMessage(stringMethodLocale & " : Unable to read the mail send log. " & logEx.Message)
+      End Try
       _email.RemoveSafeAttachments()
       If _email.Attachments.Count > 0 Then
         GarreFenDlg.LogMessage(stringMethodLocale & " : External Send Process Complete for Email containing attachment file: '" & _email.Attachments(0).Name)
@@ -491,7 +496,9 @@ Public Module MailSendManager
       ' providing for response to the email send callback without
       ' forcing the receiving object to wrap the code execution in a 
       ' separate Task.
-      ThreadPool.QueueUserWorkItem(Sub() _callbackDelegateInstance(_email))
+      Dim completedEmail As Email = _email
+      Dim completedCallback As SendMailCompleteCallback = _callbackDelegateInstance
+      ThreadPool.QueueUserWorkItem(Sub() completedCallback(completedEmail))
 
       '-- Flag the mail sending task as no longer busy
       _busy = False
@@ -1348,7 +1355,7 @@ Public Module MailSendManager
         Else
           invalidAddressTally = invalidAddressTally & ", '" & cleanAddress & "'"
         End If
-        badAddressList.Add(cleanAddress)
+        badAddressList.Add(addressList(i))
       End If
     Next
     If badAddressList.Count > 0 Then
