@@ -76,6 +76,7 @@ Partial Public Class GarreFenDlg : Implements IDisposable
         Catch ex As Exception
             LogMessage("An error occurred in ErrorToServerOnly." & vbCrLf & ex.Message)
         Finally
+            NewErrDlg.Dispose()
 
         End Try
     End Sub
@@ -279,8 +280,8 @@ Partial Public Class GarreFenDlg : Implements IDisposable
 
             End With
             ' Only the first dialog queued is shown at once. For A, B and C queued together: A is
-            ' shown. When A closes, it is removed, and B is dequeued and shown. When B closes, C
-            ' is dequeued and shown.
+            ' shown. When A closes, it is removed, and B is shown. When B closes, it is removed,
+            ' and C is shown.
             mErrorQue.Enqueue(NewErrDlg)
             If mErrorQue.Count = 1 Then
                 mQueuedAndShown = True
@@ -323,6 +324,7 @@ Partial Public Class GarreFenDlg : Implements IDisposable
                 .LogFileName = mLogFileName
 
                 .ShowDialog()
+                .Dispose()
             End With
         Catch ex As Exception
             LogMessage("An exception occurred in ShowError." & vbCrLf & ex.Message)
@@ -332,13 +334,14 @@ Partial Public Class GarreFenDlg : Implements IDisposable
     Private Shared Sub GarreFen_Closed(ByVal sender As Object, e As System.EventArgs)
         Try
             ' The flag means the dialog being shown is still at the head of the queue. A dialog
-            ' started by the code below has already been removed.
+            ' started by the code below stays at the head until it closes.
             If mQueuedAndShown AndAlso mErrorQue.Count > 0 Then
                 mErrorQue.Dequeue()
                 mQueuedAndShown = False
             End If
             If mErrorQue.Count > 0 Then
-                Dim oErrDlg As GarreFenFrm = CType(mErrorQue.Dequeue(), GarreFenFrm)
+                Dim oErrDlg As GarreFenFrm = CType(mErrorQue.Peek(), GarreFenFrm)
+                mQueuedAndShown = True
                 oErrDlg.Show()
             End If
         Catch ex As Exception
