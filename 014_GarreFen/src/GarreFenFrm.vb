@@ -271,7 +271,7 @@ Public Class GarreFenFrm
               If Not blnStar Then
                 ' Each kept line loses its last two characters before CRLF is appended, and empty
                 ' lines are skipped.
-                If sErrs(i).Length > 0 Then mExtendedServerError &= sErrs(i).Substring(0, sErrs(i).Length - 2) & vbCrLf
+                If sErrs(i).Length > 0 Then mExtendedServerError &= sErrs(i).Substring(0, Math.Max(0, sErrs(i).Length - 2)) & vbCrLf
               End If
             End If
           Next
@@ -513,10 +513,9 @@ Public Class GarreFenFrm
       Next
 
       sbDirFileInfo.Append(vbCrLf & "ZalsaVio\Updates Folder:" & vbCrLf)
-      ' If the Updates folder is missing, GetFiles throws, and the handler returns the text
-      ' gathered so far.
+      ' The Updates folder is gone once the client has started; a missing folder lists nothing.
       oDI = New DirectoryInfo(appDir.Directory & "\Updates")
-      For Each oFI As FileInfo In oDI.GetFiles()
+      For Each oFI As FileInfo In If(oDI.Exists, oDI.GetFiles(), New FileInfo() {})
         Dim versionInfo As FileVersionInfo = FileVersionInfo.GetVersionInfo(oFI.FullName)
         If versionInfo.FileVersion Is Nothing Then
           sbDirFileInfo.Append(oFI.Name.PadRight(35) & sVerStr.PadRight(20) & oFI.LastWriteTime & vbCrLf)
@@ -726,10 +725,11 @@ Public Class GarreFenFrm
 
       For Each currAssem In thisDomain.GetAssemblies
         Try
-          ' Location throws NotSupportedException for assemblies that have no file, and those rows
+          ' Location throws NotSupportedException for assemblies that have no file and is empty
+          ' for one loaded from memory (GetLastWriteTime then throws ArgumentException); those rows
           ' are listed without a date.
           modArrayList.Add(currAssem.GetName.Name.PadRight(35) & currAssem.GetName.Version.ToString.PadRight(20) & IO.File.GetLastWriteTime(currAssem.Location).ToString & vbCrLf)
-        Catch ex As NotSupportedException
+        Catch ex As Exception When TypeOf ex Is NotSupportedException OrElse TypeOf ex Is ArgumentException
           modArrayList.Add(currAssem.GetName.Name.PadRight(35) & currAssem.GetName.Version.ToString & vbCrLf)
         End Try
       Next
