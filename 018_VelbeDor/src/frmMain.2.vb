@@ -167,6 +167,7 @@ Partial Friend Class frmMain
             Else
 
                 EnvParent.ConvertUserSchemesToSchemeFiles()
+                dr = oDS.Tables("MainAppSettings").Rows(0)
                 dr("ConvertedToSchemeFiles") = True
                 oDS.Tables("MainAppSettings").AcceptChanges()
                 LoadEnvironmentSchemeFiles()
