@@ -204,7 +204,7 @@ Partial Friend Class frmMain
 	''' </summary>
 	Private Function ForegroundBackgroundColorsAreValid(ByVal ForeColor As Drawing.Color, ByVal BackColor As Drawing.Color) As Boolean
 		Try
-			If ForeColor = BackColor Then
+			If ForeColor.ToArgb = BackColor.ToArgb Then
 				DevExpress.XtraEditors.XtraMessageBox.Show("The Foreground and Background colors cannot be the same or the Text will not show up.", "Colors must be different", MessageBoxButtons.OK, MessageBoxIcon.Information)
 				Return False
 			End If
@@ -714,9 +714,13 @@ Partial Friend Class frmMain
 			End If
 			' The bad file is kept as "<name>-corrupt" and removed under its own name. Later loads
 			' then skip it, because the search pattern no longer matches.
-			File.Copy(Filename, Filename & "-corrupt", True)
-			File.Delete(Filename)
-			ShowError("An error occurred in AddEnvironmentSettingsFilesToCollection reading Scheme File '" & Filename & "'. The File may be corrupt and has been renamed to '" & Filename & "-corrupt'.", ex)
+			Try
+				File.Copy(Filename, Filename & "-corrupt", True)
+				File.Delete(Filename)
+				ShowError("An error occurred in AddEnvironmentSettingsFilesToCollection reading Scheme File '" & Filename & "'. The File may be corrupt and has been renamed to '" & Filename & "-corrupt'.", ex)
+			Catch exMove As Exception
+				ShowError("An error occurred in AddEnvironmentSettingsFilesToCollection reading Scheme File '" & Filename & "'. The File may be corrupt and could not be renamed.", ex)
+			End Try
 		Finally
 			If Not sr Is Nothing Then sr.Close()
 			If Not theFile Is Nothing Then theFile.Close()
