@@ -13,9 +13,9 @@ Namespace DraderexMessageManager
 
 #Region "Globals"
         ''' <summary>
-        ''' Created on first access through MessagePool.
+        ''' Created when the class is initialized.
         ''' </summary>
-        Private Shared m_messagePool As List(Of Message)
+        Private Shared m_messagePool As New List(Of Message)
 
         ''' <summary>
         ''' Intializes a list that will contain the instances of message objects not in use by the program.
@@ -62,7 +62,7 @@ Namespace DraderexMessageManager
         ''' <returns>A reference to a message object that can be used.</returns>
         ''' <remarks>Retrieves any available message object from the message pool, or if none are available, a new instance is created.</remarks>
         Public Shared Function GetAvailableMessage() As Message
-            ' Locking through the property creates the list on first use, so m_messagePool below
+            ' The list is created when the class is initialized, so m_messagePool below
             ' is never Nothing.
             SyncLock MessagePool
                 ' An empty pool yields a new Message, so the pool has no upper size and grows to
