@@ -525,9 +525,9 @@ Namespace SolvoVia
             SyncLock ChannelSendResorceLocker
                 ElapsedMilliseconds = TimeSinceBeginAcceptRequest.ElapsedMilliseconds
             End SyncLock
-            ' All four conditions must hold. A channel already marked as failed is left to the
-            ' error path instead of being timed out.
-            If (ElapsedMilliseconds > 8000) AndAlso Not Me.ChannelLocalSocketErrorHasOccurred AndAlso (Me.ChannelLocalSocket IsNot Nothing) AndAlso Not Me.ChannelLocalSocket.Connected Then
+            ' The channel times out while no local program has connected. A channel already marked
+            ' as failed is left to the error path instead of being timed out.
+            If (ElapsedMilliseconds > 8000) AndAlso Not Me.ChannelLocalSocketErrorHasOccurred AndAlso ((Me.ChannelLocalSocket Is Nothing) OrElse Not Me.ChannelLocalSocket.Connected) Then
                 CleanupAndRequestRemoveMe("SocketChannelManager timmed out waiting for local program to connect.")
             End If
         End Sub
@@ -594,6 +594,7 @@ Namespace SolvoVia
                 If Me.SocketReadMessage.BytesLastReadCount = 0 Then
                     ' EndReceive returns 0 when the local program has closed its side, so the
                     ' remote end is told to destroy the channel.
+                    MessageManager.ReturnMessageToPool(Me.SocketReadMessage)
                     DisconnectFromRemoteHost()
                     Exit Sub
                 End If
@@ -757,7 +758,8 @@ Namespace SolvoVia
             End Try
 
             Try
-                Me.ChannelLocalSocket.Close()
+                If Me.ListenerSocket IsNot Nothing Then Me.ListenerSocket.Close()
+                If Me.ChannelLocalSocket IsNot Nothing Then Me.ChannelLocalSocket.Close()
                 ' Removal is requested only after Close returns. If Close throws, this call is
                 ' skipped.
                 CleanupAndRequestRemoveMe()
