@@ -409,6 +409,7 @@ Public Class TunnelManager
             ' WakeUpAndDoWork can run alongside socket callbacks; that is why the shared
             ' stopwatches are locked.
             WakeUpAndDoWorkTimer.Interval = 1000.0
+            RemoveHandler WakeUpAndDoWorkTimer.Elapsed, AddressOf WakeUpAndDoWork
             AddHandler WakeUpAndDoWorkTimer.Elapsed, AddressOf WakeUpAndDoWork
 
             WakeUpAndDoWorkTimer.Enabled = True
@@ -454,11 +455,11 @@ Public Class TunnelManager
         End If
 
         If TunnelConnectionState = ConnectionState.Connected Then
+            m_AutoResetEventToMakeCallerWait = New Threading.AutoResetEvent(False)
             If TimeSinceLastPingSent.IsRunning Then
-                m_AutoResetEventToMakeCallerWait = New Threading.AutoResetEvent(False)
                 m_AutoResetEventToMakeCallerWait.WaitOne()
-                m_AutoResetEventToMakeCallerWait = Nothing
             End If
+            m_AutoResetEventToMakeCallerWait = Nothing
         End If
 
     End Sub
@@ -490,7 +491,7 @@ Public Class TunnelManager
 
     ''' <summary>
     ''' Only Connected sends a Disconnect message. Connecting and Negotiating close the socket at
-    ''' once. Reconnecting only changes the state, so a queued attempt exits.
+    ''' once. Reconnecting changes the state and starts the disconnect timeout, so a queued attempt exits.
     ''' </summary>
     Public Sub BeginDisconnectFromServer()
         Dim StartTheDisconnect As Boolean
@@ -526,6 +527,7 @@ Public Class TunnelManager
                     ' A queued ConnectToServer exits on seeing Disconnecting.
                     TunnelConnectionState = ConnectionState.Disconnecting
                     RaiseEvent OnConnectionStateChanged(TunnelConnectionState)
+                    TimeSinceDisconnectRequested.Restart()
                     Exit Sub
             End Select
         End SyncLock
@@ -849,8 +851,12 @@ Public Class TunnelManager
             ''---------------------------------------------------------------
             ''   Indicate we have connected in authentication channel is connecting
             ''---------------------------------------------------------------
-            TunnelConnectionState = ConnectionState.Negotiating
-            RaiseEvent OnConnectionStateChanged(TunnelConnectionState)
+            SyncLock (TunnelConnectionStateLocker)
+                If TunnelConnectionState <> ConnectionState.Disconnecting Then
+                    TunnelConnectionState = ConnectionState.Negotiating
+                    RaiseEvent OnConnectionStateChanged(TunnelConnectionState)
+                End If
+            End SyncLock
 
             ''---------------------------------------------------------------
             ''   We have connected, exchange public keys.
@@ -1632,6 +1638,8 @@ Public Class TunnelManager
                     SocketChannel.ProcessMessageFromTunnel(incommingMessage)
                 End If
             End If
+        Else
+            MessageManager.ReturnMessageToPool(incommingMessage)
         End If
         ''
         ''}
@@ -1666,6 +1674,8 @@ Public Class TunnelManager
         ''
         ''{
         ''
+        MessageManager.ReturnMessageToPool(incommingMessage)
+
         SyncLock TimeSinceLastPingSent
             TimeSinceLastPingSent.[Stop]()
         End SyncLock
