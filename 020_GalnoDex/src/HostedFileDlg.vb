@@ -111,10 +111,10 @@ Public MustInherit Class HostedFileDlg
                 Dim sbFilters As New System.Text.StringBuilder
 
                 For index = 0 To marrExtensions.Length - 1
-                    ' A code under three characters throws and drops the list to all-files; "jpeg"
+                    ' A code under three characters is looked up whole; "jpeg"
                     ' gives "JPE", which is unknown and becomes a custom entry.
                     Dim strType As String = _
-                        marrExtensions(index).Substring(0, 3).ToUpper()
+                        marrExtensions(index).Substring(0, Math.Min(3, marrExtensions(index).Length)).ToUpper()
 
                     Dim strFilter As String = _
                         CStr(mhtKnownExtensions(strType))
