@@ -797,7 +797,6 @@ Public Class frmPowerGrid
         Try
             ToolBar1.Buttons(17).Enabled = True 'group enabled
             mnuOptionsGroupSel.Enabled = True
-            mnuOptionsGroupSel.Enabled = False
             ' After a plain sort, saving with layout is turned off again until the next grouping.
             ToolBar1.Buttons(2).Enabled = False 'save w/ layout
         Catch ex As Exception
