@@ -108,7 +108,14 @@ Public Class AMSImage
             ' The file name is kept, so a later call reloads once the file returns with a write
             ' time different from the stored one.
             If Not File.Exists(mFileName) Then
+                If Not Image Is Nothing Then
+                    Me.Image.Dispose()
+                End If
                 Me.Image = Nothing
+                If Not MemStream Is Nothing Then
+                    MemStream.Dispose()
+                    MemStream = Nothing
+                End If
                 Exit Sub
             End If
             If Not File.GetLastWriteTime(mFileName) = mFileDate Then
@@ -381,10 +388,13 @@ Public Class AMSImage
         End If
     End Sub
     ''' <summary>
-    ''' Image and MemStream must both be set before this is called; the image is rebuilt from the
+    ''' Does nothing unless Image and MemStream are both set; the image is rebuilt from the
     ''' kept bytes, which restarts the animation.
     ''' </summary>
     Private Sub ReloadGif()
+        If Me.Image Is Nothing OrElse MemStream Is Nothing Then
+            Exit Sub
+        End If
         Me.Image.Dispose()
         Image = Nothing
         Image = Image.FromStream(MemStream)
