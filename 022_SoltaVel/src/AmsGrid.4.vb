@@ -149,10 +149,13 @@ Partial Public Class draderexGrid
                 Else
                     ' Removing a row shifts the rows below it up by one, so the target row is
                     ' selected again if it still exists.
+                    Dim RemovedRow As Integer = mRowNumberOfUserFocus
                     If RemoveAnyAbandonAddRow() Then
                         ' There could be a abandoned add row, now gone, to adjust the selection row in the grid.
-                        If e.NewRange.r1 <= Me.Rows.Count - 1 Then
-                            Me.Select(e.NewRange.r1, e.NewRange.c1)
+                        Dim TargetRow As Integer = e.NewRange.r1
+                        If RemovedRow < TargetRow Then TargetRow -= 1
+                        If TargetRow <= Me.Rows.Count - 1 Then
+                            Me.Select(TargetRow, e.NewRange.c1)
                         End If
 
                     End If
@@ -321,15 +324,18 @@ Partial Public Class draderexGrid
                             Dim cleanedData As Double
                             ' Non-numeric text compares as 0. Example: a snapshot of "" and a cell
                             ' of "0" count as unchanged.
+                            NewData = NewData.Replace("$", "").Replace("%", "")
                             If Not IsNumeric(NewData) Then
                                 NewDataValue = 0.0
                             Else
-                                NewDataValue = Double.Parse(NewData.Replace("$", "").Replace("%", ""))
+                                NewDataValue = Double.Parse(NewData)
                             End If
-                            If Not IsNumeric(Me(RowNumber, col)) Then
+                            Dim CellText As String = ""
+                            If Not Me(RowNumber, col) Is Nothing Then CellText = Me(RowNumber, col).ToString.Replace("$", "").Replace("%", "")
+                            If Not IsNumeric(CellText) Then
                                 cleanedData = 0
                             Else
-                                cleanedData = Double.Parse(Me(RowNumber, col).ToString.Replace("$", "").Replace("%", ""))
+                                cleanedData = Double.Parse(CellText)
                             End If
                             If cleanedData <> NewDataValue Then
                                 RetValue = True
