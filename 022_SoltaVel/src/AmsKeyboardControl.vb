@@ -206,6 +206,7 @@ Public Class amsKeyboardControl
                 ' ShowDialog blocks this handler until the dialog closes, with the keyboard
                 ' control as owner.
                 KBConfigForm.ShowDialog(Me)
+                KBConfigForm.Dispose()
             Case DeferedActionEnum.NoAction
                 'Do nothing
         End Select
