@@ -107,7 +107,21 @@ Public Class amsModalControl
             Return pnlBody
         End Get
         Set(ByVal Value As Panel)
-            pnlBody = Value
+            If pnlBody IsNot Value Then
+                Dim host As Control = Me
+                ' The new panel takes the old one's place in the docking order, below the caption.
+                Dim index As Integer = -1
+                If pnlBody IsNot Nothing AndAlso pnlBody.Parent IsNot Nothing Then
+                    host = pnlBody.Parent
+                    index = host.Controls.GetChildIndex(pnlBody)
+                End If
+                If pnlBody IsNot Nothing Then host.Controls.Remove(pnlBody)
+                pnlBody = Value
+                If Value IsNot Nothing Then
+                    host.Controls.Add(Value)
+                    If index >= 0 Then host.Controls.SetChildIndex(Value, index)
+                End If
+            End If
         End Set
     End Property
 
