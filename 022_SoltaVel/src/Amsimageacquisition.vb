@@ -85,8 +85,8 @@ Public Class AMSImageAcquisition
         End Get
         Set(ByVal Value As System.Drawing.Color)
             mButtonsBackColor = Value
-            For Each ctrl As Control In Controls
-                If TypeOf ctrl Is Button Then
+            For Each ctrl As Control In New Control() {mbtnOpen, mbtnPaste, mbtnCamera, mbtnClear, mbtnDragDrop}
+                If TypeOf ctrl Is SimpleButton Then
                     ctrl.BackColor = Value
                 End If
             Next
@@ -101,8 +101,8 @@ Public Class AMSImageAcquisition
         End Get
         Set(ByVal Value As System.Drawing.Color)
             mButtonsForeColor = Value
-            For Each ctrl As Control In Me.Controls
-                If TypeOf ctrl Is Button Then
+            For Each ctrl As Control In New Control() {mbtnOpen, mbtnPaste, mbtnCamera, mbtnClear, mbtnDragDrop}
+                If TypeOf ctrl Is SimpleButton Then
                     ctrl.ForeColor = Value
                 End If
             Next
@@ -145,7 +145,9 @@ Public Class AMSImageAcquisition
                 End Select
 
                 'Only instead of loading the image directly from the source, load it from a temp file
+                Dim strPrevFileName As String = mFileName
                 CopyImageFileToTempFile(ImageFldlg.FileName)
+                If mFileName = strPrevFileName Then Exit Sub
                 ' Loads from the temp copy now in mFileName, so the field's value never points at
                 ' the user's original file.
                 LoadImageFromFile(mFileName)
@@ -194,7 +196,9 @@ Public Class AMSImageAcquisition
                 End Select
 
                 'Only instead of loading the image directly from the source, load it from a temp file
+                Dim strPrevFileName As String = mFileName
                 CopyImageFileToTempFile(strImageFileName)
+                If mFileName = strPrevFileName Then Exit Sub
                 LoadImageFromFile(mFileName)
                 MarkFieldAsChanged()
             End If
@@ -264,6 +268,7 @@ Public Class AMSImageAcquisition
         ' The bitmap is re-encoded as BMP into MemStream, so the shown image is decoded from
         ' MemStream rather than sharing the caller's bitmap.
         Bm.Save(MemStream, System.Drawing.Imaging.ImageFormat.Bmp)
+        MemStream.Position = 0
         PicEd.Image = Image.FromStream(MemStream)
         'From this point on the image will always come from a temp file
         SaveImageToTempFile()
@@ -314,7 +319,9 @@ Public Class AMSImageAcquisition
                 End Select
 
                 'Only instead of loading the image directly from the source, load it from a temp file
+                Dim strPrevFileName As String = mFileName
                 CopyImageFileToTempFile(strImageFileName)
+                If mFileName = strPrevFileName Then Exit Sub
                 LoadImageFromFile(mFileName)
                 MarkFieldAsChanged()
             End If
@@ -443,9 +450,10 @@ Public Class AMSImageAcquisition
             End Select
 
             'Get a New Temp File 
-            mFileName = BuildNewEmptyTempFile(strImageFileExtension)
+            Dim strNewTempFileName As String = BuildNewEmptyTempFile(strImageFileExtension)
             'Now copy the file from its original to the tempfile
-            IO.File.Copy(strImageFileName, mFileName, True)
+            IO.File.Copy(strImageFileName, strNewTempFileName, True)
+            mFileName = strNewTempFileName
             mFileDate = IO.File.GetLastWriteTime(mFileName)
 
         Catch ex As Exception
@@ -456,7 +464,7 @@ Public Class AMSImageAcquisition
     Private Function BuildNewEmptyTempFile(ByVal FileExtension As String) As String
         'Assign a temp file to store the image replacement until 
         'either the form closes or the file is changed again.
-        Dim strTempFileName As String = IO.Path.GetTempFileName
+        Dim strTempFileName As String = Nothing
         'Change the extension to our own; so the file type displays correctly.
         Dim strTempFileNameWithExtension As String
 
