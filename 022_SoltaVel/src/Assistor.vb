@@ -359,6 +359,7 @@ Public Class draderexLookupTextBox
                 ' the text is already formatted.
                 If Text <> strDraderexTextBuffer Then
                     Text = strDraderexTextBuffer
+                    SelectionStart = Text.Length
                 End If
 
                 '/ This lookup textbox may have a primary key field that is being
