@@ -255,11 +255,10 @@ Partial Public MustInherit Class AssistorTextBox
                     ' and save the button here.
                     Dim ctl As Control
                     Dim btn As Button
-                    ' This looks for the button on mfrmAssistor, not on the panel, so the cursor
-                    ' moves only when a form has already been allocated.
-                    If Not mfrmAssistor Is Nothing Then
-                        If Not mfrmAssistor.AcceptButton Is Nothing Then
-                            For Each ctl In mfrmAssistor.Controls
+                    ' This looks for the button among the shown panel's direct children.
+                    If Not mfrmCtlAssistor Is Nothing Then
+                        If mfrmCtlAssistor.Controls.Count > 0 Then
+                            For Each ctl In mfrmCtlAssistor.Controls
                                 If TypeOf ctl Is Button Then
                                     If ctl.Name = "mbtnOK" Then
                                         btn = ctl
@@ -457,7 +456,7 @@ Partial Public MustInherit Class AssistorTextBox
                 If .Height > height Then .Height = height
 
                 ' do top and bottom first
-                If (ControlsBoundsInScreenCoords.Bottom + .Height) <= ((scr.WorkingArea.Height - 1)) Then
+                If (ControlsBoundsInScreenCoords.Bottom + .Height) <= ((scr.WorkingArea.Bottom - 1)) Then
                     ' OK to put TetherForm below control
                     offset.Y = ControlsBoundsInScreenCoords.Bottom
                 Else
@@ -653,7 +652,9 @@ Partial Public MustInherit Class AssistorTextBox
                 Else
                     ' MeasureString returns a Single and Convert.ToInt32 rounds half to even, so
                     ' 11.5 becomes 12 and 10.5 becomes 10.
-                    Return Convert.ToInt32(CreateGraphics.MeasureString("M", Me.Font).Width)
+                    Using g As Graphics = CreateGraphics()
+                        Return Convert.ToInt32(g.MeasureString("M", Me.Font).Width)
+                    End Using
                 End If
             Catch ex As Exception
                 ' Errors with this message are dropped without a dialog. After any exception the
@@ -928,7 +929,7 @@ Partial Public MustInherit Class AssistorTextBox
         Try
             ' A zero instance handle with an OBM_ id asks Windows for a predefined system bitmap,
             ' loaded again on every paint; if loading fails nothing is drawn.
-            dllResource = LoadResourceImage(IntPtr.Zero, OBM_COMBO, IMAGE_BITMAP, 0, 0, LR_SHARED Or LR_DEFAULTSIZE)
+            dllResource = LoadResourceImage(IntPtr.Zero, OBM_COMBO, IMAGE_BITMAP, 0, 0, LR_DEFAULTSIZE)
             If dllResource.Equals(IntPtr.Zero) Then
                 Exit Sub
             End If
