@@ -184,6 +184,7 @@ Public Class Caret
             ' DestroyCaret takes no window. It removes whatever caret the current thread owns.
             If DestroyCaret() Then
                 mblnCaretCreated = False
+                mblnShown = False
 
                 Return True
             End If
