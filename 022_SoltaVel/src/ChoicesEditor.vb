@@ -20,7 +20,7 @@ Public Class ChoicesEditor
             ' The editor opens only for an actual component instance. Without one, the base style
             ' is used.
             If context IsNot Nothing AndAlso context.Instance IsNot Nothing Then
-                Return System.Drawing.Design.UITypeEditorEditStyle.DropDown
+                Return System.Drawing.Design.UITypeEditorEditStyle.Modal
             End If
 
             Return (MyBase.GetEditStyle(context))
@@ -67,7 +67,10 @@ Public Class ChoicesEditor
             GarreFenDlg.ShowError("An error occurred in EditValue.", ex)
 
         Finally
-
+            If mCE IsNot Nothing Then
+                mCE.Dispose()
+                mCE = Nothing
+            End If
         End Try
     End Function 'EditValue
 
