@@ -120,23 +120,8 @@ Public Class ControlScaler
                     sizeNewClientSize.Width = CInt(Me.mClientSize.Width * WidthRatio)
                     sizeNewClientSize.Height = CInt(Me.mClientSize.Height * HeightRatio)
 
-                    Try
-                        With Me.mControl
-                            If msngFontSize <> Single.NaN Then
-                                ' The font follows the height ratio only and is rounded to
-                                ' whole points. For example, 8.25 at ratio 1.5 gives 12.375,
-                                ' stored as 12. ScaleFont may shrink it further.
-                                fsngNewFont = CInt(Me.msngFontSize * HeightRatio)
-                                ScaleFont(fsngNewFont)
-                            End If
-
-                        End With
-                    Catch ex As Exception
-                        Throw New Exception("An exception occurred getting the font size to scale.", ex)
-                    End Try
-
-                    ' This runs after the font step, so the font was fitted to the control's
-                    ' width from before this resize.
+                    ' This runs before the font step, so the font is fitted to the control's
+                    ' width from after this resize.
                     Try
                         With Me.mControl
                             ' Fill-docked controls are left to the layout engine, which would
@@ -150,6 +135,21 @@ Public Class ControlScaler
                         End With
                     Catch ex As Exception
                         Throw New Exception("An exception occurred setting control location/size.", ex)
+                    End Try
+
+                    Try
+                        With Me.mControl
+                            If msngFontSize <> Single.NaN Then
+                                ' The font follows the height ratio only and is rounded to
+                                ' whole points. For example, 8.25 at ratio 1.5 gives 12.375,
+                                ' stored as 12. ScaleFont may shrink it further.
+                                fsngNewFont = CInt(Me.msngFontSize * HeightRatio)
+                                ScaleFont(fsngNewFont)
+                            End If
+
+                        End With
+                    Catch ex As Exception
+                        Throw New Exception("An exception occurred getting the font size to scale.", ex)
                     End Try
 
                 End With
@@ -212,13 +212,17 @@ Public Class ControlScaler
             Try
                 Dim szfSizeF As SizeF
                 Dim blnFitsHorizontally As Boolean
+                Dim fntPrevious As System.Drawing.Font = Nothing
         With Me.mControl
             blnFitsHorizontally = False
             g = Me.mControl.CreateGraphics
             ' Shrinks the font in 0.5-point steps until the text measures narrower than the
             ' client width. The smallest size tried is 0.5.
             Do While ((Not blnFitsHorizontally) And (sngScaledFontSize > 0.0))
-                .Font = New System.Drawing.Font(.Font.FontFamily, sngScaledFontSize, .Font.Style)
+                Dim fntNew As New System.Drawing.Font(.Font.FontFamily, sngScaledFontSize, .Font.Style)
+                .Font = fntNew
+                If Not IsNothing(fntPrevious) Then fntPrevious.Dispose()
+                fntPrevious = fntNew
                 szfSizeF = g.MeasureString(.Text, .Font)
 
                 If TypeOf (Me.mControl) Is DRADEREXChoice.DRADEREXChoiceRadioButton Then
