@@ -179,9 +179,8 @@ Public Class ControlScalerPlus
                             ' Font follows the height ratio only and is rounded to whole
                             ' points first, e.g. 8.25 * 1.2 = 9.9 becomes 10.
                             intScaledFontSize = CInt(msngFontSize * sngRatioY)
-                            ' The font is fitted before Location and Size change, so the text
-                            ' is measured against the control's current width.
-                            ScaleFont(intScaledFontSize)
+                            ' The font is fitted after Location and Size change, so the text
+                            ' is measured against the control's new width.
                         End If
                     End With
                 Catch e As Exception
@@ -199,6 +198,7 @@ Public Class ControlScalerPlus
                             .Size = szeSize
                             .ResumeLayout()
                         End If
+                        If msngFontSize <> Single.NaN Then ScaleFont(intScaledFontSize)
                     End With
                 Catch e As Exception
                     Throw New Exception("An exception occurred setting control location/size.", e)
@@ -222,9 +222,13 @@ Public Class ControlScalerPlus
             Try
                 With mControl
                     Dim blnFit As Boolean = False
+                    Dim fntLoop As Drawing.Font = Nothing
                     grfx = .CreateGraphics()
                     While Not blnFit And sngScaledFontSize > 0
-                        .Font = New Drawing.Font(.Font.FontFamily, sngScaledFontSize, .Font.Style)
+                        Dim fntPrev As Drawing.Font = fntLoop
+                        fntLoop = New Drawing.Font(.Font.FontFamily, sngScaledFontSize, .Font.Style)
+                        .Font = fntLoop
+                        If fntPrev IsNot Nothing Then fntPrev.Dispose()
                         Dim sf As SizeF = grfx.MeasureString(.Text, .Font)
 
                         'an DRADEREXChoiceRadioButton needs to leave space for it's text check box.
