@@ -271,7 +271,7 @@ Partial Public Class DRADEREXChart
                     ' fields are ignored, and missing trailing fields leave those settings as
                     ' they were. Most empty fields also leave the current setting unchanged.
                     For intIndex = 0 To strColors.Length - 1
-                        strColors(intIndex).Trim()
+                        strColors(intIndex) = strColors(intIndex).Trim()
                         Select Case intIndex
                             Case ChartDefIndex.VersionNumber
                                 If Not strColors(intIndex).Equals(String.Empty) Then
@@ -481,7 +481,7 @@ Partial Public Class DRADEREXChart
                 strSeries = strDef.Split(ControlChars.Tab)
                 If strSeries.Length > 0 Then
                     For intMultiPlier = 0 To strSeries.Length - 1
-                        strSeries(intMultiPlier).Trim()
+                        strSeries(intMultiPlier) = strSeries(intMultiPlier).Trim()
                         Select Case intSeriesDefStep
 
                             Case SeriesDefParseState.Reserved001
@@ -634,7 +634,7 @@ Partial Public Class DRADEREXChart
                         End If
                     End If
                     For intMultiPlier = 0 To strLabels.Length - 1
-                        strLabels(intMultiPlier).Trim()
+                        strLabels(intMultiPlier) = strLabels(intMultiPlier).Trim()
                         Select Case intLabelsParseStep
 
                             Case AxisLabelsParseState.Reserved001
