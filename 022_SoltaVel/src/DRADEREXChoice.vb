@@ -349,7 +349,7 @@ Partial Public Class DRADEREXChoice
                             rbButton = Me.mrbChoices(i)
                             ' The underlined style is used only while measuring. The final regular
                             ' font is applied after both fitting loops.
-                            rbButton.Font = New Font(fntNewControl, fntNewControl.Style)
+                            rbButton.Font = fntNewControl
 
                             sizTextLayout = rbButton.MeasureString
 
@@ -452,7 +452,9 @@ CheckFontFits:
                 intHorizontalSpacing = CInt((Me.ClientSize.Width - intTotalItemPadding) / (intColumnPosition + 1))
                 'set curent x control to 0
                 i = 0
-                fntNewControl.Dispose()
+                ' The buttons still hold the measuring font. Once a pass has shrunk it to
+                ' nothing, the loop below may set no button, so it is then left undisposed.
+                If sngNewFontSize > 0 Then fntNewControl.Dispose()
                 fntNewControl = New Font(fntNewControl.FontFamily, fntNewControl.Size, FontStyle.Regular)
 
                 For intRow As Integer = 0 To Me.mintRows - 1
@@ -840,9 +842,9 @@ CheckFontFits:
                             End If
                         End If
                     End If
-                    ' This is recorded even during programmatic selection. OnClick, OnKeyDown and
-                    ' ProcessMnemonic compare against it so that re-picking the current letter
-                    ' does nothing.
+                    ' This is recorded even during programmatic selection. OnClick compares
+                    ' against it so that re-picking the current letter does nothing; OnKeyDown and
+                    ' ProcessMnemonic compare against the field's buffer.
                     mLastDRADEREXChoiceStr = mDRADEREXChoice.mTextBuffer
                 End With
 
@@ -864,7 +866,7 @@ CheckFontFits:
                     'The user did not embed a mnemonic with
                     'this choice, so it has none.
                     Return False
-                ElseIf CStr(Char.ToUpper(charCode)) = Me.mLastDRADEREXChoiceStr Then
+                ElseIf String.Equals(CStr(charCode), mDRADEREXChoice.mTextBuffer, StringComparison.OrdinalIgnoreCase) Then
                     Exit Function
                 Else
                     radioChoice = DRADEREXChoiceRadioButton.FindRadioButton(mDRADEREXChoice.DRADEREXChoiceRadioButtons, Char.ToUpper(charCode))
@@ -913,12 +915,13 @@ CheckFontFits:
             Dim radioChoice As DRADEREXChoiceRadioButton
             mblnHasFocus = True
             Try
-                If kevent.Alt = True Or kevent.Control = True Then
+                If kevent.Alt = True Or kevent.Control = True Or (kevent.KeyCode >= Keys.NumPad0 And kevent.KeyCode <= Keys.F24) Then
                 Else
                     ' For letter keys, the KeyCode value equals the upper-case character code. Alt
-                    ' and Ctrl combinations skip the lookup and go to the base handling.
+                    ' and Ctrl combinations, number-pad keys and function keys skip the lookup and
+                    ' go to the base handling.
                     chRadio = Char.ToUpper(Convert.ToChar(kevent.KeyCode))
-                    If chRadio = Me.mLastDRADEREXChoiceStr Then
+                    If String.Equals(CStr(chRadio), mDRADEREXChoice.mTextBuffer, StringComparison.OrdinalIgnoreCase) Then
                         Exit Sub
                     End If
                     radioChoice = DRADEREXChoiceRadioButton.FindRadioButton(mDRADEREXChoice.DRADEREXChoiceRadioButtons, chRadio)
