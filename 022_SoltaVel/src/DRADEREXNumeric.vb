@@ -64,7 +64,7 @@ Public Class DRADEREXNumeric
 
     <System.ComponentModel.DefaultValue(MinusSignLocation.Right)> _
     <System.ComponentModel.Browsable(True)> _
-    <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Content)> _
+    <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Visible)> _
     Public Property MinusSignLocationValue() As MinusSignLocation
         Get
             Return mMinusSignLocation
@@ -272,7 +272,7 @@ Public Class DRADEREXNumeric
             End If
 
             Try
-                decValue = Convert.ToDecimal(strDecimal)
+                decValue = Convert.ToDecimal(strDecimal, mciFormat)
             Catch ex As Exception
                 ' The specific messages are tried in order: invalid character, plus sign
                 ' placement, minus sign placement, extra decimal point. If none applies, the
@@ -337,7 +337,7 @@ Public Class DRADEREXNumeric
                     'Has Minus Sign at Beginning
 
                     If (mintDigitsToLeftOfDecimal + 1 - intDecimalPosition) < 0 Then
-                        Throw New Exception(CStr(intDecimalPosition + 2) & " integer digits exceed limit (" & String.Format("{00}", mintDigitsToLeftOfDecimal) & ").")
+                        Throw New Exception(CStr(intDecimalPosition - 1) & " integer digits exceed limit (" & String.Format("{00}", mintDigitsToLeftOfDecimal) & ").")
                     End If
                     If (intLength - 1 - intDecimalPosition) > mintDecimalDigits Then
                         Throw New Exception(CStr(intLength - 1 - intDecimalPosition) & " fractional digits exceed limit (" & String.Format("{00}", mintDecimalDigits) & ").")
@@ -346,7 +346,7 @@ Public Class DRADEREXNumeric
                     'Has Minus Sign at End
 
                     If (mintDigitsToLeftOfDecimal - intDecimalPosition) < 0 Then
-                        Throw New Exception(CStr(intDecimalPosition + 1) & " integer digits exceed limit (" & String.Format("{00}", mintDigitsToLeftOfDecimal) & ").")
+                        Throw New Exception(CStr(intDecimalPosition) & " integer digits exceed limit (" & String.Format("{00}", mintDigitsToLeftOfDecimal) & ").")
                     End If
                     If (intLength - 2 - intDecimalPosition) > mintDecimalDigits Then
                         Throw New Exception(CStr(intLength - 2 - intDecimalPosition) & " fractional digits exceed limit (" & String.Format("{00}", mintDecimalDigits) & ").")
@@ -355,7 +355,7 @@ Public Class DRADEREXNumeric
                     'Has Plus Sign or No Sign
 
                     If (mintDigitsToLeftOfDecimal - intDecimalPosition) < 0 Then
-                        Throw New Exception(CStr(intDecimalPosition + 1) & " integer digits exceed limit (" & String.Format("{00}", mintDigitsToLeftOfDecimal) & ").")
+                        Throw New Exception(CStr(intDecimalPosition) & " integer digits exceed limit (" & String.Format("{00}", mintDigitsToLeftOfDecimal) & ").")
                     End If
                     If (intLength - 1 - intDecimalPosition) > mintDecimalDigits Then
                         Throw New Exception(CStr(intLength - 1 - intDecimalPosition) & " fractional digits exceed limit (" & String.Format("{00}", mintDecimalDigits) & ").")
