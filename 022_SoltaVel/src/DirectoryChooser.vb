@@ -51,9 +51,9 @@ Public Class DirectoryChooser
             End If
         End Get
         Set(ByVal Value As String)
-            ' Value must not be Nothing. The comparison is against the previous path, not the
-            ' current one, and the current path then becomes the previous one.
-            If Not Value.Equals(mOldFolderPathName) Then
+            ' Value must not be Nothing. The comparison is against the current path, and the
+            ' current path then becomes the previous one.
+            If Not Value.Equals(mFolderPathName) Then
                 mOldFolderPathName = mFolderPathName
                 ' A bare drive such as "D:" is stored as "D:\" to match what the getter
                 ' returns.
@@ -112,13 +112,14 @@ Public Class DirectoryChooser
                         nodeSelect = tvFolders.Nodes.Add(strDriveName.Substring(0, 2))
                         nodeSelect.ImageIndex = 1
                         If strFolderFolders IsNot Nothing Then
-                            If nodeSelect.Text = strFolderFolders(0) Then ExpandFolderOneLevel(nodeSelect, strDriveName, strFolderFolders, 0)
+                            If String.Equals(nodeSelect.Text, strFolderFolders(0), StringComparison.OrdinalIgnoreCase) Then ExpandFolderOneLevel(nodeSelect, strDriveName, strFolderFolders, 0)
                         End If
                     End If
                 End If
             Next
 
-            mFolderContextMenu = New FolderContextMenu(tvFolders)
+            ' One menu serves every rebuild; disposing it would also dispose tvFolders.
+            If mFolderContextMenu Is Nothing Then mFolderContextMenu = New FolderContextMenu(tvFolders)
             tvFolders.ContextMenu = mFolderContextMenu
         Catch e As Exception
             XtraMessageBox.Show(e.ToString, "Folder Error", MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
@@ -183,7 +184,7 @@ Public Class DirectoryChooser
                 Exit Sub
             End If
 
-            If node.Text = strFolderFolders(intIdx) Then
+            If String.Equals(node.Text, strFolderFolders(intIdx), StringComparison.OrdinalIgnoreCase) Then
                 blnExpandSubfolder = True
             End If
         End If
@@ -200,7 +201,7 @@ Public Class DirectoryChooser
                 nodeFolder.ImageIndex = 1
                 'This part clunkily continues given folder list
                 If blnExpandSubfolder Then
-                    If dirFolder.Name = strFolderFolders(intIdx + 1) Then
+                    If String.Equals(dirFolder.Name, strFolderFolders(intIdx + 1), StringComparison.OrdinalIgnoreCase) Then
                         ExpandFolderOneLevel(nodeFolder, System.IO.Path.Combine(strDirectory, dirFolder.Name), strFolderFolders, intIdx + 1)
                     End If
                 End If
@@ -294,6 +295,8 @@ Public Class DirectoryChooser
 
 
     Protected Overloads Overrides Sub OnLoad(ByVal e As EventArgs)
+
+        MyBase.OnLoad(e)
 
         ' Lets UpdateSelectedFolder build the tree even when the stored path differs from the
         ' previous one.
