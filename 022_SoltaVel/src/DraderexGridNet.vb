@@ -586,23 +586,23 @@ Partial Public Class draderexGrid
                 If Me.BottomRow > TotalRows + mServerRowToLocalRowAdj Then
                     If (Me.TopRow < 1) Then
                         If GetRowsNeeded(Me.Rows.Fixed, TotalRows + mServerRowToLocalRowAdj, gotoStartRow, gotoEndRow) Then
-                            ' These row numbers are local; no mLocalRowToServerRowAdj is applied
-                            ' here.
-                            RaiseEvent GetRows(Me, gotoStartRow, gotoEndRow)
+                            ' These row numbers are local; mLocalRowToServerRowAdj is applied
+                            ' before they are sent.
+                            RaiseEvent GetRows(Me, gotoStartRow + mLocalRowToServerRowAdj, gotoEndRow + mLocalRowToServerRowAdj)
                         End If
                     Else
                         If GetRowsNeeded(Me.TopRow, TotalRows + mServerRowToLocalRowAdj, gotoStartRow, gotoEndRow) Then
-                            RaiseEvent GetRows(Me, gotoStartRow, gotoEndRow)
+                            RaiseEvent GetRows(Me, gotoStartRow + mLocalRowToServerRowAdj, gotoEndRow + mLocalRowToServerRowAdj)
                         End If
                     End If
                 Else
                     If (Me.TopRow < 1) Then
                         If GetRowsNeeded(Me.Rows.Fixed, Me.BottomRow, gotoStartRow, gotoEndRow) Then
-                            RaiseEvent GetRows(Me, gotoStartRow, gotoEndRow)
+                            RaiseEvent GetRows(Me, gotoStartRow + mLocalRowToServerRowAdj, gotoEndRow + mLocalRowToServerRowAdj)
                         End If
                     Else
                         If GetRowsNeeded(Me.TopRow, Me.BottomRow, gotoStartRow, gotoEndRow) Then
-                            RaiseEvent GetRows(Me, gotoStartRow, gotoEndRow)
+                            RaiseEvent GetRows(Me, gotoStartRow + mLocalRowToServerRowAdj, gotoEndRow + mLocalRowToServerRowAdj)
                         End If
                     End If
                 End If
