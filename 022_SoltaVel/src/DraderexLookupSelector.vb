@@ -85,7 +85,7 @@ Friend Class DRADEREXLookupSelector
             Dim index As Integer = lvi.Index
             mListView.Items.Remove(lvi)
             mlvItems.Remove(lvi)
-            If mListView.Items.Count > 0 Then
+            If index >= 0 AndAlso mListView.Items.Count > 0 Then
                 If mListView.Items.Count - 1 < index Then index = mListView.Items.Count - 1
                 mListView.Items(index).Selected = True
                 mListView.Items(index).Focused = True
@@ -116,6 +116,8 @@ Friend Class DRADEREXLookupSelector
 
     Public Sub Clear()
         Try
+            ' Only the rows shown leave the full list; rows the filter hides stay available.
+            mlvItems.RemoveAll(Function(lvi) lvi.ListView Is mListView)
             mListView.Items.Clear()
             ClearTextBoxes()
         Catch ex As Exception
