@@ -134,6 +134,16 @@ Public Class EditRules
 
     End Sub
 
+    Private Sub TextBox1_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox1.TextChanged
+
+        'Paste, cut and Delete change the text without a KeyPress, so mark the edit box as dirty here
+        If TextBox1.Focused Then
+            mDirty = True
+            ShowError("Not Checked")
+        End If
+
+    End Sub
+
 #End Region
 
 #Region " Private Methods "
@@ -174,8 +184,8 @@ Public Class EditRules
                 If Me.TextBox1.Text.EndsWith(vbCrLf) = False Then
                     ' The scan ends a word only at a space or a CR, and FindLastChar subtracts 3
                     ' for the CrLf, so the text must end in CrLf before the loop. This changes the
-                    ' user's text. Setting Text does not raise KeyPress, so it does not set
-                    ' mDirty.
+                    ' user's text. Setting Text does not raise KeyPress, and TextChanged sets
+                    ' mDirty only while the box has focus.
                     TextBox1.Text = TextBox1.Text + vbCrLf
                     AddedCarriageReturn = True
                 End If
@@ -468,7 +478,9 @@ Public Class EditRules
                                 ' accepts as the last character.
                                 QuoteStartIdx = FindNextWord(LastWordIdx)
                                 mStartWord = QuoteStartIdx
-                                If .Text.Substring(QuoteStartIdx, 1) = ControlChars.Quote Then
+                                If QuoteStartIdx = -1 Then
+                                    mStartWord = FindLastChar()
+                                ElseIf .Text.Substring(QuoteStartIdx, 1) = ControlChars.Quote Then
                                     QuoteEndIdx = .Text.IndexOf(ControlChars.Quote, QuoteStartIdx + 1)
                                     If QuoteEndIdx > -1 Then
                                         LastWordIdx = FindNextWord(QuoteEndIdx + 1)
@@ -496,7 +508,9 @@ Public Class EditRules
                                 ' One argument word, then an optional quoted message. Without a
                                 ' quote, mStartWord stops on the word after the argument.
                                 QuoteStartIdx = FindNextWord(LastWordIdx)
-                                If .Text.Substring(QuoteStartIdx, 1) = ControlChars.Quote Then
+                                If QuoteStartIdx = -1 Then
+                                    mStartWord = FindLastChar()
+                                ElseIf .Text.Substring(QuoteStartIdx, 1) = ControlChars.Quote Then
                                     QuoteEndIdx = .Text.IndexOf(ControlChars.Quote, QuoteStartIdx + 1)
                                     If QuoteEndIdx > -1 Then
                                         LastWordIdx = FindNextWord(QuoteEndIdx + 1)
@@ -524,7 +538,9 @@ Public Class EditRules
                             LastWordIdx = FindNextWord(endIdx)
                             If LastWordIdx > -1 Then
                                 QuoteStartIdx = FindNextWord(LastWordIdx)
-                                If .Text.Substring(QuoteStartIdx, 1) = ControlChars.Quote Then
+                                If QuoteStartIdx = -1 Then
+                                    mStartWord = FindLastChar()
+                                ElseIf .Text.Substring(QuoteStartIdx, 1) = ControlChars.Quote Then
                                     QuoteEndIdx = .Text.IndexOf(ControlChars.Quote, QuoteStartIdx + 1)
                                     If QuoteEndIdx > -1 Then
                                         LastWordIdx = FindNextWord(QuoteEndIdx + 1)
@@ -784,19 +800,22 @@ Public Class EditRules
             Dim SetValStartIdx As Integer
             Dim SetToIdx As Integer
 
-            ' IndexOf matches TO anywhere in the remaining text, case-insensitively, including
-            ' inside another word or on a later line. SetToIdx is relative to endIdx.
-            SetToIdx = TextBox1.Text.Substring(endIdx).IndexOf("TO", StringComparison.CurrentCultureIgnoreCase)
+            ' The match finds TO as a separate word anywhere in the remaining text,
+            ' case-insensitively, including on a later line. SetToIdx is relative to endIdx.
+            Dim SetToMatch As Match = Regex.Match(TextBox1.Text.Substring(endIdx), "(?<=\s)TO(?=\s)", RegexOptions.IgnoreCase)
+            SetToIdx = If(SetToMatch.Success, SetToMatch.Index, -1)
             If SetToIdx > -1 Then
                 'found the word to.  now skip past it and find the next word (set value)
                 BeforeSetValueIdx = FindNextWord(endIdx + SetToIdx + 1)
 
                 If BeforeSetValueIdx > -1 Then
-                    ' mStartWord moves to the word after the value, and stays unchanged when
-                    ' nothing follows the value.
+                    ' mStartWord moves to the word after the value, or to the last character
+                    ' when nothing follows the value.
                     SetValStartIdx = FindNextWord(BeforeSetValueIdx)
                     If SetValStartIdx > -1 Then
                         mStartWord = SetValStartIdx
+                    Else
+                        mStartWord = FindLastChar()
                     End If
                 Else
 
@@ -980,6 +999,8 @@ Public Class EditRules
                                 'No message is in use.  Just keep going.
                                 mStartWord = NextWordIdx
                             End If
+                        Else
+                            mStartWord = FindLastChar()
                         End If
 
                     Case "STOP"
@@ -990,6 +1011,8 @@ Public Class EditRules
                             NextWordIdx = FindNextWord(endIdx + 1)
                             If NextWordIdx > -1 Then
                                 mStartWord = NextWordIdx
+                            Else
+                                mStartWord = FindLastChar()
                             End If
                         Else
                             mStartWord = endIdx
