@@ -5,7 +5,7 @@ Imports System
 Imports DevExpress.XtraEditors
 
 ''' <summary>
-''' Designer drop-down editor for a string stored as dash-separated decimal character codes. The
+''' Designer dialog editor for a string stored as dash-separated decimal character codes. The
 ''' codes are shown as plain text while editing and are converted back to codes on OK.
 ''' </summary>
 Public Class EditRulesEditor
@@ -21,7 +21,7 @@ Public Class EditRulesEditor
 			If context Is Nothing OrElse context.Instance Is Nothing Then
 				Return MyBase.GetEditStyle(context)
 			Else
-				Return UITypeEditorEditStyle.DropDown
+				Return UITypeEditorEditStyle.Modal
 			End If
 		Catch excError As Exception
 			ShowError("An error occurred in GetEditStyle.", excError)
@@ -59,6 +59,10 @@ Public Class EditRulesEditor
 		Catch excError As Exception
 			ShowError("An error occurred in EditValue.", excError)
         Finally
+			If mER IsNot Nothing Then
+				mER.Dispose()
+				mER = Nothing
+			End If
 
 		End Try
 	End Function
@@ -73,7 +77,7 @@ Public Class EditRulesEditor
 		Dim blder As New System.Text.StringBuilder(2048)
 
 		Try
-			If value.Length > 0 Then
+			If Not String.IsNullOrEmpty(value) Then
 				strArray = value.Split(New Char() {"-"c})
 				For i = 0 To strArray.Length - 1
 					blder.Append(Chr(CInt(strArray(i))))
@@ -86,11 +90,11 @@ Public Class EditRulesEditor
 	End Function
 
 	''' <summary>
-	''' Turns text into codes, so "AB" becomes "65-66". ASCIIEncoding turns any character above 127
-	''' into 63.
+	''' Turns text into codes, so "AB" becomes "65-66". The current culture's ANSI code page is used,
+	''' matching Chr, and a character outside that code page becomes 63.
 	''' </summary>
 	Private Function EditRulesToDecimal(ByVal editRules As String) As String
-		Dim enc As New System.Text.ASCIIEncoding
+		Dim enc As System.Text.Encoding = System.Text.Encoding.GetEncoding(System.Globalization.CultureInfo.CurrentCulture.TextInfo.ANSICodePage)
 		Dim intData As Byte()
 		Dim i As Integer
 		Dim blder As New System.Text.StringBuilder(2048)
