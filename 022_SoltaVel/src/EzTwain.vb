@@ -22,7 +22,7 @@ Public Class EzTwain : Implements IDisposable
 	End Function
 
 	<DllImport("EZTW32.dll")> _
-		Public Shared Function TWAIN_GetNextSourceName(ByVal strSourceName As String) As Integer
+		Public Shared Function TWAIN_GetNextSourceName(<MarshalAs(UnmanagedType.VBByRefStr)> ByRef strSourceName As String) As Integer
 	End Function
 
 	<DllImport("EZTW32.dll")> _
