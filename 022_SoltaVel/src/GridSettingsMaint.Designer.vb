@@ -88,7 +88,7 @@ Partial Class GridSettingsMaint
         '
         'cmdDelete
         '
-        Me.cmdDelete.DialogResult = System.Windows.Forms.DialogResult.OK
+        Me.cmdDelete.DialogResult = System.Windows.Forms.DialogResult.None
         Me.cmdDelete.Location = New System.Drawing.Point(216, 170)
         Me.cmdDelete.Name = "cmdDelete"
         Me.cmdDelete.Size = New System.Drawing.Size(75, 23)
