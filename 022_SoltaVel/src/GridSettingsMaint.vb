@@ -83,9 +83,10 @@ Public Class GridSettingsMaint
                         "overwrite with the current settings?", _
                         "Overwrite Settings?", MessageBoxButtons.YesNo, _
                         MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
-                    ' The OK from cmdSave still stands, so the caller receives OK and the
-                    ' confirmed name.
+                    ' OK is set here as well, so the caller receives OK and the confirmed name
+                    ' even when this runs from a double-click.
                     mCurrentSettingDesc = txtDesc.Text
+                    Me.DialogResult = Windows.Forms.DialogResult.OK
                     Me.Close()
                 Else
                     Me.DialogResult = Windows.Forms.DialogResult.None
@@ -132,7 +133,7 @@ Public Class GridSettingsMaint
         Try
             Dim i As Integer
             Dim lbItem As Object
-            ' cmdDelete's DialogResult is OK, so the dialog closes with OK after this handler,
+            ' cmdDelete's DialogResult is None, so the dialog stays open after this handler,
             ' whatever the answer.
             If DevExpress.XtraEditors.XtraMessageBox.Show( _
                     "Are you sure you want to delete the " & _
@@ -146,6 +147,7 @@ Public Class GridSettingsMaint
                     ' The caller deletes the stored setting before the list entry goes, so a
                     ' failing delegate leaves the entry visible.
                     mDeleteGridSetting.Invoke(lbItem.ToString)
+                    If lbItem.ToString = mCurrentSettingDesc Then mDeletedCurrentGridSetting = True
                     lbSettings.Items.Remove(lbItem)
                 Next
             End If
