@@ -46,6 +46,8 @@ Public Class PrintGrid
                                                    "Fit to Page", _
                                                    "Fit to Page Width"})
 
+            mLayoutFlag = C1.Win.C1FlexGrid.PrintGridFlags.ActualSize
+
             ' The layout stored on draderexGrid is preselected, and any unknown value falls back to
             ' Actual Size.
             Select Case draderexGrid.LayoutFlag
@@ -64,7 +66,6 @@ Public Class PrintGrid
             ' mPrintMethod.
             cboPrintMethod.SelectedIndex = 1
 
-            mLayoutFlag = C1.Win.C1FlexGrid.PrintGridFlags.ActualSize
             mPrintMethod = C1.Win.C1FlexGrid.PrintGridFlags.ShowPreviewDialog
 
             If Not (Draderex.Utils.cUtils.CrntDraderexForm Is Nothing) AndAlso Draderex.Utils.cUtils.CrntDraderexForm.Text.Length > 0 Then
