@@ -171,12 +171,12 @@ Public Class ProgressBarLooping
                     ' Each line leans 10 px left, so ten extra steps on both sides cover the
                     ' edges. With w=5, i=2 and j=3, a line runs from x=13 at the top to x=3 at the
                     ' bottom.
-                    For i As Integer = -10 To CInt(pe.ClipRectangle.Width / w + 10)
-                        pe.Graphics.DrawLine(pen, w * i + j, 0, w * i - 10 + j, pe.ClipRectangle.Height)
+                    For i As Integer = -10 To CInt(Me.Width / w + 10)
+                        pe.Graphics.DrawLine(pen, w * i + j, 0, w * i - 10 + j, Me.Height)
                     Next
             End Select
 
-            txtSize = pe.Graphics.MeasureString("Bytes: " & mFillValue.ToString(), Me.Font)
+            txtSize = pe.Graphics.MeasureString("Bytes: " & Format(mFillValue, "#,##0"), Me.Font)
 
             ' Clears a box behind the text so the fill or stripes do not run through the digits.
             pe.Graphics.FillRectangle(solidBrush, Me.Width \ 2 - CLng(txtSize.Width) \ 2, Me.Height \ 2 - CLng(txtSize.Height) \ 2, txtSize.Width, txtSize.Height)
