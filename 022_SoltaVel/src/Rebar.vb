@@ -509,6 +509,7 @@ Public Class Rebar
                 ' RBBS_CHILDEDGE Or RBBS_NOVERT, 4 + 16 = 20. A new band is not in the shared list
                 ' until Insert succeeds.
                 mrbbi.fStyle = REBARBANDSTYLE.RBBS_CHILDEDGE Or REBARBANDSTYLE.RBBS_NOVERT
+                mrbbi.iImage = Unspecified
             Catch ex As Exception
                 GarreFenDlg.ShowError("An error occurred in SoltaVel:Rebar:New", ex)
             End Try
@@ -557,9 +558,9 @@ Public Class Rebar
                 If mrbbi.cxHeader > 0 Then mrbbi.fMask += RebarBandMask.RBBIM_HEADERSIZE
                 If mrbbi.cxIdeal > 0 Then mrbbi.fMask += RebarBandMask.RBBIM_IDEALSIZE
                 If mrbbi.wID <> 0 Then mrbbi.fMask += RebarBandMask.RBBIM_ID
-                ' An image index of 0 does not set RBBIM_IMAGE, so only indexes from 1 upward are
-                ' sent.
-                If mrbbi.iImage > 0 Then mrbbi.fMask += RebarBandMask.RBBIM_IMAGE
+                ' A negative image index does not set RBBIM_IMAGE, so only indexes from 0 upward
+                ' are sent.
+                If mrbbi.iImage >= 0 Then mrbbi.fMask += RebarBandMask.RBBIM_IMAGE
                 If mrbbi.lParam <> 0 Then mrbbi.fMask += RebarBandMask.RBBIM_LPARAM
                 ' 64 is RBBIM_SIZE (&H40), so a positive Length sends cx.
                 If mrbbi.cx > 0 Then mrbbi.fMask += 64
@@ -692,7 +693,7 @@ Public Class Rebar
         Public Function GetRect(ByRef r As Rectangle) As Boolean
             Dim rectWin32 As W32RECT
             Try
-                If SendRectMessage(mRebar.mhWndRebar, RB_GETRECT, 0, rectWin32) = 0 Then Return False
+                If SendRectMessage(mRebar.mhWndRebar, RB_GETRECT, BandIndex, rectWin32) = 0 Then Return False
                 r.X = rectWin32.left
                 r.Y = rectWin32.top
                 r.Width = rectWin32.right - rectWin32.left
@@ -1007,6 +1008,8 @@ Public Class Rebar
 
     Public Function GetImageList() As IntPtr
         Dim rbi As REBARINFO
+        rbi.cbSize = Len(rbi)
+        rbi.fMask = RBIM_IMAGELIST
         If GetBarInfo(rbi) Then Return rbi.himl
         Return IntPtr.Zero
     End Function
@@ -1171,6 +1174,10 @@ Public Class Rebar
     Public Function SizeToRect(ByRef r As Rectangle) As Boolean
         Dim rectWin32 As W32RECT
         Try
+            rectWin32.left = r.X
+            rectWin32.top = r.Y
+            rectWin32.right = r.Right
+            rectWin32.bottom = r.Bottom
             If SendRectMessage(mhWndRebar, RB_SIZETORECT, 0, rectWin32) = 0 Then Return False
             r.X = rectWin32.left
             r.Y = rectWin32.top
