@@ -30,6 +30,10 @@ Public Class RoundButton
         ' Text starts at x = borderThickness and y = Height / 2 - 10. A 50 px tall button puts it
         ' at y = 15.
         g.DrawString(Me.Text, txtFont, txtBrush, borderThickness, (Height / 2) - fontSize)
+        txtBrush.Dispose()
+        bkBrush.Dispose()
+        txtFont.Dispose()
+        borderColor.Dispose()
 
     End Sub
 
@@ -51,6 +55,11 @@ Public Class RoundButton
         Dim txtBrush As SolidBrush = New SolidBrush(Color.Black)
         g.DrawEllipse(borderColor, CSng(borderThickness / 2), CSng(borderThickness / 2), Me.Width - borderThickness, Me.Height - borderThickness)
         g.DrawString(Me.Text, txtFont, txtBrush, borderThickness, (Height / 2) - fontSize)
+        txtBrush.Dispose()
+        bkBrush.Dispose()
+        txtFont.Dispose()
+        borderColor.Dispose()
+        g.Dispose()
     End Sub
 
     Protected Overrides Sub OnMouseUp(ByVal e As System.Windows.Forms.MouseEventArgs)
@@ -67,6 +76,11 @@ Public Class RoundButton
         Dim txtBrush As SolidBrush = New SolidBrush(Color.Black)
         g.DrawEllipse(borderColor, CSng(borderThickness / 2), CSng(borderThickness / 2), Me.Width - borderThickness, Me.Height - borderThickness)
         g.DrawString(Me.Text, txtFont, txtBrush, borderThickness, (Height / 2) - fontSize)
+        txtBrush.Dispose()
+        bkBrush.Dispose()
+        txtFont.Dispose()
+        borderColor.Dispose()
+        g.Dispose()
     End Sub
 
 
