@@ -284,6 +284,7 @@ Partial Public Class SelectWizardControl
                     If FieldText.Length >= 3 Then
                         FieldCountCount += 1
                         ' Iniitalize to null to be used if search is for title which returns bad data from FindField.
+                        rowLookupFields = Nothing
                         If IsValidField(FieldText) Then
                             rowLookupFields = GetValuesLookupTableRow(FieldText, filterText)
 
