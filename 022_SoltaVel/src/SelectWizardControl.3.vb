@@ -57,9 +57,9 @@ Partial Public Class SelectWizardControl
             'If it is not in the dictionary don't use it for autofill.
 
             'If the field has an invalid character then reset
-            If selectWizardTextBox.Text.Contains("'"c) Then
-                ' Field names are placed inside single-quoted DataTable.Select filters in
-                ' GetValuesLookupTableRow, where an apostrophe would end the quoted literal.
+            If selectWizardTextBox.Text.Contains("'"c) OrElse ((Not selectWizardTextBox.Sel2 Is Nothing) AndAlso selectWizardTextBox.Sel2.Text.Contains("'"c)) Then
+                ' An apostrophe counts as an invalid character in either box, since the
+                ' statement may be split between them at any space or comma.
                 HadError = True
                 UpdateStatus("Found invalid character: '.")
                 selectWizardTextBox.garreFenString = "Found invalid character: '."
@@ -562,7 +562,7 @@ Partial Public Class SelectWizardControl
             ' Tabs and line breaks were turned into spaces above. Runs of spaces now collapse to
             ' one, so "A  =   5" becomes "A = 5".
             For i As Integer = 0 To outChars.Length - 1
-                If (Asc(outChars(i)) >= 32) Or (Asc(outChars(i)) <= 127) Then
+                If (AscW(outChars(i)) >= 32) Then
                     If (spaceFlag = False) Then
                         If (outChars(i) = " "c) Then
                             spaceFlag = True
@@ -608,7 +608,7 @@ Partial Public Class SelectWizardControl
             ' Exact FieldId matches come first, ordered by DataSetSeq, so drs(0) is the lowest
             ' sequence.
             Dim drs As DataRow() = mdsDataDictionary.Tables("DataDict").Select( _
-                    "FieldId = '" & FieldName & "'", "DataSetSeq")
+                    "FieldId = '" & FieldName.Replace("'", "''") & "'", "DataSetSeq")
             If Not drs Is Nothing AndAlso drs.Length > 0 Then
                 If drs.Length = 1 Then
                     'There was an exact match found.
@@ -635,7 +635,7 @@ Partial Public Class SelectWizardControl
                 ' With no exact match, the name is taken as an abbreviation: any FieldId that
                 ' starts with it matches, and the same uniqueness rule applies.
                 drs = mdsDataDictionary.Tables("DataDict").Select( _
-                            "FieldId Like '" & FieldName & "%'", "DataSetSeq")
+                            "FieldId Like '" & FieldName.Replace("'", "''") & "%'", "DataSetSeq")
                 If Not drs Is Nothing AndAlso drs.Length > 0 Then
                     If drs.Length = 1 Then
                         'There was a single match found.
@@ -676,8 +676,8 @@ Partial Public Class SelectWizardControl
 
             dataRowField = GetValuesLookupTableRow(FieldName, errorStr)
             If Not IsNothing(dataRowField) Then
-                tblId = dataRowField(0).Item("TblId").ToString
-                draderexLookupFlag = dataRowField(0).Item("LookupFlag").ToString
+                tblId = dataRowField.Item("TblId").ToString
+                draderexLookupFlag = dataRowField.Item("LookupFlag").ToString
                 ' Here a non-blank TblId wins and the lookup flag applies only when TblId is
                 ' blank, the reverse of the order in ValidateSelectField.
                 If tblId.Trim.Length = 0 Then
