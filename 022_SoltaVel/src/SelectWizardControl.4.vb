@@ -446,7 +446,7 @@ Partial Public Class SelectWizardControl
                     'only add it if it has
                     'a char before it (and it isn't followed by a space)
                     If i > 0 Then
-                        If theChars(i - 1) <> " " Then
+                        If theChars(i - 1) <> " " AndAlso theChars(i - 1) <> """"c Then
 
                             'Add additional parsed item
                             ReDim Preserve sItems(nItems)
@@ -455,7 +455,7 @@ Partial Public Class SelectWizardControl
                             nItems += 1
                         End If
                     End If
-                Else
+                ElseIf theChars(i) <> """"c Then
 
                     'Add other characters to the running item
                     sItem = sItem & theChars(i)
@@ -629,7 +629,7 @@ Partial Public Class SelectWizardControl
 
                     If length = -1 Then Exit For '// no further spaces found
 
-                    If i + (length - i) > tempSt.Length Then
+                    If tempSt.Length - i > tempLen Then
                         rslt = rslt & tempSt.Substring(i, length - i) _
                             & vbNewLine
                     Else
