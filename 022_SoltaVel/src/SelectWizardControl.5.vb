@@ -57,9 +57,11 @@ Partial Public Class SelectWizardControl
                         If IsRowValid(iRow, ErrorCol) Then
                             ''nor if it is incomplete
                             If fgSelect(iRow, 1).ToString.Trim.Length >= 3 Then
+                                Dim bValidSoFar As Boolean = bValid
+                                bValid = True
                                 'not only is it a valid row, need to check actual extended Format, Amount Types, validity of the fields entered etc.
 
-                                vals = mdsDataDictionary.Tables("DataDict").Select("DSetId='" & fgSelect(iRow, 4) & "' and FieldId Like '" & fgSelect(iRow, 1) & "%'")
+                                vals = mdsDataDictionary.Tables("DataDict").Select("DSetId='" & fgSelect(iRow, 4) & "' and FieldId Like '" & fgSelect(iRow, 1).ToString.Replace("'", "''") & "%'")
 
                                 ' Only the first row is used, out of possibly several matches on
                                 ' the DSetId and the FieldId prefix. No sort order is given, so
@@ -111,7 +113,7 @@ Partial Public Class SelectWizardControl
                                                 ' strTemp is passed ByRef and comes back holding the
                                                 ' reason for the failure, which is then shown as the
                                                 ' status.
-                                                If Not ValidateValues(sTblId, strLookupFlag, strTemp, CStr(fgSelect(iRow, 1)), CStr(fgSelect(iRow, 2)), CStr(vals(0)("DataType"))) Then
+                                                If Not ValidateValues(sTblId, strLookupFlag, strTemp, CStr(fgSelect(iRow, 1)), sOp, CStr(vals(0)("DataType"))) Then
                                                     fgSelect.SetCellStyle(iRow, 3, "Error") 'style cell with error
                                                     UpdateStatus(strTemp)
                                                     SelectRow.ValuesHasError = True
@@ -133,7 +135,7 @@ Partial Public Class SelectWizardControl
                                         If sOp = "~" Or _
                                             sOp = "|" Then
 
-                                            If Not ValidateValues(sTblId, strLookupFlag, strTemp, CStr(fgSelect(iRow, 1)), CStr(fgSelect(iRow, 2)), CStr(vals(0)("DataType"))) Then
+                                            If Not ValidateValues(sTblId, strLookupFlag, strTemp, CStr(fgSelect(iRow, 1)), sOp, CStr(vals(0)("DataType"))) Then
                                                 fgSelect.SetCellStyle(iRow, 3, "Error") 'style cell with error
                                                 UpdateStatus(strTemp)
                                                 SelectRow.ValuesHasError = True
@@ -155,13 +157,14 @@ Partial Public Class SelectWizardControl
                                     bValid = False
                                 End If
 
-                                ' bValid covers all the rows so far. After any earlier row fails,
-                                ' later rows that pass stay dirty and keep their error flags.
+                                ' bValid holds only this row's result here. The result of the
+                                ' earlier rows is combined back in afterwards.
                                 If bValid Then
                                     SelectRow.IsDirty = False
                                     SelectRow.ClearErrors()
                                     SelectRow.ClearDirtyFlags()
                                 End If
+                                bValid = bValid And bValidSoFar
                             End If
                         Else
                             'this wasn't a row that was (incomplete) or (valid and complete) so it was an invalid row
@@ -198,7 +201,7 @@ Partial Public Class SelectWizardControl
         Try
             ' Sorted by DataSetSeq with no DSetId filter. Returns Nothing when there is no match,
             ' and also after a reported exception.
-            Dim Vals() As DataRow = mdsDataDictionary.Tables("DataDict").Select("FieldId Like '" & FieldId & "%'", "DataSetSeq")
+            Dim Vals() As DataRow = mdsDataDictionary.Tables("DataDict").Select("FieldId Like '" & FieldId.Replace("'", "''") & "%'", "DataSetSeq")
             If Not Vals Is Nothing AndAlso Vals.Length > 0 Then
                 Return Vals
             Else
@@ -404,11 +407,11 @@ Partial Public Class SelectWizardControl
                                             ' ~ matches arguments containing the value and |
                                             ' matches arguments not containing it. Either passes
                                             ' when at least one row matches.
-                                            vals = mdsCentralTables.Tables(TblId).Select("TblArg like'%" & strCurrentVal.Trim & "%'")
+                                            vals = mdsCentralTables.Tables(TblId).Select("TblArg like'%" & strCurrentVal.Trim.Replace("'", "''") & "%'")
                                         ElseIf Op = "|" Then
-                                            vals = mdsCentralTables.Tables(TblId).Select("TblArg not like'%" & strCurrentVal.Trim & "%'")
+                                            vals = mdsCentralTables.Tables(TblId).Select("TblArg not like'%" & strCurrentVal.Trim.Replace("'", "''") & "%'")
                                         Else
-                                            vals = mdsCentralTables.Tables(TblId).Select("TblArg='" & strCurrentVal.Trim & "'")
+                                            vals = mdsCentralTables.Tables(TblId).Select("TblArg='" & strCurrentVal.Trim.Replace("'", "''") & "'")
                                         End If
 
 
@@ -456,11 +459,11 @@ Partial Public Class SelectWizardControl
                                         If Op = "~" Then
                                             ' This uses the same operator rules as the central
                                             ' tables, applied to TbCd.
-                                            vals = mdsBulkTables.Tables(TblId).Select("TbCd like'%" & strCurrentVal.Trim & "%'")
+                                            vals = mdsBulkTables.Tables(TblId).Select("TbCd like'%" & strCurrentVal.Trim.Replace("'", "''") & "%'")
                                         ElseIf Op = "|" Then
-                                            vals = mdsBulkTables.Tables(TblId).Select("TbCd not like'%" & strCurrentVal.Trim & "%'")
+                                            vals = mdsBulkTables.Tables(TblId).Select("TbCd not like'%" & strCurrentVal.Trim.Replace("'", "''") & "%'")
                                         Else
-                                            vals = mdsBulkTables.Tables(TblId).Select("TbCd ='" & strCurrentVal.Trim & "'")
+                                            vals = mdsBulkTables.Tables(TblId).Select("TbCd ='" & strCurrentVal.Trim.Replace("'", "''") & "'")
                                         End If
 
                                         If vals Is Nothing OrElse vals.Length = 0 Then
