@@ -101,6 +101,8 @@ Partial Public Class SelectWizardControl
             '  leaving it...
 
             Dim gr As GridRowEx = CType(CType(fgSelect.Rows(e.OldRange.r1), C1.Win.C1FlexGrid.RowCol).UserData, GridRowEx)
+            ' Rows without a GridRowEx carry no dirty or error state and are not validated.
+            If gr Is Nothing Then Exit Sub
 
             ' Cleared first so that only failures from this move set a row in error.
             mRowWithError = -1
@@ -126,6 +128,7 @@ Partial Public Class SelectWizardControl
                             ' label is refreshed only if that passes.
                             If Me.IsRowValid(e.OldRange.r1, ColumnWithError) Then
                                 If ValidateGridRows() = False Then
+                                    e.Cancel = True
                                     Beep()
                                     Exit Sub
                                 End If
@@ -140,6 +143,7 @@ Partial Public Class SelectWizardControl
                                     fgSelect.SetCellStyle(e.OldRange.r1, ColumnWithError, "Error")
                                 End If
                                 UpdateStatus("Field, Operator, and Values must be filled in for the row.")
+                                e.Cancel = True
                                 Beep()
                                 Exit Sub
                             End If
@@ -194,7 +198,7 @@ Partial Public Class SelectWizardControl
             ' Matches rows for the dataset id in column 4 whose FieldId starts with the typed
             ' text, e.g. "CUS" matches every FieldId beginning with CUS. Only the first returned
             ' row supplies the table prefix, lookup flag and data type.
-            drs = mdsDataDictionary.Tables("DataDict").Select("DSetId='" & fgSelect(row, 4) & "' and FieldId Like '" & fgSelect(row, 1) & "%'")
+            drs = mdsDataDictionary.Tables("DataDict").Select("DSetId='" & fgSelect(row, 4) & "' and FieldId Like '" & fgSelect(row, 1).ToString.Replace("'", "''") & "%'")
 
             If Not IsNothing(drs) AndAlso drs.Length > 0 Then
                 ' Look up the table prefix.
@@ -285,7 +289,12 @@ Partial Public Class SelectWizardControl
                             ' With "<" or ">" the value is accepted without ValidateValues; every
                             ' other operator, including a Nothing translation, goes through it.
                             If Not [Operator] = "<" And Not [Operator] = ">" Then
-                                If Not ValidateValues(TablePrefix, VerificationText, Value, fgSelect(row, 1), fgSelect(row, 2), drs(0).Item("DataType")) Then
+                                If drs Is Nothing OrElse drs.Length = 0 Then
+                                    mRowWithError = row
+                                    fgSelect.SetCellStyle(row, 3, "Error")
+                                    UpdateStatus("Field Unknown")
+                                    Return False
+                                ElseIf Not ValidateValues(TablePrefix, VerificationText, Value, fgSelect(row, 1), fgSelect(row, 2), drs(0).Item("DataType")) Then
                                     mRowWithError = row
                                     fgSelect.SetCellStyle(row, 3, "Error")
                                     UpdateStatus(Value)
@@ -303,7 +312,12 @@ Partial Public Class SelectWizardControl
                                 UpdateStatus("OK")
                             End If
                         Else
-                            If Not ValidateValues(TablePrefix, VerificationText, Value, fgSelect(row, 1), fgSelect(row, 2), drs(0).Item("DataType")) Then
+                            If drs Is Nothing OrElse drs.Length = 0 Then
+                                mRowWithError = row
+                                fgSelect.SetCellStyle(row, 3, "Error")
+                                UpdateStatus("Field Unknown")
+                                Return False
+                            ElseIf Not ValidateValues(TablePrefix, VerificationText, Value, fgSelect(row, 1), fgSelect(row, 2), drs(0).Item("DataType")) Then
                                 mRowWithError = row
                                 fgSelect.SetCellStyle(row, 3, "Error")
                                 UpdateStatus(Value)
@@ -384,7 +398,7 @@ Partial Public Class SelectWizardControl
                     If fgSelect(e.Row, 1) Is Nothing Then Exit Sub
 
                     ' Look up the table prefix.
-                    drs = mdsDataDictionary.Tables("DataDict").Select("FieldId='" & fgSelect(Me.mCrntGridRow, 1) & "'", "DataSetSeq")
+                    drs = mdsDataDictionary.Tables("DataDict").Select("FieldId='" & fgSelect(Me.mCrntGridRow, 1).ToString.Replace("'", "''") & "'", "DataSetSeq")
 
                     If Not drs Is Nothing AndAlso drs.Length > 0 Then
                         If drs(0).Item("LookupFlag").ToString.Trim.Length = 0 And drs(0).Item("TblId").ToString.Trim.Length = 0 Then
@@ -507,8 +521,8 @@ Partial Public Class SelectWizardControl
                 ' Reset the style of all the columns with error styles.
                 For c = 1 To fgSelect.Cols.Count - 1
 
-                    ' Empty cells are skipped, so an empty cell keeps whatever style it has.
-                    If fgSelect(r, c) Is Nothing Then
+                    ' Empty cells without a style of their own are skipped.
+                    If fgSelect(r, c) Is Nothing AndAlso fgSelect.GetCellStyle(r, c) Is Nothing Then
                         Continue For
                     End If
 
