@@ -131,6 +131,8 @@ Partial Public Class SelectWizardControl
     Public Function LoadValuesStuff() As String
         Try
             mCrntGridRow = Me.fgSelect.Row
+            mValuesFormCaption = String.Empty
+            mDataType = Nothing
 
             mdrDataDict = mdsDataDictionary.Tables("DataDict").Select("DSetId='" & Me.fgSelect(mCrntGridRow, GridCols.DataSets) & "' and FieldId='" & Me.fgSelect(mCrntGridRow, GridCols.Fields) & "'")
 
@@ -439,17 +441,17 @@ Partial Public Class SelectWizardControl
 
             ColonIndex = SelectStmt.IndexOf(",")
             If ColonIndex > -1 Then
-                For charCount As Int32 = ColonIndex To 0 Step -1
+                For charCount As Int32 = ColonIndex - 1 To 0 Step -1
                     If SelectStmt.Chars(charCount) <> " "c Then
-                        CodeAndDesc(0) = CodeAndDesc(0) & SelectStmt.Chars(charCount)
+                        CodeAndDesc(0) = SelectStmt.Chars(charCount) & CodeAndDesc(0)
                     Else
                         Exit For
                     End If
                 Next
-                For charCount As Int32 = ColonIndex To SelectStmt.Length - 1
+                For charCount As Int32 = ColonIndex + 1 To SelectStmt.Length - 1
                     If SelectStmt.Chars(charCount) <> " "c Then
                         CodeAndDesc(1) = CodeAndDesc(1) & SelectStmt.Chars(charCount)
-                    ElseIf CodeAndDesc(1).Length > 0 Then
+                    ElseIf Not String.IsNullOrEmpty(CodeAndDesc(1)) Then
                         Exit For
                     End If
                 Next
