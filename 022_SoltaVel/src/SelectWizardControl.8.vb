@@ -33,8 +33,10 @@ Partial Public Class SelectWizardControl
         Handles fgSelectCtx.Opening
         Try
             ' Right clicks on row 0 get no menu. Opening the menu before any mouse press leaves
-            ' mMouseEvntArgs as Nothing, and the error dialog is shown.
-            If mMouseEvntArgs.Button = Windows.Forms.MouseButtons.Right Then
+            ' mMouseEvntArgs as Nothing, and no menu is shown.
+            If mMouseEvntArgs Is Nothing Then
+                e.Cancel = True
+            ElseIf mMouseEvntArgs.Button = Windows.Forms.MouseButtons.Right Then
                 If mHTI.Row = 0 Then
                     e.Cancel = True
                 End If
