@@ -233,7 +233,7 @@ Partial Public Class SelectWizardControl
             fgSelect.Cols(4).Visible = False
 
             fgSelect.Cols(3).WidthDisplay = Me.fgSelect.Width - (fgSelect.Cols(0).WidthDisplay + fgSelect.Cols(1).WidthDisplay + _
-                fgSelect.Cols(2).WidthDisplay + fgSelect.Cols(3).WidthDisplay)
+                fgSelect.Cols(2).WidthDisplay)
             fgSelect.ShowButtons = ShowButtonsEnum.Always
             fgSelect.AllowSorting = AllowSortingEnum.None
 
