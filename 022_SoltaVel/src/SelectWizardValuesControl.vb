@@ -246,7 +246,7 @@ Public Class SelectWizardValuesControl
                     strArray2 = CStr(mSWF.fgSelect.Item(mCrntGridRow, GridCols.Descriptions).ToString).Split(" ")
                     For lArray = 0 To strArray.Length - 1
                         For lRow = 1 To fgValues.Rows.Count - 1
-                            If fgValues.Item(lRow, GridCols.Codes) = Trim(strArray(lArray).ToUpper) Then
+                            If Trim(Convert.ToString(fgValues.Item(lRow, GridCols.Codes))).ToUpper = Trim(strArray(lArray).ToUpper) Then
                                 fgValues.Item(lRow, GridCols.Selects) = True
                             Else
                                 If IsNumeric(fgValues.Item(lRow, GridCols.Codes)) And IsNumeric(Trim(strArray(lArray))) Then 'The arg value can be > 5 chars which will cause numbers to be strings so the values must be tested to see if they are numbers as well.
@@ -262,7 +262,7 @@ Public Class SelectWizardValuesControl
                     Next
                     For lArray2 = 0 To strArray2.Length - 1
                         For lRow = 1 To fgValues.Rows.Count - 1
-                            If fgValues.Item(lRow, GridCols.Codes) = Trim(strArray2(lArray2).ToUpper) Then
+                            If Trim(Convert.ToString(fgValues.Item(lRow, GridCols.Codes))).ToUpper = Trim(strArray2(lArray2).ToUpper) Then
                                 fgValues.Item(lRow, GridCols.Selects) = True
                             Else
                                 If IsNumeric(fgValues.Item(lRow, GridCols.Codes)) And IsNumeric(Trim(strArray2(lArray2))) Then 'The arg value can be > 5 chars which will cause numbers to be strings so the values must be tested to see if they are numbers as well.
