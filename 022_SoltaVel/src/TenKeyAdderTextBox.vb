@@ -286,7 +286,7 @@ Friend Class TenKeyAdderTextBox
                 Else
                     ' Place the current value into the float value if it is valid, otherwise complain and return immediately.
                     If Me.ValidValue Then
-                        msngCurrentValue = Convert.ToSingle(Me.Text)
+                        msngCurrentValue = Convert.ToSingle(Me.Text, CultureInfo.InvariantCulture)
                     Else
                         ' Let the user know his entry was invalid.
                         Beep()
@@ -334,7 +334,7 @@ Friend Class TenKeyAdderTextBox
 
         ' Ensure that the string is a valid decimal value.
         Try
-            Convert.ToDecimal(Me.Text)
+            Convert.ToDecimal(Me.Text, CultureInfo.InvariantCulture)
             ' Any parseable text clears the operator flag, even if the bounds checks below then
             ' fail. ProcessEnterKey also calls this.
             mblnLastKeyWasOperator = False
