@@ -13,9 +13,11 @@ Partial Public Class draderexGrid
     ''' </summary>
     Private Sub ctxGridMenu_Popup(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
         Try
-            ' The event is not cancelled here, so the menu opens with whatever state it was last
-            ' given.
-            If mShowContextMenu = False Then Exit Sub
+            ' The event is cancelled here, so the menu does not open when it is switched off.
+            If mShowContextMenu = False Then
+                e.Cancel = True
+                Exit Sub
+            End If
 
             ctxMenuGrid.Font = FontInfoList(cUtils.MenuFontIndex).RegFontNL
 
