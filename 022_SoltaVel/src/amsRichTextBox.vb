@@ -370,7 +370,7 @@ Public Class amsRichTextBox
 
         Try
             ' See if a base class wants the keystroke...
-            MyBase.IsInputKey(keyData)
+            If MyBase.IsInputKey(keyData) Then Return True
 
             ' Look for Tab
             Select Case keyData
