@@ -76,7 +76,7 @@ Public Class amsToolBar
         Try
             Dim toolbarBtn As System.Windows.Forms.ToolBarButton
             For Each toolbarBtn In Buttons
-                If toolbarBtn.Tag.ModDescription = btnText Then
+                If Not toolbarBtn.Tag Is Nothing AndAlso toolbarBtn.Tag.ModDescription = btnText Then
                     Return toolbarBtn
                 End If
             Next
