@@ -52,10 +52,12 @@ Public Class amsToolStrip
     ''' </summary>
     Public Function FindToolbarButton() As System.Windows.Forms.ToolStripButton
         Try
-            For Each b As ToolStripButton In Items
+            For Each item As ToolStripItem In Items
+                Dim b As ToolStripButton = TryCast(item, ToolStripButton)
+                If b Is Nothing Then Continue For
                 Dim rect As System.Drawing.Rectangle = b.Bounds
                 If mMouseEvntArgs.X >= rect.X And mMouseEvntArgs.X <= (rect.Left + rect.Width) Then
-                    If mMouseEvntArgs.Y >= Me.Top And mMouseEvntArgs.Y <= Me.Height Then
+                    If mMouseEvntArgs.Y >= 0 And mMouseEvntArgs.Y <= Me.Height Then
                         Return b
                     End If
                 End If
@@ -68,9 +70,9 @@ Public Class amsToolStrip
 
     Public Function ToolBarButtonExists(ByVal sBtnTag As Object) As Boolean
         Try
-            Dim toolbarBtn As System.Windows.Forms.ToolStripButton
+            Dim toolbarBtn As System.Windows.Forms.ToolStripItem
             For Each toolbarBtn In Items
-                If toolbarBtn.Tag = sBtnTag Then
+                If TypeOf toolbarBtn Is System.Windows.Forms.ToolStripButton AndAlso toolbarBtn.Tag = sBtnTag Then
                     Return True
                 End If
             Next
@@ -81,11 +83,11 @@ Public Class amsToolStrip
 
     Public Function GetButtonByText(ByVal btnText As String) As System.Windows.Forms.ToolStripButton
         Try
-            Dim toolbarBtn As System.Windows.Forms.ToolStripButton
+            Dim toolbarBtn As System.Windows.Forms.ToolStripItem
             ' The match is on the late-bound ModDescription member of each item's Tag.
             For Each toolbarBtn In Items
-                If toolbarBtn.Tag.ModDescription = btnText Then
-                    Return toolbarBtn
+                If TypeOf toolbarBtn Is System.Windows.Forms.ToolStripButton AndAlso toolbarBtn.Tag IsNot Nothing AndAlso toolbarBtn.Tag.ModDescription = btnText Then
+                    Return DirectCast(toolbarBtn, System.Windows.Forms.ToolStripButton)
                 End If
             Next
         Catch ex As Exception
