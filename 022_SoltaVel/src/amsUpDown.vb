@@ -319,12 +319,12 @@ Partial Public Class amsUpDown : Inherits DRADEREXNumeric
                 ' Round the new value to the desired number 
                 ' of decimal places.
                 dblNewValue = CType(sngNewValue, Decimal)
-                Decimal.Round(dblNewValue, Me.DecimalDigits)
+                dblNewValue = Decimal.Round(dblNewValue, Me.DecimalDigits)
 
                 ' Calculate the new value and round it.
                 dblIncrement = CType(sngIncrement, Decimal)
                 dblNewValue = dblNewValue + dblIncrement
-                Decimal.Round(dblNewValue, Me.DecimalDigits)
+                dblNewValue = Decimal.Round(dblNewValue, Me.DecimalDigits)
 
                 ' Bug fix for MS Access version:
                 sngNewValue = CType(dblNewValue, Single)
@@ -412,13 +412,13 @@ Partial Public Class amsUpDown : Inherits DRADEREXNumeric
 
             ' Round it to the designated number of decimal places.
             dblValue = CType(sngReturnValue, Decimal)
-            Decimal.Round(dblValue, Me.DecimalDigits)
+            dblValue = Decimal.Round(dblValue, Me.DecimalDigits)
             sngReturnValue = CType(dblValue, Single)
 
             Return sngReturnValue
 
         Catch ex As Exception
-            Call GarreFenDlg.ShowError("An error occurred in SoltaVel:AmsUpDown:GetValueAsSingle", ex)
+            Throw
         End Try
     End Function
 
@@ -493,6 +493,12 @@ Partial Public Class amsUpDown : Inherits DRADEREXNumeric
     ''' <exception cref="None.">None.</exception>
     Private Sub ElapsedEventHandler(ByVal sender As Object, ByVal e As EventArgs)
         Try
+            ' A disabled button receives no mouse-up, so the repeat ends here instead.
+            If mbtnTimed Is Nothing OrElse Not mbtnTimed.Enabled Then
+                Me.DestroyTimer()
+                mbtnTimed = Nothing
+                Exit Sub
+            End If
             Dim timerCur As System.Windows.Forms.Timer, intInterval As Integer
             ' Any button other than the up button decrements, which covers the down button.
             If mbtnTimed Is mbtnUp Then
