@@ -784,6 +784,7 @@ Partial Public Class draderexButton
                 e.Graphics.DrawString(Me.Text, Me.Font, foreColor, Me.ClientRectangle, strFormat)
             End Using
         End If
+        strFormat.Dispose()
 
     End Sub
 
