@@ -106,9 +106,11 @@ Public Class draderexDropDown
                     Me.DroppedDown = True
                 End If
             ElseIf (e.KeyCode = Keys.Return) Or (e.KeyCode = Keys.Enter) Then
-                ' Enter always copies the selected code and marks the field changed, even when the
-                ' selection has not moved.
-                mTextBuffer = CType(SelectedItem, DropDownItem).Code
+                ' Enter copies the selected code, if any, and always marks the field changed, even
+                ' when the selection has not moved.
+                If TypeOf SelectedItem Is DropDownItem Then
+                    mTextBuffer = CType(SelectedItem, DropDownItem).Code
+                End If
                 mFieldChanged = True
                 RaiseEvent ProcessControl(Me, iDraderexBufferControl.UserAction.EnterKey)
             End If
@@ -636,7 +638,9 @@ Public Class draderexDropDown
 
             If Not Me.Parent Is Nothing Then
                 Dim sizeText As SizeF
-                sizeText = Me.CreateGraphics.MeasureString("Test String", Me.Font)
+                Using grfxText As Graphics = Me.CreateGraphics()
+                    sizeText = grfxText.MeasureString("Test String", Me.Font)
+                End Using
                 Dim nDropDownHeight As Single = sizeText.Height
                 ' The height is one rounded-up text line per item plus 10 pixels. For example, 6
                 ' items with a 13.6-pixel line give 6 * 14 + 10 = 94. If that does not fit between
@@ -873,7 +877,9 @@ Public Class draderexDropDown
             If Not Me.Parent Is Nothing Then
                 If Me.Items.Count > 0 Then
                     Dim sizeText As SizeF
-                    sizeText = Me.CreateGraphics.MeasureString("Test String", Me.Font)
+                    Using grfxText As Graphics = Me.CreateGraphics()
+                        sizeText = grfxText.MeasureString("Test String", Me.Font)
+                    End Using
                     Dim nDropDownHeight As Single = sizeText.Height
                     ' This is the same height rule as in LoadList, reapplied because the line
                     ' height depends on the font.
@@ -918,8 +924,8 @@ Public Class draderexDropDown
             MyBase.OnDropDown(e) 'Fires any code that may be attached in subclasses or by VBA
 
             'this updates the drop-down width
+            grfx = Me.CreateGraphics()
             For Each item As DropDownItem In Me.Items
-                grfx = Me.CreateGraphics()
 
                 Dim nWidth As Integer = grfx.MeasureString(item.Description, Me.Font).Width + 15
                 If nWidth > nMaxDropDownWidth Then
