@@ -195,7 +195,7 @@ Partial Public Class draderexGrid
             Dim NumberOfDescreteRows As Integer = CInt(Me.BottomRow - Me.TopRow + 1)
             Dim Scrollup As Boolean
             ' Worked example, scrolling down with 20 visible rows and a new bottom of 120:
-            ' BottomRow 120, TopRow 120 - 20 - 1 = 99, so the window spans 22 rows.
+            ' BottomRow 120, TopRow 120 - 20 + 1 = 101, so the window spans 20 rows.
             If e.NewRange.r1 < e.OldRange.r1 Then
                 ' scrolling up
                 Scrollup = False
@@ -206,7 +206,7 @@ Partial Public Class draderexGrid
                 Scrollup = True
                 BottomRow = e.NewRange.r2
 
-                TopRow = CInt(BottomRow - NumberOfDescreteRows - 1)
+                TopRow = CInt(BottomRow - NumberOfDescreteRows + 1)
             End If
 
             If TopRow < Me.Rows.Fixed Then
@@ -216,8 +216,8 @@ Partial Public Class draderexGrid
                 BottomRow = Me.TotalRows + Me.mServerRowToLocalRowAdj
             End If
 
-            ' Three times the window is looked at ahead of it, e.g. (120 - 99) * 3 = 63, so rows
-            ' up to 183 (capped at the last row) are checked for gaps.
+            ' Three times the window is looked at ahead of it, e.g. (120 - 101) * 3 = 57, so rows
+            ' up to 177 (capped at the last row) are checked for gaps.
             RowsToLoad = (BottomRow - TopRow) * 3
             ' The True branch handles downward scrolling. It searches forward from TopRow for the
             ' first unloaded row.
@@ -348,7 +348,7 @@ Partial Public Class draderexGrid
                 If e.Delta < 0 Then
                     ' Make the grid font bigger
                     If mAutoAdjustGrid Then
-                        If Common.MinAutoFontIndex < Common.GridFontList.Count - 1 Then
+                        If Common.StdGridFontIndex < Common.GridFontList.Count - 1 Then
                             Common.StdGridFontIndex += 1
                             UserSettingsSavedInDatabaseOnServer.UserSettings.SizeOfStandardAutoSizeGridFont = Common.GetPercentScreenHeightBasedOnGridFontIndex(Common.StdGridFontIndex)
                         End If
