@@ -310,6 +310,7 @@ Partial Public Class draderexGrid
                             End Try
                             If ErrCode = 0 Then
                                 DevExpress.XtraEditors.XtraMessageBox.Show(Me, "There was a problem opening the file " & .ExportFileName & ".", "File was not opened", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                prc.Dispose()
                                 Return
                             Else
                                 prc.Dispose()
@@ -370,7 +371,7 @@ Partial Public Class draderexGrid
             CPrint.PrintInfo.PageHeaderRight = Format(cUtils.GetDateTime, "MM-dd-yy hh:mm:ss")
             CPrint.PrintInfo.PageFooter = ""
             CPrint.PrintInfo.PageFooterCenter = ""
-            CPrint.PrintInfo.PageFooterRight = "\\p of \\P"
+            CPrint.PrintInfo.PageFooterRight = "\p of \P"
             CPrint.PrintInfo.ProgressCaption = "Rendering Grid"
             CPrint.PrintInfo.PageSettings.Landscape = True
             ' Margins are in hundredths of an inch, so each side is 50, or half an inch. The
