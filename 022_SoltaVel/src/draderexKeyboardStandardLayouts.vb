@@ -155,8 +155,8 @@ Module draderexKeyboardStandardLayouts
     Public Sub TurnOffCapsLock()
         If Control.IsKeyLocked(Keys.CapsLock) Then
             ''Turn off CapsLock Set Keyboard-LED
-            keybd_event(System.Windows.Forms.Keys.CapsLock, &H45, &H1, 0)
-            keybd_event(System.Windows.Forms.Keys.CapsLock, &H45, &H1 Or &H2, 0)
+            keybd_event(System.Windows.Forms.Keys.CapsLock, &H3A, 0, 0)
+            keybd_event(System.Windows.Forms.Keys.CapsLock, &H3A, &H2, 0)
         End If
     End Sub
 
