@@ -26,6 +26,7 @@ Public Class draderexLookupForm
     Private marrLookupSelector() As DRADEREXLookupSelector
     Private marrButtons() As Button
     Private marrLabels() As Label
+    Private mToolTip As New ToolTip()
 
     Private mblnFormHandlesEscapeKey As Boolean = False
     Private mblnCancelClicked As Boolean = False
@@ -87,6 +88,7 @@ Public Class draderexLookupForm
                     Next
                 End If
 
+                mToolTip.RemoveAll()
                 If Not IsNothing(marrButtons) Then
                     For intIndex As Integer = marrButtons.GetUpperBound(0) To 0 Step -1
                         If Not IsNothing(marrButtons(intIndex)) Then
@@ -142,13 +144,13 @@ Public Class draderexLookupForm
                                 .Text = ">"
                                 AddHandler .Click, AddressOf AddSelectedButton_Click
 
-                                Dim ToolTip3 As New ToolTip()
+                                Dim ToolTip3 As ToolTip = mToolTip
                                 ToolTip3.SetToolTip(marrButtons(intIndex), "Moves the selected item from the available items list to the selected items list.  You may click this button or press the Shift and '>' keys.")
 
                             Case ButtonIndex.AddAll
                                 .Text = ">>"
 
-                                Dim ToolTip2 As New ToolTip()
+                                Dim ToolTip2 As ToolTip = mToolTip
                                 ToolTip2.SetToolTip(marrButtons(intIndex), "Moves ALL of the items from the available items list to the selected items list.")
 
                                 AddHandler .Click, AddressOf AddAllButton_Click
@@ -157,14 +159,14 @@ Public Class draderexLookupForm
                                 .Text = "<"
                                 AddHandler .Click, AddressOf RemoveSelectedButton_Click
 
-                                Dim ToolTip2 As New ToolTip()
+                                Dim ToolTip2 As ToolTip = mToolTip
                                 ToolTip2.SetToolTip(marrButtons(intIndex), "Moves the selected item from the selected items list to the available items list.  You may click this button or press the Shift and '<' keys.")
 
                             Case ButtonIndex.RemoveAll
                                 .Text = "<<"
                                 AddHandler .Click, AddressOf RemoveAllButton_Click
 
-                                Dim ToolTip2 As New ToolTip()
+                                Dim ToolTip2 As ToolTip = mToolTip
                                 ToolTip2.SetToolTip(marrButtons(intIndex), "Moves ALL of the items from the selected items list to the available items list.  You may click this button or press the Shift and '<' keys.")
                         End Select
                     End With
@@ -306,6 +308,7 @@ Public Class draderexLookupForm
                     Next
                 End If
 
+                Dim blnHeaderRow As Boolean = blnFirstLineRead AndAlso sqlReader Is Nothing
                 If blnFirstLineRead Then
                     blnFirstLineRead = False
 
@@ -355,7 +358,9 @@ Public Class draderexLookupForm
                         End If
                     End If
 
-                Else
+                End If
+
+                If Not blnHeaderRow Then
                     If strRowData.Length > 0 Then
                         'The strRowData array includes the item description data.
                         lviNew = New ListViewItem(strRowData(0))
@@ -387,11 +392,13 @@ Public Class draderexLookupForm
             If tblookup.draderexMultipleSelection Then
 
                 'Load colum headers into selected item DRADEREXLookupSelector
-                For intIndex As Integer = 0 To marrHeaders.Length - 1
-                    ' Each ListView is given its own ColumnHeader objects, so the selected list
-                    ' gets clones of the headers.
-                    marrHeaders(intIndex) = CType(marrHeaders(intIndex).Clone, ColumnHeader)
-                Next
+                If Not IsNothing(marrHeaders) Then
+                    For intIndex As Integer = 0 To marrHeaders.Length - 1
+                        ' Each ListView is given its own ColumnHeader objects, so the selected list
+                        ' gets clones of the headers.
+                        marrHeaders(intIndex) = CType(marrHeaders(intIndex).Clone, ColumnHeader)
+                    Next
+                End If
 
                 marrLookupSelector(1).InitializeListView(marrHeaders, Nothing, 31, marrLookupSelector(PRIMARY_LOOKUP_SELECTOR_INDEX))
                 marrLookupSelector(1).LayoutTextBoxes()
@@ -1226,6 +1233,10 @@ Public Class draderexLookupForm
             ' state alive.
             LoadDataToForm()
             CopyFromAssistorTextBox()
+            UpdateEnvironmentColors()
+            If Not marrLookupSelector Is Nothing Then
+                marrLookupSelector(0).SetInitialFocus()
+            End If
         Catch ex As Exception
             GarreFenDlg.ShowError("An error has occurred in draderexLookupForm.OnVisibleChanged.", ex)
         End Try
@@ -1306,6 +1317,10 @@ Public Class draderexLookupForm
         If Visible AndAlso Not marrLookupSelector Is Nothing Then
             marrLookupSelector(0).SetInitialFocus()
         End If
+    End Sub
+
+    Private Sub draderexLookupForm_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Disposed
+        mToolTip.Dispose()
     End Sub
 
     ''' <summary>
@@ -1730,7 +1745,7 @@ Public Class draderexLookupForm
                 intPos = intLen
                 While intPos <= intStartingPos
                     intCommaPos = SqlStatement.IndexOf(",", intPos)
-                    If intCommaPos > -1 Then    ' Not the end of the Select Clause
+                    If intCommaPos > -1 AndAlso intCommaPos < intStartingPos Then    ' Not the end of the Select Clause
                         strFieldName = SqlStatement.Substring(intPos, intCommaPos - intPos).Trim
                         strAlias = ConvertProperCaseToSpaces(strFieldName)
                         If strAlias.ToUpper.EndsWith("CD") Then
@@ -1747,7 +1762,7 @@ Public Class draderexLookupForm
                         End If
                         intPos = intCommaPos
                     Else    ' End of the Select Clause (last Select field)
-                        strFieldName = SqlStatement.Substring(intPos + 1, intStartingPos - intPos - 2).Trim
+                        strFieldName = SqlStatement.Substring(intPos, intStartingPos - intPos).Trim
                         strAlias = ConvertProperCaseToSpaces(strFieldName)
                         If strAlias.ToUpper.EndsWith("CD") Then
                             intCurPos = strAlias.Length - 2
