@@ -253,14 +253,18 @@ Imports Draderex.Utils
         MyBase.OnGotFocus(e)
         ' Drawn straight onto the control. The relayout below invalidates, and OnPaint then
         ' redraws the rectangle while this is the form's active control.
-        System.Windows.Forms.ControlPaint.DrawFocusRectangle(Me.CreateGraphics(), Me.ClientRectangle)
+        Using g As System.Drawing.Graphics = Me.CreateGraphics()
+            System.Windows.Forms.ControlPaint.DrawFocusRectangle(g, Me.ClientRectangle)
+        End Using
         LayoutTabPages()
     End Sub
 
     Protected Overrides Sub OnLostFocus(ByVal e As System.EventArgs)
         MyBase.OnLostFocus(e)
         'Erase the focus rectangle by clearing the control
-        Me.CreateGraphics().Clear(Me.BackColor)
+        Using g As System.Drawing.Graphics = Me.CreateGraphics()
+            g.Clear(Me.BackColor)
+        End Using
 
         ' If we have a Windows Form then invalidate the form
         ' so that the focus rectangle is erased properly.
@@ -435,7 +439,7 @@ Imports Draderex.Utils
                 ' Takes the first other tab, in control order, in the same column whose bottom
                 ' edge comes within 5 pixels of this tab's top. Columns only line up when tabs
                 ' share widths, as in Normal mode.
-                If tpz.Left = TabPage.Left And tpz.Bottom + 5 > TabPage.Top Then
+                If tpz.Left = TabPage.Left And tpz.Bottom + 5 > TabPage.Top And tpz.Bottom <= TabPage.Top + 5 Then
                     Return tpz
                 End If
             End If
@@ -448,9 +452,10 @@ Imports Draderex.Utils
 
         For Each tpz As draderexTabPage In Me.Controls
             If tpz IsNot TabPage Then
-                ' Takes the first other tab in the same column that lies lower than this one.
+                ' Takes the first other tab in the same column that lies lower than this one,
+                ' with its top edge within 5 pixels of this tab's bottom, so the next row down.
                 ' Columns only line up when tabs share widths.
-                If tpz.Left = TabPage.Left And tpz.Top > TabPage.Top Then
+                If tpz.Left = TabPage.Left And tpz.Top > TabPage.Top And tpz.Top < TabPage.Bottom + 5 Then
                     Return tpz
                 End If
             End If
@@ -468,7 +473,12 @@ Imports Draderex.Utils
             strTabPages = TabStr.Split(mTabPageDelimiter)
             ' Replaces every existing child, so the tab pages are the only controls this control
             ' holds.
+            Dim oldTabPages(Me.Controls.Count - 1) As Control
+            Me.Controls.CopyTo(oldTabPages, 0)
             Me.Controls.Clear()
+            For Each oldTabPage As Control In oldTabPages
+                oldTabPage.Dispose()
+            Next
 
             For intIndex As Integer = 0 To strTabPages.Length - 1
                 Dim tabPageZ As New draderexTabPage()
@@ -532,7 +542,9 @@ Imports Draderex.Utils
             For Each tp As draderexTabPage In Me.Controls
                 If AutoSizeTabPageMode = AutoSizeTabMode.Text Then
                     ' The width is the measured text plus 6 pixels of padding.
-                    tp.Size = New System.Drawing.Size((Me.CreateGraphics.MeasureString(tp.Text, Me.Font).ToSize.Width + 6), mTabHeight)
+                    Using g As System.Drawing.Graphics = Me.CreateGraphics()
+                        tp.Size = New System.Drawing.Size((g.MeasureString(tp.Text, Me.Font).ToSize.Width + 6), mTabHeight)
+                    End Using
                 ElseIf AutoSizeTabPageMode = AutoSizeTabMode.Normal Then
                     tp.Size = New System.Drawing.Size(mTabWidth, mTabHeight)
                 ElseIf AutoSizeTabPageMode = AutoSizeTabMode.TabControl Then
@@ -544,6 +556,8 @@ Imports Draderex.Utils
                         Dim intWrapTabsCount As Integer = Me.Width \ mTabWidth
                         If intWrapTabsCount > 0 Then
                             autoTabWidth = Me.ClientSize.Width \ intWrapTabsCount
+                        Else
+                            autoTabWidth = Me.ClientSize.Width
                         End If
                     Else
                         ' All tabs fit on one row, so they share the client width evenly; three
