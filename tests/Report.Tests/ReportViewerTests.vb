@@ -25,6 +25,20 @@ Public Class ReportViewerTests
         Next
     End Sub
 
+    ''' <summary>A quoted report path and a quoted printer name that reached the program split at their
+    ''' spaces: each is joined again on its own, and the option after them is read.</summary>
+    <Fact>
+    Public Sub CommandLineJoinsQuotedValuesSplitAtTheirSpaces()
+        Dim parsed As TalmeLio.CommandLine = Nothing
+        ' A refused command line is shown in a dialog, which would wait here for a user.
+        Dim parse As New Threading.Thread(Sub() parsed = New TalmeLio.CommandLine({"BelreLin.exe", """C:\My", "Reports\r.arf""", "/P", """Front", "Desk""", "/C", "2"})) With {.IsBackground = True}
+        parse.Start()
+        Assert.True(parse.Join(30000), "the command line was refused")
+        Assert.Equal("""C:\My Reports\r.arf""", parsed.ReportPathName)
+        Assert.Equal("""Front Desk""", parsed.PrinterName)
+        Assert.Equal(2, parsed.Copies)
+    End Sub
+
     ''' <summary>/P: the chosen pages go to the printer as many times as asked.</summary>
     <Fact>
     Public Sub PrintOptionPrintsThePagesAndCopiesAsked()
@@ -198,6 +212,61 @@ Public Class ReportViewerTests
             main.Invoke(Sub() Assert.DoesNotContain(Application.OpenForms.Cast(Of Form)(), Function(f) f.Text = "Application Startup Error"))
         Finally
             main.Invoke(Sub() main.Close())
+        End Try
+    End Sub
+
+    ''' <summary>Export: when Excel cannot open the exported file, OK leaves the viewer running.</summary>
+    <Fact>
+    Public Sub ExcelThatCannotOpenTheExportLeavesTheViewerRunning()
+        Using regedit As Process = Process.Start(Path.Combine(ReportRun.BinFolder, "Windows", "regedit"), "/s """ & Path.Combine(ReportRun.BinFolder, "Office.reg") & """")
+            regedit.WaitForExit()
+        End Using
+        Dim report As String = ReportRun.SampleCopy()
+        Dim csv As String = Path.ChangeExtension(report, "csv")
+        Dim main As BelreLin.MainForm = ReportRun.Show(Function() New BelreLin.MainForm() With {.CommandLine = New TalmeLio.CommandLine({"BelreLin.exe", report})})
+        Dim viewer As TalmeLio.Viewer = ReportRun.Find(Of TalmeLio.Viewer)(main, "mViewer")
+        Dim before As Integer = Excel.Application.Running.Length
+        Try
+            ' The file is gone by the time Excel reads it.
+            main.BeginInvoke(New Action(Sub()
+                                            viewer.Report.ExportReportToCSV(csv)
+                                            File.Delete(csv)
+                                            Using starter As New TalmeLio.ApplicationStarterForm() With {.Report = viewer.Report, .ExportedFileType = TalmeLio.ApplicationStarterForm.ExportFileType.CSV, .ExportedFileName = csv}
+                                                starter.ShowDialog(main)
+                                            End Using
+                                        End Sub))
+            Dim starterForm As Form = Nothing
+            Assert.True(ViewerHost.WaitFor(Function()
+                                               starterForm = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Name = "ApplicationStarterForm" AndAlso f.IsHandleCreated)
+                                               Return starterForm IsNot Nothing
+                                           End Function), "no window offering the programs")
+            Assert.True(ViewerHost.WaitFor(Function() CBool(starterForm.Invoke(Function() ReportRun.Find(Of RadioButton)(starterForm, "mrbExcel").Checked))), "Excel is not offered")
+            starterForm.Invoke(Sub() ReportRun.Find(Of Button)(starterForm, "mbtnOK").PerformClick())
+            Assert.True(ViewerHost.WaitFor(Function() Excel.Application.Running.Length > before), "Excel was not started")
+            ' Excel's thread fails on the file at once; the viewer is still there after it.
+            Threading.Thread.Sleep(2000)
+            main.Invoke(Sub() Assert.True(viewer.ReportOpen))
+        Finally
+            main.Invoke(Sub() main.Close())
+        End Try
+    End Sub
+
+    ''' <summary>The toolbar's zoom box and the Zoom To window's list each zoom level once.</summary>
+    <Fact>
+    Public Sub ZoomBoxesListEachLevelOnce()
+        Dim dialog As TalmeLio.ZoomToForm = ReportRun.Show(Function() New TalmeLio.ZoomToForm())
+        Try
+            dialog.Invoke(Sub()
+                              Dim zoom As TalmeLio.ZoomComboBox = ReportRun.Find(Of ToolStrip)(dialog, "ToolStrip1").Items.OfType(Of TalmeLio.ZoomComboBox)().Single()
+                              Dim levels As String() = zoom.Items.Cast(Of String)().ToArray()
+                              Assert.Equal(16, levels.Length)
+                              Assert.Equal(levels.Distinct().ToArray(), levels)
+                              Using toolbar As New TalmeLio.ViewerToolbar()
+                                  Assert.Equal(levels, toolbar.Items.OfType(Of TalmeLio.ZoomComboBox)().Single().Items.Cast(Of String)().ToArray())
+                              End Using
+                          End Sub)
+        Finally
+            dialog.Invoke(Sub() dialog.Close())
         End Try
     End Sub
 
