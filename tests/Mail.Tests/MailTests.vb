@@ -161,6 +161,60 @@ Public Class MailTests
     End Sub
 
     <Fact>
+    Public Sub CreateMail_DropsAnInvalidAddressWithBlanksAroundIt()
+        Dim answer As New Windows.Forms.Timer With {.Interval = 100}
+        AddHandler answer.Tick, Sub()
+                                    Dim dialog As DraderexMessage = Application.OpenForms.OfType(Of DraderexMessage)().FirstOrDefault(Function(f) f.Visible)
+                                    If dialog Is Nothing Then Return
+                                    answer.Stop()
+                                    dialog.Button1.PerformClick()
+                                End Sub
+        answer.Start()
+        Dim mail As Email = MailSendManager.CreateMail(New List(Of String) From {"good@example.com", " not an address "}, New List(Of String),
+                                                       New List(Of String), "Subject", "Body", New List(Of String))
+        answer.Dispose()
+
+        Assert.Equal({"good@example.com"}, mail.To.Select(Function(a) a.Address).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub SendMail_ModalThroughSimpleMapi_CancelledInTheComposeWindow_IsNotReportedAsSent()
+        MailClient.Program.Register(False)
+        Dim subject As String = "Cancelled " & Guid.NewGuid().ToString("N")
+        Dim mail As Email = MailSendManager.CreateMail(New List(Of String) From {"first@example.com"}, New List(Of String), New List(Of String),
+                                                       subject, "Body", New List(Of String))
+        Dim done As Email = Nothing
+        Try
+            Assert.True(MailSendManager.SendMail(mail, Sub(sent) done = sent, MailSendType.Modal))
+            ' The user cancels the mail client's compose window (its Cancel button answers Escape).
+            Dim window As String = ""
+            Assert.True(WaitFor(Function()
+                                    Using xdotool As Process = Process.Start(New ProcessStartInfo("xdotool", "search --onlyvisible --name ""^" & subject & " - Message$""") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+                                        window = xdotool.StandardOutput.ReadToEnd().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).FirstOrDefault()
+                                        xdotool.WaitForExit()
+                                    End Using
+                                    Return window IsNot Nothing
+                                End Function), "no compose window")
+            Using xdotool As Process = Process.Start("xdotool", "windowfocus " & window & " key --window " & window & " Escape")
+                xdotool.WaitForExit()
+            End Using
+
+            Assert.True(WaitFor(Function() done IsNot Nothing, 30000), "the callback did not come")
+            Assert.NotEqual(EmailSendStatus.SendSuccessful, done.SendStatus)
+            Assert.Null(SentMail(subject).Headers)
+        Finally
+            ' A launcher still waiting for the user is ended, as the client's exit does.
+            SyncLock cUtils.ProcsToKillIfNecessary
+                For Each launcher As Process In cUtils.ProcsToKillIfNecessary.ToList()
+                    If Not launcher.HasExited Then launcher.Kill()
+                Next
+            End SyncLock
+            WaitFor(Function() Not MailSendManager.Busy)
+            MailClient.Program.Register(True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SendMail_TheSameMailAgainAndAgainWithinThreeSeconds_TripsTheRunawayGuard()
         Dim state As FieldInfo = GetType(MailSendManager).GetField("_runawayState", BindingFlags.NonPublic Or BindingFlags.Static)
         Dim checkList As Object = GetType(MailSendManager).GetField("_runawayCheckList", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
