@@ -215,6 +215,26 @@ Public Class MailTests
     End Sub
 
     <Fact>
+    Public Sub SendMail_WhenTheSendCannotBeSetUp_StillCallsBackAndTakesTheNextMail()
+        Dim mail As Email = MailSendManager.CreateMail(New List(Of String) From {"first@example.com"}, New List(Of String), New List(Of String),
+                                                       "Not set up " & Guid.NewGuid().ToString("N"), "Body", New List(Of String))
+        ' The launcher's log cannot be made, so the manager never starts the launcher.
+        mail.LogFilePathName = Path.Combine(sFiles, "no such folder", "email_log.txt")
+        Dim done As Email = Nothing
+        Assert.True(MailSendManager.SendMail(mail, Sub(sent) done = sent))
+        Assert.True(WaitFor(Function() done IsNot Nothing AndAlso Not MailSendManager.Busy, 15000), "the callback did not come")
+        Assert.Same(mail, done)
+        Assert.Equal(EmailSendStatus.NotSet, done.SendStatus)
+        Dim dialog As GarreFenFrm = Nothing
+        Assert.True(WaitFor(Function()
+                                dialog = Application.OpenForms.OfType(Of GarreFenFrm)().FirstOrDefault(Function(f) f.Visible)
+                                Return dialog IsNot Nothing
+                            End Function, 15000))
+        Assert.Contains("An Unexpected exception occurred in the email process.", dialog.ErrString)
+        dialog.Close()
+    End Sub
+
+    <Fact>
     Public Sub SendMail_TheSameMailAgainAndAgainWithinThreeSeconds_TripsTheRunawayGuard()
         Dim state As FieldInfo = GetType(MailSendManager).GetField("_runawayState", BindingFlags.NonPublic Or BindingFlags.Static)
         Dim checkList As Object = GetType(MailSendManager).GetField("_runawayCheckList", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
