@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Reflection
 Imports SoltaVel
 Imports Xunit
 
@@ -39,6 +40,19 @@ Public Class LookupTests
         Finally
             Directory.Delete(folder, True)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub SqlLookup_NamesEachSelectedField_AndLeavesTheClausesAfterFromAlone()
+        ScreenForm.UseMainForm()
+        ' The SQL reader gives the query's fields readable aliases, which become the list's headers.
+        Dim readerType As Type = GetType(draderexLookupForm).GetNestedType("SQLDataReader", BindingFlags.NonPublic)
+        Dim reader As Object = Activator.CreateInstance(readerType, True)
+        Dim aliases As MethodInfo = readerType.GetMethod("BuildFieldNameAliases", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim rewrite = Function(sql As String) CStr(aliases.Invoke(reader, New Object() {sql}))
+        Assert.Equal("SELECT StateName as ""State Name"", Zip FROM States ORDER BY StateName, Zip",
+                     rewrite("SELECT StateName,Zip FROM States ORDER BY StateName, Zip"))
+        Assert.Equal("SELECT Zip FROM States", rewrite("SELECT Zip FROM States"))
     End Sub
 
 End Class

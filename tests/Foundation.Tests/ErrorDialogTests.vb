@@ -117,6 +117,39 @@ Public Class ErrorDialogTests
     End Sub
 
     <Fact>
+    Public Sub ShowError_WhileTheNextQueuedDialogIsOpen_WaitsForThatDialogToClose()
+        UseMainForm()
+        GarreFenDlg.StartErrorLogging()
+        Dim count As FieldInfo = GetType(GarreFenDlg).GetField("mErrorCount", BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim tag As String = Guid.NewGuid().ToString("N")
+        Dim shown = Function() Application.OpenForms.OfType(Of GarreFenFrm)().Where(Function(f) f.Visible AndAlso Find(Of TextBox)(f, "txtErrMsg").Text.EndsWith(tag)).ToList()
+        Dim shownText = Function(f As GarreFenFrm) Find(Of TextBox)(f, "txtErrMsg").Text
+        count.SetValue(Nothing, 0)
+        Try
+            ' A and B arrive together: A is shown and B waits for it.
+            GarreFenDlg.ShowError("A " & tag)
+            GarreFenDlg.ShowError("B " & tag)
+            Assert.True(WaitFor(Function() shown().Count = 1))
+            Assert.Equal("A " & tag, shownText(shown()(0)))
+            shown()(0).Close()
+            Assert.True(WaitFor(Function() shown().Count = 1 AndAlso shownText(shown()(0)) = "B " & tag))
+
+            ' C arrives while B is open: it waits for B as B waited for A.
+            GarreFenDlg.ShowError("C " & tag)
+            Assert.False(WaitFor(Function() shown().Count > 1, 1000), "C was shown next to B")
+            shown()(0).Close()
+            Assert.True(WaitFor(Function() shown().Count = 1 AndAlso shownText(shown()(0)) = "C " & tag))
+            shown()(0).Close()
+            Assert.True(WaitFor(Function() shown().Count = 0))
+        Finally
+            For Each f As GarreFenFrm In shown()
+                f.Close()
+            Next
+            count.SetValue(Nothing, 0)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub CheckErrorThreshold_SkipsTheSameErrorAndStopsABurstAfterTenDialogs()
         Dim t As Type = GetType(GarreFenDlg)
         Dim check As MethodInfo = t.GetMethod("CheckErrorThreshold", BindingFlags.NonPublic Or BindingFlags.Static)
