@@ -100,6 +100,23 @@ Public Class FieldControlsTests
     End Sub
 
     <Fact>
+    Public Sub DropDown_EnterBeforeAnyChoiceIsPicked_IsSentAsEnter()
+        Using f As New ScreenForm
+            Dim dd = f.Add(New draderexDropDown, 10, 10)
+            Dim actions As New List(Of iDraderexBufferControl.UserAction)
+            AddHandler dd.ProcessControl, Sub(ctl, ua) actions.Add(ua)
+            dd.draderexChoices = "A-Active;I-Inactive"
+            f.Show()
+            Assert.Equal(-1, dd.SelectedIndex)
+
+            GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dd, {New KeyEventArgs(Keys.Enter)})
+            Assert.Equal({iDraderexBufferControl.UserAction.EnterKey}, actions.ToArray())
+            Assert.True(dd.draderexFieldChanged)
+            Assert.Empty(ScreenForm.ErrorDialogs())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ChoiceAndCheckBox_PutTheirKeyLetterInTheBuffer()
         Using f As New ScreenForm
             Dim ch = f.Add(New DRADEREXChoice With {.Size = New Size(200, 60)}, 10, 10)

@@ -150,6 +150,62 @@ Public Class ErrorDialogTests
     End Sub
 
     <Fact>
+    Public Sub ShowError_ServerDetailWithABlankLine_StillShowsTheMessage()
+        UseMainForm()
+        GarreFenDlg.StartErrorLogging()
+        Dim msg As String = "Test error " & Guid.NewGuid().ToString("N")
+        ' The server's detail follows a null character; its lines end in CRLF and one is blank.
+        GarreFenDlg.ShowError(msg & vbNullChar & "Lookup failed on the server." & vbCrLf & vbCrLf & "In CUSTLOOKUP", Nothing)
+
+        Dim dlg As GarreFenFrm = Nothing
+        Assert.True(WaitFor(Function()
+                                dlg = Application.OpenForms.OfType(Of GarreFenFrm)().FirstOrDefault(Function(f) f.Visible)
+                                Return dlg IsNot Nothing
+                            End Function), "the error dialog did not open")
+        Try
+            Assert.Contains(msg, Find(Of TextBox)(dlg, "txtErrMsg").Text)
+        Finally
+            dlg.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PrintingDocs_AFullLastPageEndsThePrint_AndAPageRangePrintsOnlyItsPages()
+        Dim docs As New PrintingDocs
+        Dim t As Type = GetType(PrintingDocs)
+        Dim reader As FieldInfo = t.GetField("streamToPrint", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim printPage As MethodInfo = t.GetMethod("pd_PrintPage", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim font As New Font("Arial", 10)
+        t.GetField("printFont", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(docs, font)
+        Using bmp As New Bitmap(600, 600), g As Graphics = Graphics.FromImage(bmp)
+            ' A page three lines high.
+            Dim margins As New Rectangle(0, 0, 500, CInt(Math.Floor(font.GetHeight(g) * 3)))
+            Dim morePages = Function(doc As System.Drawing.Printing.PrintDocument) As Boolean
+                                Dim ev As New System.Drawing.Printing.PrintPageEventArgs(g, margins, New Rectangle(0, 0, 600, 600), doc.DefaultPageSettings)
+                                printPage.Invoke(docs, New Object() {doc, ev})
+                                Return ev.HasMorePages
+                            End Function
+            Dim lines = Function(n As Integer) New StreamReader(New MemoryStream(Text.Encoding.ASCII.GetBytes(String.Join(vbCrLf, Enumerable.Range(1, n)) & vbCrLf)))
+
+            ' Six lines fill two pages, and no third page follows.
+            reader.SetValue(docs, lines(6))
+            Dim all As New System.Drawing.Printing.PrintDocument
+            Assert.True(morePages(all))
+            Assert.False(morePages(all))
+
+            ' Page 2 of three: it is the only page printed.
+            Dim stream As StreamReader = lines(9)
+            reader.SetValue(docs, stream)
+            Dim some As New System.Drawing.Printing.PrintDocument
+            some.PrinterSettings.PrintRange = System.Drawing.Printing.PrintRange.SomePages
+            some.PrinterSettings.FromPage = 2
+            some.PrinterSettings.ToPage = 2
+            Assert.False(morePages(some))
+            Assert.Equal("7", stream.ReadLine())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CheckErrorThreshold_SkipsTheSameErrorAndStopsABurstAfterTenDialogs()
         Dim t As Type = GetType(GarreFenDlg)
         Dim check As MethodInfo = t.GetMethod("CheckErrorThreshold", BindingFlags.NonPublic Or BindingFlags.Static)
