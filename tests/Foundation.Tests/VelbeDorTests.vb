@@ -165,4 +165,35 @@ Public Class VelbeDorTests
             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub ShowForm_ForAnEnvironmentNotYetConvertedToSchemeFiles_ListsTheSchemesWithNoError()
+        WithNewUser("Conv",
+            Sub(env, user, scheme, schemeFile)
+                Dim listed As New List(Of String)
+                Dim errorShown As Boolean
+                Dim stage As Integer
+
+                ' Settings from before the scheme files: the editor converts them when it loads.
+                env.ConvertedToSchemeFiles = False
+                ShowEditor(env,
+                    Sub(editor, forms)
+                        For Each shownError In forms.OfType(Of Draderex.Utils.GarreFenFrm)().Where(Function(f) f.Visible)
+                            errorShown = True
+                            shownError.Close()
+                        Next
+                        If stage = 0 AndAlso editor IsNot Nothing AndAlso editor.Visible Then
+                            For Each item In CType(editor.Controls.Find("cboScheme", True)(0), ComboBox).Items
+                                listed.Add(item.ToString())
+                            Next
+                            stage = 1
+                            Click(editor, "cmdCancel")
+                        End If
+                    End Sub)
+
+                Assert.Equal(1, stage)
+                Assert.False(errorShown, "an error was shown")
+                Assert.Contains(listed, Function(n) n.EndsWith("AmsDefault"))
+            End Sub)
+    End Sub
+
 End Class
