@@ -67,4 +67,31 @@ Public Class AllControlsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TabExSpreadAcrossAControlNarrowerThanATab_KeepsItsTabsVisible()
+        Using f As New ScreenForm
+            Dim tabs = f.Add(New draderexTabEx With {.Width = 40}, 5, 5)
+            tabs.AutoSizeTabPageMode = draderexTabEx.AutoSizeTabMode.TabControl
+            f.Show()
+            Assert.NotEmpty(tabs.Controls)
+            For Each tp As Control In tabs.Controls
+                Assert.Equal(tabs.ClientSize.Width, tp.Width)
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TabExUpOnATabOfTheTopRow_KeepsThatTabSelected()
+        Using f As New ScreenForm
+            ' The three sample tabs, 65 wide: two on the top row, the third on the row below.
+            Dim tabs = f.Add(New draderexTabEx With {.Size = New Size(140, 60), .Position = draderexTabEx.TabControlPosition.Below}, 5, 5)
+            f.Show()
+            Dim pages = tabs.Controls.Cast(Of draderexTabPage)().ToList()
+            Assert.True(pages(2).Top > pages(0).Top)
+            pages(0).PerformClick()
+            GetType(Control).GetMethod("OnKeyUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(pages(0), {New KeyEventArgs(Keys.Up)})
+            Assert.True(tabs.GetSelectedTabPage(pages(0)))
+        End Using
+    End Sub
+
 End Class
