@@ -145,6 +145,22 @@ Public Class AgentTests
                                             End Function, 10000), "The PDF holds: " & text)
     End Sub
 
+    ''' <summary>PRINT with no printer name prints on the default printer, as PRINT DEFAULT does.</summary>
+    <Fact>
+    Public Sub PrintWithNoPrinterNameSpoolsOnTheDefaultPrinter()
+        Dim raw = Encoding.ASCII.GetBytes("raw job with no printer named" & vbCrLf & Chr(12))
+        DataFile("noname.prn", raw)
+        Dim spool = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Spool")
+        Dim jobsBefore = If(Directory.Exists(spool), Directory.GetFiles(spool, "*.prn"), {})
+
+        Dim h = m_Host.Run("PRINT < noname.prn")
+
+        m_Host.Expect(h, 1, "OK, " & raw.Length & " bytes sent")
+        Dim job = Directory.GetFiles(spool, "*.prn").Except(jobsBefore).Single()
+        Assert.Equal(raw, File.ReadAllBytes(job))
+        File.Delete(job)
+    End Sub
+
     ''' <summary>Through the agent: GETFILE's DIALOG option shows GalnoDex's open dialog with the title
     ''' and the EXT: filters; the file the user picks is the one sent.</summary>
     <Fact>
