@@ -116,6 +116,18 @@ Public Class PowerGridTests
     End Sub
 
     <Fact>
+    Public Sub AfterASortTheGroupMenuIsOfferedAsTheToolbarButtonIs()
+        Using run As New PowerGridRun(SalesFile())
+            run.OnUI(Sub()
+                         run.SelectColumns(Units, Units)
+                         run.Menu("mnuSortDesc").PerformClick()
+                         Assert.True(run.Form.ToolBar1.Buttons(17).Enabled)
+                         Assert.True(run.Menu("mnuOptionsGroupSel").Enabled)
+                     End Sub)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PrintGivesAPageWithTheHeadingsAndRowsWhole()
         ' The default printer is cups-pdf: each job becomes a PDF in the PDF folder of the home.
         Dim spool As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
