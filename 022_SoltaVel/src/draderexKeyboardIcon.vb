@@ -255,6 +255,7 @@ Public Class draderexKeyboardIcon : Inherits System.Windows.Forms.PictureBox
                 Case DeferedActionEnum.ShowConfigDialog
                     Dim ConfigDialg As New amsKeyboardConfig
                     ConfigDialg.ShowDialog(mKeyboard.FloatingKeyboardForm)
+                    ConfigDialg.Dispose()
             End Select
         End If
         DeferedAction = DeferedActionEnum.NoAction
