@@ -51,6 +51,29 @@ Public Class ViewerFieldTests
     End Sub
 
     <Fact>
+    Public Sub ImageField_WhoseGifFileIsRemoved_ClearsAndStillResizesAndShows()
+        Dim gif = TempFile(".gif")
+        Using bm As New Bitmap(12, 8)
+            bm.Save(gif, Imaging.ImageFormat.Gif)
+        End Using
+        Using f As New ScreenForm
+            Dim img = f.Add(New AMSImage With {.Size = New Size(120, 80)}, 10, 10)
+            f.Show()
+            img.amsTextBuffer = gif
+            Assert.NotNull(img.Image)
+
+            File.Delete(gif)
+            img.ReLoadImageIfTimestampChanged()
+            Assert.Null(img.Image)
+            img.Size = New Size(160, 100)
+            img.Visible = False
+            img.Visible = True
+            Assert.Null(img.Image)
+            Assert.Empty(ScreenForm.ErrorDialogs())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ImageAcquisition_OpenTakesACopyOfTheChosenPicture_AndClearEmptiesTheField()
         Dim png = NewPng(16, 16, Color.Blue)
         Using f As New ScreenForm
