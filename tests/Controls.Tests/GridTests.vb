@@ -49,4 +49,21 @@ Public Class GridTests
         File.Delete(csv)
     End Sub
 
+    <Fact>
+    Public Sub AnEditedPercentInANumberColumnCountsAsAChange()
+        Using f As New ScreenForm
+            Dim g = f.Add(New draderexGrid With {.Size = New Size(500, 200)}, 10, 10)
+            f.Show()
+            DefineGrid(g, {"CODE", "RATE"}, {"Code", "Rate"})
+            g.AddServerDataToGrid(PutRows("A1", {"1001", "5%"}, {"1002", "6%"}), New Draderex.Utils.cUtils)
+            g.Cols(2).UserData = New DraderexGridColumn(DraderexGridColumn.ColumnType.NumericControl, g, g.Cols(2))
+            g.Row = 1
+            ' The value as it was when the edit started, then the user's new value.
+            g.SetUserData(1, 2, "5%")
+            g(1, 2) = "7%"
+            Assert.True(g.UserChangedRowData(1))
+            Assert.Empty(ScreenForm.ErrorDialogs())
+        End Using
+    End Sub
+
 End Class
