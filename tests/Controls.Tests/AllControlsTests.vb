@@ -94,4 +94,20 @@ Public Class AllControlsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ToolStripBelowAnotherControl_FindsTheButtonUnderTheMouse_PastASeparator()
+        Using f As New ScreenForm
+            ' As the main form's user defined toolbar: not docked, placed below the menu.
+            Dim ts = f.Add(New amsToolStrip With {.Dock = DockStyle.None, .AutoSize = False, .Size = New Size(200, 25)}, 5, 40)
+            ts.Items.Add(New ToolStripSeparator)
+            Dim btn As New ToolStripButton With {.Text = "Go", .Tag = "GO"}
+            ts.Items.Add(btn)
+            f.Show()
+            ' The strip keeps the last mouse position in its own client coordinates.
+            ts.MouseEvntArgs = New MouseEventArgs(MouseButtons.Right, 1, btn.Bounds.X + 2, 3, 0)
+            Assert.Same(btn, ts.FindToolbarButton())
+            Assert.Empty(ScreenForm.ErrorDialogs())
+        End Using
+    End Sub
+
 End Class
