@@ -321,6 +321,7 @@ Public Class AMSTCPClient
             If intNoOfBytes <= 0 Then
                 Return True
             End If
+            If mInputByteQueue Is Nothing Then Throw New AMSCoreTerminateThreadException("AMSTCPClient.WaitForData")
 
             '   Pre-determine if only one check is required
             If intTimeout = 0 Then
@@ -390,7 +391,7 @@ Public Class AMSTCPClient
 
         Try
             If intNoOfBytes > 0 Then
-                If mInputByteQueue.Count > 0 Then
+                If Not mInputByteQueue Is Nothing AndAlso mInputByteQueue.Count > 0 Then
                     If intNoOfBytes > mInputByteQueue.Count Then
                         Return mInputByteQueue.DequeueAll
                     Else
@@ -510,8 +511,7 @@ Public Class AMSTCPClient
 
                     ' EndWrite rethrows any IO error raised by the write itself.
                     mNetworkStream.EndWrite(iar)
-                    ' TotalBytesSent grows only on the timed-write path; bytes sent by the writer
-                    ' thread are reported through DataSent instead.
+                    ' Bytes sent by the writer thread are added in AsyncSendCallback.
                     If mTotalBytesSent + bytes.Length <= Long.MaxValue Then
                         mTotalBytesSent = mTotalBytesSent + bytes.Length
                     Else
@@ -1038,6 +1038,7 @@ Public Class AMSTCPClient
 
         Public Sub New(s As Socket)
             Me.Client = s
+            Me.Active = True
             Client.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.KeepAlive, 1)
         End Sub
 
@@ -1117,6 +1118,7 @@ Public Class AMSTCPClient
                         LogMessage("AmsTCPWriterThread.Dispose")
                         StopThread(5000)
 
+                        mareDataToSend.Close()
                         mareDataToSend = Nothing
                         mOutputByteQueue = Nothing
                         mAMSTCPClient = Nothing
@@ -1150,6 +1152,9 @@ Public Class AMSTCPClient
 
                         Catch ex As IO.IOException
                             mAMSTCPClient.mEventQueueManagerThread.AddEvent(AddressOf OnNetworkFailureWaitCallback, mAMSTCPClient)
+                        Catch ex As SocketException
+                            mAMSTCPClient.mintNetworkFailureErrorCode = ex.ErrorCode
+                            mAMSTCPClient.mEventQueueManagerThread.AddEvent(AddressOf OnNetworkFailureWaitCallback, mAMSTCPClient)
                         End Try
                     End If
                 Catch ex As AMSCoreTerminateThreadException
@@ -1170,6 +1175,7 @@ Public Class AMSTCPClient
                 ' completion returns quietly.
                 If mAMSTCPClient Is Nothing Then Exit Sub
                 intNoOfBytesSent = mAMSTCPClient.mAMSPrivateTCPClient.Socket.EndSend(ar)
+                mAMSTCPClient.mTotalBytesSent += intNoOfBytesSent
 
                 ' DataSentEventData is a structure, so assigning Nothing resets it to default
                 ' field values rather than leaving a null reference.
