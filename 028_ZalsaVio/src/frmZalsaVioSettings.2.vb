@@ -206,11 +206,15 @@ Partial Friend Class frmZalsaVioSettings
 
             ' The streams are closed above first because File.Delete fails while this file is
             ' still open. The copy overwrites any older "-corrupt" file, and the delete keeps the
-            ' next load from reading this file again. If the copy or delete throws, the error
-            ' leaves this sub and ends the caller's loading loop.
-            System.IO.File.Copy(Filename, Filename & "-corrupt", True)
-            System.IO.File.Delete(Filename)
-            GarreFenDlg.ShowError("An error occurred in AddEnvironmentSettingsFilesToCollection reading Scheme File '" & Filename & "'. The File may be corrupt and has been renamed to '" & Filename & "-corrupt'.", ex)
+            ' next load from reading this file again. If the copy or delete throws, the error is
+            ' shown and the caller goes on loading the other files.
+            Try
+                System.IO.File.Copy(Filename, Filename & "-corrupt", True)
+                System.IO.File.Delete(Filename)
+                GarreFenDlg.ShowError("An error occurred in AddEnvironmentSettingsFilesToCollection reading Scheme File '" & Filename & "'. The File may be corrupt and has been renamed to '" & Filename & "-corrupt'.", ex)
+            Catch exMove As Exception
+                GarreFenDlg.ShowError("An error occurred in AddEnvironmentSettingsFilesToCollection reading Scheme File '" & Filename & "'. The File may be corrupt and could not be renamed.", ex)
+            End Try
         Finally
             If Not r Is Nothing Then
                 r.Close()
@@ -373,10 +377,10 @@ Partial Friend Class frmZalsaVioSettings
     Private Function ForegroundBackgroundColorsAreValid(ByVal ForeColor As System.Drawing.Color,
                                                         ByVal BackColor As System.Drawing.Color) As Boolean
         Try
-            ' Color equality also compares names, so a named color and an unnamed color with the
-            ' same ARGB count as different. The check is symmetric, so argument order does not
+            ' Colors are compared by ARGB value, so a named color and an unnamed color with the
+            ' same ARGB count as the same. The check is symmetric, so argument order does not
             ' matter.
-            If ForeColor = BackColor Then
+            If ForeColor.ToArgb = BackColor.ToArgb Then
                 DevExpress.XtraEditors.XtraMessageBox.Show("The Foreground and Background colors cannot be the same or the Text will not show up.",
                            "Colors must be different",
                            MessageBoxButtons.OK,
