@@ -262,9 +262,9 @@ Public Class KeyBoardHook
                     ' all other combinations pass thru to the control in focus.
                     '
                     If (.LParam.ToInt32 And &H40000000) = 0 Then
-                        KeyInfo.PreviouseKeyState = KeyInfo.PreviousKeyStateEnum.Down
-                    Else
                         KeyInfo.PreviouseKeyState = KeyInfo.PreviousKeyStateEnum.UP
+                    Else
+                        KeyInfo.PreviouseKeyState = KeyInfo.PreviousKeyStateEnum.Down
                     End If
 
                     ' Bit 24 is the extended-key flag, set for keys such as the right-hand Ctrl
@@ -295,7 +295,8 @@ Public Class KeyBoardHook
                             ' With Caps Lock on, keys 32–128 are flagged CapsLock and given the
                             ' ShiftKey chord. DeQueue's Shift branch skips CapsLock entries, so
                             ' these replay as plain keys with no synthetic Shift, unless a later
-                            ' test below replaces the chord.
+                            ' test below replaces the chord or, for a real Shift held alone,
+                            ' clears CapsLock so the entry replays with Shift.
                             If Keyboard.GetCapsState() Then
                                 If .WParam.ToInt32 >= 32 And .WParam.ToInt32 <= 128 Then
                                     KeyInfo.CapsLock = True
@@ -315,6 +316,7 @@ Public Class KeyBoardHook
                                     LogMessageToFile("Enque Shift Key is Down: " & Chr(KeyInfo.HookWindowMessage.WParam.ToInt32))
                                 End If
                                 KeyInfo.KeyChords = KeyInfo.KeyChordsEnum.ShiftKey
+                                KeyInfo.CapsLock = False
                             End If
                             If GetAsyncKeyState(KeyBoardHookMessages.VK_CONTROL) And Not GetAsyncKeyState(KeyBoardHookMessages.VK_SHIFT) And Not GetAsyncKeyState(KeyBoardHookMessages.VK_MENU) Then
                                 If mLogToFile Then
@@ -575,10 +577,10 @@ Public Class KeyBoardHook
                         mDeQueuedCount += 1
 
                     ElseIf KeyInfo.KeyChords = KeyInfo.KeyChordsEnum.AltKey Then
-                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.Alt)
+                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.Menu)
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
                         SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.Alt)
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.Menu)
 
                         If mLogToFile Then
                             LogMessageToFile("Deque Alt key Up")
@@ -601,10 +603,10 @@ Public Class KeyBoardHook
                         mDeQueuedCount += 1
                     ElseIf KeyInfo.KeyChords = KeyInfo.KeyChordsEnum.ShiftKeyAndAltKey Then
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.ShiftKey)
-                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.Alt)
+                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.Menu)
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
                         SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.Alt)
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.Menu)
                         SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.ShiftKey)
 
                         If mLogToFile Then
@@ -616,10 +618,10 @@ Public Class KeyBoardHook
                     ElseIf KeyInfo.KeyChords = KeyInfo.KeyChordsEnum.ShiftKeyAndControlKeyAndAltKey Then
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.ShiftKey)
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.ControlKey)
-                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.Alt)
+                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.Menu)
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
                         SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.Alt)
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.Menu)
                         SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.ControlKey)
                         SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.ShiftKey)
 
@@ -631,10 +633,10 @@ Public Class KeyBoardHook
 
                     ElseIf KeyInfo.KeyChords = KeyInfo.KeyChordsEnum.ControlKeyAndAltKey Then
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.ControlKey)
-                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.Alt)
+                        SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, Keys.Menu)
                         SendKeyboardKey(NativeInput.KEYEVENTF.UNICODE, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
                         SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, CType(CInt(KeyInfo.HookWindowMessage.WParam), Keys))
-                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.Alt)
+                        SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.Menu)
                         SendKeyboardKey(NativeInput.KEYEVENTF.KEYUP, Keys.ControlKey)
 
                         If mLogToFile Then
