@@ -1063,8 +1063,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' parent's width, and lScaled is that share of the working area of the screen holding
             ' the main form. For example, a 600 px grid in a 1000 px parent gives 0.6; on a 1920
             ' px working area, lScaled is 1152.
-            Dim lRefPoint As Point = (New Point(CInt(mMainForm.Left + mMainForm.Width / 2), CInt(MainForm.Top - MainForm.Height / 2)))
-            Dim ownerScreen As System.Windows.Forms.Screen = System.Windows.Forms.Screen.FromPoint(mMainForm.PointToScreen(lRefPoint))
+            Dim lRefPoint As Point = (New Point(CInt(mMainForm.Left + mMainForm.Width / 2), CInt(MainForm.Top + MainForm.Height / 2)))
+            Dim ownerScreen As System.Windows.Forms.Screen = System.Windows.Forms.Screen.FromPoint(lRefPoint)
             Dim lControlPercentOfScreen As Object = lGridInstance.Width / lGridInstance.Parent.Width
             Dim lScaled As Object = ownerScreen.WorkingArea.Width * lControlPercentOfScreen
             Dim lGridWidthInPixels As Integer = CInt(lTotalMinimumColumnsWidth * lGridInstance.CrntFontInfo.CharSize.Width)
