@@ -40,6 +40,22 @@ Public Class ChartAndKeyboardTests
     End Sub
 
     <Fact>
+    Public Sub Chart_ReadsDefinitionFieldsPaddedWithSpaces()
+        Using f As New ScreenForm
+            Dim chart = f.Add(New DRADEREXChart With {.Size = New Size(400, 250)}, 10, 10)
+            f.Show()
+            ' Field 30 shows the series legend, field 35 docks it.
+            Dim def(36) As String
+            def(0) = "1" : def(3) = "2" : def(28) = "1" : def(29) = "2"
+            def(30) = "Y " : def(35) = " Bottom"
+            chart.ChartDef = String.Join(vbTab, def)
+            Assert.True(chart.LegendBox.Visible)
+            Assert.Equal(ChartFX.WinForms.DockArea.Bottom, chart.LegendBox.Dock)
+            Assert.Empty(ScreenForm.ErrorDialogs())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub KeyboardIcon_ShowsTheTouchKeyboard_AndHidesItAgain()
         Using f As New ScreenForm
             Dim icon = f.Add(New draderexKeyboardIcon With {.Size = New Size(32, 32)}, 10, 10)

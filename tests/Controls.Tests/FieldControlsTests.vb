@@ -76,6 +76,41 @@ Public Class FieldControlsTests
     End Sub
 
     <Fact>
+    Public Sub Numeric_CountsOnlyTheIntegerDigitsInItsMessage()
+        Using f As New ScreenForm
+            Dim n = f.Add(New DRADEREXNumeric With {.DigitsToLeftOfDecimal = 3, .DecimalDigits = 2, .draderexMaxLength = 7}, 10, 10)
+            f.Show()
+            n.Text = "-1234.5"
+            Assert.False(n.draderexValidate())
+            Assert.Equal("4 integer digits exceed limit (3).", n.garreFenString)
+            n.Text = "1234.5"
+            Assert.False(n.draderexValidate())
+            Assert.Equal("4 integer digits exceed limit (3).", n.garreFenString)
+            Assert.Empty(ScreenForm.ErrorDialogs())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Numeric_ReadsThePointAsTheDecimalPoint_WhateverTheRegionalSettings()
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Using f As New ScreenForm
+                Dim n = f.Add(New DRADEREXNumeric With {.DigitsToLeftOfDecimal = 4, .DecimalDigits = 2, .draderexMaxLength = 8}, 10, 10)
+                Dim other = f.Add(New draderexTextBox, 10, 40)
+                f.Show()
+                f.ActiveControl = n
+                n.Text = "12.5"
+                f.ActiveControl = other
+                Assert.Equal("12.50", n.Text.Trim())
+                Assert.Empty(ScreenForm.ErrorDialogs())
+            End Using
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub DropDown_ListsItsChoices_AndTheSelectedCodeIsTheBuffer()
         Using f As New ScreenForm
             Dim dd = f.Add(New draderexDropDown, 10, 10)
@@ -137,6 +172,23 @@ Public Class FieldControlsTests
             cb.Checked = False
             Assert.Equal("N", cb.amsTextBuffer)
             Assert.True(cb.amsFieldChanged)
+            Assert.Empty(ScreenForm.ErrorDialogs())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Choice_PicksNoChoiceOnAFunctionKey()
+        Using f As New ScreenForm
+            Dim ch = f.Add(New DRADEREXChoice With {.Size = New Size(200, 60)}, 10, 10)
+            ch.Choices = "A _Apple;P _Pear"
+            ch.draderexTextBuffer = "A"
+            f.Show()
+            Dim buttons = ch.Controls.OfType(Of RadioButton)().ToList()
+            ' F1 pressed on the Apple button; its key code is that of "p".
+            GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(buttons(0), {New KeyEventArgs(Keys.F1)})
+            Assert.Equal("A", ch.draderexTextBuffer)
+            Assert.False(ch.draderexFieldChanged)
+            Assert.True(buttons(0).Checked)
             Assert.Empty(ScreenForm.ErrorDialogs())
         End Using
     End Sub

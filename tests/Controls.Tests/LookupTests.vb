@@ -55,4 +55,40 @@ Public Class LookupTests
         Assert.Equal("SELECT Zip FROM States", rewrite("SELECT Zip FROM States"))
     End Sub
 
+    <Fact>
+    Public Sub MultipleSelection_AddAllUnderAFilter_LeavesTheHiddenRowsToPick()
+        Dim folder = Path.Combine(Path.GetTempPath(), "lookup" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        File.WriteAllText(Path.Combine(folder, "TBLSTA_0001.TXT"),
+                          ":ST-STATE CODES" & vbCrLf & "Code" & vbTab & "Description" & vbCrLf &
+                          "CA" & vbTab & "California" & vbCrLf & "NY" & vbTab & "New York" & vbCrLf & "TX" & vbTab & "Texas" & vbCrLf)
+        Try
+            Using f As New ScreenForm
+                Dim lk = f.Add(New draderexLookupTextBox With {.draderexMaxLength = 8, .draderexMultipleSelection = True}, 10, 10)
+                lk.draderexDataSource = Path.Combine(folder, "TBLSTA_0001.TXT")
+                f.Show()
+                lk.ShowAssistorForm()
+                Dim lookup As Form = lk.AssistorForm
+                Assert.True(ScreenForm.WaitFor(Function() lookup.Visible))
+                Dim lists = ScreenForm.Descendants(Of ListView)(lookup)
+                Dim available = lists(0)
+                Dim codeFilter = ScreenForm.Descendants(Of TextBox)(available.Parent).First()
+
+                ' Filter the available list down to CA, move all shown (CA) over, then filter again.
+                codeFilter.Text = "C"
+                Assert.Equal({"CA"}, available.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray())
+                ScreenForm.Descendants(Of Button)(lookup).First(Function(b) b.Text = ">>").PerformClick()
+                Assert.Equal({"CA"}, lists(1).Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray())
+                codeFilter.Text = "N"
+                Assert.Equal({"NY"}, available.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray())
+                codeFilter.Text = ""
+                Assert.Equal({"NY", "TX"}, available.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray())
+                Assert.Empty(ScreenForm.ErrorDialogs())
+                lookup.Close()
+            End Using
+        Finally
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+
 End Class
