@@ -639,7 +639,7 @@ Friend MustInherit Class ReportView : Implements IComparer
     If (mViewer.ShowMargins) Then
      ' The margins are cloned so that scaling them leaves the report's page settings unchanged.
      m = CType(pagesettings.Margins.Clone(), Margins)
-     .ScaleMargins(m, pagesettings.Landscape)
+     .ScaleMargins(m)
     Else
      With m
       .Left = 0
@@ -689,7 +689,7 @@ Friend MustInherit Class ReportView : Implements IComparer
 
     If (mViewer.ShowMargins) Then
      m = CType(pagesettings.Margins.Clone(), Margins)
-     .ScaleMargins(m, pagesettings.Landscape)
+     .ScaleMargins(m)
     Else
      With m
       .Left = 0

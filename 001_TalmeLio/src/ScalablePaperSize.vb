@@ -131,25 +131,18 @@ Friend NotInheritable Class ScalablePaperSize
 	''' </summary>
 	''' <param name="m">Margins to scale.</param>
 	''' <remarks>This needs to be done with the ActualSizeInPixels.</remarks>
-	Public Sub ScaleMargins(ByRef m As Printing.Margins, Optional blnLandscapeOrientation As Boolean = False)
+	Public Sub ScaleMargins(ByRef m As Printing.Margins)
 		' m is overwritten in place, so pass unscaled margins; a second call would scale them
 		' again. Margins are in hundredths of an inch, and each one becomes screen pixels per
 		' physical inch, times inches, times the scale. For example, 1920 px over 16 in with a
 		' margin of 100 at scale 1 gives 120 px. Left and right always use the horizontal extent,
-		' matching the page width.
+		' matching the page width, in either orientation.
 		Dim scr As Screen = Screen.FromControl(mViewer)
 		With m
-			If blnLandscapeOrientation Then
-				.Left = CInt(scr.Bounds.Width * (m.Left / 100) / Viewer.ScreenInformation.HorizontalSizeInInches * msngScalePercentage)
-				.Top = CInt(scr.Bounds.Height * (m.Top / 100) / Viewer.ScreenInformation.VerticalSizeInInches * msngScalePercentage)
-				.Right = CInt(scr.Bounds.Width * (m.Right / 100) / Viewer.ScreenInformation.HorizontalSizeInInches * msngScalePercentage)
-				.Bottom = CInt(scr.Bounds.Height * (m.Bottom / 100) / Viewer.ScreenInformation.VerticalSizeInInches * msngScalePercentage)
-			Else
-				.Left = CInt(scr.Bounds.Width * (m.Left / 100) / Viewer.ScreenInformation.HorizontalSizeInInches * msngScalePercentage)
-				.Top = CInt(scr.Bounds.Height * (m.Top / 100) / Viewer.ScreenInformation.VerticalSizeInInches * msngScalePercentage)
-				.Right = CInt(scr.Bounds.Width * (m.Right / 100) / Viewer.ScreenInformation.HorizontalSizeInInches * msngScalePercentage)
-				.Bottom = CInt(scr.Bounds.Height * (m.Bottom / 100) / Viewer.ScreenInformation.VerticalSizeInInches * msngScalePercentage)
-			End If
+			.Left = CInt(scr.Bounds.Width * (m.Left / 100) / Viewer.ScreenInformation.HorizontalSizeInInches * msngScalePercentage)
+			.Top = CInt(scr.Bounds.Height * (m.Top / 100) / Viewer.ScreenInformation.VerticalSizeInInches * msngScalePercentage)
+			.Right = CInt(scr.Bounds.Width * (m.Right / 100) / Viewer.ScreenInformation.HorizontalSizeInInches * msngScalePercentage)
+			.Bottom = CInt(scr.Bounds.Height * (m.Bottom / 100) / Viewer.ScreenInformation.VerticalSizeInInches * msngScalePercentage)
 		End With
 	End Sub
 
