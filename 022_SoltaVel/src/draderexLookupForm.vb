@@ -144,14 +144,12 @@ Public Class draderexLookupForm
                                 .Text = ">"
                                 AddHandler .Click, AddressOf AddSelectedButton_Click
 
-                                Dim ToolTip3 As ToolTip = mToolTip
-                                ToolTip3.SetToolTip(marrButtons(intIndex), "Moves the selected item from the available items list to the selected items list.  You may click this button or press the Shift and '>' keys.")
+                                mToolTip.SetToolTip(marrButtons(intIndex), "Moves the selected item from the available items list to the selected items list.  You may click this button or press the Shift and '>' keys.")
 
                             Case ButtonIndex.AddAll
                                 .Text = ">>"
 
-                                Dim ToolTip2 As ToolTip = mToolTip
-                                ToolTip2.SetToolTip(marrButtons(intIndex), "Moves ALL of the items from the available items list to the selected items list.")
+                                mToolTip.SetToolTip(marrButtons(intIndex), "Moves ALL of the items from the available items list to the selected items list.")
 
                                 AddHandler .Click, AddressOf AddAllButton_Click
 
@@ -159,15 +157,13 @@ Public Class draderexLookupForm
                                 .Text = "<"
                                 AddHandler .Click, AddressOf RemoveSelectedButton_Click
 
-                                Dim ToolTip2 As ToolTip = mToolTip
-                                ToolTip2.SetToolTip(marrButtons(intIndex), "Moves the selected item from the selected items list to the available items list.  You may click this button or press the Shift and '<' keys.")
+                                mToolTip.SetToolTip(marrButtons(intIndex), "Moves the selected item from the selected items list to the available items list.  You may click this button or press the Shift and '<' keys.")
 
                             Case ButtonIndex.RemoveAll
                                 .Text = "<<"
                                 AddHandler .Click, AddressOf RemoveAllButton_Click
 
-                                Dim ToolTip2 As ToolTip = mToolTip
-                                ToolTip2.SetToolTip(marrButtons(intIndex), "Moves ALL of the items from the selected items list to the available items list.  You may click this button or press the Shift and '<' keys.")
+                                mToolTip.SetToolTip(marrButtons(intIndex), "Moves ALL of the items from the selected items list to the available items list.  You may click this button or press the Shift and '<' keys.")
                         End Select
                     End With
 
