@@ -142,18 +142,7 @@ Public Class MailTests
     <Fact>
     Public Sub CreateMail_DropsAnInvalidAddress_AndTellsTheUser()
         Dim shown As String = Nothing
-        Dim answer As New Windows.Forms.Timer With {.Interval = 100}
-        AddHandler answer.Tick, Sub()
-                                    Dim dialog As DraderexMessage = Application.OpenForms.OfType(Of DraderexMessage)().FirstOrDefault(Function(f) f.Visible)
-                                    If dialog Is Nothing Then Return
-                                    answer.Stop()
-                                    shown = dialog.lblMessage.Text
-                                    dialog.Button1.PerformClick()
-                                End Sub
-        answer.Start()
-        Dim mail As Email = MailSendManager.CreateMail(New List(Of String) From {"good@example.com", "not an address"}, New List(Of String),
-                                                       New List(Of String), "Subject", "Body", New List(Of String))
-        answer.Dispose()
+        Dim mail As Email = CreateMailAnsweringTheDialog({"good@example.com", "not an address"}, shown)
 
         Assert.Equal({"good@example.com"}, mail.To.Select(Function(a) a.Address).ToArray())
         Assert.NotNull(shown)
@@ -162,20 +151,30 @@ Public Class MailTests
 
     <Fact>
     Public Sub CreateMail_DropsAnInvalidAddressWithBlanksAroundIt()
+        Dim mail As Email = CreateMailAnsweringTheDialog({"good@example.com", " not an address "}, Nothing)
+
+        Assert.Equal({"good@example.com"}, mail.To.Select(Function(a) a.Address).ToArray())
+    End Sub
+
+    ''' <summary>CreateMail to these addresses; the message it shows about them is answered, and
+    ''' its text is kept in shown.</summary>
+    Private Shared Function CreateMailAnsweringTheDialog(ByVal addresses As String(), ByRef shown As String) As Email
+        Dim text As String = Nothing
         Dim answer As New Windows.Forms.Timer With {.Interval = 100}
         AddHandler answer.Tick, Sub()
                                     Dim dialog As DraderexMessage = Application.OpenForms.OfType(Of DraderexMessage)().FirstOrDefault(Function(f) f.Visible)
                                     If dialog Is Nothing Then Return
                                     answer.Stop()
+                                    text = dialog.lblMessage.Text
                                     dialog.Button1.PerformClick()
                                 End Sub
         answer.Start()
-        Dim mail As Email = MailSendManager.CreateMail(New List(Of String) From {"good@example.com", " not an address "}, New List(Of String),
+        Dim mail As Email = MailSendManager.CreateMail(New List(Of String)(addresses), New List(Of String),
                                                        New List(Of String), "Subject", "Body", New List(Of String))
         answer.Dispose()
-
-        Assert.Equal({"good@example.com"}, mail.To.Select(Function(a) a.Address).ToArray())
-    End Sub
+        shown = text
+        Return mail
+    End Function
 
     <Fact>
     Public Sub SendMail_ModalThroughSimpleMapi_CancelledInTheComposeWindow_IsNotReportedAsSent()

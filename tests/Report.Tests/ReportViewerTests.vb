@@ -180,30 +180,12 @@ Public Class ReportViewerTests
     ''' with no error.</summary>
     <Fact>
     Public Sub ExportedCsvOpensInExcel()
-        Using regedit As Process = Process.Start(Path.Combine(ReportRun.BinFolder, "Windows", "regedit"), "/s """ & Path.Combine(ReportRun.BinFolder, "Office.reg") & """")
-            regedit.WaitForExit()
-        End Using
-        Dim report As String = ReportRun.SampleCopy()
-        Dim csv As String = Path.ChangeExtension(report, "csv")
-        Dim main As BelreLin.MainForm = ReportRun.Show(Function() New BelreLin.MainForm() With {.CommandLine = New TalmeLio.CommandLine({"BelreLin.exe", report})})
+        Dim csv As String = Nothing
+        Dim main As BelreLin.MainForm = ShowSampleWithOfficeRegistered(csv)
         Dim viewer As TalmeLio.Viewer = ReportRun.Find(Of TalmeLio.Viewer)(main, "mViewer")
         Dim before As Integer = Excel.Application.Running.Length
         Try
-            ' As Viewer.ExportReport does once the user has named the file.
-            main.BeginInvoke(New Action(Sub()
-                                            viewer.Report.ExportReportToCSV(csv)
-                                            Using starter As New TalmeLio.ApplicationStarterForm() With {.Report = viewer.Report, .ExportedFileType = TalmeLio.ApplicationStarterForm.ExportFileType.CSV, .ExportedFileName = csv}
-                                                starter.ShowDialog(main)
-                                            End Using
-                                        End Sub))
-            Dim starterForm As Form = Nothing
-            Assert.True(ViewerHost.WaitFor(Function()
-                                               starterForm = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Name = "ApplicationStarterForm" AndAlso f.IsHandleCreated)
-                                               Return starterForm IsNot Nothing
-                                           End Function), "no window offering the programs")
-            ' Its Load preselects the first program the registry offers.
-            Assert.True(ViewerHost.WaitFor(Function() CBool(starterForm.Invoke(Function() ReportRun.Find(Of RadioButton)(starterForm, "mrbExcel").Checked))), "Excel is not offered")
-            starterForm.Invoke(Sub() ReportRun.Find(Of Button)(starterForm, "mbtnOK").PerformClick())
+            ExportAndChooseExcel(main, viewer, csv, False)
             Assert.True(ViewerHost.WaitFor(Function() Excel.Application.Running.Length > before), "Excel was not started")
             Dim opened As Excel.Application = Excel.Application.Running.Skip(before).Single()
             Assert.True(ViewerHost.WaitFor(Function() opened.Visible AndAlso opened.Workbooks.Count = 1), "the CSV was not opened")
@@ -218,30 +200,13 @@ Public Class ReportViewerTests
     ''' <summary>Export: when Excel cannot open the exported file, OK leaves the viewer running.</summary>
     <Fact>
     Public Sub ExcelThatCannotOpenTheExportLeavesTheViewerRunning()
-        Using regedit As Process = Process.Start(Path.Combine(ReportRun.BinFolder, "Windows", "regedit"), "/s """ & Path.Combine(ReportRun.BinFolder, "Office.reg") & """")
-            regedit.WaitForExit()
-        End Using
-        Dim report As String = ReportRun.SampleCopy()
-        Dim csv As String = Path.ChangeExtension(report, "csv")
-        Dim main As BelreLin.MainForm = ReportRun.Show(Function() New BelreLin.MainForm() With {.CommandLine = New TalmeLio.CommandLine({"BelreLin.exe", report})})
+        Dim csv As String = Nothing
+        Dim main As BelreLin.MainForm = ShowSampleWithOfficeRegistered(csv)
         Dim viewer As TalmeLio.Viewer = ReportRun.Find(Of TalmeLio.Viewer)(main, "mViewer")
         Dim before As Integer = Excel.Application.Running.Length
         Try
             ' The file is gone by the time Excel reads it.
-            main.BeginInvoke(New Action(Sub()
-                                            viewer.Report.ExportReportToCSV(csv)
-                                            File.Delete(csv)
-                                            Using starter As New TalmeLio.ApplicationStarterForm() With {.Report = viewer.Report, .ExportedFileType = TalmeLio.ApplicationStarterForm.ExportFileType.CSV, .ExportedFileName = csv}
-                                                starter.ShowDialog(main)
-                                            End Using
-                                        End Sub))
-            Dim starterForm As Form = Nothing
-            Assert.True(ViewerHost.WaitFor(Function()
-                                               starterForm = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Name = "ApplicationStarterForm" AndAlso f.IsHandleCreated)
-                                               Return starterForm IsNot Nothing
-                                           End Function), "no window offering the programs")
-            Assert.True(ViewerHost.WaitFor(Function() CBool(starterForm.Invoke(Function() ReportRun.Find(Of RadioButton)(starterForm, "mrbExcel").Checked))), "Excel is not offered")
-            starterForm.Invoke(Sub() ReportRun.Find(Of Button)(starterForm, "mbtnOK").PerformClick())
+            ExportAndChooseExcel(main, viewer, csv, True)
             Assert.True(ViewerHost.WaitFor(Function() Excel.Application.Running.Length > before), "Excel was not started")
             ' Excel's thread fails on the file at once; the viewer is still there after it.
             Threading.Thread.Sleep(2000)
@@ -249,6 +214,38 @@ Public Class ReportViewerTests
         Finally
             main.Invoke(Sub() main.Close())
         End Try
+    End Sub
+
+    ''' <summary>Registers the Office programs as their setup does and shows a copy of the sample
+    ''' report; csv is where its CSV export goes.</summary>
+    Private Shared Function ShowSampleWithOfficeRegistered(ByRef csv As String) As BelreLin.MainForm
+        Using regedit As Process = Process.Start(Path.Combine(ReportRun.BinFolder, "Windows", "regedit"), "/s """ & Path.Combine(ReportRun.BinFolder, "Office.reg") & """")
+            regedit.WaitForExit()
+        End Using
+        Dim report As String = ReportRun.SampleCopy()
+        csv = Path.ChangeExtension(report, "csv")
+        Return ReportRun.Show(Function() New BelreLin.MainForm() With {.CommandLine = New TalmeLio.CommandLine({"BelreLin.exe", report})})
+    End Function
+
+    ''' <summary>As Viewer.ExportReport does once the user has named the file: exports the CSV
+    ''' (and deletes it again if asked) and shows the window offering the programs, which must
+    ''' offer Excel; OK is clicked there.</summary>
+    Private Shared Sub ExportAndChooseExcel(main As BelreLin.MainForm, viewer As TalmeLio.Viewer, csv As String, deleteExport As Boolean)
+        main.BeginInvoke(New Action(Sub()
+                                        viewer.Report.ExportReportToCSV(csv)
+                                        If deleteExport Then File.Delete(csv)
+                                        Using starter As New TalmeLio.ApplicationStarterForm() With {.Report = viewer.Report, .ExportedFileType = TalmeLio.ApplicationStarterForm.ExportFileType.CSV, .ExportedFileName = csv}
+                                            starter.ShowDialog(main)
+                                        End Using
+                                    End Sub))
+        Dim starterForm As Form = Nothing
+        Assert.True(ViewerHost.WaitFor(Function()
+                                           starterForm = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Name = "ApplicationStarterForm" AndAlso f.IsHandleCreated)
+                                           Return starterForm IsNot Nothing
+                                       End Function), "no window offering the programs")
+        ' Its Load preselects the first program the registry offers.
+        Assert.True(ViewerHost.WaitFor(Function() CBool(starterForm.Invoke(Function() ReportRun.Find(Of RadioButton)(starterForm, "mrbExcel").Checked))), "Excel is not offered")
+        starterForm.Invoke(Sub() ReportRun.Find(Of Button)(starterForm, "mbtnOK").PerformClick())
     End Sub
 
     ''' <summary>The toolbar's zoom box and the Zoom To window's list each zoom level once.</summary>
