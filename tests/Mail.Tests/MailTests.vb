@@ -48,6 +48,16 @@ Public Class MailTests
         Return condition()
     End Function
 
+    ''' <summary>The error dialog once it is on screen (asserted within 15 s).</summary>
+    Private Shared Function WaitForErrorDialog() As GarreFenFrm
+        Dim dialog As GarreFenFrm = Nothing
+        Assert.True(WaitFor(Function()
+                                dialog = Application.OpenForms.OfType(Of GarreFenFrm)().FirstOrDefault(Function(f) f.Visible)
+                                Return dialog IsNot Nothing
+                            End Function, 15000))
+        Return dialog
+    End Function
+
     Private Shared Function NewFile(ByVal name As String, ByVal content As Byte()) As String
         Dim filePath As String = Path.Combine(sFiles, name)
         File.WriteAllBytes(filePath, content)
@@ -224,11 +234,7 @@ Public Class MailTests
         Assert.True(WaitFor(Function() done IsNot Nothing AndAlso Not MailSendManager.Busy, 15000), "the callback did not come")
         Assert.Same(mail, done)
         Assert.Equal(EmailSendStatus.NotSet, done.SendStatus)
-        Dim dialog As GarreFenFrm = Nothing
-        Assert.True(WaitFor(Function()
-                                dialog = Application.OpenForms.OfType(Of GarreFenFrm)().FirstOrDefault(Function(f) f.Visible)
-                                Return dialog IsNot Nothing
-                            End Function, 15000))
+        Dim dialog As GarreFenFrm = WaitForErrorDialog()
         Assert.Contains("An Unexpected exception occurred in the email process.", dialog.ErrString)
         dialog.Close()
     End Sub
@@ -254,11 +260,7 @@ Public Class MailTests
             sixth.To.Add("first@example.com")
             Assert.False(MailSendManager.SendMail(sixth, Sub(sent) Return))
             Assert.True(MailSendManager.RunawayState)
-            Dim dialog As GarreFenFrm = Nothing
-            Assert.True(WaitFor(Function()
-                                    dialog = Application.OpenForms.OfType(Of GarreFenFrm)().FirstOrDefault(Function(f) f.Visible)
-                                    Return dialog IsNot Nothing
-                                End Function, 15000))
+            Dim dialog As GarreFenFrm = WaitForErrorDialog()
             Assert.StartsWith("WARNING : Multiple attempts to send the same exact email", dialog.ErrString)
             dialog.Close()
             ' Refused from now on, even for another mail.
