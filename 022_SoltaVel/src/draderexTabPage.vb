@@ -213,17 +213,21 @@ Public Class draderexTabPage
                 ' width, which DrawTabPage has just set to 1.
                 DrawHighLight(gfx, Me.ClientRectangle, mTopCornerRadius, mPen, mTabSelectedHighlightColor)
                 'Draw the tab page text
-                gfx.DrawString(Me.Text, New Font(Me.Font.FontFamily, GetFontSizeToFitRect(rectTab), _
+                Using txtFont As New Font(Me.Font.FontFamily, GetFontSizeToFitRect(rectTab), _
                      IIf(mTabBoldSelectedText, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Point), _
-                     New SolidBrush(mTabSelectedTextColor), rectTab, mFrmtFlags)
+                     txtBrush As New SolidBrush(mTabSelectedTextColor)
+                    gfx.DrawString(Me.Text, txtFont, txtBrush, rectTab, mFrmtFlags)
+                End Using
             Else
                 'Draw the tab page
                 DrawTabPageBottom(gfx, Me.ClientRectangle, mTopCornerRadius, mPen, SystemColors.ControlLightLight)
                 DrawHighlightBottom(gfx, Me.ClientRectangle, mTopCornerRadius, mPen, mTabSelectedHighlightColor)
                 'Draw the tab page text
-                gfx.DrawString(Me.Text, New Font(Me.Font.FontFamily, GetFontSizeToFitRect(rectTab2), _
+                Using txtFont As New Font(Me.Font.FontFamily, GetFontSizeToFitRect(rectTab2), _
                      IIf(mTabBoldSelectedText, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Point), _
-                     New SolidBrush(mTabSelectedTextColor), rectTab2, mFrmtFlags)
+                     txtBrush As New SolidBrush(mTabSelectedTextColor)
+                    gfx.DrawString(Me.Text, txtFont, txtBrush, rectTab2, mFrmtFlags)
+                End Using
             End If
         Else
             ' Hover only changes the highlight colour of unselected tabs. Selected tabs ignore
@@ -250,11 +254,15 @@ Public Class draderexTabPage
             If mIsPositionTop.Invoke Then
                 ' Unselected text always uses the black mTxtBrush, not ForeColor or
                 ' TabSelectedTextColor.
-                gfx.DrawString(Me.Text, New Font(Me.Font.FontFamily, GetFontSizeToFitRect(rectTab), _
-                        FontStyle.Regular, GraphicsUnit.Point), mTxtBrush, rectTab, mFrmtFlags)
+                Using txtFont As New Font(Me.Font.FontFamily, GetFontSizeToFitRect(rectTab), _
+                        FontStyle.Regular, GraphicsUnit.Point)
+                    gfx.DrawString(Me.Text, txtFont, mTxtBrush, rectTab, mFrmtFlags)
+                End Using
             Else
-                gfx.DrawString(Me.Text, New Font(Me.Font.FontFamily, GetFontSizeToFitRect(rectTab2), _
-                        FontStyle.Regular, GraphicsUnit.Point), mTxtBrush, rectTab2, mFrmtFlags)
+                Using txtFont As New Font(Me.Font.FontFamily, GetFontSizeToFitRect(rectTab2), _
+                        FontStyle.Regular, GraphicsUnit.Point)
+                    gfx.DrawString(Me.Text, txtFont, mTxtBrush, rectTab2, mFrmtFlags)
+                End Using
             End If
         End If
     End Sub
@@ -322,6 +330,7 @@ Public Class draderexTabPage
         DrawPen.StartCap = LineCap.Round
 
         'Create a GraphicsPath with all of our various lines/arcs
+        If gfxPath IsNot Nothing Then gfxPath.Dispose()
         gfxPath = New GraphicsPath
         gfxPath.StartFigure()
         gfxPath.AddArc(Bounds.X, Bounds.Y, CornerRadius, CornerRadius, 180, 90)
@@ -333,7 +342,9 @@ Public Class draderexTabPage
         gfxPath.CloseAllFigures()
 
         'Fill the entire shape with our color
-        gfx.FillPath(New SolidBrush(FillColor), gfxPath)
+        Using fillBrush As New SolidBrush(FillColor)
+            gfx.FillPath(fillBrush, gfxPath)
+        End Using
 
         gfx.DrawPath(DrawPen, gfxPath)
     End Sub
@@ -353,6 +364,7 @@ Public Class draderexTabPage
         DrawPen.StartCap = LineCap.Round
 
         'Create a GraphicsPath with all of our various lines/arcs
+        If gfxPath IsNot Nothing Then gfxPath.Dispose()
         gfxPath = New GraphicsPath
         gfxPath.StartFigure()
         gfxPath.AddRectangle(New Rectangle(Bounds.X, Bounds.Y, Bounds.Width, Bounds.Height - (CornerRadius / 2)))
@@ -364,7 +376,9 @@ Public Class draderexTabPage
         gfxPath.CloseAllFigures()
 
         'Fill the entire shape with our color
-        gfx.FillPath(New SolidBrush(FillColor), gfxPath)
+        Using fillBrush As New SolidBrush(FillColor)
+            gfx.FillPath(fillBrush, gfxPath)
+        End Using
 
         gfx.DrawPath(DrawPen, gfxPath)
     End Sub
@@ -382,6 +396,7 @@ Public Class draderexTabPage
         DrawPen.StartCap = LineCap.Round
 
         'Create a GraphicsPath with all of our various lines/arcs
+        If gfxPath2 IsNot Nothing Then gfxPath2.Dispose()
         gfxPath2 = New GraphicsPath
         gfxPath2.StartFigure()
 
@@ -393,7 +408,9 @@ Public Class draderexTabPage
         gfxPath2.CloseAllFigures()
 
         'Fill the entire shape with our color
-        gfx.FillPath(New SolidBrush(FillColor), gfxPath2)
+        Using fillBrush As New SolidBrush(FillColor)
+            gfx.FillPath(fillBrush, gfxPath2)
+        End Using
 
         gfx.DrawPath(DrawPen, gfxPath2)
     End Sub
@@ -438,6 +455,7 @@ Public Class draderexTabPage
         DrawPen.StartCap = LineCap.Round
 
         'Create a GraphicsPath with all of our various lines/arcs
+        If gfxPath2 IsNot Nothing Then gfxPath2.Dispose()
         gfxPath2 = New GraphicsPath
         gfxPath2.StartFigure()
         gfxPath2.AddArc(Bounds.X, Bounds.Y, CornerRadius, CornerRadius, 180, 90)
@@ -446,7 +464,9 @@ Public Class draderexTabPage
         gfxPath2.CloseAllFigures()
 
         'Fill the entire shape with our color
-        gfx.FillPath(New SolidBrush(FillColor), gfxPath2)
+        Using fillBrush As New SolidBrush(FillColor)
+            gfx.FillPath(fillBrush, gfxPath2)
+        End Using
 
         gfx.DrawPath(DrawPen, gfxPath2)
     End Sub
@@ -470,6 +490,8 @@ Public Class draderexTabPage
             If mPen IsNot Nothing Then
                 mPen.Dispose()
             End If
+            mTxtBrush.Dispose()
+            mFrmtFlags.Dispose()
             ' Set our disposed flag.
             Me.disposed = True
         End If
