@@ -518,21 +518,25 @@ Public Class draderexTextBox
     End Property
 
     ''' <summary>
-    ''' Compares the caret's screen Y with the Y at position 0. SelectionStart is moved
-    ''' temporarily and then restored. The caret must already exist, which is the case after the
-    ''' control gets focus.
+    ''' Compares the caret's screen Y with the Y at position 0 (top) or at the end of the text
+    ''' (bottom). The selection is moved temporarily and then restored. The caret must already
+    ''' exist, which is the case after the control gets focus.
     ''' </summary>
     Private Function CaretAtTopOrBottomOfText(ByVal blnCheckTopOfText As Boolean) As Boolean
 
         Dim mPointSaved As Point = mCaret.GetPosition
         Dim mPointCompare As Point
         Dim intSaveSelStart As Integer = SelectionStart
+        Dim intSaveSelLength As Integer = SelectionLength
 
         If blnCheckTopOfText Then
             SelectionStart = 0
+        Else
+            SelectionStart = Text.Length
         End If
         mPointCompare = mCaret.GetPosition
         SelectionStart = intSaveSelStart
+        SelectionLength = intSaveSelLength
 
         If mPointSaved.Y = mPointCompare.Y Then
             Return True
@@ -1410,6 +1414,13 @@ Public Class draderexTextBox
                                 Me.SelectionStart = intSelectionStart - 1
                             End If
                             ScrollToCaret()
+                        ElseIf SelectionLength > 0 Then
+                            strBefore = Text.Substring(0, intSelectionStart)
+                            If GetInputType() = InputType.Overtype Then strBefore = strBefore.PadRight(intSelectionStart + SelectionLength, " "c)
+                            strAfter = Text.Substring(intSelectionStart + SelectionLength)
+                            mOldText = Text
+                            Me.Text = strBefore & strAfter
+                            Me.SelectionStart = intSelectionStart
                         Else
                             If GetInputType() = InputType.Overtype Then
                                 strBefore = Text.Substring(0, intSelectionStart - 1)
@@ -1669,16 +1680,16 @@ Public Class draderexTextBox
 
                 Dim blnOkToInsert As Boolean
                 ' Ask before pasting more text than the textbox can hold.
-                If strBefore.Length + strAfter.Length + cbPasteSuffix > EffectiveMaxLength() Then
+                If strTotalText.Length > EffectiveMaxLength() Then
 
-                    If DevExpress.XtraEditors.XtraMessageBox.Show("The text you are attempting to paste is " & strTotalText.Length - draderexMaxLength &
-                        " chars longer than the allowed limit of '" & draderexMaxLength & "' characters for this textbox." &
+                    If DevExpress.XtraEditors.XtraMessageBox.Show("The text you are attempting to paste is " & strTotalText.Length - EffectiveMaxLength() &
+                        " chars longer than the allowed limit of '" & EffectiveMaxLength() & "' characters for this textbox." &
                         ControlChars.CrLf & "Would you like to paste what will fit?", "Pasting too much text!",
                         MessageBoxButtons.YesNo, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1) = Windows.Forms.DialogResult.Yes Then
 
-                        ' Answering Yes keeps only the first draderexMaxLength characters of
+                        ' Answering Yes keeps only the first EffectiveMaxLength characters of
                         ' the combined text. Answering No leaves the text unchanged.
-                        strTotalText = strTotalText.Substring(0, draderexMaxLength)
+                        strTotalText = strTotalText.Substring(0, EffectiveMaxLength())
                         blnOkToInsert = True
                     End If
                 Else
