@@ -86,7 +86,6 @@ Public Class ActiveXRegistration
         Dim process As System.Diagnostics.Process
         If mRegistrationType = RegistrationType.Register Then
             strBuilder.Append(" /s ")
-            process = Utils.StartProcess("regsvr32", " /s " & Chr(34) & strPathName & Chr(34), True, True, False, ProcessWindowStyle.Hidden, False, True)
         Else
             ' /u unregisters and /s suppresses regsvr32's message boxes.
             strBuilder.Append(" /u /s ")
