@@ -378,11 +378,12 @@ Partial Public Class MainForm
 
             End Try
 
-        Finally
-            UpdateStatus("Deleting temporary setup files...")
-            DeleteFilesFromFolder(mstrInstallationFilesFolder)
-
+        Catch
+            Throw
         End Try
+
+        UpdateStatus("Deleting temporary setup files...")
+        DeleteFilesFromFolder(mstrInstallationFilesFolder)
 
         mbtnInstall.Text = "Done"
         UpdateStatus("The DRADEREX Client is now installed.")
@@ -522,6 +523,7 @@ Partial Public Class MainForm
     Private Sub ResetFileAttributes(ByVal strFolderPath As String)
         Dim objProcess As Process
         objProcess = Utils.StartProcess("attrib", " -h -r """ & strFolderPath & "\*.*"" /S", True, True, False, ProcessWindowStyle.Hidden, False, True)
+        If objProcess IsNot Nothing Then objProcess.Dispose()
     End Sub
 
     Private Sub CopyInstallationTree()
@@ -673,6 +675,9 @@ Partial Public Class MainForm
     <DllImport("kernel32.dll")> _
     Public Shared Function GetCurrentProcess() As IntPtr
     End Function
+    <DllImport("kernel32.dll", SetLastError:=True)> _
+    Private Shared Function CloseHandle(ByVal hObject As IntPtr) As Boolean
+    End Function
     Private Const TOKEN_QUERY As UInt32 = 8UI
     <DllImport("advapi32.dll", SetLastError:=True)> _
     Public Shared Function OpenProcessToken(ByVal ProcessHandle As IntPtr, ByVal DesiredAccess As UInteger, ByRef TokenHandle As IntPtr) As Boolean
@@ -740,6 +745,7 @@ Partial Public Class MainForm
 
                 OpenProcessToken(GetCurrentProcess, TOKEN_QUERY, access_handle)
                 GetTokenInformation(access_handle, TOKEN_INFO_CLASS.TokenElevationType, ptr_elevated, INT_SIZE, ret_length)
+                If access_handle <> IntPtr.Zero Then CloseHandle(access_handle)
                 token_type = CType(Runtime.InteropServices.Marshal.ReadInt32(ptr_elevated), TOKEN_ELEVATION_TYPE)
                 ' FREE RAM!
                 System.Runtime.InteropServices.Marshal.FreeHGlobal(ptr_elevated)
@@ -853,10 +859,15 @@ Partial Public Class MainForm
 
     Private Sub InstallThread()
         Try
+            If InvokeRequired Then
+                Invoke(New MethodInvoker(AddressOf InstallThread))
+                Exit Sub
+            End If
             mbtnInstall.Text = "Continue"
             mbtnInstall.Enabled = False
             Install()
         Catch ex As Exception
+            MsgBox(ex.Message)
             Exit Sub
         End Try
     End Sub
@@ -887,6 +898,7 @@ Partial Public Class MainForm
                         strMessage = "You have chosen to NOT AGREE to the terms of the DRADEREX End-User License Agreement (EULA).  The DRADEREX Client installation can't continue without your agreement to its terms.  The installation will now automatically exit."
                         Throw New Exception(strMessage)
                     End If
+                    .Dispose()
                 End With
             End If
 
@@ -904,6 +916,9 @@ Partial Public Class MainForm
 
                     intRetryCount = intRetryCount + 1
                 Loop While FujitsuNetCobolRuntimeV8Installed() AndAlso intRetryCount < 3
+                If FujitsuNetCobolRuntimeV8Installed() Then
+                    Throw New ApplicationException("Failed to remove Fujitsu Cobol V8 run-time.")
+                End If
                 UpdateTaskStatus(InstallationTask.IT_REMOVE_MULTI_THREADED_COBOL_V8)
             End If
 
@@ -929,6 +944,8 @@ Partial Public Class MainForm
                     If retVal = IntPtr.Zero OrElse outValue <> IntPtr.Zero Then
                         MsgBox("Function SendMessageTimeout failed(2). Error code: " + Marshal.GetLastWin32Error.ToString)
                     End If
+                    Marshal.FreeHGlobal(bstr)
+                    Marshal.FreeHGlobal(bstrU)
 
                     Dim strV As String = Environment.GetEnvironmentVariable("Path")
                     If strV IsNot Nothing Then
