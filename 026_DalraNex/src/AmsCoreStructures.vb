@@ -19,7 +19,7 @@ Public Class AmsFieldsByNumber
 
         ' Dictionary.Add throws ArgumentException when the number is already a key, so a second
         ' field with the same number is not stored.
-        If Not Dictionary.Contains(pField) Then
+        If Not Dictionary.Contains(pField.draderexNumber) Then
             'If key (number) is not present, add this field and its contained grids and fields
             Dictionary.Add(pField.draderexNumber, pField)
         Else    'key has already been added
@@ -90,7 +90,7 @@ Public Class AmsFieldsByPosition
         Dim lErrMsg As String
 
         ' Dictionary.Add throws ArgumentException on a position that is already a key.
-        If Not Dictionary.Contains(pField) Then
+        If Not Dictionary.Contains(pField.draderexFieldPosition) Then
             'If key (position) is not present, add this field and its contained grids and fields
             Dictionary.Add(pField.draderexFieldPosition, pField)
         Else   'key has already been added
@@ -140,7 +140,7 @@ Public Class AmsBufferControlsByAmsName
         Dim lErrMsg As String
 
         ' Dictionary.Add throws ArgumentException when the upper-cased name is already a key.
-        If Not Dictionary.Contains(pField) Then
+        If CType(pField, iDraderexControl).draderexName Is Nothing OrElse Not Dictionary.Contains(CType(pField, iDraderexControl).draderexName.ToUpper) Then
             'If key (name) is not present, add this field
             If CType(pField, iDraderexControl).draderexName Is Nothing Then
                 ' The field must also be a Control for the message to be built.
