@@ -213,6 +213,9 @@ Friend NotInheritable Class CExpressionEvaluator
                                     Case mcstrE
                                         varResult = mcdblE
                                 End Select
+                                If flagUnaryMinus Then
+                                    varResult = -varResult
+                                End If
                                 PushResult(varResult)
                             Case Else
                                 ' Tokens that are not numbers, functions or constants are skipped
@@ -453,19 +456,19 @@ Friend NotInheritable Class CExpressionEvaluator
             End If
             If mfNegateParenOps Then flagNegate = Not flagNegate
 
-            ' A minus before a bracket is not emitted as an operator. mfNegateParenOps instead
-            ' makes each factor inside carry a leading minus, e.g. "-(2+3)" becomes "-2 -3 +" =
+            ' A minus before a bracket is not emitted as a separate operator. The bracket's value
+            ' is instead multiplied by -1, e.g. "-(2+3)" becomes "2 3 + -1 *" =
             ' -5.
             If mstrToken = mcstrLParen Then
-                If flagNegate Then
-                    mfNegateParenOps = True
-                End If
                 'Advance to next token
                 GetNextToken(mstrToken, mstrSeparatorUsed)
                 ParseExpression()
                 If mstrToken = mcstrRParen Then
                     GetNextToken(mstrToken, mstrSeparatorUsed)
                     mfNegateParenOps = False
+                End If
+                If flagNegate Then
+                    m_strPostfix = m_strPostfix & mcstrUnaryMinus & "1 " & mcstrMult & " "
                 End If
             ElseIf mstrToken = mcstrSin Or mstrToken = mcstrCos Or _
                   mstrToken = mcstrTan Or mstrToken = mcstrAtan Or _
@@ -498,17 +501,32 @@ Friend NotInheritable Class CExpressionEvaluator
     Private Sub ParseTerm()
         Dim strPrev As String
         Try
-            ParseFactor()
+            ParsePower()
             Do While mstrToken = mcstrMult Or mstrToken = mcstrDiv Or _
-            mstrToken = mcstrMod Or mstrToken = mcstrPower
+            mstrToken = mcstrMod
                 strPrev = mstrToken
                 GetNextToken(mstrToken, mstrSeparatorUsed)
-                ParseFactor()
+                ParsePower()
                 m_strPostfix = m_strPostfix & strPrev & " "
             Loop
             Exit Sub
         Catch excep As Exception
             Utils.GarreFenDlg.ShowError("An error occurred in AmsScrnProj.ExpressionEvaluator.ParseTerm.", excep)
+        End Try
+    End Sub
+
+
+    Private Sub ParsePower()
+        Try
+            ParseFactor()
+            If mstrToken = mcstrPower Then
+                GetNextToken(mstrToken, mstrSeparatorUsed)
+                ParsePower() '<--- Handles right associative
+                m_strPostfix = m_strPostfix & mcstrPower & " "
+            End If
+            Exit Sub
+        Catch excep As Exception
+            Utils.GarreFenDlg.ShowError("An error occurred in AmsScrnProj.ExpressionEvaluator.ParsePower.", excep)
         End Try
     End Sub
 
