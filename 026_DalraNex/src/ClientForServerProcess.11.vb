@@ -235,7 +235,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                                         ' The whole file is read only to prove it can be opened
                                         ' and read. The bytes are dropped, and only the name goes
                                         ' back to the server.
-                                        Dim fileStr As System.IO.FileStream = New System.IO.FileStream(fileName, System.IO.FileMode.Open, System.IO.FileAccess.Read, IO.FileShare.Read)
+                                        Using fileStr As System.IO.FileStream = New System.IO.FileStream(fileName, System.IO.FileMode.Open, System.IO.FileAccess.Read, IO.FileShare.Read)
                                         Dim longBuffer As Byte()
                                         ' ReDim to Length - 1 gives an empty array for a zero-byte
                                         ' file, so empty files are accepted.
@@ -244,6 +244,7 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                                         fileStr.Close()
                                         longBuffer = Nothing
+                                        End Using
                                         keepLooking = False
                                     Else
                                         If fileExt.Length = 0 Then fileExt = "missing"
