@@ -145,8 +145,8 @@ Partial Public NotInheritable Class ClientForServerProcess
                 Try
                     DraderexFormPropertyExtention.FieldsAndGridsByTabIndex.Add(newStyleKeyableTabIndexSortedArray(i))
                 Catch ex As Exception
-                    DevExpress.XtraEditors.XtraMessageBox.Show("Control '" & newStyleKeyable(i).draderexName & "' could not be added to the collection. " & _
-                                                               "This is usually caused by two or more controls with the same draderexNumber." & vbNewLine & _
+                    DevExpress.XtraEditors.XtraMessageBox.Show("Control '" & CType(newStyleKeyableTabIndexSortedArray(i), iDraderexBufferControl).draderexName & "' could not be added to the collection. " & _
+                                                               "This is usually caused by two or more controls with the same TabIndex." & vbNewLine & _
                                                                ex.Message, "Field Not Added", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End Try
             Next
@@ -554,6 +554,9 @@ Partial Public NotInheritable Class ClientForServerProcess
             Next
             DraderexFormPropertyExtention.Form.LockingFormControls = False
         Catch ex As Exception
+            If DraderexFormPropertyExtention IsNot Nothing AndAlso DraderexFormPropertyExtention.Form IsNot Nothing Then
+                DraderexFormPropertyExtention.Form.LockingFormControls = False
+            End If
             If DraderexFormPropertyExtention IsNot Nothing Then
                 Draderex.Utils.GarreFenDlg.ShowError("Error locking form controls", ex, Me.MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
