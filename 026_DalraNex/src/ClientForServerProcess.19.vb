@@ -81,8 +81,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' others are not marked handled, so default handling still sees them.
             If e.Alt = True Then
                 Select Case e.KeyValue
-                    Case Microsoft.VisualBasic.Asc("J"c), Microsoft.VisualBasic.Asc("j"c), _
-                            Microsoft.VisualBasic.Asc("K"c), Microsoft.VisualBasic.Asc("k"c)
+                    Case Microsoft.VisualBasic.Asc("J"c), _
+                            Microsoft.VisualBasic.Asc("K"c)
 
                         ' The key value of a letter key is its upper-case code, so Chr gives
                         ' "J" or "K", the only values ProcessAltJandK acts on.
