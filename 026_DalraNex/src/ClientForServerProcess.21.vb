@@ -382,14 +382,14 @@ Partial Public NotInheritable Class ClientForServerProcess
             Dim StartField As Windows.Forms.Control = Nothing
             Dim sortedField As Windows.Forms.Control() = New Windows.Forms.Control(50) {}
             Dim lastOne As Integer = 0
-            ' Every non-null field right of the current one on the same Top is a candidate.
-            ' amsReadonly and visibility are not checked here.
+            ' Every non-null, editable field right of the current one on the same Top is a
+            ' candidate. Visibility is not checked here.
             If TypeOf crntField Is iDraderexBufferControl Then
                 For sfnum As Integer = 1 To _
                     Me.DraderexFormPropertyExtention.FieldsAndGridsByAmsFieldNumber.Count
                     FieldOnRow = Me.DraderexFormPropertyExtention.FieldsAndGridsByAmsFieldNumber(sfnum)
                     If Not FieldOnRow Is Nothing Then
-                        If FieldOnRow.Top = crntField.top Then
+                        If FieldOnRow.Top = crntField.top AndAlso Not ReadonlyOf(FieldOnRow) Then
                             If FieldOnRow.Left > crntField.left Then
                                 sortedField(lastOne) = FieldOnRow
                                 lastOne += 1
