@@ -119,7 +119,7 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
                 GarreFenDlg.LogMessage("SelectForm " & crntFormName & " was previously loaded, Port " & PortNumber)
                 ' strFormFileName equals oFormFileInfo.ModName here, so this is the same entry the
                 ' first load added to.
-                mAmsFormPropertyExtention = colFormFileInfos(strFormFileName).AmsFormInformation.Item(strScreenName)
+                mAmsFormPropertyExtention = IsFormLoaded(oFormFileInfo.ModName, strScreenName)
                 ' A reused form must not keep the focused control from its previous use.
                 mAmsFormPropertyExtention.Form.CrntActiveControl = Nothing
                 mAmsFormPropertyExtention.Form.AutoScaleMode = AutoScaleMode.None
@@ -349,6 +349,7 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
                         mShutDownError = "Error in Select Form for " & strScreenName & ". " & ex.ToString
                     End If
                     TerminateThisClientForServerProcess()
+                    Exit Sub
                 End Try
             End If
 
@@ -372,7 +373,7 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
     '               String - ByVal       - frmName:  which AMS Form name to look for.
     ' ******************************************************************************
     Private Function IsFormLoaded(ByVal FormFileName As String, ByVal frmName As String) As AmsFormPropertyExtention
-        ' Returns the cached entry whose form name equals frmName exactly. Returns Nothing when
+        ' Returns the cached entry whose form name equals frmName upper-cased. Returns Nothing when
         ' there is none. After an error it is shown and the function falls through to Nothing, so
         ' the caller loads the form again.
         Dim oDictEntry As DictionaryEntry
@@ -382,7 +383,7 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
             enumForms = colFormFileInfos.Item(FormFileName).AmsFormInformation.GetEnumerator
             While enumForms.MoveNext
                 oDictEntry = CType(enumForms.Current, DictionaryEntry)
-                If CType(oDictEntry.Value, AmsFormPropertyExtention).Form.Name = frmName Then
+                If CType(oDictEntry.Value, AmsFormPropertyExtention).Form.Name = frmName.ToUpper Then
                     Return CType(oDictEntry.Value, AmsFormPropertyExtention)
                 End If
             End While
