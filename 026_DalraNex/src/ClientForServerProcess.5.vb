@@ -99,7 +99,8 @@ Partial Public NotInheritable Class ClientForServerProcess
                             ' field's rules.
                             dtsEditRules.Remove(0, dtsEditRules.Length)
 
-                            If CType(dtpTxtBox.draderexEditRules, String).Length > 0 Then
+                            If Not dtpTxtBox.draderexEditRules Is Nothing AndAlso _
+                                CType(dtpTxtBox.draderexEditRules, String).Length > 0 Then
                                 ' Edit rules are stored as decimal character codes separated by
                                 ' dashes, and each code becomes one character, so "65-66" yields
                                 ' "AB". A part that is not a whole number throws, and the Catch
