@@ -360,6 +360,7 @@ Partial NotInheritable Class ClientForServerProcess
                             End If
                         End If
                     Next
+                    rc.OldControl.Dispose()
                 End If
             Next
 
