@@ -68,7 +68,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                         Case "P"
                             Pi.SetValue(CType(Ctl, iDraderexControl), Main.draderexFieldTypes.ftProcess, Nothing)
                     End Select
-                Case "AMSMINIMUM", "AMSMAXIMUM", "AMSINCREMENT"
+                Case "AMSMINIMUM", "AMSMAXIMUM", "AMSINCREMENT", "SINGLE"
                     Pi.SetValue(CType(Ctl, iDraderexControl), Convert.ToSingle(Properties(1)), Nothing)
                 Case "CHAR"
                     ' Blank or whitespace-only text clears the character. Longer text keeps only
@@ -129,11 +129,11 @@ Partial Public NotInheritable Class ClientForServerProcess
                     Else
                         ' A name matching no property throws, and no reply is sent for the whole
                         ' command.
-                        ControlProperties.Append(Properties(0) & Chr(28) & CStr(CInt(TB.GetType.GetProperty(Properties(0), BindingFlags.IgnoreCase Or BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).Attributes)) & Chr(30))
+                        ControlProperties.Append(Properties(0) & Chr(28) & Convert.ToString(TB.GetType.GetProperty(Properties(0), BindingFlags.IgnoreCase Or BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).GetValue(TB, Nothing)) & Chr(30))
                     End If
                 ElseIf TypeOf Ctl Is draderexGrid Then
                     G = CType(Ctl, draderexGrid)
-                    ControlProperties.Append(Properties(0) & Chr(28) & CStr(CInt(G.GetType.GetProperty(Properties(0), BindingFlags.IgnoreCase Or BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).Attributes)) & Chr(30))
+                    ControlProperties.Append(Properties(0) & Chr(28) & Convert.ToString(G.GetType.GetProperty(Properties(0), BindingFlags.IgnoreCase Or BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).GetValue(G, Nothing)) & Chr(30))
                 End If
             Next
             ' Fields are separated by Chr(255) and the message ends with Chr(0).
