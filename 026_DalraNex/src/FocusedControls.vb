@@ -36,6 +36,7 @@ Public Class FocusedControls
             End If
             AddHandler Ctl.Enter, AddressOf ControlEnter
             AddHandler Ctl.Leave, AddressOf ControlLeave
+            Return Ctl
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in AddControl.", ex)
         Finally
@@ -83,12 +84,19 @@ Public Class FocusedControls
                     Dim placeString As String = "TabIndex: " & ctl.TabIndex & ", draderexFieldPosition: " & CType(ctl, SoltaVel.iDraderexBufferControl).draderexFieldPosition & ", draderexReadonly: " & ReadonlyOf(CType(ctl, SoltaVel.iDraderexBufferControl))
                     mLabel.Text = placeString
                     ' Converts to the grandparent's coordinates by adding the parent's offset. A
-                    ' field at Left 30 in a panel at Left 100 puts the label at 130.
-                    mLabel.Left = ctl.Left + parent.Left
+                    ' field at Left 30 in a panel at Left 100 puts the label at 130. A parent that
+                    ' is the form itself adds no offset.
+                    Dim offsetX As Integer = 0
+                    Dim offsetY As Integer = 0
+                    If Not TypeOf parent Is Form Then
+                        offsetX = parent.Left
+                        offsetY = parent.Top
+                    End If
+                    mLabel.Left = ctl.Left + offsetX
                     ' Keeps the label's right edge inside the parent. With a parent 400 wide and a
                     ' label 150 wide, Left is pulled back to 250.
                     If mLabel.Left + mLabel.Width > parent.Width Then mLabel.Left = parent.Width - mLabel.Width
-                    mLabel.Top = ctl.Top - mLabel.Height + parent.Top
+                    mLabel.Top = ctl.Top - mLabel.Height + offsetY
                     mLabel.Show()
                     mLabel.BringToFront()
                 End If
@@ -116,7 +124,7 @@ Public Class FocusedControls
                 ' The area reaches 5 pixels past each side of the control. That covers the frame
                 ' ControlPaint draws 2 pixels outside, so the parent's repaint clears it.
                 Dim r As Drawing.Rectangle = New Drawing.Rectangle(ctlStuff.Ctl.Left - 5, ctlStuff.Ctl.Top - 5, ctlStuff.Ctl.Width + 10, ctlStuff.Ctl.Height + 10)
-                ctl.Parent.Invalidate(New Drawing.Region(r))
+                ctl.Parent.Invalidate(r)
             End If
         Catch ex As Exception
             GarreFenDlg.ShowError("An exception occurred in ControlLeave.", ex)
