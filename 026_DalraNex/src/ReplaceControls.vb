@@ -15,6 +15,7 @@ Public Class ReplaceControls
             .OldControl = oldControl
         End With
         Me.InnerList.Add(ctl)
+        Return ctl
     End Function
 
     ''' <summary>
