@@ -75,7 +75,7 @@ Imports Draderex.Utils
             ErrBuff = Space(200)
             ' The last-error value is read here, so call this right after the failing Windows
             ' call, before any other call can overwrite it.
-            FormatMessage(FORMAT_MESSAGE_FROM_SYSTEM, Nothing, GetLastError(), LANG_NEUTRAL, ErrBuff, 200, 0)
+            FormatMessage(FORMAT_MESSAGE_FROM_SYSTEM, Nothing, System.Runtime.InteropServices.Marshal.GetLastWin32Error(), LANG_NEUTRAL, ErrBuff, 200, 0)
             If ErrBuff.TrimEnd.Length > 0 Then
                 XtraMessageBox.Show(ErrBuff, "Error!", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
@@ -120,7 +120,7 @@ Imports Draderex.Utils
     Declare Function GetLastError Lib "kernel32" Alias "GetLastError" () As Integer
     Declare Sub SetLastError Lib "kernel32" Alias "SetLastError" (ByVal dwErrCode As Integer)
 
-    Declare Unicode Function FormatMessage Lib "kernel32" Alias "FormatMessageA" (ByVal dwFlags As Integer, ByRef lpSource As Object, ByVal dwMessageId As Integer, ByVal dwLanguageId As Integer, ByVal lpBuffer As String, ByVal nSize As Integer, ByVal Arguments As Integer) As Integer
+    Declare Unicode Function FormatMessage Lib "kernel32" Alias "FormatMessageW" (ByVal dwFlags As Integer, ByRef lpSource As Object, ByVal dwMessageId As Integer, ByVal dwLanguageId As Integer, ByVal lpBuffer As String, ByVal nSize As Integer, ByVal Arguments As Integer) As Integer
 
     ''' <summary>
     ''' Blocks the calling thread; on the UI thread the screen stops repainting until it returns.
