@@ -240,23 +240,24 @@ Public Class Connect
     End Sub
     Public Sub ReadAmsConnectionFile(ByVal fileToRead As String)
 
+        Dim fs As Stream = Nothing
+        Dim br As BinaryReader = Nothing
         Try
             If traceApp Then GarreFenDlg.LogMessage("In Connect:ReadAmsConnectionFile")
 
             ' First, try to read from the app directory
-            Dim fs As Stream
             Try
                 fs = File.Open(fileToRead, FileMode.Open, FileAccess.Read, FileShare.Read)
             Catch ex1 As Exception
                 ' If the .DraderexCNF file cannot be opened for any reason, the same name with the
-                ' .AmsCF extension is tried instead. The cut is at the first dot anywhere in the
-                ' path, so no folder in the path may contain a dot.
-                Dim index As Integer = fileToRead.IndexOf(".")
+                ' .AmsCF extension is tried instead. The cut is at the last dot in the path,
+                ' which starts the file's extension.
+                Dim index As Integer = fileToRead.LastIndexOf(".")
                 Dim newFileName As String = fileToRead.Substring(0, index)
                 newFileName += ".AmsCF"
                 fs = File.Open(newFileName, FileMode.Open, FileAccess.Read, FileShare.Read)
             End Try
-            Dim br As BinaryReader = New BinaryReader(fs)
+            br = New BinaryReader(fs)
             Dim crypt As New Encryption
             If mConnection Is Nothing Then
                 mConnection = New Connection
@@ -345,7 +346,7 @@ Public Class Connect
 
             ' After all entries are read, a bad address clears IPAddress and stops here, so the
             ' name, file name and type below are not copied.
-            If Not utils.IsValidIP(mConnection.IPAddress.ToString) Then
+            If mConnection.IPAddress Is Nothing OrElse Not utils.IsValidIP(mConnection.IPAddress.ToString) Then
                 XtraMessageBox.Show(Me, "This is an invalid connection settings file. Please delete this file and create a new one, or use a different one.", _
                                     "Invalid Connection Settings File!", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 mConnection.IPAddress = Nothing
@@ -367,6 +368,8 @@ Public Class Connect
         Catch exp As Exception
             GarreFenDlg.ShowError("An error occurred reading a connection file. Please use a different file or create a new one.", exp)
         Finally
+            If br IsNot Nothing Then br.Close()
+            If fs IsNot Nothing Then fs.Close()
             If traceApp Then GarreFenDlg.LogMessage("Leave Connect:ReadAmsConnectionFile")
         End Try
 
