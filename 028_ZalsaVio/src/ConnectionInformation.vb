@@ -206,7 +206,13 @@ Public Class ConnectionInformation
             StringOutput.Append(vbCrLf)
             StringOutput.Append(vbCrLf)
             StringOutput.Append(Me.HelpText.Text)
-            System.Windows.Forms.Clipboard.SetText(StringOutput.ToString, Windows.Forms.TextDataFormat.Text)
+            ' Keep any rich text already placed on the clipboard alongside the plain text.
+            Dim ClipData As New System.Windows.Forms.DataObject
+            If System.Windows.Forms.Clipboard.ContainsText(Windows.Forms.TextDataFormat.Rtf) Then
+                ClipData.SetText(System.Windows.Forms.Clipboard.GetText(Windows.Forms.TextDataFormat.Rtf), Windows.Forms.TextDataFormat.Rtf)
+            End If
+            ClipData.SetText(StringOutput.ToString, Windows.Forms.TextDataFormat.Text)
+            System.Windows.Forms.Clipboard.SetDataObject(ClipData, True)
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in ConnectionInformation:PutPlainTextOnClipboard.", ex)
 
