@@ -413,6 +413,8 @@ Public Class DeliveryGrid
 
             Next
 
+            Rows.Count = row
+
             Visible = True
 
             If Not sortColArgs Is Nothing Then
@@ -729,10 +731,10 @@ Public Class DeliveryGrid
                     "d.CoverLetterCd, d.ClientSentFlag " & _
                     "From DeliverDtl d, DeliverHdr h " & _
                     "Where h.filename = d.filename " & _
-                    "and d.FileName = '" & cUtils.CleanSqlString(FileName) & "' and " & _
-                    "d.SeqNo = '" & cUtils.CleanSqlString(SeqNo) & "' or " & _
-                    "(d.BodyFileName = '" & cUtils.CleanSqlString(FileName) & "' and d.BodySeqNo = '" & cUtils.CleanSqlString(SeqNo) & "') and d.DoneSw='Y' " & _
-                    "and d.AttachFlag <> 'S' " & _
+                    "and ((d.FileName = '" & cUtils.CleanSqlString(FileName) & "' and " & _
+                    "d.SeqNo = '" & cUtils.CleanSqlString(SeqNo) & "') or " & _
+                    "(d.BodyFileName = '" & cUtils.CleanSqlString(FileName) & "' and d.BodySeqNo = '" & cUtils.CleanSqlString(SeqNo) & "' and d.DoneSw='Y' " & _
+                    "and d.AttachFlag <> 'S')) " & _
                     "Order By h.JoblibDate, h.JoblibTime Desc", False)
 
             'if no info exists...then just return empty arraylist
@@ -1278,7 +1280,7 @@ Public Class DeliveryGrid
             col = Nothing
             col = Me.Cols(33)
             With col
-                .Name = "CoverLetterCode"
+                .Name = "CoverLetterCd"
                 .Caption = "Cover Letter Code"
                 .DataType = System.Type.GetType("System.String")
                 .TextAlign = TextAlignEnum.LeftCenter
@@ -1290,7 +1292,7 @@ Public Class DeliveryGrid
             With col
                 .Name = "ClientSentFlag"
                 .Caption = "Client Sent Flag"
-                .DataType = System.Type.GetType("SystemString")
+                .DataType = System.Type.GetType("System.String")
                 .TextAlign = TextAlignEnum.LeftCenter
                 .Visible = False
                 .Width = -1
@@ -1403,6 +1405,8 @@ Public Class DeliveryGrid
 
                 'remove the events
                 RemoveHandler cUtils.OnMenuFontIndexChange, AddressOf Me.UpdateFont
+
+                MyBase.Dispose(disposing)
 
                 'after he calls dispose then call it
                 mDisposed = True
@@ -1603,6 +1607,7 @@ Public Class DeliveryGrid
 #End Region
 
     Protected Overrides Sub OnGotFocus(ByVal e As System.EventArgs)
+        MyBase.OnGotFocus(e)
         Try
             GetFileInfo()
         Catch ex As Exception
@@ -1880,6 +1885,9 @@ Public Class DeliveryGrid
                                                 "Where dt.FileName= '" & FileName.ToUpper & "' AND " & _
                                                 "SeqNo='" & SeqNo & "'", ex)
                     End Try
+                    If numRows = -1 Then
+                        Throw New Exception("There was an error moving the file to the Deleted page.")
+                    End If
                 End Try
             Else
                 Try
@@ -1906,6 +1914,9 @@ Public Class DeliveryGrid
                                                     "Where dt.FileName= '" & FileName.ToUpper & "' AND " & _
                                                     "SeqNo='" & SeqNo & "'", ex)
                     End Try
+                    If numRows = -1 Then
+                        Throw New Exception("There was an error moving the file to the Deleted page.")
+                    End If
                 End Try
             End If
 
@@ -2042,7 +2053,7 @@ Public Class DeliveryGrid
         Dim oPage As outPage
         Dim bookmark As String
 
-        Dim visibility As Boolean = Enabled
+        Dim visibility As Boolean = Visible
 
         Try
 
