@@ -63,6 +63,10 @@ Public Class FavoritesPage
         mCtxToolbarMenu.Font = Common.FontInfoList.Item(cUtils.MenuFontIndex).RegFontNL
     End Sub
 
+    Private Sub FavoritesPage_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        RemoveHandler cUtils.OnMenuFontIndexChange, AddressOf ContextMenuFontChanged
+    End Sub
+
     Private Sub Favorites_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
         Try
             Dim hit As Boolean
