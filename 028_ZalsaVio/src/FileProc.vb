@@ -228,13 +228,14 @@ Public Class FileProc
         Dim shellSuccess As Integer
         Dim f As FileInfo
         Dim ad As AMSApplicationDirectory
+        Dim p As Process = Nothing
         Try
             ad = New AMSApplicationDirectory
             defExecPath = ""
             ' Pre-filled buffer for FindExecutable to write into; only the text before the
             ' first null is kept.
             execPath = Space(256)
-            Dim p As New Process
+            p = New Process
             f = New FileInfo(mFileName)
             If Not f.Exists Then Throw New Exception("File '" & mFileName & "' does not exist!")
             FindExecutable(f.FullName, "", execPath)
@@ -316,6 +317,8 @@ Public Class FileProc
             PostMessage(Me.mMdiHandle, WM_ShellProcDone, Me.mID, 0)
         Catch ex As Exception
             mShellFileError = True
+        Finally
+            If Not p Is Nothing Then p.Dispose()
         End Try
     End Sub
 
