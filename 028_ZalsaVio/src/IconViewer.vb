@@ -55,7 +55,7 @@ Public Class IconViewer
 #Region "Event Handlers"
     Private Sub IconViewer_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
-            If lvIcons.Items.Count > 0 Then
+            If lvIcons.Items.Count > 0 AndAlso lvIcons.SelectedIndices.Count = 0 Then
                 lvIcons.Items(0).Selected = True
             End If
         Catch ex As Exception
