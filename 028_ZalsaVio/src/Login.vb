@@ -333,6 +333,7 @@ Public Class Login
             ' exactly "Change &Password", or every click takes the cancel branch.
             If Me.cmdChangePW.Text = "Change &Password" Then
                 mShowNewPassword = True
+                Me.CmdLogin.Enabled = ValidateFields()
                 ShowNewPasswordFields()
                 Me.cmdChangePW.Text = "Cancel Change & Password"
             Else
@@ -342,6 +343,7 @@ Public Class Login
                 Me.txtNewPW.Text = ""
                 Me.txtRetypePW.Text = ""
                 Me.ShowWithoutNewPasswordFields()
+                Me.CmdLogin.Enabled = ValidateFields()
                 Me.cmdChangePW.Text = "Change &Password"
 
             End If
