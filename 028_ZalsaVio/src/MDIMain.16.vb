@@ -82,7 +82,7 @@ Partial Public Class mdiMain
                     ' A file already on the Deleted page needs confirmation, and the default
                     ' button is No. Its ClientLoc becomes 'DELETEDDELETED' and only its row is
                     ' removed; no other grid is touched.
-                    If curGrid.Name = "grdDeleted" Then
+                    If curGrid IsNot Nothing AndAlso curGrid.Name = "grdDeleted" Then
 
                         If (XtraMessageBox.Show(Me, "The selected file(s) and all references to it will be deleted. Do you want to Delete the file(s)?", "Confirm Delete", _
                                                MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.Yes) Then
@@ -110,7 +110,7 @@ Partial Public Class mdiMain
                         If i = -1 Then
                             Throw New Exception("There was an error moving the file to the Deleted page.")
                         Else
-                            curGrid.Rows.Remove(curGrid.FindRowWithFileName(fp.ShortName, fp.SequenceNo).Index)
+                            If curGrid IsNot Nothing Then curGrid.Rows.Remove(curGrid.FindRowWithFileName(fp.ShortName, fp.SequenceNo).Index)
                             ' The database row is already changed when this lookup runs, so a
                             ' missing Deleted grid throws after the update has been stored.
                             curGridDest = GetFilesGridFromPageName("Deleted")
