@@ -51,7 +51,10 @@ Friend Module PleaseWaitSpinner
     'Close the Form (because it's make a copy like in hide and try close it)
     Public Sub Close()
 
-        If Not FrmSpinner Is Nothing Then FrmSpinner.Close()
+        If Not FrmSpinner Is Nothing Then
+            FrmSpinner.Close()
+            FrmSpinner = Nothing
+        End If
     End Sub
 
     'Make the Form the center on another Form (Sender)
@@ -140,10 +143,13 @@ Friend Module PleaseWaitSpinner
 
             ' Skips building a clip region from a zero or negative size.
             If Width <= 0 Then Return
-            Dim gp As New System.Drawing.Drawing2D.GraphicsPath()
-            gp.AddEllipse(New Rectangle(0, 0, Width, Height))
-            ' The bounds are always square, so the ellipse clips the form to a circle.
-            Region = New System.Drawing.Region(gp)
+            Using gp As New System.Drawing.Drawing2D.GraphicsPath()
+                gp.AddEllipse(New Rectangle(0, 0, Width, Height))
+                ' The bounds are always square, so the ellipse clips the form to a circle.
+                Dim oldRegion As System.Drawing.Region = Region
+                Region = New System.Drawing.Region(gp)
+                If oldRegion IsNot Nothing Then oldRegion.Dispose()
+            End Using
         End Sub
 
 
