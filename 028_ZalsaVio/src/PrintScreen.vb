@@ -38,10 +38,12 @@ Public Class PrintScreen
         PictureBox1.Image = Nothing
 
         'Hide screen instead of doing the real closing
-        e.Cancel = True
-        ' The form is only hidden, so the same instance, its printer settings and its save dialogs
-        ' survive between uses.
-        Me.Hide()
+        If e.CloseReason = CloseReason.UserClosing Then
+            e.Cancel = True
+            ' The form is only hidden, so the same instance, its printer settings and its save dialogs
+            ' survive between uses.
+            Me.Hide()
+        End If
     End Sub
 
     Private Sub ToolBar1_ButtonClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs) Handles ToolBar1.ButtonClick
@@ -137,7 +139,7 @@ Public Class PrintScreen
                                     If File.Exists(frmFileSaveAsDlg.FileName) Then
                                         File.Delete(frmFileSaveAsDlg.FileName)
                                     End If
-                                    PictureBox1.Image.Save(frmFileSaveAsDlg.FileName)
+                                    PictureBox1.Image.Save(frmFileSaveAsDlg.FileName, ImageFormatForFile(frmFileSaveAsDlg.FileName))
                                     Me.Hide()
                                     Exit While
                                 Catch ex As Exception
@@ -179,7 +181,7 @@ Public Class PrintScreen
                                     If File.Exists(frmFileSaveAsNumbDlg.FileName) Then
                                         File.Delete(frmFileSaveAsNumbDlg.FileName)
                                     End If
-                                    PictureBox1.Image.Save(frmFileSaveAsNumbDlg.FileName)
+                                    PictureBox1.Image.Save(frmFileSaveAsNumbDlg.FileName, ImageFormatForFile(frmFileSaveAsNumbDlg.FileName))
                                     Me.Hide()
                                     Exit While
                                 Catch ex As Exception
@@ -260,6 +262,19 @@ Public Class PrintScreen
 
         Return ReturnFileName
 
+    End Function
+
+    Private Function ImageFormatForFile(FileName As String) As System.Drawing.Imaging.ImageFormat
+        Select Case System.IO.Path.GetExtension(FileName).ToUpperInvariant()
+            Case ".JPG", ".JPEG"
+                Return System.Drawing.Imaging.ImageFormat.Jpeg
+            Case ".BMP"
+                Return System.Drawing.Imaging.ImageFormat.Bmp
+            Case ".GIF"
+                Return System.Drawing.Imaging.ImageFormat.Gif
+            Case Else
+                Return System.Drawing.Imaging.ImageFormat.Png
+        End Select
     End Function
 
 
@@ -368,11 +383,16 @@ Public Class PrintScreen
             ' If everything is cool draw the bitmap
 
             Dim bm As New Bitmap(PrintRectangle.Width, PrintRectangle.Height)
-            Using g As Graphics = Graphics.FromImage(bm)
-                ' The rectangle is in screen coordinates and is copied to the bitmap's origin.
-                g.CopyFromScreen(PrintRectangle.Left, PrintRectangle.Top, 0, 0,
-                                 bm.Size, System.Drawing.CopyPixelOperation.SourceCopy)
-            End Using
+            Try
+                Using g As Graphics = Graphics.FromImage(bm)
+                    ' The rectangle is in screen coordinates and is copied to the bitmap's origin.
+                    g.CopyFromScreen(PrintRectangle.Left, PrintRectangle.Top, 0, 0,
+                                     bm.Size, System.Drawing.CopyPixelOperation.SourceCopy)
+                End Using
+            Catch
+                bm.Dispose()
+                Throw
+            End Try
             PictureBox1.Image = bm
 
         Catch exAll As Exception
