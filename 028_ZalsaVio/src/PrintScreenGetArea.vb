@@ -105,6 +105,10 @@ Public Class PrintScreenGetArea
 
     Private Sub Form1_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.Escape Then
+            If ptLast.X <> -1 Then MyDrawReversibleRectangle(ptOriginal, ptLast)
+            bHaveMouse = False
+            ptLast.X = -1
+            ptLast.Y = -1
             mSelectedArea.Width = 0
             mSelectedArea.Height = 0
             Me.Hide()
@@ -113,6 +117,10 @@ Public Class PrintScreenGetArea
 
 
     Private Sub mTimeoutTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles mTimeoutTimer.Tick
+        If ptLast.X <> -1 Then MyDrawReversibleRectangle(ptOriginal, ptLast)
+        bHaveMouse = False
+        ptLast.X = -1
+        ptLast.Y = -1
         mSelectedArea.Width = 0
         mSelectedArea.Height = 0
         Me.Hide()
