@@ -441,15 +441,29 @@ Public Class StatusBarMdiMain
     Private Sub cboCommandBar_TextChanged(sender As Object, e As EventArgs) Handles cboCommandBar.TextChanged
         If UserClickedASelection.Enabled Then
             UserClickedASelection.Stop()
-            RaiseEvent Command(cboCommandBar.Text)
+            RaiseEvent Command(SelectedCommandString())
         End If
     End Sub
 
     Private Sub UserClickedASelection_Tick(sender As Object, e As EventArgs) Handles UserClickedASelection.Tick
             UserClickedASelection.Stop()
-            RaiseEvent Command(cboCommandBar.Text)
+            RaiseEvent Command(SelectedCommandString())
 
     End Sub
+
+    Private Function SelectedCommandString() As String
+        Dim MnuOpt As MenuOpt = TryCast(cboCommandBar.SelectedItem, MenuOpt)
+        If MnuOpt Is Nothing Then
+            MnuOpt = New MenuOpt
+            MnuOpt.MenuOption = cboCommandBar.Text
+            MnuOpt.MenuDescription = MnuOpt.MenuOption
+        End If
+        Dim NdxColon As Integer = MnuOpt.MenuOption.IndexOf("•")
+        If NdxColon > 0 And MnuOpt.MenuDescription.Length > 1 Then
+            Return MnuOpt.MenuOption.Substring(0, NdxColon - 1).ToUpper
+        End If
+        Return MnuOpt.MenuOption.ToUpper
+    End Function
 
     Private Sub cboCommandBar_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles cboCommandBar.KeyDown
         ' The flag is reset on every key down, so only the key just handled suppresses its
