@@ -24,6 +24,10 @@ Public Class ToolBarMaint
     ''' Row whose tag is the same object as this button's tag is selected on load.
     ''' </summary>
     Private mCrntButton As ToolStripButton
+    ''' <summary>
+    ''' Button text of each edited tag as it was before the edit, so Cancel can put it back.
+    ''' </summary>
+    Private mSavedButtonText As New System.Collections.Generic.List(Of System.Collections.Generic.KeyValuePair(Of TreeNodeTag, String))
 
 
 
@@ -306,7 +310,8 @@ Public Class ToolBarMaint
                 If .ShowDialog(Me) = DialogResult.OK Then
                     ListView1.Items(mSelectedItemIdx).ImageIndex = .SelectedIconIndex
                     ListView1.Items(mSelectedItemIdx).Text = strPadSpaces & mfrmToolbarEdit.txtShortText.Text
-                    ' Changes the shared tag at once, before OK is pressed.
+                    ' Changes the shared tag at once, before OK is pressed. Cancel restores it.
+                    mSavedButtonText.Add(New System.Collections.Generic.KeyValuePair(Of TreeNodeTag, String)(ChangedTreeNodeTag, ChangedTreeNodeTag.ButtonText))
                     ChangedTreeNodeTag.ButtonText = mfrmToolbarEdit.txtShortText.Text
                     ListView1.AutoResizeColumns(ColumnHeaderAutoResizeStyle.ColumnContent)
                     ListView1.AutoResizeColumns(ColumnHeaderAutoResizeStyle.HeaderSize)
@@ -334,9 +339,12 @@ Public Class ToolBarMaint
         Try
             If mButtonToAdd IsNot Nothing Then
                 Me.UdfToolbar.Items.Remove(mButtonToAdd)
-                ' Keeps a caller from rebuilding the toolbar after the added button is removed.
-                mIsDirty = False  ' reset to false just in case other code is set to rebuild toolbar
             End If
+            For i As Integer = mSavedButtonText.Count - 1 To 0 Step -1
+                mSavedButtonText(i).Key.ButtonText = mSavedButtonText(i).Value
+            Next
+            ' Keeps a caller from rebuilding the toolbar, since nothing was rebuilt.
+            mIsDirty = False  ' reset to false just in case other code is set to rebuild toolbar
             Me.Close()
 
         Catch Ex As Exception
@@ -363,7 +371,7 @@ Public Class ToolBarMaint
                             ' The list's image index is also used as the position in
                             ' MdiMainFrm.oResources.Icons, so both must be in the same order.
                             tTNT.ImageName = MdiMainFrm.oResources.Icons.Item(tLvItem.ImageIndex).IconName
-                            tTNT.ButtonText = tLvItem.Text
+                            tTNT.ButtonText = tLvItem.Text.Trim
                             mBtn.ToolTipText = tTNT.ModDescription
                             .ImageIndex = tLvItem.ImageIndex
                         Else
@@ -374,7 +382,9 @@ Public Class ToolBarMaint
                             mBtn.ToolTipText = tTNT.ModDescription
                             tTNT.ImageName = ""
                             ' Width is set from the measured text so the whole label shows.
-                            .Width = CreateGraphics.MeasureString(.Text, mBtn.Font).Width
+                            Using tGraphics As System.Drawing.Graphics = CreateGraphics()
+                                .Width = tGraphics.MeasureString(.Text, mBtn.Font).Width
+                            End Using
                         End If
                     End With
 
