@@ -16,9 +16,9 @@ Public Class ToolbarMaintOfOneItem
         If rbIcon.Checked Then
             cmdChangeIcon.Enabled = True
             txtShortText.Enabled = False
-            ' With no image index on the toolbar button, OK stays disabled and the icon picker
+            ' With no icon chosen, OK stays disabled and the icon picker
             ' opens at once, so icon mode cannot be accepted without an icon.
-            If ToolStrip.Items(0).ImageIndex = -1 Then
+            If mSelectedIconIndex = -1 Then
                 cmdOk.Enabled = False
                 cmdChangeIcon_Click(Nothing, Nothing)
             Else
