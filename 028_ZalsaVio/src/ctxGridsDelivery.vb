@@ -412,7 +412,7 @@ Public Class ctxGridsDelivery
 
             Dim sel As CellRange = grd.Selection
             sel.Normalize()
-            mGridSelection = grd.Selection
+            mGridSelection = sel
 
             fileName = Convert.ToString(grd(grd.Row, grd.GetColumnNumber("FileName")))
             fileNameIsValid = fileName.Length > 0
@@ -803,6 +803,10 @@ Public Class ctxGridsDelivery
             Dim defaultPrinterName As String = PrintingDocs.DefaultPrinterName()
 
             ' clear all printers from the menu items
+            Dim oldPrinterItems As ToolStripItemCollection = CType(Me.Items(ctxMi.Print), ToolStripMenuItem).DropDownItems
+            For i As Integer = oldPrinterItems.Count - 1 To 0 Step -1
+                oldPrinterItems(i).Dispose()
+            Next
             CType(Me.Items(ctxMi.Print), ToolStripMenuItem).DropDownItems.Clear()
 
             Dim oneprinter As String
@@ -823,7 +827,11 @@ Public Class ctxGridsDelivery
             Next
             ' The printers go into a separate ContextMenuStrip set as the dropdown, so their
             ' clicks go to Printers_Click and never reach ctxGridsDelivery_Click.
+            Dim oldPrinterMenu As ToolStripDropDown = CType(Me.Items(ctxMi.Print), ToolStripMenuItem).DropDown
             CType(Me.Items(ctxMi.Print), ToolStripMenuItem).DropDown = printerMenu
+            If oldPrinterMenu IsNot Nothing AndAlso oldPrinterMenu IsNot printerMenu Then
+                oldPrinterMenu.Dispose()
+            End If
 
 
         Catch ex As Exception
@@ -888,6 +896,7 @@ Public Class ctxGridsDelivery
                 For theRow = grd.Rows.Fixed To grd.Rows.Count - 1
                     If grd.Rows(theRow).Selected Then
                         fileInfo = grd.GetFileInfo(theRow)
+                        notAuthorized = False
 
                         ' Check only if running in restricted mode
                         If MdiMainFrm.mRestrictToMenu Then
@@ -895,9 +904,8 @@ Public Class ctxGridsDelivery
 
                             ' Cannot open the file if not allowed to run the Menu Option
                             If MenuOptIsInMenuTree = False Then
-                                ' This flag is never cleared inside the loop. After one refused
-                                ' row, no later selected row is opened or requested, though the
-                                ' check still runs and can show its message again.
+                                ' This flag is cleared for each selected row, so only the refused
+                                ' row is skipped.
                                 notAuthorized = True
                                 XtraMessageBox.Show(Me,
                                                     "You are not currently authorized to run this file. This file requires that you have access to the Menu Option '" & fileInfo.MenuOpt & "'.",
