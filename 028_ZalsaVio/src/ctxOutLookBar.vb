@@ -100,6 +100,12 @@ Public Class ctxOutLookBar
                         If newName.TrimEnd.ToUpper = "DELETEDDELETED" Then
                             XtraMessageBox.Show(Me, "The Page Name cannot be 'DELETEDDELETED'. This is a reserved name.", "Reserved Name!", MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Else
+                            For Idx As Integer = 0 To DirectCast(Me.SourceControl, C1.Win.C1Command.C1OutBar).Pages.Count - 1
+                                If DirectCast(Me.SourceControl, C1.Win.C1Command.C1OutBar).Pages.Item(Idx) IsNot ctl.mCrntPage AndAlso DirectCast(Me.SourceControl, C1.Win.C1Command.C1OutBar).Pages.Item(Idx).Text.ToUpper = newName.ToUpper Then
+                                    XtraMessageBox.Show(Me, "There is already a Page named '" & newName & "'. Choose a different name.", "Item Exists", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                                    Exit Sub
+                                End If
+                            Next
                             CType(SourceControl, draderexOutlookBar).mCrntPage.Text = newName
                             RaiseEvent RenamePageInDatabase(oldname, newName)
                         End If
