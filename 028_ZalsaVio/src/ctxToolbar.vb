@@ -171,15 +171,15 @@ Public Class ctxToolBar
                         ' Database rows are matched by CommandText on the page. A duplicate name
                         ' would make later updates and deletes hit more than one row.
                         If CheckNameExists(NewName, tFP) Then
-                            XtraMessageBox.Show(Me, "This Favorite's name '" & cl.Text & "' is already being used. Choose another name.", "Favorite Exists", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            XtraMessageBox.Show(Me, "This Favorite's name '" & NewName & "' is already being used. Choose another name.", "Favorite Exists", MessageBoxButtons.OK, MessageBoxIcon.Error)
                             Exit Sub
                         End If
                         cl.Text = NewName
                         'update the db
-                        iResult = modMain.MdiMainFrm.oAcntDb.ExecuteNonQuery("Update MuClientOutPageCmnds Set CommandText='" & cUtils.FixAmpersand(cUtils.CleanSqlString(cl.Text)) & "' where OutPageID='" & SourcePage.OutPageGuid & "' and OutPageIndex = " & SourcePage.TabIndex & " and TabPageIndex=" & modMain.MdiMainFrm.FAVORITES_TAB_INDEX & " and CommandText='" & cUtils.CleanSqlString(OldName) & "'")
+                        iResult = modMain.MdiMainFrm.oAcntDb.ExecuteNonQuery("Update MuClientOutPageCmnds Set CommandText='" & cUtils.FixAmpersand(cUtils.CleanSqlString(cl.Text)) & "' where OutPageID='" & SourcePage.OutPageGuid & "' and OutPageIndex = " & SourcePage.TabIndex & " and TabPageIndex=" & modMain.MdiMainFrm.FAVORITES_TAB_INDEX & " and CommandText in ('" & cUtils.CleanSqlString(OldName) & "','" & cUtils.FixAmpersand(cUtils.CleanSqlString(OldName)) & "')")
                         RaiseEvent UpdateStartMenuFavorites()
                     ElseIf NewName.Length > 50 Then
-                        XtraMessageBox.Show(Me, "This Favorite's name '" & cl.Text & "' is too long. Limit is 50 characters.", "Name too long", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        XtraMessageBox.Show(Me, "This Favorite's name '" & NewName & "' is too long. Limit is 50 characters.", "Name too long", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Exit Sub
                     End If
 
@@ -228,6 +228,7 @@ Public Class ctxToolBar
                             'add new page
                             If cmMaint.mNewPages.Count > 0 Then
                                 For tIx As Integer = 0 To cmMaint.mNewPages.Count - 1
+                                    MoveToPage = False
                                     For Each sourcePg As outPage In TabPage.Pages
                                         If sourcePg.Text = Convert.ToString(cmMaint.mNewPages(tIx)) Then
                                             MoveToPage = True
