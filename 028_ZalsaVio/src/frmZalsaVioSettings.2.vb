@@ -417,6 +417,11 @@ Partial Friend Class frmZalsaVioSettings
             ' counts as no change.
             If colorDlg.Color.ToArgb <> bgColor.ToArgb Then
                 crntLabel.BackColor = colorDlg.Color
+                ' A text color equal to its background is put back to the starting color.
+                If Not PairedColorsAreValid(crntLabel) Then
+                    crntLabel.BackColor = bgColor
+                    Return False
+                End If
                 ' Marking the scheme dirty is what later triggers the confirmation in
                 ' PutEnvironmentScheme.
                 mSchemeDirty = True
@@ -432,6 +437,22 @@ Partial Friend Class frmZalsaVioSettings
             If trace Then GarreFenDlg.LogMessage("Leave frmMain:SetNewColor")
         End Try
 
+    End Function
+
+    Private Function PairedColorsAreValid(ByVal lbl As Label) As Boolean
+        If lbl Is lblMessageText OrElse lbl Is lblMessageBG Then
+            Return ForegroundBackgroundColorsAreValid(lblMessageText.BackColor, lblMessageBG.BackColor)
+        End If
+        If lbl Is lblErrorText OrElse lbl Is lblErrorBG Then
+            Return ForegroundBackgroundColorsAreValid(lblErrorText.BackColor, lblErrorBG.BackColor)
+        End If
+        If lbl Is lblKeyableText OrElse lbl Is lblKeyableBG Then
+            Return ForegroundBackgroundColorsAreValid(lblKeyableBG.BackColor, lblKeyableText.BackColor)
+        End If
+        If lbl Is lblBgFKeyColor OrElse lbl Is lblFgFkeyColor Then
+            Return ForegroundBackgroundColorsAreValid(lblBgFKeyColor.BackColor, lblFgFkeyColor.BackColor)
+        End If
+        Return True
     End Function
 
     Private Sub lblKeyableText_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblKeyableText.Click
