@@ -28,7 +28,8 @@ Partial Public Class mdiMain
         Dim errSource As String = "(Email) - ZalsaVioExe MdiMain.SendMailComplete()"
 
         ' Only the first control on each outlook page is checked, and the grid is matched by
-        ' the name carried on the email. If no grid matches, targetGrid stays Nothing.
+        ' the name carried on the email. If no grid matches, the grid is found later from the
+        ' first attachment's file name.
         Dim targetGrid As DeliveryGrid = Nothing
         For Each page As C1.Win.C1Command.C1OutPage In Me.AmsFiles.Pages
             If page.Controls.Count > 0 Then
@@ -132,6 +133,9 @@ Partial Public Class mdiMain
             ' in the inbox grid they are moved to the Deleted page. Type "E" rows already sent
             ' and type "I" rows only get their Normal style back. Rows of any other type leave
             ' sentMailType as it was.
+            If targetGrid Is Nothing AndAlso lastEmailSent.Attachments.Count > 0 Then
+                targetGrid = GetGridFromFileName(lastEmailSent.Attachments(0).Name, lastEmailSent.Attachments(0).SequenceNumber)
+            End If
             For Each attach As FileAttachment In lastEmailSent.Attachments
                 Dim gridRow As Row = targetGrid.FindRowWithFileName(attach.Name, attach.SequenceNumber)
                 Dim rowInfo As RowFileInfo = targetGrid.GetFileInfo(gridRow.Index)
@@ -252,7 +256,7 @@ Partial Public Class mdiMain
 
             If gridRow.Selected = True Then
                 'Mark file as unsent
-                Dim fileInfo As RowFileInfo = grdInbox.GetFileInfo(gridRow)
+                Dim fileInfo As RowFileInfo = delivGrid.GetFileInfo(gridRow)
                 ' csEmailPending is the style that marks a row as unsent.
                 delivGrid.ChangeRowStyle(fileInfo.FileName, fileInfo.SeqNo, delivGrid.csEmailPending)
             End If
@@ -378,7 +382,7 @@ Partial Public Class mdiMain
                             mFileProcs.Add(fproc)
                             LoadReport(fproc)
                         End If
-                    Case ".XLS", ".XLSX", "TAB"
+                    Case ".XLS", ".XLSX", ".TAB"
 
                         fproc.ShellProc = True
                         fproc.MdiHandle = Me.Handle.ToInt32
@@ -405,7 +409,7 @@ Partial Public Class mdiMain
                             If Not CType(fproc.UIChildForm, PelteRel.ReportViewerForm).ReportHasError Then
                                 grd.ChangeRowStyle(fproc.ShortName, fproc.SequenceNo, grd.csFileOpen)
                             End If
-                        Else
+                        ElseIf fproc.ShellProc OrElse fproc.UIChildForm IsNot Nothing Then
                             grd.ChangeRowStyle(fproc.ShortName, fproc.SequenceNo, grd.csFileOpen)
                         End If
                     End If
@@ -424,6 +428,7 @@ Partial Public Class mdiMain
 
     Public Sub ShowGridRowProperties(ByVal grd As DeliveryGrid)
 
+        Dim propertyForm As PropertySheet = Nothing
         Try
             Dim sValue As String
             Dim sTitle As String
@@ -431,7 +436,7 @@ Partial Public Class mdiMain
             Dim code As String
             Dim sz As System.Drawing.Size
             Dim t, s As String
-            Dim propertyForm As New PropertySheet
+            propertyForm = New PropertySheet
             Dim lastRow As Integer = -1
             ' Removes every row after the first, leaving an empty property grid for the rows
             ' appended below.
@@ -455,7 +460,7 @@ Partial Public Class mdiMain
                         ' until the first non-digit. For example "R12345.ARF" gives "12345".
                         ' The JobNumber row shows this value, so it depends on the FileName
                         ' column coming before JobNumber.
-                        Do While IsNumeric(zValue(i))
+                        Do While i < zValue.Length AndAlso IsNumeric(zValue(i))
                             sValue = sValue & CStr(zValue(i))
                             i += 1
                         Loop
@@ -512,6 +517,9 @@ Partial Public Class mdiMain
         Catch ex As Exception
             ShowError("An error occurred showing grid properties", ex)
         Finally
+            If propertyForm IsNot Nothing Then
+                propertyForm.Dispose()
+            End If
 
         End Try
     End Sub
