@@ -285,7 +285,7 @@ Partial Public Class mdiMain
                                 FindNode(RequestedCurrentMenuOptTreeNodeTag.MenuOption & "." & CmdParts(0), tvMenu.Nodes)
                                 If mFoundMenuOpt Then
                                     CommandLine = RequestedCurrentMenuOptTreeNodeTag.MenuOption & "." & CmdParts(0)
-                                    If Not IsMenuOptionLoaded_BringItForward(CommandLine) Then
+                                    If RunAdditionalInstance OrElse Not IsMenuOptionLoaded_BringItForward(CommandLine) Then
                                         If CType(mCrntNode.Tag, TreeNodeTag).NodeDisabled Then
                                             XtraMessageBox.Show(Me, "This Menu Option '" & CommandLine & "' is currently unavailable.", "Disabled Menu Option", MessageBoxButtons.OK, MessageBoxIcon.Information)
                                         Else
@@ -615,7 +615,7 @@ Partial Public Class mdiMain
 
                 ' With mRestrictToMenu set, only options present in tvMenu may be requested.
                 mFoundMenuOpt = False
-                FindNode(MenuOptPlusArgs(0), tvMenu.Nodes)
+                FindNode(If(MenuOptPlusArgs(0).StartsWith("+"), MenuOptPlusArgs(0).Substring(1), MenuOptPlusArgs(0)), tvMenu.Nodes)
                 If mFoundMenuOpt = False Then
                     XtraMessageBox.Show(Me, "You are not currently authorized to run the Menu Option '" & MenuOptPlusArgs(0) & "'.", "Menu Option Access Denied", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     Exit Sub
