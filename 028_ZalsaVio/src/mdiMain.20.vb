@@ -81,6 +81,10 @@ Partial Public Class mdiMain
                 Return
             End If
 
+            If currentMenuOptionAndMod Is Nothing Then
+                HideProgressBarClientForServerProcessIfNotNeeded()
+                Return
+            End If
             Dim sModuleDescription As String = FindMenuOptionModDescription(currentMenuOptionAndMod.MenuOption)
             If sModuleDescription Is Nothing Then sModuleDescription = String.Empty
             AddToCommandBarDropDown(currentMenuOptionAndMod.MenuOption, sModuleDescription)
@@ -92,7 +96,7 @@ Partial Public Class mdiMain
             ' The server's text in pCommands(2) is shown for every finished option. It is skipped
             ' only when running under debug, the option is PCDEBUGON and the row starts with
             ' PCDEBUGON.
-            If pCommands.Length > 0 AndAlso pCommands(1).Length > 0 Then
+            If pCommands.Length > 2 AndAlso pCommands(1).Length > 0 Then
                 If Not modMain.bRunningUnderDebug OrElse currentMenuOptionAndMod.MenuOption <> "PCDEBUGON" Then
                 Else
                     If pCommands(1).StartsWith("PCDEBUGON") Then
