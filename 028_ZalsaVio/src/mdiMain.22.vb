@@ -866,17 +866,20 @@ Try_Again:
                 End If
             Loop
 
-            '-- Close the reader and the stream
-            istFileStrmRdr.Close()
-            tv.EndUpdate()
-            tv.ResumeLayout()
-
             LoadMenuTree = True
 
         Catch exp As Exception
             GarreFenDlg.ShowError("An error occurred loading menu tree", exp)
 
         Finally
+            '-- Close the reader and the stream
+            If Not istFileStrmRdr Is Nothing Then
+                istFileStrmRdr.Close()
+            ElseIf Not istFile Is Nothing Then
+                istFile.Close()
+            End If
+            tv.EndUpdate()
+            tv.ResumeLayout()
             If traceApp Then
                 GarreFenDlg.LogMessage("Leave modMain:LoadMenuTree")
 
