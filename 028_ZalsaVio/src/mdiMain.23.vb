@@ -131,11 +131,13 @@ Partial Public Class mdiMain
             'For 0, an as-complete without knowing the total size.. maybe a continuously rotating bar graph
             Dim BC As Draderex.Utils.ByteConvOut
             ' With fewer than 4 params, lngFileSize stays 0 and the bar is reset with Maximum 0.
-            ' mProgressBytesSoFar keeps its earlier value.
+            ' mProgressBytesSoFar is set back to 0.
             If Params.Length >= 4 Then
                 lngFileSize = Convert.ToInt32(Params(1))
                 mProgressBytesSoFar = Convert.ToInt32(Params(2))
                 strStatus = Params(3) 'Right now you can't get statuses from the packaged file
+            Else
+                mProgressBytesSoFar = 0
             End If
 
             If Not mFrmConnecting.ProgressBar.Visible Then
