@@ -98,6 +98,8 @@ Partial Public Class mdiMain
         Try
           'Printing to the default DeskJet printer
           Dim oPrinter As New Draderex.Utils.Win32Printer
+          Dim stmFile As System.IO.FileStream = Nothing
+          Try
           With oPrinter
             ' An empty printer name falls back to the Windows default. If there is no default
             ' either, the exception is caught below, the row is marked as failed to print, and the
@@ -112,13 +114,15 @@ Partial Public Class mdiMain
             .StartDoc(fiInboxFile.Name)
             .StartPage()
 
-            Dim stmFile As New System.IO.FileStream(fiInboxFile.FullName, IO.FileMode.Open, IO.FileAccess.Read)
+            stmFile = New System.IO.FileStream(fiInboxFile.FullName, IO.FileMode.Open, IO.FileAccess.Read)
             Dim buff(0 To stmFile.Length) As Byte
             stmFile.Read(buff, 0, stmFile.Length)
             .Write(buff, stmFile.Length)
-            .Dispose()
-            stmFile.Close()
           End With
+          Finally
+            oPrinter.Dispose()
+            If stmFile IsNot Nothing Then stmFile.Close()
+          End Try
           Draderex.Utils.GarreFenDlg.LogMessage("DeliverPutRows Printing PCL " + fiInboxFile.FullName)
         Catch ex As System.Exception
           grdInbox.ChangeRowStyle(fileName, seqNo, grdInbox.csFailedToPrint)
@@ -159,17 +163,19 @@ Partial Public Class mdiMain
             Try
               report.Open(fiInboxFile.FullName, oCmdLine)
             Catch ex As System.Exception
+              report.Dispose()
               grdInbox.ChangeRowStyle(fileName, seqNo, grdInbox.csFailedToPrint)
               downLoadSw = "N"
               Throw New System.Exception("An exception occurred Opening the Report file.", ex)
             End Try
             Try
               report.Print()
-              report.Dispose()
             Catch ex As System.Exception
               grdInbox.ChangeRowStyle(fileName, seqNo, grdInbox.csFailedToPrint)
               downLoadSw = "N"
               Throw New System.Exception("An exception occurred printing the Report file.", ex)
+            Finally
+              report.Dispose()
             End Try
           Else
             ' With no printer name, the report gets only "/P" and no printer argument.
@@ -181,17 +187,19 @@ Partial Public Class mdiMain
             Try
               report.Open(fiInboxFile.FullName, oCmdLine)
             Catch ex As System.Exception
+              report.Dispose()
               grdInbox.ChangeRowStyle(fileName, seqNo, grdInbox.csFailedToPrint)
               downLoadSw = "N"
               Throw New System.Exception("An exception occurred Opening the Report file.", ex)
             End Try
             Try
               report.Print()
-              report.Dispose()
             Catch ex As System.Exception
               grdInbox.ChangeRowStyle(fileName, seqNo, grdInbox.csFailedToPrint)
               downLoadSw = "N"
               Throw New System.Exception("An exception occurred printing the Report file.", ex)
+            Finally
+              report.Dispose()
             End Try
           End If
           ' This is reached only when both the open and the print succeed, because every failure
@@ -201,6 +209,8 @@ Partial Public Class mdiMain
           Try
             'Printing to Windows Default printer
             Dim oPrinter As New Draderex.Utils.Win32Printer
+            Dim stmFile As System.IO.FileStream = Nothing
+            Try
             With oPrinter
               If printerName.Length = 0 Then
                 printerName = Draderex.Utils.PrintingDocs.DefaultPrinterName
@@ -212,13 +222,15 @@ Partial Public Class mdiMain
               .StartDoc(fiInboxFile.Name)
               .StartPage()
 
-              Dim stmFile As New System.IO.FileStream(fiInboxFile.FullName, IO.FileMode.Open, IO.FileAccess.Read)
+              stmFile = New System.IO.FileStream(fiInboxFile.FullName, IO.FileMode.Open, IO.FileAccess.Read)
               Dim buff(0 To stmFile.Length) As Byte
               stmFile.Read(buff, 0, stmFile.Length)
               .Write(buff, stmFile.Length)
-              .Dispose()
-              stmFile.Close()
             End With
+            Finally
+              oPrinter.Dispose()
+              If stmFile IsNot Nothing Then stmFile.Close()
+            End Try
             Draderex.Utils.GarreFenDlg.LogMessage("DeliverPutRows Printing document " + fiInboxFile.FullName)
           Catch ex As System.Exception
             grdInbox.ChangeRowStyle(fileName, seqNo, grdInbox.csFailedToPrint)
