@@ -304,6 +304,7 @@ Partial Public Class mdiMain
             End If
             f.StartPosition = FormStartPosition.CenterParent
             f.ShowDialog(pParent)
+            f.Dispose()
 
             ' 21739 
             ' 21653
