@@ -179,9 +179,9 @@ Partial Public Class mdiMain
                     End If
                     .TypeAhead.StopQueue(False, IntPtr.Zero, Nothing)
                     ' Only the command bar text is upper-cased, so it is cleared only when
-                    ' menuOpt is already upper case and equal to it.
+                    ' menuOpt is already upper case and equal to its leading characters.
                     If StatusBarMdiMain1.cboCommandBar.Text.Length >= menuOpt.Length Then
-                        If StatusBarMdiMain1.cboCommandBar.Text.Substring(0).ToUpper = menuOpt Then
+                        If StatusBarMdiMain1.cboCommandBar.Text.Substring(0, menuOpt.Length).ToUpper = menuOpt Then
                             StatusBarMdiMain1.cboCommandBar.Text = ""
                             StatusBarMdiMain1.cboCommandBar.SelectionStart = 0
                             StatusBarMdiMain1.cboCommandBar.SelectionLength = 0
