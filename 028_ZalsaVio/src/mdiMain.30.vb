@@ -264,10 +264,10 @@ Partial Public Class mdiMain
             For Each lMdiChild As Form In Me.MdiChildren
                 lMdiChild.Close()
             Next
-            ' Closing a form removes it from OwnedForms while the index still counts up. The
-            ' empty catch absorbs the resulting out-of-range access.
+            ' Closing a form removes it from OwnedForms, so the index counts down to keep the
+            ' entries not yet visited in place.
             Try
-                For i As Integer = 0 To Me.OwnedForms.Length - 1
+                For i As Integer = Me.OwnedForms.Length - 1 To 0 Step -1
                     ' The form named Exiting is left open, because the exit sequence closes it
                     ' itself.
                     If Me.OwnedForms(i).Name <> "Exiting" Then
@@ -309,6 +309,7 @@ Partial Public Class mdiMain
                     Else
                         Select Case cUtils.GetDateTime.DayOfWeek
                             Case DayOfWeek.Tuesday, DayOfWeek.Saturday
+                                lProcessRetentionRules = True
                             Case Else
                                 lProcessRetentionRules = False
                         End Select
