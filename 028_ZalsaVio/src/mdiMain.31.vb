@@ -124,8 +124,8 @@ Partial Public Class mdiMain
 
             ' This count decides both whether inbox rows move to DELETED and whether the inbox
             ' grid is flagged for reload later.
-            Dim x = oPgmsDb.ExecuteNonQuery(String.Concat("SELECT Count(FileName) as RecCount FROM DeliverDtl where ClientLoc = 'INBOX' AND via = '", userIdSql, "' and SentDate < '", strKeepInbox, "'"))
-            affectedRecords = Convert.ToInt32(x)
+            Dim x As DataTable = oPgmsDb.GetDataTable(String.Concat("SELECT Count(FileName) as RecCount FROM DeliverDtl where ClientLoc = 'INBOX' AND via = '", userIdSql, "' and SentDate < '", strKeepInbox, "'"), False)
+            If x IsNot Nothing AndAlso x.Rows.Count > 0 Then affectedRecords = Convert.ToInt32(x.Rows(0).Item("RecCount"))
 
             If affectedRecords > 0 Then
                 oPgmsDb.ExecuteNonQuery(String.Concat("Update DeliverDtl Set ClientLoc = 'DELETED' where ClientLoc = 'INBOX' AND via = '", userIdSql, "' and SentDate < '", strKeepInbox, "'"))
