@@ -228,7 +228,7 @@ Partial Public Class mdiMain
                 End If
 
                 If DoesExist Then
-                    DevExpress.XtraEditors.XtraMessageBox.Show(Me, "The Menu Option '" & MenuOption & "' for the selected item '" & CType(mNodeSelected.Tag, TreeNodeTag).ModDescription & "' already exists and won't be Copied/Moved.", "Menu Option Exists", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    DevExpress.XtraEditors.XtraMessageBox.Show(Me, "The Menu Option '" & MenuOption & "' for the selected item '" & FindMenuOptionModDescription(MenuOption) & "' already exists and won't be Copied/Moved.", "Menu Option Exists", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
                 Else
 
@@ -328,6 +328,7 @@ Partial Public Class mdiMain
                 If frm.ShowDialog = DialogResult.OK Then
                     If frm.IsDirty Then Me.SaveUserDefinedToolbar()
                 End If
+                frm.Dispose()
             End If                   ' checking for number of buttons
             ' This runs even when the cap was hit, and it hides the strip when it holds no items.
             tsUserDefined.Visible = tsUserDefined.Items.Count > 0
