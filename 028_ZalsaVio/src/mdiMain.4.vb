@@ -139,17 +139,18 @@ Partial Public Class mdiMain
             If mFlatMenu = True Then Exit Try
             ' Only a node with no descendants at any depth gets its category highlighted.
             ' Afterwards mCrntNode points at that category, not at the option. If the walk reaches
-            ' the root without a match, mCrntMenuNode keeps its previous value.
+            ' the root without a match, mCrntMenuNode is left empty and mCrntNode stays on the option.
             If mCrntNode IsNot Nothing AndAlso mCrntNode.GetNodeCount(True) = 0 Then
                 Dim tNode As TreeNodeTag
                 Dim aChar As Char
 
                 Dim parentNode = mCrntNode.Parent
+                mCrntMenuNode = Nothing
 
                 While parentNode IsNot Nothing
                     tNode = parentNode.Tag
                     ' A parent with no tag or an empty option is taken as the menu node at once.
-                    If tNode IsNot Nothing AndAlso tNode.MenuOption.Length > 0 Then
+                    If tNode IsNot Nothing AndAlso Not String.IsNullOrEmpty(tNode.MenuOption) Then
                         aChar = Convert.ToChar(tNode.MenuOption.Substring(tNode.MenuOption.Length - 1, 1))
 
                         ' Codes whose last character is above 'Z' (90) are subordinates and are
@@ -308,20 +309,21 @@ Partial Public Class mdiMain
     'Given MenuOption find then return NodeText
     Public Function GetNodeTextUsingMenuOpt(ByVal nodes As TreeNodeCollection, ByVal MenuOpt As String) As String
         Try
+            nodeText = Nothing
             For Each node In nodes
                 If node.Tag IsNot Nothing Then
                     Dim tNode As TreeNodeTag
                     tNode = node.Tag
-                    ' The result lives in the nodeText field and is never cleared, so a search
-                    ' that finds nothing returns the text from the previous call. Exit For stops
-                    ' only this level. With duplicate options, the last match visited wins.
+                    ' The result lives in the nodeText field, which each call clears first, and
+                    ' nested calls run only while nothing has been found. Exit For stops only
+                    ' this level.
                     If tNode.MenuOption = MenuOpt Then
                         nodeText = node.Text
                         Exit For
                     End If
                 End If
                 ' The return value is ignored; the nested call reports through nodeText.
-                GetNodeTextUsingMenuOpt(node.Nodes, MenuOpt)
+                If nodeText Is Nothing Then GetNodeTextUsingMenuOpt(node.Nodes, MenuOpt)
             Next
             Return nodeText
 
