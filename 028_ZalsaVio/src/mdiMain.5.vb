@@ -564,13 +564,14 @@ Partial Public Class mdiMain : Inherits DalreLix.DalreLix
         HideKeyboard()
         Dim tmpFilePath As String
         ' Prefers the first file name and falls back to the second. When neither exists, this
-        ' throws out of the handler.
+        ' shows an error and returns.
         If System.IO.File.Exists(appsPath.Directory & "\ZalsaVioRevisionHistory.pdf") Then
             tmpFilePath = appsPath.Directory & "\ZalsaVioRevisionHistory.pdf"
         ElseIf System.IO.File.Exists(appsPath.Directory & "\DRADEREX Client Revision History.pdf") Then
             tmpFilePath = appsPath.Directory & "\DRADEREX Client Revision History.pdf"
         Else
-            Throw New Exception("The DRADEREX Client Revision History file could not be found! (ZalsaVioRevisionHistory.pdf)")
+            ShowError("Client Error in mdiMain:tsmiRevisionHistory_Click", New Exception("The DRADEREX Client Revision History file could not be found! (ZalsaVioRevisionHistory.pdf)"))
+            Exit Sub
         End If
         ShowPDFDoc(tmpFilePath)
     End Sub
