@@ -21,6 +21,7 @@ Partial Public Class mdiMain
     Inherits DalreLix.DalreLix
 
 #Region "Private Fields"
+    Private mMaximizedBeforeFullScreen As New System.Collections.Generic.List(Of TelvaRenMDIChildForm)
 
 #End Region
 
@@ -382,6 +383,10 @@ Partial Public Class mdiMain
             ' Save original state so we can restore
             If FormToFullScreen.WindowState = FormWindowState.Normal Then
                 FormToFullScreen.BoundsBeforeFullScreen = FormToFullScreen.Bounds
+                mMaximizedBeforeFullScreen.Remove(FormToFullScreen)
+            Else
+                FormToFullScreen.BoundsBeforeFullScreen = FormToFullScreen.RestoreBounds
+                If FormToFullScreen.WindowState = FormWindowState.Maximized AndAlso Not mMaximizedBeforeFullScreen.Contains(FormToFullScreen) Then mMaximizedBeforeFullScreen.Add(FormToFullScreen)
             End If
             'Find the screen that most of the app window is displayed on (if spans multiple 
             'screens, though I don't think it can)
@@ -433,6 +438,7 @@ Partial Public Class mdiMain
             End If
             FormToUnFullScreen.FormBorderStyle = FormBorderStyle.Sizable
             FormToUnFullScreen.Bounds = FormToUnFullScreen.BoundsBeforeFullScreen
+            If mMaximizedBeforeFullScreen.Remove(FormToUnFullScreen) AndAlso Not FormToUnFullScreen.WasDockedBeforeFullScreen Then FormToUnFullScreen.WindowState = FormWindowState.Maximized
             ' The form is redocked only if FullScreenTheForm floated it out of a tab.
             If FormToUnFullScreen.WasDockedBeforeFullScreen Then DockFloatingForm(FormToUnFullScreen)
         Catch ex As System.Exception
