@@ -97,7 +97,7 @@ Partial Public Class mdiMain
                         oConn.IPAddress = System.Net.IPAddress.Parse(f.txtIPAddress.Text)
                     Else
                         XtraMessageBox.Show(Me, "The IP Address is invalid. Please try again.", "Invalid Entry", MessageBoxButtons.OK, MessageBoxIcon.Information)
-                        PromptForMissingCredentials(missingArgs, forceShow)
+                        Return PromptForMissingCredentials(missingArgs, forceShow)
                     End If
                     oConn.ServerName = mServerName
                     ' ServerName is assigned first because the path includes it. Example:
@@ -130,10 +130,12 @@ Partial Public Class mdiMain
     ''' are stored only in encrypted form.
     ''' </summary>
     Private Sub GetArgsFromFile(ByVal fileName As String)
+        Dim fs As Stream = Nothing
+        Dim br As BinaryReader = Nothing
         Try
             If traceApp Then Draderex.Utils.GarreFenDlg.LogMessage("In mdiMain:GetArgsFromFile")
-            Dim fs As Stream = File.Open(fileName, FileMode.Open, FileAccess.Read, FileShare.Read)
-            Dim br As New BinaryReader(fs)
+            fs = File.Open(fileName, FileMode.Open, FileAccess.Read, FileShare.Read)
+            br = New BinaryReader(fs)
             Dim cSEncr As New Draderex.Utils.Encryption With {.TraceEnabled = ZalsaVio.traceApp}
             Dim s As String
             Dim arArgs() As String
@@ -187,6 +189,8 @@ Partial Public Class mdiMain
         Catch ex As Exception
             ShowError("Client Error in mdiMain:GetArgsFromFile", ex)
         Finally
+            If br IsNot Nothing Then br.Close()
+            If fs IsNot Nothing Then fs.Close()
             If traceApp Then Draderex.Utils.GarreFenDlg.LogMessage("Leave mdiMain:GetArgsFromFile")
         End Try
     End Sub
