@@ -283,9 +283,10 @@ Module modMain
             Dim exTemp As System.Exception
             exTemp = CType(e.ExceptionObject, System.Exception)
             ' One report is made per level of the InnerException chain. Each report uses the
-            ' outermost exception ex, and exceptMsg gains the inner exception's text again on
-            ' every pass.
+            ' exception at the current level, and exceptMsg gains that level's inner exception
+            ' text on every pass.
             Do While (Not (exTemp) Is Nothing)
+                ex = exTemp
                 'Get the current exception's stack trace information.
                 If ex.InnerException IsNot Nothing Then
                     exceptMsg = exceptMsg + vbCrLf + "Inner Exception: " & vbCrLf + ex.InnerException.Message + vbCrLf + ex.InnerException.StackTrace
@@ -343,6 +344,7 @@ Module modMain
             exTemp = e.Exception
             ' Same per-level reporting as GlobalExceptionHandler.
             Do While (Not (exTemp) Is Nothing)
+                ex = exTemp
                 'Get the current exception's stack trace information.
                 If ex.InnerException IsNot Nothing Then
                     exceptMsg = exceptMsg + vbCrLf + "Inner Exception: " & vbCrLf + ex.InnerException.Message + vbCrLf + ex.InnerException.StackTrace
