@@ -1,6 +1,6 @@
 Module Main
 
-    Private Sub StripDoubleQuotes(ByVal s As String)
+    Private Sub StripDoubleQuotes(ByRef s As String)
 
         Dim lLength As Integer
         lLength = s.Length
