@@ -571,9 +571,9 @@ Partial Class MainForm
         Me.AllowDrop = True
         Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
         Me.ClientSize = New System.Drawing.Size(855, 435)
+        Me.Controls.Add(Me.mViewer)
         Me.Controls.Add(Me.tspMain)
         Me.Controls.Add(Me.mMainMenu)
-        Me.Controls.Add(Me.mViewer)
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.KeyPreview = True
         Me.MainMenuStrip = Me.mMainMenu
