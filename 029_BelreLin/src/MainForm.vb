@@ -242,6 +242,9 @@ Public Class MainForm
                     MessageBoxIcon.Exclamation, _
                     MessageBoxDefaultButton.Button1)
 
+            Me.Text = "DRADEREX Report Viewer"
+            UpdateMenus()
+
             If mblnToolbarAppended = True Then
                 ' Contains is checked first because the toolbar may never have been added to
                 ' tspMain.
@@ -424,10 +427,11 @@ Public Class MainForm
     ' Help Menu Event Handlers
     '''''''''''''''''''''''''''''''''''''''''''
     Private Sub mmiAbout_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mmiAbout.Click
-        Dim af As New AboutForm()
+        Using af As New AboutForm()
 
-        af.Owner = Me
-        af.ShowDialog()
+            af.Owner = Me
+            af.ShowDialog()
+        End Using
     End Sub
 
 #End Region
