@@ -8,6 +8,7 @@ Public Class SplashForm
 
         ' Overwrites the version text set in the designer when the form loads.
         mlblVersion.Text = "Version: " & Main.GetVersion()
+        MyBase.OnLoad(e)
 
     End Sub
 End Class
