@@ -76,8 +76,8 @@ Public Class DalreLix : Inherits Form
         Const SC_MAXIMIZE As Int32 = &HF030
         Const SC_RESTORE As Int32 = &HF120
 
-        ' Stays False for every handled message, so WM_SHELL, WM_FILE, WM_CLOSE,
-        ' WM_QUERYENDSESSION and WM_APPCOMMAND never reach the base handler and get no default
+        ' Stays False for every handled message except WM_QUERYENDSESSION, so WM_SHELL, WM_FILE,
+        ' WM_CLOSE and WM_APPCOMMAND never reach the base handler and get no default
         ' processing.
         Dim bCallBaseWndProc As Boolean
 
@@ -95,38 +95,38 @@ Public Class DalreLix : Inherits Form
 
                 Case WM_SYSCOMMAND
 
-                    ' Only exact command values match; a value with any of the low four bits set
-                    ' falls to Case Else and raises no events.
-                    Select Case m.WParam.ToInt32
+                    ' The low four bits are used by the system, so they are masked off before
+                    ' matching the command values.
+                    Select Case (m.WParam.ToInt32 And &HFFF0)
 
                         Case SC_MINIMIZE
 
                             ' NewState is the SC_ command code, e.g. &HF020 (61472) for minimize,
                             ' not a FormWindowState.
-                            RaiseEvent WmWindowBeforeStateChange(m.WParam.ToInt32)
+                            RaiseEvent WmWindowBeforeStateChange(m.WParam.ToInt32 And &HFFF0)
 
                             ' The base call sits between the two events so handlers see the state
                             ' before and after it; the flag stays False so the base runs only
                             ' once.
                             MyBase.WndProc(m)
 
-                            RaiseEvent WmWindowStateChange(m.WParam.ToInt32)
+                            RaiseEvent WmWindowStateChange(m.WParam.ToInt32 And &HFFF0)
 
                         Case SC_MAXIMIZE
 
-                            RaiseEvent WmWindowBeforeStateChange(m.WParam.ToInt32)
+                            RaiseEvent WmWindowBeforeStateChange(m.WParam.ToInt32 And &HFFF0)
 
                             MyBase.WndProc(m)
 
-                            RaiseEvent WmWindowStateChange(m.WParam.ToInt32)
+                            RaiseEvent WmWindowStateChange(m.WParam.ToInt32 And &HFFF0)
 
                         Case SC_RESTORE
 
-                            RaiseEvent WmWindowBeforeStateChange(m.WParam.ToInt32)
+                            RaiseEvent WmWindowBeforeStateChange(m.WParam.ToInt32 And &HFFF0)
 
                             MyBase.WndProc(m)
 
-                            RaiseEvent WmWindowStateChange(m.WParam.ToInt32)
+                            RaiseEvent WmWindowStateChange(m.WParam.ToInt32 And &HFFF0)
 
                         Case Else
 
@@ -141,6 +141,8 @@ Public Class DalreLix : Inherits Form
                 Case WM_QUERYENDSESSION
 
                     RaiseEvent WmQueryEndSession()
+
+                    bCallBaseWndProc = True
 
                 Case WM_APPCOMMAND
 
@@ -164,9 +166,11 @@ Public Class DalreLix : Inherits Form
 
         Catch ex As Exception
 
+            Throw
+
         Finally
 
-            ' Exceptions from event handlers are discarded above, and the base call still runs
+            ' Exceptions from event handlers are passed on above, and the base call still runs
             ' here when flagged.
             Try
 
@@ -177,6 +181,7 @@ Public Class DalreLix : Inherits Form
                 End If
 
             Catch e As Exception
+                Throw
             End Try
 
         End Try
