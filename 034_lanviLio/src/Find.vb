@@ -25,7 +25,7 @@ Public Class Find
 
             ' Up searches backward only over the text before the selection start.
             If rdbDown.Checked Then
-                If TextViewerToSearch.SelectionStart = 0 Then
+                If TextViewerToSearch.SelectionStart = 0 AndAlso TextViewerToSearch.SelectionLength = 0 Then
                     StartSearchFrom = 0
                 ElseIf TextViewerToSearch.SelectionStart + txtFind.Text.Length > TextViewerToSearch.Text.Length Then
                     ' Adding the length would pass the end of the text, so the search starts at
