@@ -348,11 +348,11 @@ Public Class TextViewer
                 .Rows.Count = 0
                 .Cols.Count = 0
 
-                ' The format follows the extension only, and anything not ending in xls or csv is
-                ' loaded as tab-delimited.
+                ' The format follows the extension, or comma-separated when OpenFile found the file
+                ' to be comma separated, and anything else is loaded as tab-delimited.
                 If FileName.EndsWith("xls", StringComparison.CurrentCultureIgnoreCase) Then
                     .LoadGrid(FileName, FileFormatEnum.Excel)
-                ElseIf FileName.EndsWith("csv", StringComparison.CurrentCultureIgnoreCase) Then
+                ElseIf FileName.EndsWith("csv", StringComparison.CurrentCultureIgnoreCase) OrElse mGridViewOK Then
                     .LoadGrid(FileName, FileFormatEnum.TextComma)
                 Else
                     .LoadGrid(FileName, FileFormatEnum.TextTab)
@@ -579,7 +579,7 @@ Public Class TextViewer
 
         Dim strProcedure As String = "(Email) - LanviLio TextViewer.SendMailComplete()"
         Dim ItWorked As Boolean = lastEmailSent.SendStatus = EmailSendStatus.SendSuccessful
-        If Not (ItWorked) Then
+        If (ItWorked) Then
             GarreFenDlg.LogMessage(strProcedure & " : Send Successful.")
         End If
     End Sub
@@ -712,9 +712,11 @@ Public Class TextViewer
                                 Dim pcl As New Win32Printer
                                 With pcl
                                     .Open(printerName)
+                                    Dim fs As FileStream = Nothing
+                                    Try
                                     .StartDoc(fi.Name)
                                     .StartPage()
-                                    Dim fs As New FileStream(fi.FullName, FileMode.Open, FileAccess.Read)
+                                    fs = New FileStream(fi.FullName, FileMode.Open, FileAccess.Read)
                                     ' A VB array bound is the last index, so a 1000-byte file gets
                                     ' a 1001-byte buffer, but only the first fs.Length bytes are
                                     ' read and written. CInt throws OverflowException for a file
@@ -722,8 +724,10 @@ Public Class TextViewer
                                     Dim b(CInt(fs.Length)) As Byte
                                     fs.Read(b, 0, CInt(fs.Length))
                                     .Write(b, CInt(fs.Length))
-                                    .Dispose()
-                                    fs.Close()
+                                    Finally
+                                        If fs IsNot Nothing Then fs.Close()
+                                        .Dispose()
+                                    End Try
                                 End With
                             End If
                         End If
@@ -754,6 +758,7 @@ Public Class TextViewer
     Private Sub miFileSendTo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsmiSendTo.Click
 
         GarreFenDlg.LogMessage("Send Email - TextViewer.miFileSendTo_Click")
+        If fi Is Nothing Then Exit Sub
         Dim ame As Email = MailSendManager.CreateMail(fi.FullName)
         ' The mail is created before the runaway check, and nothing is sent while the manager is
         ' in that state.
