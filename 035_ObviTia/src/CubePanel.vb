@@ -31,8 +31,8 @@ Partial Public Class CubePanel
 		Dim WParam As Integer
 		Dim blnIgnoreKeyStroke As Boolean = False
 
-		' Only key-down messages are examined; anything else is reported as not handled.
-		If msg.Msg <> &H100 Then Return False
+		' Only key-down messages are examined; anything else goes to the base handling.
+		If msg.Msg <> &H100 Then Return MyBase.PreProcessMessage(msg)
 
 		WParam = msg.WParam.ToInt32
 
