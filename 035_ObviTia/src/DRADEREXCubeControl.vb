@@ -263,7 +263,7 @@ Public Class DRADEREXCubeControl
                                 If strDRADEREXReport = "" Then
                                     strDRADEREXReport = "All"
                                 End If
-                                intLeadSpaces = intLength - Len(strDRADEREXReport)
+                                intLeadSpaces = Math.Max(0, intLength - Len(strDRADEREXReport))
                                 If intBlankRows = 0 Then
                                     sw.Write(Space(intLeadSpaces) & strDRADEREXReport & " ")
                                 Else
@@ -516,6 +516,7 @@ Public Class DRADEREXCubeControl
             mPCX.MapLoad(strMapFileName)
             mblnChanged = False
         Catch ex As Exception
+            Throw
         Finally
             mblnLoading = False
         End Try
