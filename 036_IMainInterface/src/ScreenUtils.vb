@@ -236,7 +236,7 @@ Public Class ScreenUtils
             Case FontStyle.Bold
                 Ctl.Font = Fi.BoldFontNlLrgr
             Case FontStyle.Underline
-                Ctl.Font = Fi.UnderlineFontNL
+                Ctl.Font = Fi.UnderlineFontNlLrgr
             Case FontStyle.Bold + FontStyle.Underline
                 Ctl.Font = Fi.BoldUnderlineFontNlLrgr
             Case FontStyle.Italic
