@@ -38,9 +38,9 @@ Partial Class draderexFormBase
                     ' Flag that the object has been disposed.
                     mDisposed = True
                 End If
-                ' Dispose base class.
-                MyBase.Dispose(disposing)
             End If
+            ' Dispose base class.
+            MyBase.Dispose(disposing)
         Catch ex As Exception
             XtraMessageBox.Show("An error occurred in AmsFormBase:Dispose. Please save a copy of this error message and notify AMS." _
             & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "GarreFen!", MessageBoxButtons.OK, MessageBoxIcon.Error)
