@@ -628,7 +628,7 @@ Public Class AMSTCPClient
             If mBytesSent + bytes.Length > Int64.MaxValue Then
                 mBytesSent = 0
             End If
-            mBytesSent += bytes.Length
+            If Not mblnFlushingData Then mBytesSent += bytes.Length
             '*******************
 
 

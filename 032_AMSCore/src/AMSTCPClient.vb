@@ -368,6 +368,7 @@ Public Class AMSTCPClient
                     dtAfter = DateTime.Now
                     tsInterval = dtAfter.Subtract(dtInitial)
                     intTimeout = intTimeout - CInt(tsInterval.TotalMilliseconds)
+                    dtInitial = dtAfter
                     If intTimeout <= 0 Then
                         Return False
                     End If
@@ -477,7 +478,7 @@ Public Class AMSTCPClient
             End If
             ' BytesSent counts bytes when WriteData accepts them, before buffering or queuing, so
             ' it includes bytes still buffered and bytes whose send later fails.
-            mBytesSent = mBytesSent + bytes.Length
+            If Not mblnFlushingData Then mBytesSent = mBytesSent + bytes.Length
 
             ' While OutputBuffer.Flush is running it calls WriteData itself; mblnFlushingData
             ' makes that call bypass the buffer so the flushed block goes to the socket instead of
