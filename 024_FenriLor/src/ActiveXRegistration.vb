@@ -95,6 +95,7 @@ Public Class ActiveXRegistration
         strBuilder.Append(Chr(34) & strPathName & Chr(34))
 
         process = Utils.StartProcess("regsvr32", strBuilder.ToString(), True, True, False, ProcessWindowStyle.Hidden, False, True)
+        If process IsNot Nothing Then process.Dispose()
     End Sub
 
     ''' <summary>
