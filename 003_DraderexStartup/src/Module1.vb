@@ -1010,6 +1010,7 @@ Module Module1
                 Dim inTEType As IntPtr = Marshal.AllocHGlobal(INT_SIZE)
                 OpenProcessToken(GetCurrentProcess(), TOKEN_QUERY, hToken)
                 GetTokenInformation(hToken, TOKEN_INFO_CLASS.TokenElevationType, inTEType, INT_SIZE, 0)
+                If hToken <> IntPtr.Zero Then CloseHandle(hToken)
                 Dim teType As TOKEN_ELEVATION_TYPE = Marshal.ReadInt32(inTEType)
                 Marshal.FreeHGlobal(inTEType)
                 Select Case teType
@@ -1035,6 +1036,7 @@ Module Module1
     Private Const INT_SIZE As Integer = 4
     Private Declare Function GetCurrentProcess Lib "kernel32.dll" Alias _
     "GetCurrentProcess" () As IntPtr
+    Private Declare Function CloseHandle Lib "kernel32.dll" (ByVal hObject As IntPtr) As Boolean
     Private Declare Function OpenProcessToken Lib "advapi32.dll" (ByVal _
     ProcessHandle As IntPtr, ByVal DesiredAccess As UInteger, ByRef _
     TokenHandle As IntPtr) As Boolean
