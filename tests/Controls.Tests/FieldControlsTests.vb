@@ -33,6 +33,21 @@ Public Class FieldControlsTests
     End Sub
 
     <Fact>
+    Public Sub TextBox_BackspaceOverASelection_ClearsTheSelectedText()
+        Using f As New ScreenForm
+            Dim t = f.Add(New draderexTextBox With {.draderexMaxLength = 5}, 10, 10)
+            f.Show()
+            Type(t, "ABCDE")
+            t.SelectionStart = 1
+            t.SelectionLength = 3
+            Type(t, ControlChars.Back)
+            ' Overtype, the default mode, keeps the field's width.
+            Assert.Equal("A   E", t.Text)
+            Assert.Empty(ScreenForm.ErrorDialogs())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DateBox_AcceptsSixDigitDates_TurnsShortcutsIntoDates_AndRefusesBadOnes()
         Using f As New ScreenForm
             Dim d = f.Add(New draderexDateBox With {.draderexMaxLength = 6}, 10, 10)
