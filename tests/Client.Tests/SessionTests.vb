@@ -16,6 +16,20 @@ Public Class SessionTests
     End Sub
 
     <Fact>
+    Public Sub LoginWaitsForTheNewPasswordWhileItIsChanged()
+        Using s As New ClientSession()
+            s.StartClient(ClientSession.SignOnArguments(pw:=""))
+            s.WaitForForm("Login")
+            s.SetText("Login.txtPassword", ClientSession.Password)
+            s.Click("Login.cmdChangePW")
+            ClientSession.WaitFor(Function() s.Query("Login.CmdLogin.Enabled") = "False", "Login to wait for the new password")
+            ' Cancelling the change gives it back.
+            s.Click("Login.cmdChangePW")
+            ClientSession.WaitFor(Function() s.Query("Login.CmdLogin.Enabled") = "True", "Login to be enabled again")
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub WrongPasswordIsRefusedWithTheServersMessage()
         Using s As New ClientSession()
             s.StartClient(ClientSession.SignOnArguments(pw:="wrong1"))
