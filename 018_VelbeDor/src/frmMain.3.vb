@@ -198,8 +198,7 @@ Partial Friend Class frmMain
 #Region " Colors "
 
 	''' <summary>
-	''' Only equality is checked, so argument order does not matter to the result. When it returns
-	''' False, the clicked label keeps its new colour but EnvParent keeps the old pair. If an
+	''' Only equality is checked, so argument order does not matter to the result. If an
 	''' exception is caught, this returns the default False.
 	''' </summary>
 	Private Function ForegroundBackgroundColorsAreValid(ByVal ForeColor As Drawing.Color, ByVal BackColor As Drawing.Color) As Boolean
@@ -240,6 +239,11 @@ Partial Friend Class frmMain
 				' False and leaves the scheme clean.
 				If newColor.ToArgb <> oldColor.ToArgb Then
 					crntLabel.BackColor = .Color
+					' A text colour equal to its background is put back to the starting colour.
+					If Not PairedColorsAreValid(crntLabel) Then
+						crntLabel.BackColor = oldColor
+						Return False
+					End If
 					mSchemeDirty = True
 					Return True
 				Else
@@ -253,6 +257,22 @@ Partial Friend Class frmMain
 			If gTraceEnabled Then LogMessage("Leave frmMain:SetNewColor")
 		End Try
 
+	End Function
+
+	Private Function PairedColorsAreValid(ByVal lbl As Label) As Boolean
+		If lbl Is lblMessageText OrElse lbl Is lblMessageBG Then
+			Return ForegroundBackgroundColorsAreValid(lblMessageText.BackColor, lblMessageBG.BackColor)
+		End If
+		If lbl Is lblErrorText OrElse lbl Is lblErrorBG Then
+			Return ForegroundBackgroundColorsAreValid(lblErrorText.BackColor, lblErrorBG.BackColor)
+		End If
+		If lbl Is lblKeyableText OrElse lbl Is lblKeyableBG Then
+			Return ForegroundBackgroundColorsAreValid(lblKeyableBG.BackColor, lblKeyableText.BackColor)
+		End If
+		If lbl Is lblBgFKeyColor OrElse lbl Is lblFgFkeyColor Then
+			Return ForegroundBackgroundColorsAreValid(lblBgFKeyColor.BackColor, lblFgFkeyColor.BackColor)
+		End If
+		Return True
 	End Function
 
 
