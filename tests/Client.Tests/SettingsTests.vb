@@ -177,6 +177,10 @@ Public Class SettingsTests
         m_Session.Click("DialogForm.owner.openSaveButton")
         Closed("PrintScreen")
         Assert.Equal({"ScreenCapture_0001.jpg", "ScreenCapture_0002.jpg"}, Directory.GetFiles(m_Folder, "ScreenCapture*").Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
+        ' A .jpg holds a JPEG image.
+        Using shot = Image.FromFile(Path.Combine(m_Folder, "ScreenCapture_0001.jpg"))
+            Assert.Equal(Imaging.ImageFormat.Jpeg, shot.RawFormat)
+        End Using
         Assert.Equal("True", m_Session.Query("mdiMain.Enabled"))
     End Sub
 
