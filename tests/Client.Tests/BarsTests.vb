@@ -391,6 +391,16 @@ Public Class BarsSessionTests
     End Sub
 
     <Fact>
+    Public Sub RestrictedMenuRunsAnotherInstanceOfAnOptionOnIt()
+        Using s As New ClientSession("RestrictToMenu=Y")
+            s.SignOn()
+            ' "+" asks for another instance; the option is on the user's menu, so it is allowed.
+            s.TypeCommand("+ar.custmnt")
+            ClientSession.WaitFor(Function() s.ServerLogged("menu option AR.CUSTMNT starts"), "the request for AR.CUSTMNT")
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub OffCommandEndsTheSessionHelloOffersToConnectAndExitEnds()
         Using s As New ClientSession()
             s.SignOn()
