@@ -114,8 +114,9 @@ Partial Public Class mdiMain
                                         End If
 
                                     ElseIf fi.FileName.EndsWith(".PCL") Then
+                                        Dim win32StartPrinter As New Draderex.Utils.Win32Printer
+                                        Dim win32File As FileStream = Nothing
                                         Try
-                                            Dim win32StartPrinter As New Draderex.Utils.Win32Printer
                                             With win32StartPrinter
                                                 If PrinterName Is Nothing Then
                                                     .Open(Draderex.Utils.PrintingDocs.DefaultPrinterName)
@@ -126,13 +127,10 @@ Partial Public Class mdiMain
                                                 .StartPage()
                                                 ' The whole file is read into memory and written to
                                                 ' the printer as raw bytes with no conversion.
-                                                Dim win32File As New FileStream(sPath & fi.FileName, FileMode.Open, FileAccess.Read)
+                                                win32File = New FileStream(sPath & fi.FileName, FileMode.Open, FileAccess.Read)
                                                 Dim win32FileData(win32File.Length) As Byte
                                                 win32File.Read(win32FileData, 0, win32File.Length)
                                                 .Write(win32FileData, win32File.Length)
-                                                .Dispose()
-                                                win32File.Close()
-                                                win32StartPrinter = Nothing
                                             End With
                                             ' A successful reprint returns a row marked failed to
                                             ' the Downloaded style.
@@ -152,6 +150,9 @@ Partial Public Class mdiMain
                                             ' are not printed. The outer Catch reports the error
                                             ' and the Finally block closes the progress form.
                                             Throw New Exception("An exception occurred printing the PCL document '" & fi.FileName & "'.", ex)
+                                        Finally
+                                            win32StartPrinter.Dispose()
+                                            If win32File IsNot Nothing Then win32File.Close()
                                         End Try
                                     ElseIf fi.FileName.EndsWith(".ARF") Then
                                         ' Index 0 is left Nothing, and the arguments occupy
@@ -165,10 +166,11 @@ Partial Public Class mdiMain
                                         Try
                                             rpt.Open(sPath & fi.FileName, cmdLine)
                                             rpt.Print()
-                                            rpt.Dispose()
                                         Catch ex As Exception
                                             grd.ChangeRowStyle(fi.FileName, fi.SeqNo, grd.csFailedToPrint)
                                             Throw ex
+                                        Finally
+                                            rpt.Dispose()
                                         End Try
                                         If r.Style IsNot Nothing AndAlso r.Style.Name = grd.csFailedToPrint.Name Then
                                             grd.ChangeRowStyle(fi.FileName, fi.SeqNo, grd.csDownloaded)
@@ -180,8 +182,9 @@ Partial Public Class mdiMain
                                             End If
                                         End If
                                     Else
+                                        Dim win32StartPrinter As New Draderex.Utils.Win32Printer
+                                        Dim win32File As FileStream = Nothing
                                         Try
-                                            Dim win32StartPrinter As New Draderex.Utils.Win32Printer
                                             With win32StartPrinter
                                                 If PrinterName Is Nothing Then
                                                     .Open(Draderex.Utils.PrintingDocs.DefaultPrinterName)
@@ -190,13 +193,10 @@ Partial Public Class mdiMain
                                                 End If
                                                 .StartDoc(fi.FileName)
                                                 .StartPage()
-                                                Dim win32File As New FileStream(sPath & fi.FileName, FileMode.Open, FileAccess.Read)
+                                                win32File = New FileStream(sPath & fi.FileName, FileMode.Open, FileAccess.Read)
                                                 Dim win32FileData(win32File.Length) As Byte
                                                 win32File.Read(win32FileData, 0, win32File.Length)
                                                 .Write(win32FileData, win32File.Length)
-                                                .Dispose()
-                                                win32File.Close()
-                                                win32StartPrinter = Nothing
                                             End With
                                             If mPrintFailedToPrintFiles Then
                                                 If grd.Name = "grdInBox" Then
@@ -207,6 +207,9 @@ Partial Public Class mdiMain
                                         Catch ex As Exception
                                             grd.ChangeRowStyle(fi.FileName, fi.SeqNo, grd.csFailedToPrint)
                                             Throw New Exception("An exception occurred printing the document '" & fi.FileName & "'.", ex)
+                                        Finally
+                                            win32StartPrinter.Dispose()
+                                            If win32File IsNot Nothing Then win32File.Close()
                                         End Try
                                     End If
                                 Else
@@ -227,8 +230,9 @@ Partial Public Class mdiMain
                                         End If
 
                                     ElseIf fi.FileName.EndsWith(".PCL") Then
+                                        Dim win32StartPrinter As New Draderex.Utils.Win32Printer
+                                        Dim win32File As FileStream = Nothing
                                         Try
-                                            Dim win32StartPrinter As New Draderex.Utils.Win32Printer
                                             With win32StartPrinter
                                                 If PrinterName Is Nothing Then
                                                     .Open(Draderex.Utils.PrintingDocs.DefaultPrinterName)
@@ -237,13 +241,10 @@ Partial Public Class mdiMain
                                                 End If
                                                 .StartDoc(fi.FileName)
                                                 .StartPage()
-                                                Dim win32File As New FileStream(sPath & fi.FileName, FileMode.Open, FileAccess.Read)
+                                                win32File = New FileStream(sPath & fi.FileName, FileMode.Open, FileAccess.Read)
                                                 Dim win32FileData(win32File.Length) As Byte
                                                 win32File.Read(win32FileData, 0, win32File.Length)
                                                 .Write(win32FileData, win32File.Length)
-                                                .Dispose()
-                                                win32File.Close()
-                                                win32StartPrinter = Nothing
                                             End With
                                             If r.Style IsNot Nothing AndAlso r.Style.Name = grd.csFailedToPrint.Name Then
                                                 grd.ChangeRowStyle(fi.FileName, fi.SeqNo, grd.csDownloaded)
@@ -259,6 +260,9 @@ Partial Public Class mdiMain
                                             ' csFailedToPrint, so it will not pick this row up.
                                             grd.ChangeRowStyle(fi.FileName, fi.SeqNo, grd.csEmailFaxNotSent)
                                             Throw New Exception("An exception occurred printing the PCL document '" & fi.FileName & "'.", ex)
+                                        Finally
+                                            win32StartPrinter.Dispose()
+                                            If win32File IsNot Nothing Then win32File.Close()
                                         End Try
                                     ElseIf fi.FileName.EndsWith(".ARF") Then
                                         Dim InputArgs(2) As String
@@ -269,10 +273,11 @@ Partial Public Class mdiMain
                                         Try
                                             rpt.Open(sPath & fi.FileName, cmdLine)
                                             rpt.Print()
-                                            rpt.Dispose()
                                         Catch ex As Exception
                                             grd.ChangeRowStyle(fi.FileName, fi.SeqNo, grd.csFailedToPrint)
                                             Throw ex
+                                        Finally
+                                            rpt.Dispose()
                                         End Try
                                         If r.Style IsNot Nothing AndAlso r.Style.Name = grd.csFailedToPrint.Name Then
                                             grd.ChangeRowStyle(fi.FileName, fi.SeqNo, grd.csDownloaded)
@@ -284,8 +289,9 @@ Partial Public Class mdiMain
                                             End If
                                         End If
                                     Else
+                                        Dim win32StartPrinter As New Draderex.Utils.Win32Printer
+                                        Dim win32File As FileStream = Nothing
                                         Try
-                                            Dim win32StartPrinter As New Draderex.Utils.Win32Printer
                                             With win32StartPrinter
                                                 If PrinterName Is Nothing Then
                                                     .Open(Draderex.Utils.PrintingDocs.DefaultPrinterName)
@@ -294,13 +300,10 @@ Partial Public Class mdiMain
                                                 End If
                                                 .StartDoc(fi.FileName)
                                                 .StartPage()
-                                                Dim win32File As New FileStream(sPath & fi.FileName, FileMode.Open, FileAccess.Read)
+                                                win32File = New FileStream(sPath & fi.FileName, FileMode.Open, FileAccess.Read)
                                                 Dim win32FileData(win32File.Length) As Byte
                                                 win32File.Read(win32FileData, 0, win32File.Length)
                                                 .Write(win32FileData, win32File.Length)
-                                                .Dispose()
-                                                win32File.Close()
-                                                win32StartPrinter = Nothing
                                             End With
                                             If mPrintFailedToPrintFiles Then
                                                 If grd.Name = "grdInBox" Then
@@ -311,6 +314,9 @@ Partial Public Class mdiMain
                                         Catch ex As Exception
                                             grd.ChangeRowStyle(fi.FileName, fi.SeqNo, grd.csFailedToPrint)
                                             Throw New Exception("An exception occurred printing the document '" & fi.FileName & "'.", ex)
+                                        Finally
+                                            win32StartPrinter.Dispose()
+                                            If win32File IsNot Nothing Then win32File.Close()
                                         End Try
                                     End If
                                 End If
