@@ -181,7 +181,7 @@ Public Class MainForm
 
         If mCommandLine IsNot Nothing Then
             ' Open the specified report
-            OpenReport(mCommandLine.ReportPathName, mCommandLine)
+            OpenReport(mCommandLine.ReportPathName.Trim(""""c), mCommandLine)
         End If
 
         ' Display the Form with size = 80% of primary screen area in the center of the display.
