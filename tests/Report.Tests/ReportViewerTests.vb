@@ -25,6 +25,18 @@ Public Class ReportViewerTests
         Next
     End Sub
 
+    ''' <summary>/PDF with the report path still in its double quotes, as the command line keeps a
+    ''' quoted path: the PDF is written beside the report all the same.</summary>
+    <Fact>
+    Public Sub PdfOptionTakesTheReportPathInQuotes()
+        Dim report As String = ReportRun.SampleCopy()
+        Dim folder As String = Path.GetDirectoryName(report)
+
+        ReportRun.BelreLin(folder, "\""" & report & "\""", "/PDF")
+
+        Assert.True(File.Exists(Path.Combine(folder, "sample.pdf")))
+    End Sub
+
     ''' <summary>A quoted report path and a quoted printer name that reached the program split at their
     ''' spaces: each is joined again on its own, and the option after them is read.</summary>
     <Fact>
