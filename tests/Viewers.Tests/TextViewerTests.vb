@@ -114,6 +114,11 @@ Public Class TextViewerTests
         For Each firstLine In {(Line:="a,b,c", Grid:=True), (Line:="Region Product Qty, as of today", Grid:=False)}
             Dim other As lanviLio.TextViewer = Open("list.txt", firstLine.Line & vbCrLf & "1,2,3" & vbCrLf)
             Assert.Equal(firstLine.Grid, Item(other.MainMenuStrip, "tsmiGridView").Enabled)
+            ' As a grid its lines are split at the commas, as a .csv's are.
+            If firstLine.Grid Then
+                Item(other.MainMenuStrip, "tsmiGridView").PerformClick()
+                Assert.Equal(3, ViewerHost.Find(Of C1FlexGrid)(other, "fgViewer").Cols.Count)
+            End If
             ViewerHost.CloseWindow(other)
         Next
     End Sub
