@@ -181,7 +181,7 @@ Public Class MainForm
 
         If mCommandLine IsNot Nothing Then
             ' Open the specified report
-            OpenReport(mCommandLine.ReportPathName, mCommandLine)
+            OpenReport(mCommandLine.ReportPathName.Trim(""""c), mCommandLine)
         End If
 
         ' Display the Form with size = 80% of primary screen area in the center of the display.
@@ -241,6 +241,9 @@ Public Class MainForm
                     MessageBoxButtons.OK, _
                     MessageBoxIcon.Exclamation, _
                     MessageBoxDefaultButton.Button1)
+
+            Me.Text = "DRADEREX Report Viewer"
+            UpdateMenus()
 
             If mblnToolbarAppended = True Then
                 ' Contains is checked first because the toolbar may never have been added to
@@ -424,10 +427,11 @@ Public Class MainForm
     ' Help Menu Event Handlers
     '''''''''''''''''''''''''''''''''''''''''''
     Private Sub mmiAbout_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mmiAbout.Click
-        Dim af As New AboutForm()
+        Using af As New AboutForm()
 
-        af.Owner = Me
-        af.ShowDialog()
+            af.Owner = Me
+            af.ShowDialog()
+        End Using
     End Sub
 
 #End Region
