@@ -1604,7 +1604,6 @@ Public Class draderexTextBox
             If IsNothing(objData) Then
                 Return False
             Else
-                Dim cbPasteSuffix As Integer
                 Dim strBefore As String
                 Dim strAfter As String
                 Dim strPasteData As String = DirectCast(objData, String)
@@ -1666,12 +1665,6 @@ Public Class draderexTextBox
                 ' with a maximum of 10, "AB" plus 8 spaces and "CDEF" pasted at 2 gives
                 ' "ABCDEF".
                 strAfter = strAfter.TrimEnd()
-                ' cbPasteSuffix is the net growth: the pasted length less the selected
-                ' characters it replaces.
-                If SelectionLength > 0 Then
-                    cbPasteSuffix = strPasteOnly.Length - SelectionLength
-                Else : cbPasteSuffix = strPasteOnly.Length
-                End If
 
                 If strBefore Is Nothing Then strBefore = ""
                 If strAfter Is Nothing Then strAfter = ""

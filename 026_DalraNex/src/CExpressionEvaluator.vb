@@ -45,7 +45,6 @@ Friend NotInheritable Class CExpressionEvaluator
     'Local variable(s) to hold property value(s)
     Private m_strExpression As String 'local copy
     Private m_strPostfix As String
-    Private mfNegateParenOps As Boolean
 
     'Module-level variables used in several routines 
     Private mstrToken As String
@@ -454,7 +453,6 @@ Friend NotInheritable Class CExpressionEvaluator
                 End If
                 GetNextToken(mstrToken, mstrSeparatorUsed)
             End If
-            If mfNegateParenOps Then flagNegate = Not flagNegate
 
             ' A minus before a bracket is not emitted as a separate operator. The bracket's value
             ' is instead multiplied by -1, e.g. "-(2+3)" becomes "2 3 + -1 *" =
@@ -465,7 +463,6 @@ Friend NotInheritable Class CExpressionEvaluator
                 ParseExpression()
                 If mstrToken = mcstrRParen Then
                     GetNextToken(mstrToken, mstrSeparatorUsed)
-                    mfNegateParenOps = False
                 End If
                 If flagNegate Then
                     m_strPostfix = m_strPostfix & mcstrUnaryMinus & "1 " & mcstrMult & " "
