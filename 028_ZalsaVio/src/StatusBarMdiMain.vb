@@ -452,12 +452,18 @@ Public Class StatusBarMdiMain
     End Sub
 
     Private Function SelectedCommandString() As String
+        ' A selected list item supplies its option. Typed text is used as both
+        ' option and description.
         Dim MnuOpt As MenuOpt = TryCast(cboCommandBar.SelectedItem, MenuOpt)
         If MnuOpt Is Nothing Then
             MnuOpt = New MenuOpt
             MnuOpt.MenuOption = cboCommandBar.Text
             MnuOpt.MenuDescription = MnuOpt.MenuOption
         End If
+        ' An option such as "AP •Payables" has the bullet at index 3. Substring(0,
+        ' 2) gives "AP", dropping the bullet and the character before it. A bullet
+        ' at index 0 keeps the whole option. Listeners always receive the command in
+        ' upper case.
         Dim NdxColon As Integer = MnuOpt.MenuOption.IndexOf("•")
         If NdxColon > 0 And MnuOpt.MenuDescription.Length > 1 Then
             Return MnuOpt.MenuOption.Substring(0, NdxColon - 1).ToUpper
@@ -488,19 +494,7 @@ Public Class StatusBarMdiMain
                     UserClickedASelection.Stop()
 
 
-                    Dim AppCommandString As String
-                    Dim NdxColon As Integer
-                    Dim MnuOpt As New MenuOpt
                     If cboCommandBar.Text.Trim.Length > 0 Then
-
-                        ' A selected list item supplies its option. Typed text is used as both
-                        ' option and description.
-                        If cboCommandBar.SelectedIndex > -1 AndAlso TypeOf cboCommandBar.SelectedItem Is MenuOpt Then
-                            MnuOpt = DirectCast(cboCommandBar.SelectedItem, MenuOpt)
-                        Else
-                            MnuOpt.MenuOption = cboCommandBar.Text.Substring(0)
-                            MnuOpt.MenuDescription = MnuOpt.MenuOption
-                        End If
 
                         'Need to set this no matter what, since if we use
                         'dropdown select, we go into this stream AFTER the KeyDown event, also,
@@ -509,17 +503,7 @@ Public Class StatusBarMdiMain
                         'command line text instead of what is selected, here
                         KeyEventHandled = True
                         e.Handled = True
-                        ' An option such as "AP •Payables" has the bullet at index 3. Substring(0,
-                        ' 2) gives "AP", dropping the bullet and the character before it. A bullet
-                        ' at index 0 keeps the whole option.
-                        NdxColon = MnuOpt.MenuOption.IndexOf("•")
-                        If NdxColon > 0 And MnuOpt.MenuDescription.Length > 1 Then
-                            AppCommandString = MnuOpt.MenuOption.Substring(0, NdxColon - 1)
-                        Else
-                            AppCommandString = MnuOpt.MenuOption
-                        End If
-                        ' Listeners always receive the command in upper case.
-                        RaiseEvent Command(AppCommandString.ToUpper)
+                        RaiseEvent Command(SelectedCommandString())
                     Else
                         ' Blank or whitespace-only text raises no Command. It clears the box and
                         ' beeps.
