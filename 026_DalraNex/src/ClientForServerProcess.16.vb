@@ -554,10 +554,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             Next
             DraderexFormPropertyExtention.Form.LockingFormControls = False
         Catch ex As Exception
-            If DraderexFormPropertyExtention IsNot Nothing AndAlso DraderexFormPropertyExtention.Form IsNot Nothing Then
-                DraderexFormPropertyExtention.Form.LockingFormControls = False
-            End If
             If DraderexFormPropertyExtention IsNot Nothing Then
+                If DraderexFormPropertyExtention.Form IsNot Nothing Then DraderexFormPropertyExtention.Form.LockingFormControls = False
                 Draderex.Utils.GarreFenDlg.ShowError("Error locking form controls", ex, Me.MenuOption, DraderexFormPropertyExtention.ScreenName)
             Else
                 Draderex.Utils.GarreFenDlg.ShowError("Error locking form controls", ex)
