@@ -363,6 +363,8 @@ Public Class BarsSessionTests
             ClientSession.WaitFor(Function() s.Query("ToolBarMaint.ListView1.Items(" & (before - 1) & ").ImageIndex") = "2", "the row's icon")
             s.Click("ToolBarMaint.cmdOk")
             ClientSession.WaitFor(Function() s.Query(button & ".ImageIndex") = "2", "the button's icon")
+            ' The toolbar is saved once the dialog's loop has ended; BYE typed sooner may end the program first.
+            ClientSession.WaitFor(Function() Not s.FormOpen("ToolBarMaint"), "the toolbar to be saved")
 
             ' BYE ends the program.
             s.TypeCommand("BYE")
@@ -386,6 +388,7 @@ Public Class BarsSessionTests
             ClientSession.WaitFor(Function() s.Query("ToolBarMaint.ListView1.Items.Count") = CStr(before), "the row to go")
             s.Click("ToolBarMaint.cmdOk")
             ClientSession.WaitFor(Function() s.Query("mdiMain.tsUserDefined.Items.Count") = CStr(before), "the button to go")
+            ClientSession.WaitFor(Function() Not s.FormOpen("ToolBarMaint"), "the toolbar to be saved")
             Assert.DoesNotContain("Client Error", s.ClientLog())
         End Using
     End Sub
