@@ -70,12 +70,12 @@ Public Class DraderexStartupTests
         Assert.True(File.Exists(ClientExe), "bin/ZalsaVio.exe (028) is needed: Draderex.exe starts it")
         Dim installedTime As Date = File.GetLastWriteTime(ClientExe)
         Dim newer As Date = installedTime.AddMinutes(5)
-        Dim dll As String = Path.Combine(Bin, "J23Update.dll")
+        Dim dll As String = Path.Combine(Bin, "NewUpdate.dll")
         Directory.CreateDirectory(Updates)
         File.Copy(ClientExe, Path.Combine(Updates, "ZalsaVio.exe"), True)
         File.SetLastWriteTime(Path.Combine(Updates, "ZalsaVio.exe"), newer)
         newer = File.GetLastWriteTime(Path.Combine(Updates, "ZalsaVio.exe")) ' as set: Mono keeps whole microseconds
-        File.WriteAllBytes(Path.Combine(Updates, "J23Update.dll"), New Byte() {77, 90, 0, 1})
+        File.WriteAllBytes(Path.Combine(Updates, "NewUpdate.dll"), New Byte() {77, 90, 0, 1})
         File.Delete(NorL)
         Dim list As String = Path.Combine(NewFolder("regsvr32"), "registered")
         Dim asked As Integer = 0
@@ -110,7 +110,7 @@ Public Class DraderexStartupTests
                 Assert.Contains(Path.GetFullPath(dll), Registered(list))
                 Dim log As String = File.ReadAllText(Path.Combine(Bin, "FilesUpdated.txt"))
                 Assert.Contains("ZalsaVio.exe - Updated!", log)
-                Assert.Contains("J23Update.dll - Registered", log)
+                Assert.Contains("NewUpdate.dll - Registered", log)
                 Assert.NotNull(started)
                 For Each arg As String In Environment.GetCommandLineArgs().Skip(1)
                     Assert.Contains(arg, started)
@@ -118,7 +118,7 @@ Public Class DraderexStartupTests
             End Using
         Finally
             File.Delete(Path.Combine(Updates, "ZalsaVio.exe"))
-            File.Delete(Path.Combine(Updates, "J23Update.dll"))
+            File.Delete(Path.Combine(Updates, "NewUpdate.dll"))
             File.Delete(dll)
             File.Delete(NorL)
             File.Delete(Path.Combine(Bin, "FilesUpdated.txt"))
@@ -133,7 +133,7 @@ Public Class DraderexStartupTests
         Dim update As String = Path.Combine(Updates, "FujitsuNetCobolSVR101.exe")
         Directory.CreateDirectory(Updates)
         File.Copy(Path.Combine(Bin, "FujitsuNetCobolSVR101.exe"), update, True)
-        Dim notAFolder As String = Path.Combine(NewFolder("J23Cobol"), "file")
+        Dim notAFolder As String = Path.Combine(NewFolder("CobolRuntime"), "file")
         File.WriteAllText(notAFolder, "")
         Try
             Using cobol As IDisposable = NoCobolRunTime(),
@@ -169,7 +169,7 @@ Public Class DraderexStartupTests
         Assert.True(File.Exists(ClientExe), "bin/ZalsaVio.exe (028) is needed: Draderex.exe starts it")
         Directory.CreateDirectory(Updates)
         File.WriteAllText(Path.Combine(Updates, "BlockUpdate"), "")
-        File.WriteAllBytes(Path.Combine(Updates, "J23Blocked.dll"), New Byte() {77, 90})
+        File.WriteAllBytes(Path.Combine(Updates, "Blocked.dll"), New Byte() {77, 90})
         Try
             Using person As New User(Function(f) False)
                 ' With Updates\BlockUpdate nothing is asked or copied; the client is still started.
@@ -177,11 +177,11 @@ Public Class DraderexStartupTests
                 Assert.Empty(person.Seen.Where(Function(s) Not s.StartsWith("Splash")))
                 Assert.NotNull(started)
             End Using
-            Assert.False(File.Exists(Path.Combine(Bin, "J23Blocked.dll")))
+            Assert.False(File.Exists(Path.Combine(Bin, "Blocked.dll")))
             Assert.False(File.Exists(NorL))
         Finally
             File.Delete(Path.Combine(Updates, "BlockUpdate"))
-            File.Delete(Path.Combine(Updates, "J23Blocked.dll"))
+            File.Delete(Path.Combine(Updates, "Blocked.dll"))
         End Try
     End Sub
 
