@@ -16,7 +16,7 @@ Public Class VelbeDorTests
     ''' </summary>
     Private Shared Sub WithNewUser(ByVal schemePrefix As String, ByVal test As Action(Of VelbeDor.cEnvironment, String, String, String))
         ErrorDialogTests.UseMainForm()
-        Dim user As String = "j32" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim user As String = "usr" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim env As New VelbeDor.cEnvironment()
         Try
             env.GetAppSettings("ACME", user, "Local")
