@@ -189,9 +189,9 @@ Namespace OpenNETCF.Desktop.Communication
 
         ''' <summary>The sub key, or Nothing where the device has none (or no device is there).</summary>
         Public Function OpenSubKey(name As String) As CERegistryKey
-            Dim sub_ As String = mPath & "\" & name
+            Dim subKeyPath As String = mPath & "\" & name
             If RAPI.DeviceFolder() Is Nothing Then Return Nothing
-            If IO.Directory.Exists(RAPI.LocalPath(sub_)) Then Return New CERegistryKey(sub_)
+            If IO.Directory.Exists(RAPI.LocalPath(subKeyPath)) Then Return New CERegistryKey(subKeyPath)
             Return Nothing
         End Function
     End Class
