@@ -66,7 +66,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             If TraceEnabled Then GarreFenDlg.LogMessage("In ClientForServerProcess:SetProperty")
             Dim pnCtl = DirectCast(Me.DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).PanelCtl
             If Not pnCtl Is Nothing Then
-                propertyParams = pCommandParams.Split(CChar(Chr(28)))
+                propertyParams = pCommandParams.Split(CChar(FIELD_SEP))
                 Dim ctl As Control
                 Dim prop As PropertyInfo
                 Dim tmpLookUpTB As SoltaVel.draderexTextBox
@@ -84,7 +84,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                 For i = 0 To propertyParams.Length - 1 Step 2
                     ctl = DirectCast(Me.DraderexFormPropertyExtention.FieldsAndGridColsByAmsName.Item(ctlName), Control)
                     If ctl Is Nothing Then
-                        SendErrorToServer("SetProperty", "SetProperty - Control not Found: " & ctlName, Me.MenuOption & Chr(28) & Me.Token & Chr(28) & Me.PortNumber)
+                        SendErrorToServer("SetProperty", "SetProperty - Control not Found: " & ctlName, Me.MenuOption & FIELD_SEP & Me.Token & FIELD_SEP & Me.PortNumber)
                     Else
                         If TypeOf (ctl) Is SoltaVel.draderexLookupTextBox Then
                             tmpLookUpTB = CType(ctl, SoltaVel.draderexLookupTextBox)
@@ -92,7 +92,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                             BindingFlags.Instance Or BindingFlags.Public Or _
                             BindingFlags.NonPublic)
                             If prop Is Nothing Then
-                                SendErrorToServer("SetProperty", "Property not found: " & propertyParams(0), Me.MenuOption & Chr(28) & Me.Token & Chr(28) & Me.PortNumber)
+                                SendErrorToServer("SetProperty", "Property not found: " & propertyParams(0), Me.MenuOption & FIELD_SEP & Me.Token & FIELD_SEP & Me.PortNumber)
                             Else
                                 Select Case propertyParams(0).ToUpper
                                     Case "AMSDATASOURCE"
@@ -111,7 +111,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                             BindingFlags.Instance Or BindingFlags.Public Or _
                             BindingFlags.NonPublic)
                             If prop Is Nothing Then
-                                SendErrorToServer("SetProperty", "Property not Found: " & propertyParams(0), Me.MenuOption & Chr(28) & Me.Token & Chr(28) & Me.PortNumber)
+                                SendErrorToServer("SetProperty", "Property not Found: " & propertyParams(0), Me.MenuOption & FIELD_SEP & Me.Token & FIELD_SEP & Me.PortNumber)
                             Else
                                 Select Case propertyParams(0).ToUpper
                                     Case "ALLOWSORTING"
@@ -135,7 +135,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                             BindingFlags.Instance Or BindingFlags.Public Or _
                             BindingFlags.NonPublic)
                             If prop Is Nothing Then
-                                SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & propertyParams(0), Me.MenuOption & Chr(28) & Me.Token & Chr(28) & Me.PortNumber)
+                                SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & propertyParams(0), Me.MenuOption & FIELD_SEP & Me.Token & FIELD_SEP & Me.PortNumber)
                             Else
                                 SetStandardProperties(tmpBtn, prop, propertyParams)
                             End If
@@ -145,7 +145,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                             BindingFlags.Instance Or BindingFlags.Public Or _
                             BindingFlags.NonPublic)
                             If prop Is Nothing Then
-                                SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & propertyParams(0), Me.MenuOption & Chr(28) & Me.Token & Chr(28) & Me.PortNumber)
+                                SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & propertyParams(0), Me.MenuOption & FIELD_SEP & Me.Token & FIELD_SEP & Me.PortNumber)
                             Else
                                 SetStandardProperties(tmpChkbox, prop, propertyParams)
                             End If
@@ -155,7 +155,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                             BindingFlags.Instance Or BindingFlags.Public Or _
                             BindingFlags.NonPublic)
                             If prop Is Nothing Then
-                                SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & propertyParams(0), Me.MenuOption & Chr(28) & Me.Token & Chr(28) & Me.PortNumber)
+                                SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & propertyParams(0), Me.MenuOption & FIELD_SEP & Me.Token & FIELD_SEP & Me.PortNumber)
                             Else
                                 tmpDropDown.DoingSetProperty = True
                                 SetStandardProperties(tmpDropDown, prop, propertyParams)
@@ -167,7 +167,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                             BindingFlags.Instance Or BindingFlags.Public Or _
                             BindingFlags.NonPublic)
                             If prop Is Nothing Then
-                                SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & propertyParams(0), Me.MenuOption & Chr(28) & Me.Token & Chr(28) & Me.PortNumber)
+                                SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & propertyParams(0), Me.MenuOption & FIELD_SEP & Me.Token & FIELD_SEP & Me.PortNumber)
                             Else
                                 SetStandardProperties(tmpUpDown, prop, propertyParams)
                             End If
@@ -176,7 +176,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                             BindingFlags.Instance Or BindingFlags.Public Or _
                             BindingFlags.NonPublic)
                             If prop Is Nothing Then
-                                SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & propertyParams(0), Me.MenuOption & Chr(28) & Me.Token & Chr(28) & Me.PortNumber)
+                                SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & propertyParams(0), Me.MenuOption & FIELD_SEP & Me.Token & FIELD_SEP & Me.PortNumber)
                             Else
                                 SetStandardProperties(ctl, prop, propertyParams)
                             End If
@@ -221,7 +221,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                     propertyList(0, 0) = propertyTblLookupTB(propPosition, 0)
                     propertyList(0, 1) = propertyTblLookupTB(propPosition, 1)
             End Select
-            Return propertyList(0, 0) & Chr(28) & propertyString & Chr(28)
+            Return propertyList(0, 0) & FIELD_SEP & propertyString & FIELD_SEP
         Catch ex As Exception
             If mAmsFormPropertyExtention IsNot Nothing Then
                 Draderex.Utils.GarreFenDlg.ShowError("An error occurred Getting Property Names and Vals", ex, Me.MenuOption, Me.mAmsFormPropertyExtention.ScreenName)
@@ -305,18 +305,18 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                 If msgDavData.Length = 0 Then
                     For i = 0 To funkeys.Length - 1
-                        msgDavData.Append(CStr(i) & Chr(30))
+                        msgDavData.Append(CStr(i) & ROW_SEP)
                     Next
                 End If
 
                 If textDavData.Length = 0 Then
                     For i = 0 To funkeys.Length - 1
-                        textDavData.Append(CStr(i) & Chr(30))
+                        textDavData.Append(CStr(i) & ROW_SEP)
                     Next
                 End If
 
                 For i = 0 To msgDavData.Length - 1
-                    If msgDavData.ToString.Substring(i, 1) = Chr(30) Then
+                    If msgDavData.ToString.Substring(i, 1) = ROW_SEP Then
                         funkeys(charCnt) = msgDavData.ToString.Substring(startIdx, i - startIdx)
                         startIdx = CType(i + 1, Short)
                         charCnt = CType(charCnt + 1, Short)
@@ -325,7 +325,7 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                 For i = 0 To funkeys.Length - 1
                     If Not funkeys(i) Is Nothing Then
-                        Dim splitElements() As String = funkeys(i).Split(CChar(Chr(28)))
+                        Dim splitElements() As String = funkeys(i).Split(CChar(FIELD_SEP))
                         Select Case splitElements(1)
                             Case "Y"
                                 splitElements(1) = "1"
@@ -357,7 +357,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                 startIdx = 0
                 charCnt = 0
                 For i = 0 To textDavData.Length - 1
-                    If textDavData.ToString.Substring(i, 1) = Chr(30) Then
+                    If textDavData.ToString.Substring(i, 1) = ROW_SEP Then
                         funkeys(charCnt) = textDavData.ToString.Substring(startIdx, i - startIdx).TrimEnd
                         startIdx = CType(i + 1, Short)
                         charCnt = CType(charCnt + 1, Short)
@@ -367,7 +367,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                 Dim textString As String = seperator(x)
 
                 For i = 0 To charCnt - 1
-                    seperator = funkeys(i).Split(CChar(Chr(28)))
+                    seperator = funkeys(i).Split(CChar(FIELD_SEP))
                     For x = 1 To seperator.Length - 1
                         textString = seperator(x)
                         Dim e As Integer = 0
@@ -375,7 +375,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                         If textString.Length > 0 Then
                             e = textString.Length
                             Do While e >= 0
-                                If textString.Substring(e - 1, 1).EndsWith(CType(Chr(28), String)) = False Then
+                                If textString.Substring(e - 1, 1).EndsWith(CType(FIELD_SEP, String)) = False Then
                                     If e = 0 Then
                                         seperator(x) = ""
                                     Else

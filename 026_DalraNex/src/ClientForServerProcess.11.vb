@@ -76,7 +76,7 @@ Partial Public NotInheritable Class ClientForServerProcess
         Dim fieldNumbers(127) As String
         Try
             If mTraceEnabled Then GarreFenDlg.LogMessage("In ClientForServerProcess:ProcessServersFieldErrorCommand")
-            fieldNumbers = pCommandParams(1).Split(Chr(28))
+            fieldNumbers = pCommandParams(1).Split(FIELD_SEP)
             Dim ix As Short
             ' Each field number must be followed by Chr(28), and the last element after the split
             ' is never read. For example, "12{1C}15{1C}" splits into "12", "15" and "", and only
@@ -198,7 +198,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                                                                                           BindingFlags.Public Or BindingFlags.NonPublic Or
                                                                                           BindingFlags.Instance Or BindingFlags.IgnoreCase)
                                 If pInfo Is Nothing Then
-                                    SendErrorToServer("Browse", "SetProperty - Property not Found: " & Columns(PROPERTYNAME), MenuOption & Chr(28) & Token & Chr(28) & PortNumber)
+                                    SendErrorToServer("Browse", "SetProperty - Property not Found: " & Columns(PROPERTYNAME), MenuOption & FIELD_SEP & Token & FIELD_SEP & PortNumber)
                                     ' After an unknown property the dialog is still shown, but
                                     ' only once. A rejected or unreadable file then ends the loop
                                     ' with an empty name instead of reopening the dialog.
@@ -285,7 +285,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                                 BindingFlags.Public Or BindingFlags.NonPublic Or
                                 BindingFlags.Instance Or BindingFlags.IgnoreCase)
                             If pInfo Is Nothing Then
-                                SendErrorToServer("Browse", "SetProperty - Property not Found: " & Columns(PROPERTYNAME), MenuOption & Chr(28) & Token & Chr(28) & PortNumber)
+                                SendErrorToServer("Browse", "SetProperty - Property not Found: " & Columns(PROPERTYNAME), MenuOption & FIELD_SEP & Token & FIELD_SEP & PortNumber)
                             Else
                                 Select Case pInfo.PropertyType.Name
                                     Case "Boolean"
@@ -360,8 +360,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             'pEnhanceTbl = a list of enhancements for those fields with a change.
             'pFieldTypeTbl = a list of fieldProtectionTypes for those fields with a change.
 
-            Dim fieldInfo As String() = pEnhanceTbl.Split(Chr(30)) 'fieldnum,enhancement,{1E} (},{th chr} added by screencapturefromserver)
-            Dim fieldTypes As String() = pFieldTypeTbl.Split(Chr(30)) 'fields.amsNumber,fieldOptionCodes)
+            Dim fieldInfo As String() = pEnhanceTbl.Split(ROW_SEP) 'fieldnum,enhancement,{1E} (},{th chr} added by screencapturefromserver)
+            Dim fieldTypes As String() = pFieldTypeTbl.Split(ROW_SEP) 'fields.amsNumber,fieldOptionCodes)
             Dim i, j As Integer
             Dim vTbx As SoltaVel.draderexTextBox
             Dim cntl As SoltaVel.iDraderexBufferControl
@@ -375,7 +375,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             If DirectCast(DraderexFormPropertyExtention.Form, TelvaRen.TelvaRenMDIChildForm).draderexLegacy Then ScrnResetFieldAttributes()
 
             For i = 0 To fieldInfo.Length - 1
-                Dim tmpFi As String() = fieldInfo(i).Split(Chr(28))  'fieldNum,EnhancementCode
+                Dim tmpFi As String() = fieldInfo(i).Split(FIELD_SEP)  'fieldNum,EnhancementCode
                 ' Entries with fewer than two parts are skipped, such as the empty text after a
                 ' trailing Chr(30).
                 If tmpFi.Length > 1 Then
@@ -387,7 +387,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             Next
 
             For j = 0 To fieldTypes.Length - 1
-                fld = fieldTypes(j).Split(Chr(28))
+                fld = fieldTypes(j).Split(FIELD_SEP)
                 If fld.Length > 1 Then
                     ' The result is not checked for Nothing. TypeOf Nothing is False, so a missing
                     ' field passes every branch unchanged.

@@ -477,7 +477,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                 ' NUL, control name, NUL, grid count, NUL, user action name. For example, a server
                 ' lookup clicked with active number 7, name LOOKUP1 and no grids ends "0 NUL 7 NUL
                 ' LOOKUP1 NUL 0 NUL GotThePointingDeviceClick".
-                retAndRetEx.Append(ChrW(30) & ChrW(0))
+                retAndRetEx.Append(ROW_SEP & ChrW(0))
             End If
 
             ' Control types not listed append no action code, which leaves that field empty

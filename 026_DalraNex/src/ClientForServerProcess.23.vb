@@ -31,12 +31,12 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                 If Not fld.draderexTextBuffer Is Nothing AndAlso fld.draderexFieldChanged Then
                     If fld.draderexTextBuffer.Trim.Length = 0 Then
-                        sScreenRet.Append(" " & Chr(28))
+                        sScreenRet.Append(" " & FIELD_SEP)
                     Else
-                        sScreenRet.Append(fld.draderexTextBuffer.TrimEnd & Chr(28))
+                        sScreenRet.Append(fld.draderexTextBuffer.TrimEnd & FIELD_SEP)
                     End If
                 Else
-                    sScreenRet.Append(Chr(28))
+                    sScreenRet.Append(FIELD_SEP)
                 End If
 
 
@@ -261,7 +261,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                 Dim servRowAdjust As Integer
                 servRowAdjust = servCurrentRow + .mLocalRowToServerRowAdj
 
-                sGridRowChanges.Append(servRowAdjust & Chr(28) & intFieldNum & Chr(28) & Chr(30))
+                sGridRowChanges.Append(servRowAdjust & FIELD_SEP & intFieldNum & FIELD_SEP & ROW_SEP)
                 If flagGridContainsAtLeastOneChange Then
                     For intColServerSeq = .Cols.Fixed To intColServerSeqThatHadChange
 
@@ -278,44 +278,44 @@ Partial Public NotInheritable Class ClientForServerProcess
                             fld = CType(CType(grd.Cols(colIdx), C1.Win.C1FlexGrid.RowCol).UserData, SoltaVel.DraderexGridColumn)
 
                             If fld.draderexReadonly OrElse Not fld.draderexFieldChanged Then
-                                sGridFieldData.Append(Chr(28))
+                                sGridFieldData.Append(FIELD_SEP)
                             Else
                                 Select Case fld.ColType
 
                                     Case SoltaVel.DraderexGridColumn.ColumnType.DateControl
                                         If IsDate(grd.Item(servCurrentRow, colIdx)) Then
-                                            sGridFieldData.Append(cdt.ConvertDateToServer(CType(grd.Item(servCurrentRow, colIdx), Date)) & Chr(28))
+                                            sGridFieldData.Append(cdt.ConvertDateToServer(CType(grd.Item(servCurrentRow, colIdx), Date)) & FIELD_SEP)
                                         Else
-                                            sGridFieldData.Append(Chr(28))
+                                            sGridFieldData.Append(FIELD_SEP)
                                         End If
                                     Case SoltaVel.DraderexGridColumn.ColumnType.NumericControl
 
                                         If grd.Item(servCurrentRow, colIdx) Is Nothing OrElse grd.Item(servCurrentRow, colIdx).trim.length = 0 Then
-                                            sGridFieldData.Append(" " & Chr(28))
+                                            sGridFieldData.Append(" " & FIELD_SEP)
                                         Else
-                                            sGridFieldData.Append(grd.Item(servCurrentRow, colIdx).replace("$", "").Replace(",", "").Replace("%", "").TrimEnd & Chr(28))
+                                            sGridFieldData.Append(grd.Item(servCurrentRow, colIdx).replace("$", "").Replace(",", "").Replace("%", "").TrimEnd & FIELD_SEP)
                                         End If
 
                                     Case SoltaVel.DraderexGridColumn.ColumnType.LookupControl
-                                        sGridFieldData.Append(grd.Item(servCurrentRow, colIdx) & Chr(28))
-                                        sGridFieldData.Append(Chr(28))
+                                        sGridFieldData.Append(grd.Item(servCurrentRow, colIdx) & FIELD_SEP)
+                                        sGridFieldData.Append(FIELD_SEP)
 
                                     Case SoltaVel.DraderexGridColumn.ColumnType.CheckBoxControl
-                                        sGridFieldData.Append(grd.Item(servCurrentRow, colIdx) & Chr(28))
-                                        sGridFieldData.Append(Chr(28))
+                                        sGridFieldData.Append(grd.Item(servCurrentRow, colIdx) & FIELD_SEP)
+                                        sGridFieldData.Append(FIELD_SEP)
 
                                     Case SoltaVel.DraderexGridColumn.ColumnType.CheckBoxControl
                                         If grd.Item(servCurrentRow, colIdx) = True Then
-                                            sGridFieldData.Append("Y" & Chr(28))
+                                            sGridFieldData.Append("Y" & FIELD_SEP)
                                         Else
-                                            sGridFieldData.Append("N" & Chr(28))
+                                            sGridFieldData.Append("N" & FIELD_SEP)
                                         End If
 
                                     Case Else
                                         If grd.Item(servCurrentRow, colIdx) Is Nothing OrElse grd.Item(servCurrentRow, colIdx).trim.length = 0 Then
-                                            sGridFieldData.Append(" " & Chr(28))
+                                            sGridFieldData.Append(" " & FIELD_SEP)
                                         Else
-                                            sGridFieldData.Append(grd.Item(servCurrentRow, colIdx).TrimEnd & Chr(28))
+                                            sGridFieldData.Append(grd.Item(servCurrentRow, colIdx).TrimEnd & FIELD_SEP)
                                         End If
                                 End Select
                             End If
@@ -330,7 +330,7 @@ Partial Public NotInheritable Class ClientForServerProcess
 
             End With
 
-            sGridFieldData.Append(Chr(30))
+            sGridFieldData.Append(ROW_SEP)
 
             If grd.mAllowsDataChanges Then
                 Select Case editModeAtRoundTrip
@@ -341,9 +341,9 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                     Case SoltaVel.draderexGrid.draderexGridEditMode.A
                         If flagGridContainsAtLeastOneChange Then
-                            sGridRet.Append("0" & Chr(28) & Chr(30) & Chr(0) & editModeAtRoundTrip.ToString & Chr(0) & sGridFieldData.ToString)
+                            sGridRet.Append("0" & FIELD_SEP & ROW_SEP & Chr(0) & editModeAtRoundTrip.ToString & Chr(0) & sGridFieldData.ToString)
                         Else
-                            sGridRet.Append("0" & Chr(28) & Chr(30) & Chr(0) & editModeAtRoundTrip.ToString)
+                            sGridRet.Append("0" & FIELD_SEP & ROW_SEP & Chr(0) & editModeAtRoundTrip.ToString)
                         End If
 
                     Case SoltaVel.draderexGrid.draderexGridEditMode.C

@@ -111,15 +111,15 @@ Partial Public NotInheritable Class ClientForServerProcess
                     With grd
                         If iTrueOrFalse Then
                             cIndexOfStartOfTrueOrFalse = mAccumulatedStringOfColsAndTrueFalseValuesToSend.Length
-                            mAccumulatedStringOfColsAndTrueFalseValuesToSend.Append("Y" + Chr(28))
+                            mAccumulatedStringOfColsAndTrueFalseValuesToSend.Append("Y" + FIELD_SEP)
                             sendFirstCharOnNewFalse = CChar("Y")
                         Else
                             cIndexOfStartOfLastTrueOrFalse = mAccumulatedStringOfColsAndTrueFalseValuesToSend.Length
-                            mAccumulatedStringOfColsAndTrueFalseValuesToSend.Append("N" + Chr(28))
+                            mAccumulatedStringOfColsAndTrueFalseValuesToSend.Append("N" + FIELD_SEP)
                             sendFirstCharOnNewFalse = CChar("N")
                         End If
                     End With 'grd
-                    mAccumulatedStringOfColsAndTrueFalseValuesToSend.Append(Chr(30))
+                    mAccumulatedStringOfColsAndTrueFalseValuesToSend.Append(ROW_SEP)
                     TotalRowsProcessed += 1
                 Else
                     ' "Y" marks the last message of this call; it goes back to "N" when another

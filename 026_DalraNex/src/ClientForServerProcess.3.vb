@@ -40,7 +40,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                         If commandParams.Length >= 2 Then
                             ScrnWriteMessage(commandParams(1))
                         Else
-                            SendErrorToServer("Screen", "SCREENMSG command has missing arguments.", Me.mMenuOption & ChrW(28) & Me.mToken & ChrW(28) & Me.mPortNumber)
+                            SendErrorToServer("Screen", "SCREENMSG command has missing arguments.", Me.mMenuOption & FIELD_SEP & Me.mToken & FIELD_SEP & Me.mPortNumber)
                         End If
                     Case "SCREENWRITE"
                         ProcessServersScreenWriteCommand(commandParams)
@@ -54,7 +54,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                         If commandParams.Length >= 3 Then
                             ProcessServersFieldAttrCommand(commandParams(1), commandParams(2))
                         Else
-                            SendErrorToServer("Screen", "FIELDATTR command has missing arguments.", Me.mMenuOption & ChrW(28) & Me.mToken & ChrW(28) & Me.mPortNumber)
+                            SendErrorToServer("Screen", "FIELDATTR command has missing arguments.", Me.mMenuOption & FIELD_SEP & Me.mToken & FIELD_SEP & Me.mPortNumber)
                         End If
                     Case "GETFIELDINFO"
                         ProcessServersGetFieldInfoCommand()
@@ -93,7 +93,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                     Case "BLOCKNEEDROWS"
                         mBlockNeedRows = True
                     Case Else
-                        SendErrorToServer("UnknownCommand", "Unknown Command '" & commandParams(0).ToUpper.TrimEnd & "' in ScreenProc:ProcessCommands", mMenuOption & ChrW(28) & Me.mToken & ChrW(28) & Me.mPortNumber)
+                        SendErrorToServer("UnknownCommand", "Unknown Command '" & commandParams(0).ToUpper.TrimEnd & "' in ScreenProc:ProcessCommands", mMenuOption & FIELD_SEP & Me.mToken & FIELD_SEP & Me.mPortNumber)
                 End Select
             End If
         Catch ex As Exception
@@ -237,7 +237,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                     Throw New Exception("Unknown JobRequestFlag!")
             End Select
             If IsOldVersionInMemory(FormFileName, version) Then
-                SendErrorToServer("OldDllVersion", "An older version of " & Me.mMenuOption & " is currently in memory. A new version was downloaded to your PC. You will need to exit and restart AMS to run the new version.", Me.mMenuOption & ChrW(28) & Me.mToken & ChrW(28) & Me.mPortNumber)
+                SendErrorToServer("OldDllVersion", "An older version of " & Me.mMenuOption & " is currently in memory. A new version was downloaded to your PC. You will need to exit and restart AMS to run the new version.", Me.mMenuOption & FIELD_SEP & Me.mToken & FIELD_SEP & Me.mPortNumber)
                 GarreFenDlg.LogMessage("ScreenProc:SelectFormFile - Old version " & Me.mMenuOption & " in memory")
                 TerminateThisClientForServerProcess()
                 XtraMessageBox.Show("An older version of " & Me.mMenuOption & " is currently in memory. A new version was downloaded to your PC. You will need to exit and restart AMS to run the new version.", _

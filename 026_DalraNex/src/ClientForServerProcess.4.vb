@@ -97,9 +97,9 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
                 mAmsFormPropertyExtention.ParentScreen = strParentForm
             Catch InnerEx As Exception
                 If mAmsFormPropertyExtention.ParentScreen Is Nothing Then
-                    SendErrorToServer("Screen", "Couldn't find Screen or ParentForm " & crntFormName & " for formfile '" & strFormFileName & "' in SelectForm - " & InnerEx.Message, mMenuOption & Chr(28) & mToken & Chr(28) & mPortNumber)
+                    SendErrorToServer("Screen", "Couldn't find Screen or ParentForm " & crntFormName & " for formfile '" & strFormFileName & "' in SelectForm - " & InnerEx.Message, mMenuOption & FIELD_SEP & mToken & FIELD_SEP & mPortNumber)
                 Else
-                    SendErrorToServer("Screen", "Couldn't find Screen " & crntFormName & " for formfile " & strFormFileName & " or ParentForm " & strParentForm & " in SelectForm - " & InnerEx.Message, mMenuOption & Chr(28) & mToken & Chr(28) & mPortNumber)
+                    SendErrorToServer("Screen", "Couldn't find Screen " & crntFormName & " for formfile " & strFormFileName & " or ParentForm " & strParentForm & " in SelectForm - " & InnerEx.Message, mMenuOption & FIELD_SEP & mToken & FIELD_SEP & mPortNumber)
                 End If
                 ' Unlike the other failures, this reports to the server but does not terminate the
                 ' process.
@@ -158,7 +158,7 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
                     ' reason.
                     If AmsFormProperty.Form Is Nothing Then
                         mShutDownError = "Couldn't find Screen " & crntFormName & " for Module " & strFormFileName & "."
-                        SendErrorToServer("Screen", "Couldn't find Screen " & crntFormName & " for Module " & strFormFileName & ".", mMenuOption & Chr(28) & mToken & Chr(28) & mPortNumber)
+                        SendErrorToServer("Screen", "Couldn't find Screen " & crntFormName & " for Module " & strFormFileName & ".", mMenuOption & FIELD_SEP & mToken & FIELD_SEP & mPortNumber)
                         TerminateThisClientForServerProcess()
                         Exit Sub
                     End If
@@ -344,7 +344,7 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
                         Else
                             mShutDownError = "Unable to Load Form " & strScreenName & " in SelectForm. " & Chr(13) & Chr(10) & ex.Message & ", Inner exception: " & ex.InnerException.Message & Chr(13) & Chr(10) & ex.StackTrace & ", Inner StackTrace: " & ex.InnerException.StackTrace
                         End If
-                        SendErrorToServer("Screen", "Unable to Load Form " & strScreenName & " in SelectForm.", mMenuOption & Chr(28) & mToken & Chr(28) & mPortNumber)
+                        SendErrorToServer("Screen", "Unable to Load Form " & strScreenName & " in SelectForm.", mMenuOption & FIELD_SEP & mToken & FIELD_SEP & mPortNumber)
                     Else
                         mShutDownError = "Error in Select Form for " & strScreenName & ". " & ex.ToString
                     End If
@@ -356,7 +356,7 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
             mbSelectFormFailed = False
         Catch ex As Exception
             mShutDownError = "Error in Select Form for " & strScreenName & ". " & ex.ToString
-            SendErrorToServer("Screen", ex.Message, mMenuOption & Chr(28) & mToken & Chr(28) & mPortNumber)
+            SendErrorToServer("Screen", ex.Message, mMenuOption & FIELD_SEP & mToken & FIELD_SEP & mPortNumber)
             TerminateThisClientForServerProcess()
         Finally
             ' Runs on every exit, including the Exit Sub paths.

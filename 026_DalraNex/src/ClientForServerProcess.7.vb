@@ -66,24 +66,24 @@ Partial Public NotInheritable Class ClientForServerProcess
                         ' amsMaxLength.
                         wizCtrl = TryCast(iAmsCtrl, amsSelectWizardTextBox)
                         If wizCtrl IsNot Nothing Then
-                            rsp.Append(Convert.ToString(iAmsCtrl.draderexNumber) & Chr(28) & _
-                            Convert.ToString(wizCtrl.OriginalAmsMaxLength) & Chr(28) & _
-                            Convert.ToString(iAmsCtrl.draderexName) & Chr(28) & _
-                            Convert.ToString(iAmsCtrl.draderexEnhancement) & Chr(28))
+                            rsp.Append(Convert.ToString(iAmsCtrl.draderexNumber) & FIELD_SEP & _
+                            Convert.ToString(wizCtrl.OriginalAmsMaxLength) & FIELD_SEP & _
+                            Convert.ToString(iAmsCtrl.draderexName) & FIELD_SEP & _
+                            Convert.ToString(iAmsCtrl.draderexEnhancement) & FIELD_SEP)
                         Else
-                            rsp.Append(Convert.ToString(iAmsCtrl.draderexNumber) & Chr(28) & _
-                            Convert.ToString(iAmsCtrl.draderexMaxLength) & Chr(28) & _
-                            Convert.ToString(iAmsCtrl.draderexName) & Chr(28) & _
-                            Convert.ToString(iAmsCtrl.draderexEnhancement) & Chr(28))
+                            rsp.Append(Convert.ToString(iAmsCtrl.draderexNumber) & FIELD_SEP & _
+                            Convert.ToString(iAmsCtrl.draderexMaxLength) & FIELD_SEP & _
+                            Convert.ToString(iAmsCtrl.draderexName) & FIELD_SEP & _
+                            Convert.ToString(iAmsCtrl.draderexEnhancement) & FIELD_SEP)
                         End If
                         ' Only these four types add a code and the Chr(30) record terminator. For
                         ' any other type the record has just its first four values and joins onto
                         ' the next record.
                         Select Case iAmsCtrl.draderexFieldType
-                            Case draderexFieldTypes.ftOptional : rsp.Append("O" & Chr(28) & Chr(30))
-                            Case draderexFieldTypes.ftDisplay : rsp.Append("D" & Chr(28) & Chr(30))
-                            Case draderexFieldTypes.ftProcess : rsp.Append("P" & Chr(28) & Chr(30))
-                            Case draderexFieldTypes.ftRequired : rsp.Append("R" & Chr(28) & Chr(30))
+                            Case draderexFieldTypes.ftOptional : rsp.Append("O" & FIELD_SEP & ROW_SEP)
+                            Case draderexFieldTypes.ftDisplay : rsp.Append("D" & FIELD_SEP & ROW_SEP)
+                            Case draderexFieldTypes.ftProcess : rsp.Append("P" & FIELD_SEP & ROW_SEP)
+                            Case draderexFieldTypes.ftRequired : rsp.Append("R" & FIELD_SEP & ROW_SEP)
                         End Select
                     End If
                 Next
@@ -163,13 +163,13 @@ Partial Public NotInheritable Class ClientForServerProcess
             End If
 
             Dim aPropsp As String = pCommandParams(2)
-            Dim asep() As Char = {Chr(30)}
+            Dim asep() As Char = {ROW_SEP}
             aCtrlProp = aPropsp.Split(asep)
 
             ' A payload without a trailing Chr(30) loses its last record here. An empty payload
             ' splits to one element, so the loop does not run.
             For I As Integer = 0 To aCtrlProp.Length - 2 'The last delim creates an extra string 
-                Dim aAsep() As Char = {Chr(28)}
+                Dim aAsep() As Char = {FIELD_SEP}
                 ' Every branch reads aProp(1) for a value, so a record without Chr(28) throws. The
                 ' outer Catch then ends the loop, and later records in the same command are not
                 ' applied.
@@ -214,14 +214,14 @@ Partial Public NotInheritable Class ClientForServerProcess
                     ' once per property record.
                     lControl = CType(Me.DraderexFormPropertyExtention.FieldsAndGridColsByAmsName(lControlName), System.Windows.Forms.Control)
                     If lControl Is Nothing Then
-                        SendErrorToServer("Control", "SetProperty - " & lControlName & " Not Found!", MenuOption & Chr(28) & Token & Chr(28) & PortNumber)
+                        SendErrorToServer("Control", "SetProperty - " & lControlName & " Not Found!", MenuOption & FIELD_SEP & Token & FIELD_SEP & PortNumber)
                     ElseIf TypeOf (lControl) Is draderexLookupTextBox Then
                         lTextBox = CType(lControl, draderexLookupTextBox)
                         ' The lookup is case-insensitive and includes non-public properties. Any
                         ' name the server sends that matches a member can therefore be set.
                         lProperty = lTextBox.GetType.GetProperty(aProp(0), BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.IgnoreCase)
                         If lProperty Is Nothing Then
-                            SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & aProp(0), MenuOption & Chr(28) & Token & Chr(28) & PortNumber)
+                            SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & aProp(0), MenuOption & FIELD_SEP & Token & FIELD_SEP & PortNumber)
                         Else
                             If aProp(0).ToUpper = "AMSDATASOURCE" Then
                                 ' Data source paths always go through CheckForDriveAndPath, both
@@ -281,7 +281,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                             ' the name is reported as not found before the Select is reached.
                             lProperty = lGrid.GetType.GetProperty(aProp(0), BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.IgnoreCase)
                             If lProperty Is Nothing Then
-                                SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & aProp(0), MenuOption & Chr(28) & Token & Chr(28) & PortNumber)
+                                SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & aProp(0), MenuOption & FIELD_SEP & Token & FIELD_SEP & PortNumber)
                             Else
                                 Select Case aProp(0).ToUpper
                                     Case "ALLOWSORTING"
@@ -308,7 +308,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                         lButton = CType(lControl, draderexButton)
                         lProperty = lButton.GetType.GetProperty(aProp(0), BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.IgnoreCase)
                         If lProperty Is Nothing Then
-                            SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & aProp(0), MenuOption & Chr(28) & Token & Chr(28) & PortNumber)
+                            SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & aProp(0), MenuOption & FIELD_SEP & Token & FIELD_SEP & PortNumber)
                         Else
                             SetStandardProperties(lButton, lProperty, aProp)
                         End If
@@ -316,7 +316,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                         lCheckbox = CType(lControl, amsCheckbox)
                         lProperty = lCheckbox.GetType.GetProperty(aProp(0), BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.IgnoreCase)
                         If lProperty Is Nothing Then
-                            SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & aProp(0), MenuOption & Chr(28) & Token & Chr(28) & PortNumber)
+                            SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & aProp(0), MenuOption & FIELD_SEP & Token & FIELD_SEP & PortNumber)
                         Else
                             SetStandardProperties(lCheckbox, lProperty, aProp)
                         End If
@@ -324,7 +324,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                         lDropDown = CType(lControl, draderexDropDown)
                         lProperty = lDropDown.GetType.GetProperty(aProp(0), BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.IgnoreCase)
                         If lProperty Is Nothing Then
-                            SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & aProp(0), MenuOption & Chr(28) & Token & Chr(28) & PortNumber)
+                            SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & aProp(0), MenuOption & FIELD_SEP & Token & FIELD_SEP & PortNumber)
                         Else
                             ' DoingSetProperty is True only while this server-driven assignment
                             ' runs.
@@ -336,7 +336,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                         lUpDown = CType(lControl, amsUpDown)
                         lProperty = lUpDown.GetType.GetProperty(aProp(0), BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.IgnoreCase)
                         If lProperty Is Nothing Then
-                            SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & aProp(0), MenuOption & Chr(28) & Token & Chr(28) & PortNumber)
+                            SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & aProp(0), MenuOption & FIELD_SEP & Token & FIELD_SEP & PortNumber)
                         Else
                             SetStandardProperties(lUpDown, lProperty, aProp)
                         End If
@@ -360,7 +360,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                     Else
                         lProperty = lControl.GetType.GetProperty(aProp(0), BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.IgnoreCase)
                         If lProperty Is Nothing Then
-                            SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & aProp(0), MenuOption & Chr(28) & Token & Chr(28) & PortNumber)
+                            SendErrorToServer("SetProperty", "SetProperty - Property not Found: " & aProp(0), MenuOption & FIELD_SEP & Token & FIELD_SEP & PortNumber)
                         Else
                             SetStandardProperties(CType(lControl, iDraderexControl), lProperty, aProp)
                         End If

@@ -109,31 +109,31 @@ Partial Public NotInheritable Class ClientForServerProcess
             If TraceEnabled Then GarreFenDlg.LogMessage("In ClientForServerProcess:GetProperty")
             Dim CtlName As String = pCommandParams(1)
             Dim ControlProperties As New System.Text.StringBuilder(1000)
-            Dim PropertiesColl() As String = pCommandParams(2).Split(CType(Chr(30), Char))
+            Dim PropertiesColl() As String = pCommandParams(2).Split(CType(ROW_SEP, Char))
             Dim Ctl As Control
             Dim TB As draderexTextBox
             Dim G As draderexGrid
             ' The last split element is never read, so the list must end with a Chr(30), as the
             ' reply does. "A<30>B<30>" reads A and B.
             For i As Integer = 0 To PropertiesColl.Length - 2
-                Dim Properties() As String = PropertiesColl(i).Split(CType(Chr(28), Char))
+                Dim Properties() As String = PropertiesColl(i).Split(CType(FIELD_SEP, Char))
                 Ctl = CType(DraderexFormPropertyExtention.FieldsAndGridColsByAmsName(CtlName), Control)
                 ' The lookup repeats for every property, so a missing control reports one error
                 ' per property and still sends a reply.
                 If Ctl Is Nothing Then
-                    SendErrorToServer("GetProperty", "GetProperty - Control not found: " & CtlName, MenuOption & Chr(28) & Token & Chr(28) & PortNumber)
+                    SendErrorToServer("GetProperty", "GetProperty - Control not found: " & CtlName, MenuOption & FIELD_SEP & Token & FIELD_SEP & PortNumber)
                 ElseIf TypeOf Ctl Is draderexTextBox Then
                     TB = CType(Ctl, draderexTextBox)
                     If Properties(0).ToUpper = "AMSCURSORPOSITION" Then
-                        ControlProperties.Append(Properties(0) & Chr(28) & CStr(TB.SelectionStart) & Chr(30))
+                        ControlProperties.Append(Properties(0) & FIELD_SEP & CStr(TB.SelectionStart) & ROW_SEP)
                     Else
                         ' A name matching no property throws, and no reply is sent for the whole
                         ' command.
-                        ControlProperties.Append(Properties(0) & Chr(28) & Convert.ToString(TB.GetType.GetProperty(Properties(0), BindingFlags.IgnoreCase Or BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).GetValue(TB, Nothing)) & Chr(30))
+                        ControlProperties.Append(Properties(0) & FIELD_SEP & Convert.ToString(TB.GetType.GetProperty(Properties(0), BindingFlags.IgnoreCase Or BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).GetValue(TB, Nothing)) & ROW_SEP)
                     End If
                 ElseIf TypeOf Ctl Is draderexGrid Then
                     G = CType(Ctl, draderexGrid)
-                    ControlProperties.Append(Properties(0) & Chr(28) & Convert.ToString(G.GetType.GetProperty(Properties(0), BindingFlags.IgnoreCase Or BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).GetValue(G, Nothing)) & Chr(30))
+                    ControlProperties.Append(Properties(0) & FIELD_SEP & Convert.ToString(G.GetType.GetProperty(Properties(0), BindingFlags.IgnoreCase Or BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).GetValue(G, Nothing)) & ROW_SEP)
                 End If
             Next
             ' Fields are separated by Chr(255) and the message ends with Chr(0).

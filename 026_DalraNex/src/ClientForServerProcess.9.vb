@@ -30,9 +30,9 @@ Partial Public NotInheritable Class ClientForServerProcess
             Dim lSourceParms() As String
             Dim lGridColumnParms() As String 'Passed in value as an array of values.
 
-            If pCommandParams(2).EndsWith(ChrW(30)) Then
+            If pCommandParams(2).EndsWith(ROW_SEP) Then
                 lSource = pCommandParams(2).Substring(0, pCommandParams(2).Length - 1)
-                lSourceParms = lSource.Split(ChrW(28))
+                lSourceParms = lSource.Split(FIELD_SEP)
             End If
             Dim lBaseNewGridNumber As Integer = -1
             ' An unknown grid number with a numeric field 9 creates a new grid modelled on that
@@ -438,9 +438,9 @@ Partial Public NotInheritable Class ClientForServerProcess
                         End If
                     End If
                 End If
-                If pCommandParams(3).EndsWith(ChrW(30)) Then
+                If pCommandParams(3).EndsWith(ROW_SEP) Then
                     lSource = pCommandParams(3).Substring(0, pCommandParams(3).Length - 1)
-                    lGridColumnParms = lSource.Split(ChrW(30))
+                    lGridColumnParms = lSource.Split(ROW_SEP)
                 End If
 
             End With
@@ -476,9 +476,9 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                 Dim lDefineColParams() As String
 
-                If lGridColumnParms(lColNumber).EndsWith(ChrW(28)) Then
+                If lGridColumnParms(lColNumber).EndsWith(FIELD_SEP) Then
                     lSource = lGridColumnParms(lColNumber).Substring(0, lGridColumnParms(lColNumber).Length - 1)
-                    lDefineColParams = lSource.Split(ChrW(28))
+                    lDefineColParams = lSource.Split(FIELD_SEP)
                 End If
 
                 ' The field spec is padded with blanks so the fixed-position Substring calls below
