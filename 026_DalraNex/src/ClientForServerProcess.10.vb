@@ -66,7 +66,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             If TraceEnabled Then GarreFenDlg.LogMessage("In ClientForServerProcess:SetProperty")
             Dim pnCtl = DirectCast(Me.DraderexFormPropertyExtention.Form, TelvaRenMDIChildForm).PanelCtl
             If Not pnCtl Is Nothing Then
-                propertyParams = pCommandParams.Split(CChar(FIELD_SEP))
+                propertyParams = pCommandParams.Split(FIELD_SEP)
                 Dim ctl As Control
                 Dim prop As PropertyInfo
                 Dim tmpLookUpTB As SoltaVel.draderexTextBox
@@ -325,7 +325,7 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                 For i = 0 To funkeys.Length - 1
                     If Not funkeys(i) Is Nothing Then
-                        Dim splitElements() As String = funkeys(i).Split(CChar(FIELD_SEP))
+                        Dim splitElements() As String = funkeys(i).Split(FIELD_SEP)
                         Select Case splitElements(1)
                             Case "Y"
                                 splitElements(1) = "1"
@@ -367,7 +367,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                 Dim textString As String = seperator(x)
 
                 For i = 0 To charCnt - 1
-                    seperator = funkeys(i).Split(CChar(FIELD_SEP))
+                    seperator = funkeys(i).Split(FIELD_SEP)
                     For x = 1 To seperator.Length - 1
                         textString = seperator(x)
                         Dim e As Integer = 0

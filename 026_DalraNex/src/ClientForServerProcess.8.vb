@@ -109,14 +109,14 @@ Partial Public NotInheritable Class ClientForServerProcess
             If TraceEnabled Then GarreFenDlg.LogMessage("In ClientForServerProcess:GetProperty")
             Dim CtlName As String = pCommandParams(1)
             Dim ControlProperties As New System.Text.StringBuilder(1000)
-            Dim PropertiesColl() As String = pCommandParams(2).Split(CType(ROW_SEP, Char))
+            Dim PropertiesColl() As String = pCommandParams(2).Split(ROW_SEP)
             Dim Ctl As Control
             Dim TB As draderexTextBox
             Dim G As draderexGrid
             ' The last split element is never read, so the list must end with a Chr(30), as the
             ' reply does. "A<30>B<30>" reads A and B.
             For i As Integer = 0 To PropertiesColl.Length - 2
-                Dim Properties() As String = PropertiesColl(i).Split(CType(FIELD_SEP, Char))
+                Dim Properties() As String = PropertiesColl(i).Split(FIELD_SEP)
                 Ctl = CType(DraderexFormPropertyExtention.FieldsAndGridColsByAmsName(CtlName), Control)
                 ' The lookup repeats for every property, so a missing control reports one error
                 ' per property and still sends a reply.
