@@ -246,7 +246,7 @@ Partial Public NotInheritable Class ClientForServerProcess
         Dim sourceToolTip As ToolTip
         Dim b As Color
         Dim toolTipMessage As String
-        Dim rent As Control
+        Dim childCtl As Control
         Try
             ' A modal or wizard form already inside MainForm is only centered and shown again. The
             ' full load below is skipped, but the Finally block still runs.
@@ -337,16 +337,16 @@ Partial Public NotInheritable Class ClientForServerProcess
                     MainForm.FormToolTip.Dispose()
                     MainForm.FormToolTip = New ToolTip()
                     sourceToolTip = formToShow.FormToolTip
-                    For Each rent1 As Control In formToShow.PanelCtl.Controls
-                        rent = rent1
-                        If TypeOf rent Is draderexGrid Then
-                            thisGrid = CType(rent, draderexGrid)
+                    For Each panelChild As Control In formToShow.PanelCtl.Controls
+                        childCtl = panelChild
+                        If TypeOf childCtl Is draderexGrid Then
+                            thisGrid = CType(childCtl, draderexGrid)
                             ' Grids are given the ToolTip object itself rather than a copied text.
                             thisGrid.ToolTip = MainForm.FormToolTip
                         Else
-                            toolTipMessage = sourceToolTip.GetToolTip(rent)
+                            toolTipMessage = sourceToolTip.GetToolTip(childCtl)
                             If toolTipMessage.Length > 0 Then
-                                MainForm.FormToolTip.SetToolTip(rent, toolTipMessage)
+                                MainForm.FormToolTip.SetToolTip(childCtl, toolTipMessage)
                             End If
                         End If
                     Next

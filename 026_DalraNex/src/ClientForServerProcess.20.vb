@@ -239,36 +239,35 @@ Partial Public NotInheritable Class ClientForServerProcess
             End If
             Dim i As Integer
             Dim bc As iDraderexBufferControl
-            Dim BC1 As Control
-            Dim khh As Integer = -1
+            Dim bcControl As Control
+            Dim crntFieldIndex As Integer = -1
             ' First pass: before the current control is reached in the list, any editable,
             ' enabled, visible control with a higher TabIndex wins. If the current control is not
             ' in the list, the whole list is checked this way.
             For i = 0 To DraderexFormPropertyExtention.FieldsAndGridsByTabIndex.Count - 1
                 bc = DirectCast(DraderexFormPropertyExtention.FieldsAndGridsByTabIndex.Item(i), iDraderexBufferControl)
                 If bc Is crntfield Then
-                    khh = i
+                    crntFieldIndex = i
                     Exit For
                 End If
                 If DraderexFormPropertyExtention.FieldsAndGridsByTabIndex(i).TabIndex > crntfield.TabIndex Then
                     If Not ReadonlyOf(bc) Then
-                        BC1 = bc
-                        If BC1.Enabled AndAlso BC1.Visible Then
-                            BC1.Focus()
+                        bcControl = bc
+                        If bcControl.Enabled AndAlso bcControl.Visible Then
+                            bcControl.Focus()
                             Return bc
                         End If
                     End If
                 End If
             Next
-            ' Second pass: controls after the current one in list order. khh stays -1 when the
+            ' Second pass: controls after the current one in list order. crntFieldIndex stays -1 when the
             ' current control was not found, so this pass then starts at 0.
-            Dim jjj As Integer = khh + 1
-            For i = jjj To DraderexFormPropertyExtention.FieldsAndGridsByTabIndex.Count - 1
+            For i = crntFieldIndex + 1 To DraderexFormPropertyExtention.FieldsAndGridsByTabIndex.Count - 1
                 bc = DirectCast(DraderexFormPropertyExtention.FieldsAndGridsByTabIndex.Item(i), iDraderexBufferControl)
                 If Not ReadonlyOf(bc) Then
-                    BC1 = bc
-                    If BC1.Enabled AndAlso BC1.Visible Then
-                        BC1.Focus()
+                    bcControl = bc
+                    If bcControl.Enabled AndAlso bcControl.Visible Then
+                        bcControl.Focus()
                         Return bc
                     End If
                 End If
@@ -277,9 +276,9 @@ Partial Public NotInheritable Class ClientForServerProcess
             For i = 0 To DraderexFormPropertyExtention.FieldsAndGridsByTabIndex.Count - 1
                 bc = DirectCast(DraderexFormPropertyExtention.FieldsAndGridsByTabIndex.Item(i), iDraderexBufferControl)
                 If Not ReadonlyOf(bc) Then
-                    BC1 = bc
-                    If BC1.Enabled = True AndAlso BC1.Visible Then
-                        BC1.Focus()
+                    bcControl = bc
+                    If bcControl.Enabled = True AndAlso bcControl.Visible Then
+                        bcControl.Focus()
                         Return bc
                     End If
                 End If
@@ -306,11 +305,11 @@ Partial Public NotInheritable Class ClientForServerProcess
                 Return ScrnGotoFirstKeyableField()
             End If
             Dim bc As iDraderexBufferControl
-            Dim khh As Integer = -1
+            Dim crntFieldIndex As Integer = -1
             For i As Integer = DraderexFormPropertyExtention.FieldsAndGridsByTabIndex.Count - 1 To 0 Step -1
                 bc = DirectCast(DraderexFormPropertyExtention.FieldsAndGridsByTabIndex.Item(i), iDraderexBufferControl)
                 If bc Is crntfield Then
-                    khh = i
+                    crntFieldIndex = i
                     Exit For
                 End If
                 ' Mirror of the forward search: before the current control is reached, any usable
@@ -326,8 +325,8 @@ Partial Public NotInheritable Class ClientForServerProcess
                 End If
             Next
 
-            ' If the current control was not found, khh is -1 and this loop does not run.
-            For i As Integer = khh - 1 To 0 Step -1
+            ' If the current control was not found, crntFieldIndex is -1 and this loop does not run.
+            For i As Integer = crntFieldIndex - 1 To 0 Step -1
                 bc = DirectCast(DraderexFormPropertyExtention.FieldsAndGridsByTabIndex.Item(i), iDraderexBufferControl)
                 If Not ReadonlyOf(bc) Then
                     Dim fld = DirectCast(bc, Control)

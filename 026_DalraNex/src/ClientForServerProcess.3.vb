@@ -304,17 +304,17 @@ Partial Public NotInheritable Class ClientForServerProcess
 
             End If
             GarreFenDlg.LogMessage("FormFileRet - Success! " & DllFileName)
-            Dim Bytes2() As Byte = bytConv.ProcessBytes("FormFileRet" & Chr(255) & "0" & Chr(255) & _
+            Dim successBytes() As Byte = bytConv.ProcessBytes("FormFileRet" & Chr(255) & "0" & Chr(255) & _
                                                             "Success! Module " & DllFileName & " loaded." & Chr(255) & mAppsPath.Directory & vbNullChar, "N")
-            Me.SendBytesToChannel(Bytes2)
+            Me.SendBytesToChannel(successBytes)
         Catch ex As Exception
             GarreFenDlg.LogMessage("SelectFormFile FailedToLoad " & DllFileName & " " & ex.ToString)
             Try
-                Dim Bytes3() As Byte = bytConv.ProcessBytes("FormFileRet" & Chr(255) & _
+                Dim failedBytes() As Byte = bytConv.ProcessBytes("FormFileRet" & Chr(255) & _
                                                                 "FailedToLoad" & Chr(255) & _
                                                                 "Module " & DllFileName & " could not be loaded - " & ex.Message & Chr(255) & mAppsPath.Directory & vbNullChar, _
                                                                 "N")
-                Me.SendBytesToChannel(Bytes3)
+                Me.SendBytesToChannel(failedBytes)
 
                 If Not (Me.mAmsFormPropertyExtention Is Nothing) Then
                     mShutDownError = "Select Form File Error. " & MenuOption & "." & Me.mAmsFormPropertyExtention.ScreenName & vbNewLine & ex.Message & vbNewLine & ex.StackTrace
