@@ -511,7 +511,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                         If DraderexFormPropertyExtention.ParentScreen.Length Then
                             ctrlToBeLockedOrUnlocked.Enabled = Not [readonly]
                         Else
-                            If ReadonlyOf(DirectCast(iField, iDraderexBufferControl)) Then
+                            If ReadonlyOf(iField) Then
                                 ctrlToBeLockedOrUnlocked.Enabled = False
                             Else
                                 ctrlToBeLockedOrUnlocked.Enabled = Not [readonly]
@@ -519,7 +519,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                         End If
                         ' If the Assistor button is in the list to be tabbed to.
                         If TypeOf iField Is draderexLookupTextBox Then
-                            If ReadonlyOf(DirectCast(iField, iDraderexBufferControl)) Then
+                            If ReadonlyOf(iField) Then
                                 DirectCast(ctrlToBeLockedOrUnlocked, AssistorTextBox).Assistor.Enabled = False
                             Else
                                 DirectCast(ctrlToBeLockedOrUnlocked, AssistorTextBox).Assistor.Enabled = Not [readonly]
@@ -527,7 +527,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                         End If
                     End If
                     If TypeOf iField Is draderexLookupTextBox Then
-                        If ReadonlyOf(DirectCast(iField, iDraderexBufferControl)) Then
+                        If ReadonlyOf(iField) Then
                             DirectCast(ctrlToBeLockedOrUnlocked, AssistorTextBox).Assistor.BackColor = System.Drawing.SystemColors.Control
                         Else
                             ' The Assistor colour is derived from the text box BackColor with the

@@ -60,7 +60,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                                  TypeOf AmsCtl Is SoltaVel.amsCheckbox, _
                                  TypeOf AmsCtl Is SoltaVel.draderexDropDown, _
                                  TypeOf AmsCtl Is SoltaVel.draderexTabEx
-                                With CType(AmsCtl, Control)
+                                With AmsCtl
                                     RemoveHandler .KeyDown, AddressOf AmsControlKeyDown
                                     RemoveHandler .Enter, AddressOf AmsControlEnter
                                     RemoveHandler .Leave, AddressOf AmsControlLeave
@@ -71,11 +71,11 @@ Partial Public NotInheritable Class ClientForServerProcess
                                     RemoveHandler .Leave, AddressOf AmsFieldLeave
                                 End With
                             Case TypeOf AmsCtl Is SoltaVel.amsBox
-                                With CType(AmsCtl, Control)
+                                With AmsCtl
                                     RemoveHandler .Click, AddressOf HideKeyboardBecauseOfClick
                                 End With
                             Case TypeOf AmsCtl Is SoltaVel.draderexLabel
-                                With CType(AmsCtl, Control)
+                                With AmsCtl
                                     RemoveHandler .Click, AddressOf HideKeyboardBecauseOfClick
                                 End With
                             Case TypeOf AmsCtl Is SoltaVel.draderexMessageLabel

@@ -60,16 +60,16 @@ Partial Public NotInheritable Class ClientForServerProcess
                     ' Codes other than O, R, D and P leave the field mode unchanged.
                     Select Case Properties(1)
                         Case "O"
-                            Pi.SetValue(CType(Ctl, iDraderexControl), Main.draderexFieldTypes.ftOptional, Nothing)
+                            Pi.SetValue(Ctl, Main.draderexFieldTypes.ftOptional, Nothing)
                         Case "R"
-                            Pi.SetValue(CType(Ctl, iDraderexControl), Main.draderexFieldTypes.ftRequired, Nothing)
+                            Pi.SetValue(Ctl, Main.draderexFieldTypes.ftRequired, Nothing)
                         Case "D"
-                            Pi.SetValue(CType(Ctl, iDraderexControl), Main.draderexFieldTypes.ftDisplay, Nothing)
+                            Pi.SetValue(Ctl, Main.draderexFieldTypes.ftDisplay, Nothing)
                         Case "P"
-                            Pi.SetValue(CType(Ctl, iDraderexControl), Main.draderexFieldTypes.ftProcess, Nothing)
+                            Pi.SetValue(Ctl, Main.draderexFieldTypes.ftProcess, Nothing)
                     End Select
                 Case "AMSMINIMUM", "AMSMAXIMUM", "AMSINCREMENT", "SINGLE"
-                    Pi.SetValue(CType(Ctl, iDraderexControl), Convert.ToSingle(Properties(1)), Nothing)
+                    Pi.SetValue(Ctl, Convert.ToSingle(Properties(1)), Nothing)
                 Case "CHAR"
                     ' Blank or whitespace-only text clears the character. Longer text keeps only
                     ' its first character, so "YES" sets 'Y'.

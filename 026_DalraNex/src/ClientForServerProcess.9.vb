@@ -943,7 +943,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                         .Visible = True
                     End If
 
-                    If (CType(lCol, C1.Win.C1FlexGrid.Column).Visible) Then
+                    If (lCol.Visible) Then
                         lTotalMinimumColumnsWidth = CInt(lTotalMinimumColumnsWidth + lAmsColumn.ColWidthInMServer)
                     End If
 
@@ -960,7 +960,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                         Else
                             lGridInstance.mRowSelCtlColNum = lCol.Index
                             lCol.AllowDragging = False
-                            If (CType(lCol, C1.Win.C1FlexGrid.Column).Visible) Then
+                            If (lCol.Visible) Then
                                 lGridInstance.mMutiSelectMode = SoltaVel.draderexGrid.MutiSelectModes.MutliSelectVisableCheck
                                 lGridInstance.SelectionMode = C1.Win.C1FlexGrid.SelectionModeEnum.ListBox
                             Else
