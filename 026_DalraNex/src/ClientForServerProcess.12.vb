@@ -197,7 +197,7 @@ Partial NotInheritable Class ClientForServerProcess
                 ' If they are blindly added to the clipboard, they show up as E and C symbols on the screen.
 
                 ' See if the string ends with 001E, with no need to worry about value lengths.
-                If commandParam1.EndsWith(ChrW(&H1E)) Then
+                If commandParam1.EndsWith(ROW_SEP) Then
                     ' The order matters. A payload ending in 1C then 1E loses both, so
                     ' "A<1C>B<1C><1E>" becomes "A<1C>B" and splits to {"A","B"}. Checking 1C first
                     ' would leave the trailing 1C in place and give an extra empty segment.
@@ -205,13 +205,13 @@ Partial NotInheritable Class ClientForServerProcess
                 End If
 
                 ' See if the string ends with 001C, with no need to worry about value lengths.
-                If commandParam1.EndsWith(ChrW(&H1C)) Then
+                If commandParam1.EndsWith(FIELD_SEP) Then
                     commandParam1 = commandParam1.Substring(0, commandParam1.Length - 1)
                 End If
                 ' Each segment goes to the next non-grid control in position order, and grids are
                 ' skipped by growing skipFebsCnt. With positions [field, grid, field] and
                 ' {"A","B"}, "A" goes to position 0 and "B" goes to position 2.
-                Dim servers() As String = commandParam1.Split(ChrW(&H1C))
+                Dim servers() As String = commandParam1.Split(FIELD_SEP)
 
                 Dim skipFebsCnt As Integer
 
@@ -374,7 +374,7 @@ Partial NotInheritable Class ClientForServerProcess
             ' A 1C anywhere in the string selects the table format. Otherwise the old format is
             ' used, where each character is one grid number, so "13" enables grids 1 and 3 and
             ' only single digit grid numbers can be expressed.
-            If GridsToEnable.IndexOf(ChrW(&H1C)) > -1 Then
+            If GridsToEnable.IndexOf(FIELD_SEP) > -1 Then
                 showGridActive = True
             End If
             ' Do the show session commands
