@@ -370,24 +370,24 @@ Partial Public NotInheritable Class ClientForServerProcess
             Next
 
 
-        Catch ex7 As TargetInvocationException
+        Catch invocationEx As TargetInvocationException
             ' This is raised by the reflection setter. The inner exception carries the real cause.
             ' aProp is Nothing if the failure came before the first split.
             If aProp IsNot Nothing AndAlso aProp(0) IsNot Nothing Then
                 GarreFenDlg.ShowError("Error setting property" & vbCrLf &
-                                "Control " & lControlName & ", Property " & aProp(0), ex7.InnerException)
+                                "Control " & lControlName & ", Property " & aProp(0), invocationEx.InnerException)
             Else
                 GarreFenDlg.ShowError("Error setting property" & vbCrLf &
-                                "Control " & lControlName & ", Property Unknown", ex7.InnerException)
+                                "Control " & lControlName & ", Property Unknown", invocationEx.InnerException)
             End If
 
-        Catch ex6 As Exception
+        Catch ex As Exception
             If aProp IsNot Nothing AndAlso aProp(0) IsNot Nothing AndAlso Me.DraderexFormPropertyExtention IsNot Nothing Then
                 GarreFenDlg.ShowError("Error setting property" & vbCrLf &
-                                "Control " & lControlName & ", Property " & aProp(0), ex6, MenuOption, Me.DraderexFormPropertyExtention.ScreenName)
+                                "Control " & lControlName & ", Property " & aProp(0), ex, MenuOption, Me.DraderexFormPropertyExtention.ScreenName)
             Else
                 GarreFenDlg.ShowError("Error setting property" & vbCrLf &
-                                "Control " & lControlName & ", Property Unknown", ex6)
+                                "Control " & lControlName & ", Property Unknown", ex)
             End If
         Finally
             If TraceEnabled Then GarreFenDlg.LogMessage("Leave ClientForServerProcess:SetProperty")

@@ -39,7 +39,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                             End If
                             Throw New Exception("Bad color")
                         End If
-                    Catch ex0 As Exception
+                    Catch colorEx As Exception
                         GarreFenDlg.ErrorToServerOnly("SetProperty " & Properties(0) & " to unknown color (" & Properties(1) & ")")
                     End Try
                     Pi.SetValue(Ctl, myColor, Nothing)
