@@ -577,9 +577,9 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
 
     Private Sub CloseAndDisposeForms()
         Dim oModFileInfo As AmsFormPropertyExtention
-        Dim kvp1 As DictionaryEntry
+        Dim fileInfoEntry As DictionaryEntry
         Dim kvp As DictionaryEntry
-        Dim oAPI As AmsFormFileDllInfo
+        Dim oFileDllInfo As AmsFormFileDllInfo
         Try
             Try
                 ' A form disposes its child controls, so the panel is taken out first to keep it
@@ -593,10 +593,10 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
                 CloseAndDisposeForm(MainForm)
 
                 If Not colFormFileInfos Is Nothing Then
-                    For Each kvp1 In colFormFileInfos
-                        oAPI = kvp1.Value
-                        If Not oAPI Is Nothing Then
-                            For Each kvp In oAPI.AmsFormInformation
+                    For Each fileInfoEntry In colFormFileInfos
+                        oFileDllInfo = fileInfoEntry.Value
+                        If Not oFileDllInfo Is Nothing Then
+                            For Each kvp In oFileDllInfo.AmsFormInformation
                                 oModFileInfo = kvp.Value
                                 If Not oModFileInfo Is Nothing Then
                                     ' Forms that are already disposed are not closed again, but
@@ -615,8 +615,8 @@ Partial Public NotInheritable Class ClientForServerProcess : Implements IDisposa
                             Next
                             ' Cleared after the loop, not inside it, because changing a collection
                             ' during For Each throws.
-                            oAPI.AmsFormInformation.Clear()
-                            oAPI.Dispose()
+                            oFileDllInfo.AmsFormInformation.Clear()
+                            oFileDllInfo.Dispose()
                         End If
                     Next
                 End If
