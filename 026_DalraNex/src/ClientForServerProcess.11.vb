@@ -310,8 +310,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' parameters arrive.
             Dim bytez As ByteConvOut = New ByteConvOut
             GarreFenDlg.LogMessage("Browsed: Action=" & Action & ", FileName=" & fileName)
-            Dim BytesToBeSent As Byte() = bytez.ProcessBytes("BrowseRet" & Chr(255) & fileName, "N")
-            SendBytesToChannel(BytesToBeSent)
+            SendBytesToChannel(bytez.ProcessBytes("BrowseRet" & Chr(255) & fileName, "N"))
 
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in Browse.", ex)

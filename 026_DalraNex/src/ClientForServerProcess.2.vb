@@ -436,9 +436,8 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' Nothing is rejected here and reported through the dialog, but an empty string is
             ' converted and sent.
             If pCommands Is Nothing Then Throw New Exception("There is nothng to send to the server!")
-            Dim pBytes() As Byte = mByteConvOut.ProcessBytes(pCommands, compressionFlag)
 
-            SendBytesToChannel(pBytes)
+            SendBytesToChannel(mByteConvOut.ProcessBytes(pCommands, compressionFlag))
         Catch ex As Exception
             If mAmsFormPropertyExtention IsNot Nothing Then
                 GarreFenDlg.ShowError("An error ocurred writing to the server", ex, MenuOption, mAmsFormPropertyExtention.ScreenName)

@@ -317,8 +317,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                     Dim convOut As New ByteConvOut
                     ' The cancel is sent directly to the channel. No round trip is recorded and
                     ' the screen buffer is not built.
-                    Dim msgBytes() As Byte = convOut.ProcessBytes("CancelProgRet", "N")
-                    SendBytesToChannel(msgBytes)
+                    SendBytesToChannel(convOut.ProcessBytes("CancelProgRet", "N"))
                     Exit Sub
                 End If
             End If

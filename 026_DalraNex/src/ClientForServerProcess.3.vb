@@ -185,8 +185,7 @@ Partial Public NotInheritable Class ClientForServerProcess
 
             bytConv = New ByteConvOut
             Dim retString As String = "AgentRet" & Chr(255) & ServerId & Chr(255) & "S" & Chr(255) & ""
-            Dim byts() As Byte = bytConv.ProcessBytes(retString, "N")
-            Me.SendBytesToChannel(byts)
+            Me.SendBytesToChannel(bytConv.ProcessBytes(retString, "N"))
 
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in ClientForServerProcess.ProcessAgentCommands", ex)

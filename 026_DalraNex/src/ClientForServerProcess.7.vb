@@ -92,8 +92,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                 Else
                     rsp.Append(Chr(255) & "ParentScreen not known!")
                 End If
-                Dim buff() As Byte = sob.ProcessBytes(rsp.ToString, "N")
-                SendBytesToChannel(buff)
+                SendBytesToChannel(sob.ProcessBytes(rsp.ToString, "N"))
             Else
                 ' The server still gets an answer when the screen failed to load.
                 SendErrorToServer("SCREEN", "FieldInfoRet failed because a screen could not be loaded!", MenuOption)

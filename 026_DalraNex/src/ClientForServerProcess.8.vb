@@ -137,8 +137,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                 End If
             Next
             ' Fields are separated by Chr(255) and the message ends with Chr(0).
-            Dim Bytes() As Byte = (New ByteConvOut).ProcessBytes("PropertyRet" & Chr(255) & CtlName & Chr(255) & ControlProperties.ToString & Chr(0), "N")
-            SendBytesToChannel(Bytes)
+            SendBytesToChannel((New ByteConvOut).ProcessBytes("PropertyRet" & Chr(255) & CtlName & Chr(255) & ControlProperties.ToString & Chr(0), "N"))
             ControlProperties = Nothing
         Catch ex As Exception
             If DraderexFormPropertyExtention IsNot Nothing Then

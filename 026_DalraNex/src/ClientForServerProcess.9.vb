@@ -599,8 +599,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                 End If
                 Dim lAmsColumn As SoltaVel.DraderexGridColumn
 
-                Dim lEntryType As String = lFieldType
-                Select Case lEntryType
+                Select Case lFieldType
                     Case "T"
                         lAmsColumn = New SoltaVel.DraderexGridColumn(SoltaVel.DraderexGridColumn.ColumnType.Text, lGridInstance, lCol)
                         If lGridInstance.mAllowsDataChanges Then
