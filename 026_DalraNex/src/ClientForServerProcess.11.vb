@@ -308,9 +308,9 @@ Partial Public NotInheritable Class ClientForServerProcess
             ' The reply is sent for every action handled here. The name is empty on cancel, on a
             ' rejected or unreadable file, for an unknown action, or when fewer than three
             ' parameters arrive.
-            Dim bytez As ByteConvOut = New ByteConvOut
+            Dim bytConv As ByteConvOut = New ByteConvOut
             GarreFenDlg.LogMessage("Browsed: Action=" & Action & ", FileName=" & fileName)
-            SendBytesToChannel(bytez.ProcessBytes("BrowseRet" & Chr(255) & fileName, "N"))
+            SendBytesToChannel(bytConv.ProcessBytes("BrowseRet" & Chr(255) & fileName, "N"))
 
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in Browse.", ex)

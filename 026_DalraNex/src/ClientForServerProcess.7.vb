@@ -52,7 +52,7 @@ Partial Public NotInheritable Class ClientForServerProcess
             GarreFenDlg.LogMessage("FieldInfoRet, Port " & PortNumber)
 
             If Not mbSelectFormFailed Then
-                Dim sob As New ByteConvOut
+                Dim bytConv As New ByteConvOut
                 Dim rsp As New StringBuilder(4096)
                 Dim colList As draderexPanel
                 Dim iAmsCtrl As iDraderexBufferControl
@@ -92,7 +92,7 @@ Partial Public NotInheritable Class ClientForServerProcess
                 Else
                     rsp.Append(Chr(255) & "ParentScreen not known!")
                 End If
-                SendBytesToChannel(sob.ProcessBytes(rsp.ToString, "N"))
+                SendBytesToChannel(bytConv.ProcessBytes(rsp.ToString, "N"))
             Else
                 ' The server still gets an answer when the screen failed to load.
                 SendErrorToServer("SCREEN", "FieldInfoRet failed because a screen could not be loaded!", MenuOption)
