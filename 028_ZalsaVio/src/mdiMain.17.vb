@@ -39,8 +39,8 @@ Partial Public Class mdiMain
             ' Logs the text as typed, before any trimming or cutting.
             GarreFenDlg.LogMessage("In mdiMain:StatusBarMdiMain1_Command. User typed: " & CommandLine)
             Dim arrCommandLine() As String
-            'For bug fix 8.0# after menu option on command line, you can put anything you want if you separate by at least one space from the menu option.
-            'Thus text will NOT be truncated after space.  Fixes bug 8.0# 
+            'After the menu option on the command line, you can put anything you want if you separate it by at least one space from the menu option.
+            'Thus text will NOT be truncated after space.
             HideKeyboard()
             Dim PositionOfIllegalCLChar As Integer = CommandLine.IndexOf(Chr(149))
 
