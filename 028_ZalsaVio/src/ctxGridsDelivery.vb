@@ -889,7 +889,7 @@ Public Class ctxGridsDelivery
 
             If cr.IsValid Then
                 Dim fileInfo As RowFileInfo
-                Dim ool As New ArrayList
+                Dim missingFiles As New ArrayList
                 Dim theRow As Integer
                 Dim MenuOptIsInMenuTree As Boolean
 
@@ -920,7 +920,7 @@ Public Class ctxGridsDelivery
                             ' missing file or a failed check both count as not present and lead to
                             ' the server request below.
                             If Not ValidateFile(grd.oConn.InboxPath & "\" & fileInfo.FileName) Then
-                                ool.Add(fileInfo)
+                                missingFiles.Add(fileInfo)
                             Else
                                 'Do Not Allow .PCL File to open
                                 If fileInfo.FileName.EndsWith(".PCL") Then
@@ -936,7 +936,7 @@ Public Class ctxGridsDelivery
 
                 ' Only the count is used. The collected rows themselves are not passed on, and the
                 ' delegate gets the grid instead.
-                If ool.Count > 0 Then
+                If missingFiles.Count > 0 Then
                     mRequestFileFromServer.Invoke(grd, True)
 
                 End If

@@ -428,8 +428,8 @@ Partial Public Class mdiMain
                     Case "KEEPALIVE"
                         Dim lByteConv As New ByteConvOut
                         ' The reply fields are separated by Chr(255) and end with Chr(0).
-                        Dim lMe() As Byte = lByteConv.ProcessBytes("KEEPALIVERET" + Chr(255) + "KeepAliveRet" + Chr(0), "N")
-                        SendBytesToServer(lMe)
+                        Dim lKeepAliveRet() As Byte = lByteConv.ProcessBytes("KEEPALIVERET" + Chr(255) + "KeepAliveRet" + Chr(0), "N")
+                        SendBytesToServer(lKeepAliveRet)
                     Case "WARNING"
                         GarreFenDlg.LogMessage("Server Warning - " + lExtendedErrorMessage)
                     Case Else

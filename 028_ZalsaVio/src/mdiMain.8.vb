@@ -268,74 +268,74 @@ Partial Public Class mdiMain
                                 ' example, "COMPANY=ACME USER=U1 PORT=5000" gives three tokens.
                                 ' Keys are compared in upper case, but values keep their case.
                                 Dim arrCmdLineOp() As String = ArgArray(i).Split(" "c)
-                                Dim sXXX() As String, sProp As String, sProp2 As String
+                                Dim sKeyValue() As String, sProp As String, sValue As String
                                 If arrCmdLineOp.Length > 0 Then oConn.ConnectionTypeOriginal = Draderex.Utils.Connection.ConnectionTypes.CommandLine
                                 For j As Integer = 0 To arrCmdLineOp.Length - 1
-                                    ' Every key except NPP reads sXXX(1), so it must be written
+                                    ' Every key except NPP reads sKeyValue(1), so it must be written
                                     ' with "=". Anything after a second "=" in a value is dropped.
-                                    sXXX = arrCmdLineOp(j).Split(Convert.ToChar("="))
-                                    sProp = sXXX(0).ToUpper
+                                    sKeyValue = arrCmdLineOp(j).Split(Convert.ToChar("="))
+                                    sProp = sKeyValue(0).ToUpper
                                     If sProp = "PORT" Then
                                         ' CInt throws on a non-numeric value, and that error goes
                                         ' to the Catch block. A zero or negative port leaves
                                         ' oConn.Port unchanged.
-                                        If CInt(sXXX(1)) > 0 Then oConn.Port = Convert.ToInt32(sXXX(1))
+                                        If CInt(sKeyValue(1)) > 0 Then oConn.Port = Convert.ToInt32(sKeyValue(1))
                                         sArgs = sArgs & "Port: " & oConn.Port & ", "
                                     ElseIf sProp = "IP" Then
                                         ' The IP text is kept in sErr so the Catch block can show
                                         ' the address that failed to parse.
-                                        sErr = sXXX(1)
+                                        sErr = sKeyValue(1)
                                         oConn.IPAddress = IPAddress.Parse(sErr)
                                         If sErr.Length = 0 Then sMissingObjects &= "  IP"
                                         sArgs = sArgs & "IP Address: " & oConn.IPAddress.ToString & ", "
                                     ElseIf sProp = "COMPANY" Then
-                                        oConn.Company = sXXX(1).TrimEnd()
+                                        oConn.Company = sKeyValue(1).TrimEnd()
                                         sArgs = sArgs & "Company: " & oConn.Company & ", "
-                                        sProp2 = sXXX(1).Trim
-                                        If sProp2.Length = 0 Then
+                                        sValue = sKeyValue(1).Trim
+                                        If sValue.Length = 0 Then
                                             sMissingObjects &= "  COMPANY, "
                                         Else
                                             ' The trimmed company is cut to 8 characters, so
                                             ' ABCDEFGHIJ becomes ABCDEFGH. USER is cut the same
                                             ' way but not trimmed.
-                                            If sProp2.Length > 8 Then
-                                                oConn.Company = sProp2.Substring(0, 8)
+                                            If sValue.Length > 8 Then
+                                                oConn.Company = sValue.Substring(0, 8)
                                             Else
-                                                oConn.Company = sProp2
+                                                oConn.Company = sValue
                                             End If
                                         End If
                                     ElseIf sProp = "USER" Then
-                                        oConn.UserID = sXXX(1)
+                                        oConn.UserID = sKeyValue(1)
                                         sArgs = sArgs & "User: " & oConn.UserID & ", "
-                                        sProp2 = sXXX(1)
-                                        If sProp2.Length = 0 Then
+                                        sValue = sKeyValue(1)
+                                        If sValue.Length = 0 Then
                                             sMissingObjects &= "  USER, "
                                         Else
-                                            If sProp2.Length > 8 Then
-                                                oConn.UserID = sProp2.Substring(0, 8)
+                                            If sValue.Length > 8 Then
+                                                oConn.UserID = sValue.Substring(0, 8)
                                             Else
-                                                oConn.UserID = sProp2
+                                                oConn.UserID = sValue
                                             End If
                                         End If
                                     ElseIf sProp = "PW" Then
                                         ' The password is never added to sArgs, which keeps it out
                                         ' of the log written below.
-                                        oConn.Password = sXXX(1)
-                                        If sXXX(1).Length = 0 Then sMissingObjects &= "  PW, "
+                                        oConn.Password = sKeyValue(1)
+                                        If sKeyValue(1).Length = 0 Then sMissingObjects &= "  PW, "
                                     ElseIf sProp = "NPP" Then 'No Prompt for Password.
                                         oConn.PromptForPassword = False
                                     ElseIf sProp = "STARTEDFROMCLIENT" Then
                                         ' Only an upper-case Y sets this to True.
-                                        mStartedFromClient = (sXXX(1) = "Y")
+                                        mStartedFromClient = (sKeyValue(1) = "Y")
                                         sArgs = sArgs & "StartedFromClient: " & mStartedFromClient.ToString & ", "
                                     ElseIf sProp = "CONNECTIONTYPE" Then
-                                        If sXXX(1) = "CommandLine" Then
+                                        If sKeyValue(1) = "CommandLine" Then
                                             oConn.ConnectionTypeOriginal = Draderex.Utils.Connection.ConnectionTypes.CommandLine
                                         End If
-                                        sArgs = sArgs & "ConnectionType: " & sXXX(1) & ", "
+                                        sArgs = sArgs & "ConnectionType: " & sKeyValue(1) & ", "
                                     ElseIf sProp = "CMD" OrElse sProp = "CMDS" OrElse sProp = "COMMAND" OrElse sProp = "COMMANDS" Then
                                         'Assign the menu command to be processed after connection is made but before login.
-                                        mCmds = sXXX(1).Split(Convert.ToChar(";"))
+                                        mCmds = sKeyValue(1).Split(Convert.ToChar(";"))
                                     End If
                                 Next
                             End If
