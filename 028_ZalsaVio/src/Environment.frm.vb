@@ -263,27 +263,26 @@ Partial Friend Class frmZalsaVioSettings
     End Sub
 
     ''' <summary>
-    ''' EnvParent must also be a cSchemeDetail, or the casts throw and the error dialog is shown.
     ''' Only the 14 non-grid swatches are filled here, while LoadEnvironmentScheme also fills the
     ''' grid swatches.
     ''' </summary>
     Private Sub LoadCurrentScheme()
         Try
             If cEnvironment.gTraceEnabled Then GarreFenDlg.LogMessage("In frmMain:LoadCurrentScheme")
-            lblPanelColor.BackColor = DirectCast(EnvParent, cSchemeDetail).ColorBgPanel
-            lblFieldHeadings.BackColor = DirectCast(EnvParent, cSchemeDetail).ColorFGFieldHeadings
-            lblUnderline.BackColor = DirectCast(EnvParent, cSchemeDetail).ColorFGUnderLine
-            lblLines.BackColor = DirectCast(EnvParent, cSchemeDetail).ColorFGLines
-            lblFormColor.BackColor = DirectCast(EnvParent, cSchemeDetail).ColorBgForm
-            lblNonKeyableText.BackColor = DirectCast(EnvParent, cSchemeDetail).ColorFgNonKeyable
-            lblKeyableText.BackColor = DirectCast(EnvParent, cSchemeDetail).ColorFgKeyable
-            lblKeyableBG.BackColor = DirectCast(EnvParent, cSchemeDetail).ColorBgKeyable
-            lblErrorText.BackColor = DirectCast(EnvParent, cSchemeDetail).ColorFgError
-            lblErrorBG.BackColor = DirectCast(EnvParent, cSchemeDetail).ColorBgError
-            lblMessageText.BackColor = DirectCast(EnvParent, cSchemeDetail).ColorFgMessage
-            lblMessageBG.BackColor = DirectCast(EnvParent, cSchemeDetail).ColorBgMessage
-            lblBgFKeyColor.BackColor = DirectCast(EnvParent, cSchemeDetail).ColorBgFKeys
-            lblFgFkeyColor.BackColor = DirectCast(EnvParent, cSchemeDetail).ColorFgFKeys
+            lblPanelColor.BackColor = EnvParent.ColorBgPanel
+            lblFieldHeadings.BackColor = EnvParent.ColorFGFieldHeadings
+            lblUnderline.BackColor = EnvParent.ColorFGUnderLine
+            lblLines.BackColor = EnvParent.ColorFGLines
+            lblFormColor.BackColor = EnvParent.ColorBgForm
+            lblNonKeyableText.BackColor = EnvParent.ColorFgNonKeyable
+            lblKeyableText.BackColor = EnvParent.ColorFgKeyable
+            lblKeyableBG.BackColor = EnvParent.ColorBgKeyable
+            lblErrorText.BackColor = EnvParent.ColorFgError
+            lblErrorBG.BackColor = EnvParent.ColorBgError
+            lblMessageText.BackColor = EnvParent.ColorFgMessage
+            lblMessageBG.BackColor = EnvParent.ColorBgMessage
+            lblBgFKeyColor.BackColor = EnvParent.ColorBgFKeys
+            lblFgFkeyColor.BackColor = EnvParent.ColorFgFKeys
             SetAccess()
         Catch ex As System.Exception
             GarreFenDlg.ShowError("An error occurred in Environment.Main.LoadCurrentScheme", ex)
@@ -363,28 +362,28 @@ Partial Friend Class frmZalsaVioSettings
                 With e
                     If .SchemeName = SchemeName Then
                         mCrntScheme = e
-                        lblFormColor.BackColor = DirectCast(e, cSchemeDetail).ColorBgForm
-                        lblPanelColor.BackColor = DirectCast(e, cSchemeDetail).ColorBgPanel
-                        lblFieldHeadings.BackColor = DirectCast(e, cSchemeDetail).ColorFGFieldHeadings
+                        lblFormColor.BackColor = e.ColorBgForm
+                        lblPanelColor.BackColor = e.ColorBgPanel
+                        lblFieldHeadings.BackColor = e.ColorFGFieldHeadings
 
-                        lblUnderline.BackColor = DirectCast(e, cSchemeDetail).ColorFGUnderLine
-                        lblLines.BackColor = DirectCast(e, cSchemeDetail).ColorFGLines
+                        lblUnderline.BackColor = e.ColorFGUnderLine
+                        lblLines.BackColor = e.ColorFGLines
 
-                        lblKeyableText.BackColor = DirectCast(e, cSchemeDetail).ColorFgKeyable
-                        lblKeyableBG.BackColor = DirectCast(e, cSchemeDetail).ColorBgKeyable
-                        lblNonKeyableText.BackColor = DirectCast(e, cSchemeDetail).ColorFgNonKeyable
+                        lblKeyableText.BackColor = e.ColorFgKeyable
+                        lblKeyableBG.BackColor = e.ColorBgKeyable
+                        lblNonKeyableText.BackColor = e.ColorFgNonKeyable
 
-                        lblErrorText.BackColor = DirectCast(e, cSchemeDetail).ColorFgError
-                        lblErrorBG.BackColor = DirectCast(e, cSchemeDetail).ColorBgError
-                        lblMessageText.BackColor = DirectCast(e, cSchemeDetail).ColorFgMessage
-                        lblMessageBG.BackColor = DirectCast(e, cSchemeDetail).ColorBgMessage
-                        lblBgFKeyColor.BackColor = DirectCast(e, cSchemeDetail).ColorBgFKeys
-                        lblFgFkeyColor.BackColor = DirectCast(e, cSchemeDetail).ColorFgFKeys
+                        lblErrorText.BackColor = e.ColorFgError
+                        lblErrorBG.BackColor = e.ColorBgError
+                        lblMessageText.BackColor = e.ColorFgMessage
+                        lblMessageBG.BackColor = e.ColorBgMessage
+                        lblBgFKeyColor.BackColor = e.ColorBgFKeys
+                        lblFgFkeyColor.BackColor = e.ColorFgFKeys
 
-                        lblBGGridColor.BackColor = DirectCast(e, cSchemeDetail).ColorBGGrid
-                        lblFGGridLineColor.BackColor = DirectCast(e, cSchemeDetail).ColorFGGridLines
-                        lblBGGridHeading.BackColor = DirectCast(e, cSchemeDetail).ColorBGGRidFixed
-                        lblFGGridHeading.BackColor = DirectCast(e, cSchemeDetail).ColorFGGridFixed
+                        lblBGGridColor.BackColor = e.ColorBGGrid
+                        lblFGGridLineColor.BackColor = e.ColorFGGridLines
+                        lblBGGridHeading.BackColor = e.ColorBGGRidFixed
+                        lblFGGridHeading.BackColor = e.ColorFGGridFixed
 
                         ' Colours are applied to the screen only once mSchemeLoaded is True, which
                         ' Load sets after the scheme files are loaded. Before that only the

@@ -46,7 +46,7 @@ Public Class FavoritesPage
             mCtxToolbarMenu = New ctxToolBar
             ContextMenuStrip = mCtxToolbarMenu
             Me.AutoSize = True
-            Me.ButtonLookVert = CType(C1.Win.C1Command.ButtonLookFlags.Text, C1.Win.C1Command.ButtonLookFlags)
+            Me.ButtonLookVert = C1.Win.C1Command.ButtonLookFlags.Text
             Me.ButtonLayoutVert = CType(1, C1.Win.C1Command.ButtonLayoutEnum)
             Me.ButtonAlign = StringAlignment.Near
             Me.ButtonLookEnforceVert = True

@@ -479,10 +479,10 @@ Public Class ctxGridsDelivery
                     ' Delete and Move are refused while the row is styled "FileOpen", matching the
                     ' open-file message in DeleteFile.
                     Me.Items(ctxMi.Delete).Enabled = (fileNameIsValid = True) _
-                        And Not CBool(grd.Rows(grd.Row).Style.Name = "FileOpen")
+                        And Not (grd.Rows(grd.Row).Style.Name = "FileOpen")
 
                     Me.Items(ctxMi.Move).Enabled = (fileNameIsValid = True) _
-                        And Not CBool(grd.Rows(grd.Row).Style.Name = "FileOpen")
+                        And Not (grd.Rows(grd.Row).Style.Name = "FileOpen")
 
                     Me.Items(ctxMi.Export).Enabled = fileIsOnDisk       ' if file not on disk can't export it
                     Me.Items(ctxMi.SendMail).Enabled = sendMailOk
@@ -535,9 +535,9 @@ Public Class ctxGridsDelivery
                     ' copy selected item
                     Me.Items(ctxMi.Copy).Visible = False
                     Me.Items(ctxMi.Delete).Enabled = (fileNameIsValid = True) _
-                        And Not CBool(grd.Rows(grd.Row).Style.Name = "FileOpen")
+                        And Not (grd.Rows(grd.Row).Style.Name = "FileOpen")
                     Me.Items(ctxMi.Move).Enabled = (fileNameIsValid = True) _
-                        And Not CBool(grd.Rows(grd.Row).Style.Name = "FileOpen")
+                        And Not (grd.Rows(grd.Row).Style.Name = "FileOpen")
                     Me.Items(ctxMi.Export).Enabled = fileIsOnDisk       ' if file not on disk can't export it
                     Me.Items(ctxMi.SendMail).Enabled = sendMailOk
 
@@ -634,9 +634,9 @@ Public Class ctxGridsDelivery
                     ' copy selected item
                     Me.Items(ctxMi.Copy).Visible = False
                     Me.Items(ctxMi.Delete).Enabled = (fileNameIsValid = True) _
-                        And Not CBool(grd.Rows(grd.Row).Style.Name = "FileOpen")
+                        And Not (grd.Rows(grd.Row).Style.Name = "FileOpen")
                     Me.Items(ctxMi.Move).Enabled = (fileNameIsValid = True) _
-                        And Not CBool(grd.Rows(grd.Row).Style.Name = "FileOpen")
+                        And Not (grd.Rows(grd.Row).Style.Name = "FileOpen")
                     Me.Items(ctxMi.Export).Enabled = fileIsOnDisk       ' if file not on disk can't export it
                     Me.Items(ctxMi.SendMail).Enabled = sendMailOk
 

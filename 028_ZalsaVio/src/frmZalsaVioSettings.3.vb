@@ -418,10 +418,10 @@ Partial Class frmZalsaVioSettings
     ''' </summary>
     Private Sub SetGridColor()
         Try
-            CType(mEnvParent, cSchemeDetail).ColorBGGrid = lblBGGridColor.BackColor
-            CType(mEnvParent, cSchemeDetail).ColorFGGridLines = lblFGGridLineColor.BackColor
-            CType(mEnvParent, cSchemeDetail).ColorBGGRidFixed = lblBGGridHeading.BackColor
-            CType(mEnvParent, cSchemeDetail).ColorFGGridFixed = lblFGGridHeading.BackColor
+            mEnvParent.ColorBGGrid = lblBGGridColor.BackColor
+            mEnvParent.ColorFGGridLines = lblFGGridLineColor.BackColor
+            mEnvParent.ColorBGGRidFixed = lblBGGridHeading.BackColor
+            mEnvParent.ColorFGGridFixed = lblFGGridHeading.BackColor
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in Environment.Main.SetGridColor", ex)
         End Try

@@ -344,7 +344,7 @@ Partial Public Class mdiMain
                     ConnectedViaWifi = True
                     If IpFilter.Length > 0 Then
 
-                        Dim ipProps As System.Net.NetworkInformation.IPInterfaceProperties = CType(objInterface.GetIPProperties, System.Net.NetworkInformation.IPInterfaceProperties)
+                        Dim ipProps As System.Net.NetworkInformation.IPInterfaceProperties = objInterface.GetIPProperties
                         If ipProps Is Nothing = False Then
                             For Each ipinfo As System.Net.NetworkInformation.UnicastIPAddressInformation In ipProps.UnicastAddresses
                                 If ipinfo.Address.AddressFamily = System.Net.Sockets.AddressFamily.InterNetwork Then

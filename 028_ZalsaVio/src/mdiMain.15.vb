@@ -43,7 +43,7 @@ Partial Public Class mdiMain
         Try
             ' Pages to remove are gathered first and removed after the loop, because removing from
             ' Pages while enumerating it would break the For Each.
-            For Each oPage As C1.Win.C1Command.C1OutPage In DirectCast(AmsFiles, C1OutBar).Pages
+            For Each oPage As C1.Win.C1Command.C1OutPage In AmsFiles.Pages
                 ' InBox and Deleted keep their pages and grids; only their rows are cleared,
                 ' without going back to the database.
                 If oPage.Text = "InBox" Or oPage.Text = "Deleted" Then
@@ -193,7 +193,7 @@ Partial Public Class mdiMain
         Dim foundgrid As Boolean
         Dim seqNumIndex As Integer = -1
         Try
-            For Each oPage As C1.Win.C1Command.C1OutPage In DirectCast(AmsFiles, C1OutBar).Pages
+            For Each oPage As C1.Win.C1Command.C1OutPage In AmsFiles.Pages
                 If oPage.Controls.Count > 0 Then
                     If TypeOf oPage.Controls(0) Is DeliveryGrid Then
                         Dim oGrid As DeliveryGrid = DirectCast(oPage.Controls(0), DeliveryGrid)
@@ -228,7 +228,7 @@ Partial Public Class mdiMain
             Dim fileNameIndex As Integer
             Dim foundgrid As Boolean
             Dim seqNumIndex As Integer
-            For Each oPage As C1.Win.C1Command.C1OutPage In DirectCast(AmsFiles, C1OutBar).Pages
+            For Each oPage As C1.Win.C1Command.C1OutPage In AmsFiles.Pages
                 If oPage.Controls.Count > 0 Then
                     If TypeOf oPage.Controls(0) Is DeliveryGrid Then
                         Dim oGrid As DeliveryGrid = DirectCast(oPage.Controls(0), DeliveryGrid)

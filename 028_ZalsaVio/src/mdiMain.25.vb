@@ -303,7 +303,7 @@ Partial Public Class mdiMain
         'This is so the device can still work in full screen mode even if the required
         'DLLs fail to register from the client MSI setup for the current release of DRADEREX.
 
-        Dim DevInfo As String = CType(oWin.GetManufacturerInfo(), String).ToUpper
+        Dim DevInfo As String = oWin.GetManufacturerInfo().ToUpper
         ' Manufacturer names are matched upper-case, some with a trailing space, as substrings.
         If DevInfo.Contains("MICROSOFT ") OrElse DevInfo.Contains("MOTION ") OrElse DevInfo.Contains("ELO TOUCH") Then Return True
 
