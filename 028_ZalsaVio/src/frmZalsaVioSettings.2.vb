@@ -259,30 +259,26 @@ Partial Friend Class frmZalsaVioSettings
 
     Private Sub SetPanelColor()
         Try
-            Dim trace As Boolean = cEnvironment.gTraceEnabled
-            If trace Then GarreFenDlg.LogMessage("In frmMain:SetPanelColor")
+            If cEnvironment.gTraceEnabled Then GarreFenDlg.LogMessage("In frmMain:SetPanelColor")
 
             EnvParent.ColorBgPanel = lblPanelColor.BackColor
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in Environment.Main.SetPanelColor", ex)
         Finally
             ' The leave message is logged even after an error.
-            Dim trace As Boolean = cEnvironment.gTraceEnabled
-            If trace Then GarreFenDlg.LogMessage("Leave frmMain:SetPanelColor")
+            If cEnvironment.gTraceEnabled Then GarreFenDlg.LogMessage("Leave frmMain:SetPanelColor")
         End Try
     End Sub
 
     Private Sub SetFormColor()
         Try
-            Dim trace As Boolean = cEnvironment.gTraceEnabled
-            If trace Then GarreFenDlg.LogMessage("In frmMain:SetFormColor")
+            If cEnvironment.gTraceEnabled Then GarreFenDlg.LogMessage("In frmMain:SetFormColor")
             EnvParent.ColorBgForm = lblFormColor.BackColor
 
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in Environment.Main.SetFormColor", ex)
         Finally
-            Dim trace As Boolean = cEnvironment.gTraceEnabled
-            If trace Then GarreFenDlg.LogMessage("Leave frmMain:SetFormColor")
+            If cEnvironment.gTraceEnabled Then GarreFenDlg.LogMessage("Leave frmMain:SetFormColor")
         End Try
     End Sub
 
@@ -401,8 +397,7 @@ Partial Friend Class frmZalsaVioSettings
         Dim bgColor As System.Drawing.Color
         Dim colorDlg As ColorDialog
         Try
-            Dim trace As Boolean = cEnvironment.gTraceEnabled
-            If trace Then GarreFenDlg.LogMessage("In frmMain:SetNewColor")
+            If cEnvironment.gTraceEnabled Then GarreFenDlg.LogMessage("In frmMain:SetNewColor")
 
             bgColor = crntLabel.BackColor
 
@@ -433,8 +428,7 @@ Partial Friend Class frmZalsaVioSettings
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in Environment.Main.SetNewColor", ex)
         Finally
-            Dim trace As Boolean = cEnvironment.gTraceEnabled
-            If trace Then GarreFenDlg.LogMessage("Leave frmMain:SetNewColor")
+            If cEnvironment.gTraceEnabled Then GarreFenDlg.LogMessage("Leave frmMain:SetNewColor")
         End Try
 
     End Function
@@ -486,8 +480,7 @@ Partial Friend Class frmZalsaVioSettings
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in Environment.Main.GetIndexFromName", ex)
         Finally
-            Dim trace As Boolean = cEnvironment.gTraceEnabled
-            If trace Then GarreFenDlg.LogMessage("Leave frmMain:GetIndexFromName")
+            If cEnvironment.gTraceEnabled Then GarreFenDlg.LogMessage("Leave frmMain:GetIndexFromName")
         End Try
 
     End Function
@@ -526,8 +519,7 @@ Partial Friend Class frmZalsaVioSettings
     ''' </summary>
     Private Sub cmdOk_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdOk.Click, cmdFieldOK.Click, cmdSizeOk.Click
         Try
-            Dim trace As Boolean = cEnvironment.gTraceEnabled
-            If trace Then GarreFenDlg.LogMessage("In frmMain:cmdOk_click")
+            If cEnvironment.gTraceEnabled Then GarreFenDlg.LogMessage("In frmMain:cmdOk_click")
             Dim MyRow As DataRow = oDS.Tables("MainAppSettings").Rows(0)
             If MyRow Is Nothing Then Throw New Exception("MainAppSettings row not found!")
 
@@ -576,8 +568,7 @@ Partial Friend Class frmZalsaVioSettings
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in Environment.Main.cmdOk_Click", ex)
         Finally
-            Dim trace As Boolean = cEnvironment.gTraceEnabled
-            If trace Then GarreFenDlg.LogMessage("Leave frmMain:cmdOk_clcik")
+            If cEnvironment.gTraceEnabled Then GarreFenDlg.LogMessage("Leave frmMain:cmdOk_clcik")
         End Try
     End Sub
 

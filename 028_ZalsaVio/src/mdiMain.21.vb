@@ -111,8 +111,7 @@ Partial Public Class mdiMain
                     lExtendedErrorMessage += Chr(&H0) + lErrCodeFromServer
                 End If
                 If pCommandParams.Length > 5 AndAlso pCommandParams(5).Length > 0 Then
-                    Dim lStr As String = pCommandParams(5)
-                    lExtendedErrorMessage += Chr(&H0) + "Error Code: " + lStr
+                    lExtendedErrorMessage += Chr(&H0) + "Error Code: " + pCommandParams(5)
                 End If
                 HideProgressBarClientForServerProcessIfNotNeeded()
                 GarreFenDlg.LogMessage("Server's menu processor sent an error. Error Code: " & lErrCode & ", Message: " & lErrMessage)

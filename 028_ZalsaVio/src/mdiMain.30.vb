@@ -163,11 +163,10 @@ Partial Public Class mdiMain
                 Exit Sub
             End If
             If Not modMain.mProcessingUpdates Then
-                Dim LsessionEnded As Boolean = True
                 ' Select Case on True takes the first flag that is set, so a server shutdown
                 ' outranks an inactivity timeout, which outranks an abandoned session and then
                 ' plain expiry. Reordering the cases changes which message the user sees.
-                Select Case LsessionEnded
+                Select Case True
                     Case mDraderexServerIsGoingDown
                         mSessionEndedMessage = "The DRADEREX server has shut down and you’ve been disconnected.  You will be able to sign back in once the sever has been restarted."
                     Case mUserTimeOut
