@@ -496,7 +496,7 @@ Public Class StartMenuEx
 
             ' One renderer instance is shared by all the menu-file strips.
             Dim prts As ToolStripRenderer = New AmsContextMenuRenderer
-            Dim irv As Integer
+            Dim iPrevLevel As Integer
             Dim isi2 As Integer
             Dim isi3 As Integer
             Dim isi4 As Integer
@@ -569,11 +569,11 @@ Public Class StartMenuEx
                         mTsmiMenu.DropDown = Me.ctxMenuLevel1
 
                     Case 2  'Level 2 Node
-                        ' irv is the previous line's level. A level-2 line right after a level-1
+                        ' iPrevLevel is the previous line's level. A level-2 line right after a level-1
                         ' line starts a new strip under that parent, unless the parent already has
-                        ' one. Later siblings (irv = 2 or deeper) append to the current
+                        ' one. Later siblings (iPrevLevel = 2 or deeper) append to the current
                         ' ctxMenuLevel2. Levels 3 and 4 follow the same pattern.
-                        If irv = 1 Then
+                        If iPrevLevel = 1 Then
                             If Not DirectCast(Me.ctxMenuLevel1.Items(isi2), amsToolStripMenuItem).HasDropDownItems Then
                                 Me.ctxMenuLevel2 = New amsContextMenuStrip
                                 Me.ctxMenuLevel2.ShowImageMargin = False
@@ -647,7 +647,7 @@ Public Class StartMenuEx
                             isi3 = Me.ctxMenuLevel2.Items.Add(tsi2)
                         End If
                     Case 3  'Level 3 Node
-                        If irv = 2 Then
+                        If iPrevLevel = 2 Then
                             If Not DirectCast(Me.ctxMenuLevel2.Items(isi3), amsToolStripMenuItem).HasDropDownItems Then
                                 Me.ctxMenuLevel3 = New amsContextMenuStrip
                                 Me.ctxMenuLevel3.ShowImageMargin = False
@@ -721,7 +721,7 @@ Public Class StartMenuEx
                             isi4 = Me.ctxMenuLevel3.Items.Add(tsi3)
                         End If
                     Case 4 'Level 4 Node
-                        If irv = 3 Then
+                        If iPrevLevel = 3 Then
                             If Not DirectCast(Me.ctxMenuLevel3.Items(isi4), amsToolStripMenuItem).HasDropDownItems Then
                                 Me.ctxMenuLevel4 = New amsContextMenuStrip
                                 Me.ctxMenuLevel4.ShowImageMargin = False
@@ -798,7 +798,7 @@ Public Class StartMenuEx
                         End If
                 End Select
                 ' Set for every line, including levels outside 1 to 4, which add nothing.
-                irv = oNode.LevelID
+                iPrevLevel = oNode.LevelID
             Loop
             If Not Fstream Is Nothing Then Fstream.Close()
             If Not sreader Is Nothing Then sreader.Close()
