@@ -947,7 +947,7 @@ Public Class ctxGridsDelivery
                                 "One or more of the files you attempted to open could not be opened." & vbCrLf &
                                 "PCL files are not viewable and cannot be opened for viewing, however they can be printed.",
                                 "Invalid File Format",
-                                8192)
+                                draderexMessageBox.mbFlags.TASKMODAL)
                 End If
 
 

@@ -464,7 +464,7 @@ Partial Class frmZalsaVioSettings
     ''' </summary>
     Private Sub updnInbox_KeyPress(sender As Object, e As KeyPressEventArgs) Handles updnInbox.KeyPress, updnDeleted.KeyPress
         Try
-            If Char.IsDigit(e.KeyChar) = False And e.KeyChar <> Convert.ToChar(8) Then
+            If Char.IsDigit(e.KeyChar) = False And e.KeyChar <> ControlChars.Back Then
 
                 e.Handled = True
                 Beep()

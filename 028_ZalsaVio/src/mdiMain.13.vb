@@ -549,7 +549,7 @@ Partial Public Class mdiMain
                         End If
                         Dim Btn As Integer
                         ' vbDefaultButton2 makes No the default answer.
-                        Btn = oMbox.MsgBox(0, "The selected " & sDeletedText & " and all references to it will be deleted. Do you want to Delete the " & sDeletedText & "?", "Confirm Delete", 8192 + vbQuestion + vbYesNo + vbDefaultButton2)
+                        Btn = oMbox.MsgBox(0, "The selected " & sDeletedText & " and all references to it will be deleted. Do you want to Delete the " & sDeletedText & "?", "Confirm Delete", draderexMessageBox.mbFlags.TASKMODAL + vbQuestion + vbYesNo + vbDefaultButton2)
                         If Btn = vbYes Then
                             grd.IgnoreEnterKey = True
 

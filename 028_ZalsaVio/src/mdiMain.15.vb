@@ -331,7 +331,7 @@ Partial Public Class mdiMain
                             msg &= Convert.ToString(failedToDelete(i)) & vbNewLine
                         Next
                         Dim m As New amsMessageBox
-                        m.MsgBox(Me.Handle.ToInt32, msg, "Failed to delete", 8192)
+                        m.MsgBox(Me.Handle.ToInt32, msg, "Failed to delete", draderexMessageBox.mbFlags.TASKMODAL)
                     End If
                 End If
             End If

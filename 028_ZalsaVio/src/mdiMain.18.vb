@@ -624,7 +624,7 @@ Partial Public Class mdiMain
 
             If mUserDisconnected Then
                 Dim oMsgBox As New amsMessageBox
-                oMsgBox.MsgBox(Me.Handle.ToInt32, "You are not currently connected to the AMS Server. Please connect and try again.", "Not Connected!", 8192)
+                oMsgBox.MsgBox(Me.Handle.ToInt32, "You are not currently connected to the AMS Server. Please connect and try again.", "Not Connected!", draderexMessageBox.mbFlags.TASKMODAL)
 
                 Exit Sub
             End If

@@ -300,7 +300,7 @@ Partial Public Class mdiMain
                 draderexMsg.MsgBox(pParent.Handle.ToInt32, _
                               "Retention Rules have not yet been setup for your system. The Retention Rules dialog will now be shown so you can complete this step. Once Retention Rules have been setup for your system you will no longer see this message.", _
                               "Setup Retention Rules", _
-                              System.Windows.Forms.MessageBoxButtons.OK Or 8192)
+                              System.Windows.Forms.MessageBoxButtons.OK Or draderexMessageBox.mbFlags.TASKMODAL)
             End If
             f.StartPosition = FormStartPosition.CenterParent
             f.ShowDialog(pParent)
