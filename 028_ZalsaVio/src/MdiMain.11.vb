@@ -274,7 +274,7 @@ Partial Public Class mdiMain
     ''' Nothing when the row is not unsent user mail.
     ''' </summary>
     Private Function PrepareMailFromNewRequest(ByVal fileName As String, ByVal fileSeqNo As String, ByVal delivGrid As DeliveryGrid) As Messaging.Email
-        Dim att1 As Messaging.FileAttachment
+        Dim attachment As Messaging.FileAttachment
         Dim attachments As List(Of Messaging.FileAttachment)
         Dim gridRow As Row = delivGrid.FindRowWithFileName(fileName, fileSeqNo)
         Dim rowInfo As RowFileInfo = delivGrid.GetFileInfo(gridRow)
@@ -283,8 +283,8 @@ Partial Public Class mdiMain
             Return Nothing
         Else
 
+            Dim mailSubject As String = String.Empty
             Dim mailBody As String = String.Empty
-            Dim mailBody2 As String = String.Empty
             Dim bodySw As String
             Dim attachFlag As String
             Dim fileNameW As String = Path.Combine(oConn.InboxPath, rowInfo.FileName)
@@ -305,14 +305,14 @@ Partial Public Class mdiMain
             ' The length check keeps Substring from throwing on job names shorter than 6
             ' characters.
             If JobName.Trim.Length >= 6 AndAlso JobName.Substring(0, 6) = "OEK520" Then
-                mailBody = "Order Confirmation..."
+                mailSubject = "Order Confirmation..."
             Else
-                mailBody = JnOutQueDesc
+                mailSubject = JnOutQueDesc
                 ' The body text falls back from RepTitle to JobDesc to fixed text, so it is never
                 ' empty.
-                If mailBody.Length = 0 Then
-                    mailBody = SubjectHeader
-                    If mailBody.Length = 0 Then mailBody = "Please see attached file(s)"
+                If mailSubject.Length = 0 Then
+                    mailSubject = SubjectHeader
+                    If mailSubject.Length = 0 Then mailSubject = "Please see attached file(s)"
                 End If
             End If
 
@@ -329,16 +329,16 @@ Partial Public Class mdiMain
             ' if body requested then ...
             If bodySw = "Y" AndAlso attachFlag <> "S" Then
                 ' read file into stream
-                Dim fs1 As New FileStream(fileNameW, FileMode.Open, FileAccess.Read, FileShare.Read)
-                Dim sr1 As New StreamReader(fs1)
-                mailBody2 = sr1.ReadToEnd()
-                sr1.Close()
-                fs1.Close()
+                Dim fs As New FileStream(fileNameW, FileMode.Open, FileAccess.Read, FileShare.Read)
+                Dim sr As New StreamReader(fs)
+                mailBody = sr.ReadToEnd()
+                sr.Close()
+                fs.Close()
             End If
 
             attachments = New List(Of Messaging.FileAttachment)
-            att1 = New Messaging.FileAttachment(fileNameW, rowInfo.SeqNo)
-            attachments.Add(att1)
+            attachment = New Messaging.FileAttachment(fileNameW, rowInfo.SeqNo)
+            attachments.Add(attachment)
 
             delivGrid.ChangeRowStyle(rowInfo.FileName, rowInfo.SeqNo, delivGrid.csEmailPending)
 
@@ -354,7 +354,7 @@ Partial Public Class mdiMain
                 mailTo = rowInfo.DestName
             End If
             ' Create New Mail
-            Dim myMail As Messaging.Email = MailSendManager.CreateMail(mailTo, mailBody, mailBody2, attachments)
+            Dim myMail As Messaging.Email = MailSendManager.CreateMail(mailTo, mailSubject, mailBody, attachments)
 
             ' mark name of grid so mail window knows where it came from
             myMail.DeliveryGridName = delivGrid.Name
@@ -372,8 +372,8 @@ Partial Public Class mdiMain
 
         Dim rowInfo As RowFileInfo = delivGrid.GetFileInfo(unsentRow)
         Dim mailTo As String = rowInfo.DestName
+        Dim mailSubject As String = String.Empty
         Dim mailBody As String = String.Empty
-        Dim mailBody2 As String = String.Empty
         Dim bodySw As String
         Dim attachFlag As String
         Dim fileNameW As String = Path.Combine(oConn.InboxPath, rowInfo.FileName)
@@ -390,12 +390,12 @@ Partial Public Class mdiMain
         SubjectHeader = Convert.ToString(delivGrid(unsentRow.Index, delivGrid.GetColumnNumber("JobDesc"))).Trim
         JnOutQueDesc = Convert.ToString(delivGrid(unsentRow.Index, delivGrid.GetColumnNumber("RepTitle"))).Trim
         If JobName.Trim.Length >= 6 AndAlso JobName.Substring(0, 6) = "OEK520" Then
-            mailBody = "Order Confirmation..."
+            mailSubject = "Order Confirmation..."
         Else
-            mailBody = JnOutQueDesc
-            If mailBody.Length = 0 Then
-                mailBody = SubjectHeader
-                If mailBody.Length = 0 Then mailBody = "Please see attached file(s)"
+            mailSubject = JnOutQueDesc
+            If mailSubject.Length = 0 Then
+                mailSubject = SubjectHeader
+                If mailSubject.Length = 0 Then mailSubject = "Please see attached file(s)"
             End If
         End If
 
@@ -410,19 +410,19 @@ Partial Public Class mdiMain
         ' if body requested then ...
         If bodySw = "Y" AndAlso attachFlag <> "S" Then
             ' read file into stream
-            Dim fs1 As New FileStream(fileNameW, FileMode.Open, FileAccess.Read, FileShare.Read)
-            Dim sr1 As New StreamReader(fs1)
-            mailBody2 = sr1.ReadToEnd()
-            sr1.Close()
-            fs1.Close()
+            Dim fs As New FileStream(fileNameW, FileMode.Open, FileAccess.Read, FileShare.Read)
+            Dim sr As New StreamReader(fs)
+            mailBody = sr.ReadToEnd()
+            sr.Close()
+            fs.Close()
         End If
 
         ' Create New Mail
         Dim attachments As New List(Of Messaging.FileAttachment)
-        Dim att1 As New Messaging.FileAttachment(fileNameW, rowInfo.SeqNo)
-        attachments.Add(att1)
+        Dim attachment As New Messaging.FileAttachment(fileNameW, rowInfo.SeqNo)
+        attachments.Add(attachment)
 
-        Return MailSendManager.CreateMail(mailTo, mailBody, mailBody2, attachments)
+        Return MailSendManager.CreateMail(mailTo, mailSubject, mailBody, attachments)
 
     End Function
 
