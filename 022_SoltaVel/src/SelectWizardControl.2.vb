@@ -165,7 +165,7 @@ Partial Public Class SelectWizardControl
                 ParseSelectField(lblSelect.Text)
 
                 ' Starts the user on the field column of the first data row.
-                fgSelect.Select(1, 1)
+                fgSelect.Select(1, GridCols.Fields)
                 fgSelect.Focus()
 
                 ShowFieldsOrValues(amsSelectWizardTextBox.ShowLookup.SelectValues)
@@ -289,11 +289,11 @@ Partial Public Class SelectWizardControl
                             rowLookupFields = GetValuesLookupTableRow(FieldText, filterText)
 
                             If rowLookupFields IsNot Nothing Then
-                                fgSelect.Item(FieldCountCount, 1) = rowLookupFields("FieldId")
-                                fgSelect.Item(FieldCountCount, 4) = rowLookupFields("DsetId")
+                                fgSelect.Item(FieldCountCount, GridCols.Fields) = rowLookupFields("FieldId")
+                                fgSelect.Item(FieldCountCount, GridCols.DataSets) = rowLookupFields("DsetId")
                                 DsetId = CStr(rowLookupFields("DsetId"))
                             Else
-                                fgSelect.SetCellStyle(FieldCountCount, 1, "Error")
+                                fgSelect.SetCellStyle(FieldCountCount, GridCols.Fields, "Error")
                                 ' When no lookup row is returned, filterText is what the user sees
                                 ' as the reason.
                                 UpdateStatus(filterText)
@@ -304,18 +304,18 @@ Partial Public Class SelectWizardControl
                         Else
                             bHasError = True
                             UpdateStatus("Field, Operator, or Values bad. F12 for Select Wizard.")
-                            fgSelect.SetCellStyle(FieldCountCount, 1, "Error")
+                            fgSelect.SetCellStyle(FieldCountCount, GridCols.Fields, "Error")
                         End If
 
                         ' An empty operator is shown as "=", matching the space-to-"="
                         ' substitution above.
                         If SearchText.Trim.Length = 0 Then
-                            fgSelect.Item(FieldCountCount, 2) = "="
+                            fgSelect.Item(FieldCountCount, GridCols.Operators) = "="
                         Else
-                            fgSelect.Item(FieldCountCount, 2) = SearchText
+                            fgSelect.Item(FieldCountCount, GridCols.Operators) = SearchText
                         End If
 
-                        fgSelect.Item(FieldCountCount, 3) = ValuesText
+                        fgSelect.Item(FieldCountCount, GridCols.Values) = ValuesText
 
                         Dim Values() As String = GetValues(ValuesText)
 
@@ -338,7 +338,7 @@ Partial Public Class SelectWizardControl
                                 Dim FieldId As String = CStr(rowLookupFields("TblId"))
 
                                 If ValidateValues(mTblId, "", ValuesText, FieldText, SearchText, CStr(rowLookupFields("DataType"))) = False Then
-                                    fgSelect.SetCellStyle(FieldCountCount, 3, "Error")
+                                    fgSelect.SetCellStyle(FieldCountCount, GridCols.Values, "Error")
                                     UpdateStatus(ValuesText)
                                     Dim ge As GridRowEx = CType(CType(fgSelect.Rows(FieldCountCount), Row).UserData, GridRowEx)
                                     ge.ValuesHasError = True

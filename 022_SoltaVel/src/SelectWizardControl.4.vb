@@ -101,27 +101,27 @@ Partial Public Class SelectWizardControl
                     'If we don't translate this, we could wind up with a string
                     'that has a number in it where the number had been allocated to
                     'the = operator
-                    NewStatement = TranslateOperator(fgSelect(r, 2).ToString.Trim())
+                    NewStatement = TranslateOperator(fgSelect(r, GridCols.Operators).ToString.Trim())
 
                     'build up the statement
                     If lblSelect.Text.Length = 0 Then
                         '"FIN <<   1602 >>"
-                        lblSelect.Text = lblSelect.Text & fgSelect(r, 1).ToString.TrimEnd() & _
+                        lblSelect.Text = lblSelect.Text & fgSelect(r, GridCols.Fields).ToString.TrimEnd() & _
                                         Space(1) & NewStatement & Space(1) & _
-                                        CleanValues(fgSelect(r, 3).ToString.TrimEnd())
+                                        CleanValues(fgSelect(r, GridCols.Values).ToString.TrimEnd())
                     Else
                         '"   ,FIN < 1602 >"
                         lblSelect.Text = lblSelect.Text & Space(2) & _
-                                        fgSelect(r, 1).ToString.TrimEnd() & Space(1) & _
+                                        fgSelect(r, GridCols.Fields).ToString.TrimEnd() & Space(1) & _
                                         NewStatement & Space(1) & _
-                                        CleanValues(fgSelect(r, 3).ToString.TrimEnd())
+                                        CleanValues(fgSelect(r, GridCols.Values).ToString.TrimEnd())
                     End If
 
                     ' Resetting the three styles on every valid row clears any OverFlow or Error
                     ' colouring left from an earlier pass.
-                    fgSelect.SetCellStyle(r, 1, mColFieldsStyle)
-                    fgSelect.SetCellStyle(r, 2, mColOperatorsStyle)
-                    fgSelect.SetCellStyle(r, 3, mColValuesStyle)
+                    fgSelect.SetCellStyle(r, GridCols.Fields, mColFieldsStyle)
+                    fgSelect.SetCellStyle(r, GridCols.Operators, mColOperatorsStyle)
+                    fgSelect.SetCellStyle(r, GridCols.Values, mColValuesStyle)
 
                     ' Compaction happens in two steps: double spaces first, then ", " to ",". For
                     ' example, "FIN = 1602  DEPT = NE" (21 chars) becomes 20 chars after the first
@@ -136,9 +136,9 @@ Partial Public Class SelectWizardControl
                             If FinalStatement.Length > mMaxAllowedChars Then
 
                                 'colour the row red
-                                fgSelect.SetCellStyle(r, 1, "OverFlow")
-                                fgSelect.SetCellStyle(r, 2, "OverFlow")
-                                fgSelect.SetCellStyle(r, 3, "OverFlow")
+                                fgSelect.SetCellStyle(r, GridCols.Fields, "OverFlow")
+                                fgSelect.SetCellStyle(r, GridCols.Operators, "OverFlow")
+                                fgSelect.SetCellStyle(r, GridCols.Values, "OverFlow")
 
                                 'colour the label red and disable OK button
                                 lblSelect.BackColor = fgSelect.Styles("OverFlow").BackColor

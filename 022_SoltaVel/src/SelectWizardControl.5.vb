@@ -56,12 +56,12 @@ Partial Public Class SelectWizardControl
                         ' means no cell is styled.
                         If IsRowValid(iRow, ErrorCol) Then
                             ''nor if it is incomplete
-                            If fgSelect(iRow, 1).ToString.Trim.Length >= 3 Then
+                            If fgSelect(iRow, GridCols.Fields).ToString.Trim.Length >= 3 Then
                                 Dim bValidSoFar As Boolean = bValid
                                 bValid = True
                                 'not only is it a valid row, need to check actual extended Format, Amount Types, validity of the fields entered etc.
 
-                                vals = mdsDataDictionary.Tables("DataDict").Select("DSetId='" & fgSelect(iRow, 4) & "' and FieldId Like '" & fgSelect(iRow, 1).ToString.Replace("'", "''") & "%'")
+                                vals = mdsDataDictionary.Tables("DataDict").Select("DSetId='" & fgSelect(iRow, GridCols.DataSets) & "' and FieldId Like '" & fgSelect(iRow, GridCols.Fields).ToString.Replace("'", "''") & "%'")
 
                                 ' Only the first row is used, out of possibly several matches on
                                 ' the DSetId and the FieldId prefix. No sort order is given, so
@@ -89,23 +89,23 @@ Partial Public Class SelectWizardControl
                                     ' TblId is blank.
                                     strLookupFlag = String.Empty
 
-                                    sOp = TranslateOperator(fgSelect(iRow, 2).ToString.Trim)
+                                    sOp = TranslateOperator(fgSelect(iRow, GridCols.Operators).ToString.Trim)
                                     If Array.IndexOf(mOperators, sOp) = -1 Then  'for some very odd reason, browsing and modifing things slightly messes this up...
-                                        fgSelect.SetCellStyle(iRow, 2, "Error")  'style cell with error
+                                        fgSelect.SetCellStyle(iRow, GridCols.Operators, "Error")  'style cell with error
                                         UpdateStatus("Operator Unknown")
                                         SelectRow.OperatorHasError = True
                                         bValid = False
                                     End If
 
                                     ' A missing value cell is an error whatever the operator is.
-                                    If Not fgSelect(iRow, 3) Is Nothing Then
-                                        Dim strTemp As String = fgSelect(iRow, 3).ToString
+                                    If Not fgSelect(iRow, GridCols.Values) Is Nothing Then
+                                        Dim strTemp As String = fgSelect(iRow, GridCols.Values).ToString
 
                                         ' Only =, <>, ~ and | look values up in the tables. Other
                                         ' operators get only the wildcard check below.
                                         If sOp = "=" Or sOp = "<>" Then
-                                            If fgSelect(iRow, 3).ToString = "*" And sOp <> "=" Then
-                                                fgSelect.SetCellStyle(iRow, 3, "Error") 'style cell with error
+                                            If fgSelect(iRow, GridCols.Values).ToString = "*" And sOp <> "=" Then
+                                                fgSelect.SetCellStyle(iRow, GridCols.Values, "Error") 'style cell with error
                                                 UpdateStatus("Values can only contain the * wildcard when the operator is set to equals.")
                                                 SelectRow.ValuesHasError = True
                                                 bValid = False
@@ -113,8 +113,8 @@ Partial Public Class SelectWizardControl
                                                 ' strTemp is passed ByRef and comes back holding the
                                                 ' reason for the failure, which is then shown as the
                                                 ' status.
-                                                If Not ValidateValues(sTblId, strLookupFlag, strTemp, CStr(fgSelect(iRow, 1)), sOp, CStr(vals(0)("DataType"))) Then
-                                                    fgSelect.SetCellStyle(iRow, 3, "Error") 'style cell with error
+                                                If Not ValidateValues(sTblId, strLookupFlag, strTemp, CStr(fgSelect(iRow, GridCols.Fields)), sOp, CStr(vals(0)("DataType"))) Then
+                                                    fgSelect.SetCellStyle(iRow, GridCols.Values, "Error") 'style cell with error
                                                     UpdateStatus(strTemp)
                                                     SelectRow.ValuesHasError = True
                                                     bValid = False
@@ -125,8 +125,8 @@ Partial Public Class SelectWizardControl
                                         ' For <> with "*" this repeats the check above, so the row
                                         ' is marked twice and this message is the one left in the
                                         ' status.
-                                        If sOp <> "=" And fgSelect(iRow, 3).ToString = "*" Then
-                                            fgSelect.SetCellStyle(iRow, 3, "Error") 'style cell with error
+                                        If sOp <> "=" And fgSelect(iRow, GridCols.Values).ToString = "*" Then
+                                            fgSelect.SetCellStyle(iRow, GridCols.Values, "Error") 'style cell with error
                                             UpdateStatus("Wildcard * can only be used when operator is equals.")
                                             SelectRow.ValuesHasError = True
                                             bValid = False
@@ -135,8 +135,8 @@ Partial Public Class SelectWizardControl
                                         If sOp = "~" Or _
                                             sOp = "|" Then
 
-                                            If Not ValidateValues(sTblId, strLookupFlag, strTemp, CStr(fgSelect(iRow, 1)), sOp, CStr(vals(0)("DataType"))) Then
-                                                fgSelect.SetCellStyle(iRow, 3, "Error") 'style cell with error
+                                            If Not ValidateValues(sTblId, strLookupFlag, strTemp, CStr(fgSelect(iRow, GridCols.Fields)), sOp, CStr(vals(0)("DataType"))) Then
+                                                fgSelect.SetCellStyle(iRow, GridCols.Values, "Error") 'style cell with error
                                                 UpdateStatus(strTemp)
                                                 SelectRow.ValuesHasError = True
                                                 bValid = False
@@ -145,13 +145,13 @@ Partial Public Class SelectWizardControl
                                         End If
                                     Else
                                         'all other operators should have values
-                                        fgSelect.SetCellStyle(iRow, 3, "Error")  'style cell with error
+                                        fgSelect.SetCellStyle(iRow, GridCols.Values, "Error")  'style cell with error
                                         UpdateStatus("Values don't match")
                                         SelectRow.ValuesHasError = True
                                         bValid = False
                                     End If
                                 Else
-                                    fgSelect.SetCellStyle(iRow, 1, "Error") 'style cell with error
+                                    fgSelect.SetCellStyle(iRow, GridCols.Fields, "Error") 'style cell with error
                                     UpdateStatus("Field doesn't match")
                                     SelectRow.FieldHasError = True
                                     bValid = False
@@ -219,7 +219,7 @@ Partial Public Class SelectWizardControl
 
             ' No DSetId filter here, unlike ValidateGridRows, so a prefix matching in any dataset
             ' passes. After a reported exception the function returns False by default.
-            Dim Vals() As DataRow = mdsDataDictionary.Tables("DataDict").Select("FieldId Like '" & fgSelect(row, 1) & "%'", "DataSetSeq")
+            Dim Vals() As DataRow = mdsDataDictionary.Tables("DataDict").Select("FieldId Like '" & fgSelect(row, GridCols.Fields) & "%'", "DataSetSeq")
             If Not IsNothing(Vals) AndAlso Vals.Length > 0 Then
 
                 sTblId = Vals(0).Item("TblId").ToString
@@ -235,7 +235,7 @@ Partial Public Class SelectWizardControl
                 End If
                 Return True
             Else
-                fgSelect.SetCellStyle(row, 1, "Error") 'style cell with error
+                fgSelect.SetCellStyle(row, GridCols.Fields, "Error") 'style cell with error
                 UpdateStatus("Field unknown")
                 Return False
             End If
@@ -249,9 +249,9 @@ Partial Public Class SelectWizardControl
     ''' </summary>
     Private Function ValidateOperator(ByVal row As Integer) As Boolean 'validates    and returns true if operator okay
         Try
-            Dim sOp As String = TranslateOperator(fgSelect(row, 2).ToString.Trim)
+            Dim sOp As String = TranslateOperator(fgSelect(row, GridCols.Operators).ToString.Trim)
             If Array.IndexOf(mOperators, sOp) = -1 Then
-                fgSelect.SetCellStyle(row, 2, "Error") 'style cell with error
+                fgSelect.SetCellStyle(row, GridCols.Operators, "Error") 'style cell with error
                 UpdateStatus("Operator Unknown")
                 DirectCast(fgSelect.Rows(row).UserData, SelectWizardControl.GridRowEx).OperatorHasError = True
                 Return False

@@ -15,15 +15,15 @@ Partial Public Class SelectWizardControl
             End If
 
             ' Validate the field column.
-            If fgSelect(RowToValidate, 1) Is Nothing OrElse fgSelect(RowToValidate, 1).ToString.Length = 0 Then
+            If fgSelect(RowToValidate, GridCols.Fields) Is Nothing OrElse fgSelect(RowToValidate, GridCols.Fields).ToString.Length = 0 Then
                 ColumnThatFailed = SoltaVel.SelectWizardControl.GridCols.Fields
                 Return False
             End If
-            If fgSelect(RowToValidate, 2) Is Nothing OrElse fgSelect(RowToValidate, 2).ToString.Length = 0 Then
+            If fgSelect(RowToValidate, GridCols.Operators) Is Nothing OrElse fgSelect(RowToValidate, GridCols.Operators).ToString.Length = 0 Then
                 ColumnThatFailed = SoltaVel.SelectWizardControl.GridCols.Operators
                 Return False
             End If
-            If fgSelect(RowToValidate, 3) Is Nothing OrElse fgSelect(RowToValidate, 3).ToString.Length = 0 Then
+            If fgSelect(RowToValidate, GridCols.Values) Is Nothing OrElse fgSelect(RowToValidate, GridCols.Values).ToString.Length = 0 Then
                 ColumnThatFailed = SoltaVel.SelectWizardControl.GridCols.Values
                 Return False
             End If
@@ -42,13 +42,13 @@ Partial Public Class SelectWizardControl
             '  gridrowex object...
             If mRowWithError = RowToClear Then mRowWithError = -1
 
-            fgSelect(RowToClear, 1) = Nothing
-            fgSelect(RowToClear, 2) = Nothing
-            fgSelect(RowToClear, 3) = Nothing
+            fgSelect(RowToClear, GridCols.Fields) = Nothing
+            fgSelect(RowToClear, GridCols.Operators) = Nothing
+            fgSelect(RowToClear, GridCols.Values) = Nothing
 
-            fgSelect.SetCellStyle(RowToClear, 1, Me.mColFieldsStyle)
-            fgSelect.SetCellStyle(RowToClear, 2, Me.mColOperatorsStyle)
-            fgSelect.SetCellStyle(RowToClear, 3, Me.mColValuesStyle)
+            fgSelect.SetCellStyle(RowToClear, GridCols.Fields, Me.mColFieldsStyle)
+            fgSelect.SetCellStyle(RowToClear, GridCols.Operators, Me.mColOperatorsStyle)
+            fgSelect.SetCellStyle(RowToClear, GridCols.Values, Me.mColValuesStyle)
 
             ' Every data row is expected to carry a GridRowEx in UserData; without one this cast
             ' throws and the error dialog is shown.
@@ -117,7 +117,7 @@ Partial Public Class SelectWizardControl
                         ' either missing a field - or an operator - or a value, then we do 
                         ' NOT want the user to leave the row...
 
-                        If (fgSelect.GetData(e.OldRange.r1, 1) Is Nothing OrElse fgSelect.GetData(e.OldRange.r1, 1).ToString.Length = 0) And (fgSelect.GetData(e.OldRange.r1, 3) Is Nothing OrElse fgSelect.GetData(e.OldRange.r1, 3).ToString.Length = 0) Then
+                        If (fgSelect.GetData(e.OldRange.r1, GridCols.Fields) Is Nothing OrElse fgSelect.GetData(e.OldRange.r1, GridCols.Fields).ToString.Length = 0) And (fgSelect.GetData(e.OldRange.r1, GridCols.Values) Is Nothing OrElse fgSelect.GetData(e.OldRange.r1, GridCols.Values).ToString.Length = 0) Then
 
                             ' If both the field and the value are empty - clear that row - 
                             ' then allow the user to move on...
@@ -187,8 +187,8 @@ Partial Public Class SelectWizardControl
 
             ' Fewer than three trimmed characters is rejected before the prefix lookup below, so a
             ' one- or two-letter entry cannot match a broad set of fields.
-            If fgSelect(row, 1) Is Nothing OrElse fgSelect(row, 1).ToString.Trim.Length < 3 Then
-                fgSelect.SetCellStyle(row, 1, "Error")
+            If fgSelect(row, GridCols.Fields) Is Nothing OrElse fgSelect(row, GridCols.Fields).ToString.Trim.Length < 3 Then
+                fgSelect.SetCellStyle(row, GridCols.Fields, "Error")
                 mRowWithError = row
                 UpdateStatus("A valid Field is required")
                 gr.FieldHasError = True
@@ -198,7 +198,7 @@ Partial Public Class SelectWizardControl
             ' Matches rows for the dataset id in column 4 whose FieldId starts with the typed
             ' text, e.g. "CUS" matches every FieldId beginning with CUS. Only the first returned
             ' row supplies the table prefix, lookup flag and data type.
-            drs = mdsDataDictionary.Tables("DataDict").Select("DSetId='" & fgSelect(row, 4) & "' and FieldId Like '" & fgSelect(row, 1).ToString.Replace("'", "''") & "%'")
+            drs = mdsDataDictionary.Tables("DataDict").Select("DSetId='" & fgSelect(row, GridCols.DataSets) & "' and FieldId Like '" & fgSelect(row, GridCols.Fields).ToString.Replace("'", "''") & "%'")
 
             If Not IsNothing(drs) AndAlso drs.Length > 0 Then
                 ' Look up the table prefix.
@@ -222,24 +222,24 @@ Partial Public Class SelectWizardControl
             End If
 
             Select Case col
-                Case 1
+                Case GridCols.Fields
                     ' Only a dirty field is looked up again, and ValidateField replaces the typed
                     ' text with the dictionary FieldId.
                     If gr.FieldIsDirty Then
                         drs = ValidateField(fgSelect(row, col).ToString.Trim)
 
                         If Not drs Is Nothing Then
-                            fgSelect(row, 1) = drs(0).Item("FieldId")
+                            fgSelect(row, GridCols.Fields) = drs(0).Item("FieldId")
                             ' Column 4 keeps the dataset id of the matched field; the dictionary
                             ' lookup above reads it on later validations of this row.
-                            fgSelect(row, 4) = drs(0).Item("DsetId")
+                            fgSelect(row, GridCols.DataSets) = drs(0).Item("DsetId")
 
                             gr.FieldIsDirty = False
                             gr.FieldHasError = False
                             fgSelect.SetCellStyle(row, col, mColFieldsStyle)
                             UpdateStatus("OK")
                         Else
-                            fgSelect.SetCellStyle(row, 1, "Error")
+                            fgSelect.SetCellStyle(row, GridCols.Fields, "Error")
                             mRowWithError = row
                             UpdateStatus("Field Unknown")
                             gr.FieldHasError = True
@@ -249,7 +249,7 @@ Partial Public Class SelectWizardControl
                         UpdateStatus("OK")
                     End If
 
-                Case 2
+                Case GridCols.Operators
                     If gr.OperatorIsDirty Then
                         If Not ValidateOperator(row) Then
                             mRowWithError = row
@@ -266,19 +266,19 @@ Partial Public Class SelectWizardControl
                         UpdateStatus("OK")
                     End If
 
-                Case 3
+                Case GridCols.Values
                     If gr.ValuesIsDirty Then
                         ' A value cannot be checked without an operator; the Values cell gets the
                         ' error style because that is the cell being edited.
-                        If fgSelect(row, 2) Is Nothing OrElse fgSelect(row, 2).ToString.Length = 0 Then
+                        If fgSelect(row, GridCols.Operators) Is Nothing OrElse fgSelect(row, GridCols.Operators).ToString.Length = 0 Then
                             mRowWithError = row
-                            fgSelect.SetCellStyle(row, 3, "Error")
+                            fgSelect.SetCellStyle(row, GridCols.Values, "Error")
                             UpdateStatus("An Operator is required.")
                             Return False
                         End If
 
-                        [Operator] = TranslateOperator(fgSelect(row, 2).ToString.Trim)
-                        Value = fgSelect(row, 3).ToString
+                        [Operator] = TranslateOperator(fgSelect(row, GridCols.Operators).ToString.Trim)
+                        Value = fgSelect(row, GridCols.Values).ToString
 
                         ' 3/21/2013 - allow the user to enter "nothing" in the value field
                         ' (set the operator as a "=") - by leaving the Value field blank - and 
@@ -291,12 +291,12 @@ Partial Public Class SelectWizardControl
                             If Not [Operator] = "<" And Not [Operator] = ">" Then
                                 If drs Is Nothing OrElse drs.Length = 0 Then
                                     mRowWithError = row
-                                    fgSelect.SetCellStyle(row, 3, "Error")
+                                    fgSelect.SetCellStyle(row, GridCols.Values, "Error")
                                     UpdateStatus("Field Unknown")
                                     Return False
-                                ElseIf Not ValidateValues(TablePrefix, VerificationText, Value, fgSelect(row, 1), fgSelect(row, 2), drs(0).Item("DataType")) Then
+                                ElseIf Not ValidateValues(TablePrefix, VerificationText, Value, fgSelect(row, GridCols.Fields), fgSelect(row, GridCols.Operators), drs(0).Item("DataType")) Then
                                     mRowWithError = row
-                                    fgSelect.SetCellStyle(row, 3, "Error")
+                                    fgSelect.SetCellStyle(row, GridCols.Values, "Error")
                                     UpdateStatus(Value)
                                     Return False
                                 Else
@@ -314,12 +314,12 @@ Partial Public Class SelectWizardControl
                         Else
                             If drs Is Nothing OrElse drs.Length = 0 Then
                                 mRowWithError = row
-                                fgSelect.SetCellStyle(row, 3, "Error")
+                                fgSelect.SetCellStyle(row, GridCols.Values, "Error")
                                 UpdateStatus("Field Unknown")
                                 Return False
-                            ElseIf Not ValidateValues(TablePrefix, VerificationText, Value, fgSelect(row, 1), fgSelect(row, 2), drs(0).Item("DataType")) Then
+                            ElseIf Not ValidateValues(TablePrefix, VerificationText, Value, fgSelect(row, GridCols.Fields), fgSelect(row, GridCols.Operators), drs(0).Item("DataType")) Then
                                 mRowWithError = row
-                                fgSelect.SetCellStyle(row, 3, "Error")
+                                fgSelect.SetCellStyle(row, GridCols.Values, "Error")
                                 UpdateStatus(Value)
                                 Return False
                             Else
@@ -395,10 +395,10 @@ Partial Public Class SelectWizardControl
                     ' table and display them.
 
                     ' Has a field been selected?
-                    If fgSelect(e.Row, 1) Is Nothing Then Exit Sub
+                    If fgSelect(e.Row, GridCols.Fields) Is Nothing Then Exit Sub
 
                     ' Look up the table prefix.
-                    drs = mdsDataDictionary.Tables("DataDict").Select("FieldId='" & fgSelect(Me.mCrntGridRow, 1).ToString.Replace("'", "''") & "'", "DataSetSeq")
+                    drs = mdsDataDictionary.Tables("DataDict").Select("FieldId='" & fgSelect(Me.mCrntGridRow, GridCols.Fields).ToString.Replace("'", "''") & "'", "DataSetSeq")
 
                     If Not drs Is Nothing AndAlso drs.Length > 0 Then
                         If drs(0).Item("LookupFlag").ToString.Trim.Length = 0 And drs(0).Item("TblId").ToString.Trim.Length = 0 Then
@@ -406,17 +406,17 @@ Partial Public Class SelectWizardControl
                             Exit Sub
                         End If
                     Else
-                        DevExpress.XtraEditors.XtraMessageBox.Show("Field name'" & fgSelect(Me.mCrntGridRow, 1) & "' not found in data dictionary!", "Invalid Field", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                        DevExpress.XtraEditors.XtraMessageBox.Show("Field name'" & fgSelect(Me.mCrntGridRow, GridCols.Fields) & "' not found in data dictionary!", "Invalid Field", MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Exit Sub
                     End If
 
                     ' Has a field AND an operator been selected?
-                    If fgSelect(e.Row, 1) Is Nothing Or fgSelect(e.Row, 2) Is Nothing Then
+                    If fgSelect(e.Row, GridCols.Fields) Is Nothing Or fgSelect(e.Row, GridCols.Operators) Is Nothing Then
                         DevExpress.XtraEditors.XtraMessageBox.Show("You must choose a Field and Operator before you can choose the Values.", "Required Field & Operator", MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Exit Sub
                     End If
 
-                    If fgSelect(e.Row, 1).ToString.Length = 0 Or fgSelect(e.Row, 2).ToString.Length = 0 Then
+                    If fgSelect(e.Row, GridCols.Fields).ToString.Length = 0 Or fgSelect(e.Row, GridCols.Operators).ToString.Length = 0 Then
                         DevExpress.XtraEditors.XtraMessageBox.Show("You must choose a Field and Operator before you can choose the Values.", "Required Field & Operator", MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Exit Sub
                     End If
@@ -445,7 +445,7 @@ Partial Public Class SelectWizardControl
                         Me.mValues.Show()
                         Me.mValues.Focus()
                     Else
-                        DevExpress.XtraEditors.XtraMessageBox.Show("No values found for '" & fgSelect(Me.mCrntGridRow, 1) & "'.", "No Lookups", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                        DevExpress.XtraEditors.XtraMessageBox.Show("No values found for '" & fgSelect(Me.mCrntGridRow, GridCols.Fields) & "'.", "No Lookups", MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Exit Sub
                     End If
             End Select

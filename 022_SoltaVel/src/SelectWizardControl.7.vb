@@ -73,7 +73,7 @@ Partial Public Class SelectWizardControl
                         Me.ClearRow(Me.fgSelect.Row)
                     End If
                 Case Keys.F12
-                    If Me.fgSelect.Col = 2 Then
+                    If Me.fgSelect.Col = GridCols.Operators Then
                         Me.fgSelect.StartEditing(Me.fgSelect.Row, Me.fgSelect.Col)
                     Else
                         ' If in values column open browse window.     

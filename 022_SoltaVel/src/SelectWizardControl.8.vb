@@ -109,15 +109,14 @@ Partial Public Class SelectWizardControl
 
             Case Else
                 Select Case e.Col
-                    ' The numbers 1 and 3 must match GridCols.Fields and GridCols.Values.
-                    Case 1 'Fields - do not allow *, <, = or >
+                    Case GridCols.Fields 'Fields - do not allow *, <, = or >
                         Select Case e.KeyChar
                             Case "*"c, "<"c, "="c, ">"c
                                 e.Handled = True
                                 Beep()
                         End Select
 
-                    Case 3 'Values - do not allow <, = or >
+                    Case GridCols.Values 'Values - do not allow <, = or >
                         Select Case e.KeyChar
                             Case "<"c, "="c, ">"c
                                 e.Handled = True
@@ -169,9 +168,6 @@ Partial Public Class SelectWizardControl
         BulkTables = 2
     End Enum
 
-    ''' <summary>
-    ''' The KeyPressEdit column checks use these values as literal numbers.
-    ''' </summary>
     Public Enum GridCols As Integer
         Fields = 1
         Operators = 2

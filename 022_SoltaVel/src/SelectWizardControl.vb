@@ -210,11 +210,11 @@ Partial Public Class SelectWizardControl
 
             ' Row 1 styles of the field, operator and value columns, taken before any row gets the
             ' Error or OverFlow style.
-            Me.mColFieldsStyle = fgSelect.GetCellStyle(1, 1)
-            Me.mColOperatorsStyle = fgSelect.GetCellStyle(1, 2)
-            Me.mColValuesStyle = fgSelect.GetCellStyle(1, 3)
+            Me.mColFieldsStyle = fgSelect.GetCellStyle(1, GridCols.Fields)
+            Me.mColOperatorsStyle = fgSelect.GetCellStyle(1, GridCols.Operators)
+            Me.mColValuesStyle = fgSelect.GetCellStyle(1, GridCols.Values)
 
-            With fgSelect.Cols(2)
+            With fgSelect.Cols(GridCols.Operators)
                 .ComboList = ""
                 .DataMap = New System.Collections.SortedList()
                 ' Keys "1" to "6" follow the order of mOperators, so key n shows mOperators(n -
@@ -230,10 +230,10 @@ Partial Public Class SelectWizardControl
             '
             ' The Item column is hidden.
             '
-            fgSelect.Cols(4).Visible = False
+            fgSelect.Cols(GridCols.DataSets).Visible = False
 
-            fgSelect.Cols(3).WidthDisplay = Me.fgSelect.Width - (fgSelect.Cols(0).WidthDisplay + fgSelect.Cols(1).WidthDisplay + _
-                fgSelect.Cols(2).WidthDisplay)
+            fgSelect.Cols(GridCols.Values).WidthDisplay = Me.fgSelect.Width - (fgSelect.Cols(0).WidthDisplay + fgSelect.Cols(GridCols.Fields).WidthDisplay + _
+                fgSelect.Cols(GridCols.Operators).WidthDisplay)
             fgSelect.ShowButtons = ShowButtonsEnum.Always
             fgSelect.AllowSorting = AllowSortingEnum.None
 
