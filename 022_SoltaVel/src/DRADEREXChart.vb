@@ -629,7 +629,7 @@ Partial Public Class DRADEREXChart
                         ' Only the X axis is checked. Fewer labels than values is allowed. For
                         ' example, with 5 values, 8 + 5 fields pass and 8 + 6 fields throw
                         ' before any field is applied.
-                        If strLabels.Length - 8 > mintNoOfValues Then
+                        If strLabels.Length - NoOfNonLabelItems > mintNoOfValues Then
                             Throw New Exception("DRADEREX internal error: ""SetAxisLabels"" property -- the # of labels must be equal to the # of values.")
                         End If
                     End If

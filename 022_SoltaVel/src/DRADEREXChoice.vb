@@ -642,7 +642,7 @@ CheckFontFits:
             If msg.Msg = &H100 Then   ' WM_KEYDOWN
                 intKey = msg.WParam.ToInt32
                 Select Case intKey
-                    Case 9 ' Tab key
+                    Case Keys.Tab ' Tab key
                         ' Ctrl+Tab and Ctrl+Shift+Tab fall through to the base handling. Tab and
                         ' Shift+Tab are turned into KeyDown events for the screen to process.
                         If System.Windows.Forms.Control.ModifierKeys <> Keys.Control And System.Windows.Forms.Control.ModifierKeys <> (Keys.Control Or Keys.Shift) Then
@@ -653,10 +653,10 @@ CheckFontFits:
                             End If
                             Return True
                         End If
-                    Case 40 ' DownArrow key
+                    Case Keys.Down ' DownArrow key
                         Me.OnKeyDown(New KeyEventArgs(Keys.Down))
                         Return True
-                    Case 38 ' UpArrow key
+                    Case Keys.Up ' UpArrow key
                         Me.OnKeyDown(New KeyEventArgs(Keys.Up))
                         Return True
                 End Select

@@ -138,7 +138,7 @@ Public Class SelectWizardValuesControl
             cmdClearSelected.Enabled = cmdGetRows.Enabled
 
             ' This puts the cursor on the first data row, in the Selects column.
-            If fgValues.Rows.Count > 1 Then fgValues.Select(1, 1)
+            If fgValues.Rows.Count > 1 Then fgValues.Select(1, GridCols.Selects)
 
             'Set the status label forecolor so errors show up red
             lblStatus.ForeColor = amsSelectWizardTextBox.StatusForeColor

@@ -646,8 +646,8 @@ Partial Public Class draderexGrid
         Try
             ' CR and LF are replaced separately, so "a" CrLf "b" becomes "a  b". This keeps cell
             ' text from splitting rows or fields.
-            Dim cString As String = cellStr.Replace(Chr(13), " ")
-            cString = cString.Replace(Chr(10), " ")
+            Dim cString As String = cellStr.Replace(ControlChars.Cr, " ")
+            cString = cString.Replace(ControlChars.Lf, " ")
             cString = cString.Replace(delimiter, " "c)
 
             Return cString

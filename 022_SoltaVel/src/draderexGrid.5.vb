@@ -159,14 +159,14 @@ Partial Public Class draderexGrid
             ' filling the row number column.
             StartServerRowNum += mServerRowToLocalRowAdj
             EndServerRowNum += mServerRowToLocalRowAdj
-            ' Only data ending in Chr(30) is parsed; otherwise ColumnItem stays Nothing and no
+            ' Only data ending in ROW_SEP is parsed; otherwise ColumnItem stays Nothing and no
             ' cells are written, though the row count, sort and go-to settings from this call
             ' still apply. The trailing delimiter is cut before Split so no empty last row
-            ' appears, e.g. "r1" & Chr(30) & "r2" & Chr(30) gives two items, not three.
-            If pCommandParams(7) IsNot Nothing AndAlso pCommandParams(7).EndsWith(Chr(30)) Then
+            ' appears, e.g. "r1" & ROW_SEP & "r2" & ROW_SEP gives two items, not three.
+            If pCommandParams(7) IsNot Nothing AndAlso pCommandParams(7).EndsWith(cUtils.ROW_SEP) Then
                 ' Pick up the data, seperate it into delimited rows based on the ending delimiter and place into a string array
                 Dim ListOfEncodedRows As String = pCommandParams(7).Substring(0, pCommandParams(7).Length - 1)
-                ColumnItem = ListOfEncodedRows.Split(Chr(30))
+                ColumnItem = ListOfEncodedRows.Split(cUtils.ROW_SEP)
             End If
 
             If pCommandParams.Length >= 10 AndAlso pCommandParams(9) IsNot Nothing Then
@@ -202,8 +202,8 @@ Partial Public Class draderexGrid
                 ' For each row coming back from the server
                 For ServerRowNum = 0 To ColumnItem.Length - 1
                     Row = StartServerRowNum + ServerRowNum
-                    If ColumnItem(ServerRowNum).EndsWith(Chr(28)) Then
-                        Fields = ColumnItem(ServerRowNum).Substring(0, ColumnItem(ServerRowNum).Length - 1).Split(Chr(28))
+                    If ColumnItem(ServerRowNum).EndsWith(cUtils.FIELD_SEP) Then
+                        Fields = ColumnItem(ServerRowNum).Substring(0, ColumnItem(ServerRowNum).Length - 1).Split(cUtils.FIELD_SEP)
                     End If
 
                     ' Cols can not exceed the Cols specified at design time on the form since
