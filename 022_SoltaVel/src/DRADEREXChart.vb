@@ -340,7 +340,7 @@ Partial Public Class DRADEREXChart
                                 End If
                             Case ChartDefIndex.XAxisAutoScaleIndex
                                 If Not strColors(intIndex).Equals(String.Empty) Then
-                                    Me.AxisX.AutoScale = IIf(CStr(strColors(intIndex)).ToUpper = "Y", True, False)
+                                    Me.AxisX.AutoScale = IIf(strColors(intIndex).ToUpper = "Y", True, False)
                                 End If
                             Case ChartDefIndex.XAxisScaleUnitIndex
                                 If Not strColors(intIndex).Equals(String.Empty) Then
@@ -393,7 +393,7 @@ Partial Public Class DRADEREXChart
                                 End If
                             Case ChartDefIndex.YAxisAutoScaleIndex
                                 If Not strColors(intIndex).Equals(String.Empty) Then
-                                    Me.AxisY.AutoScale = IIf(CStr(strColors(intIndex)).ToUpper = "Y", True, False)
+                                    Me.AxisY.AutoScale = IIf(strColors(intIndex).ToUpper = "Y", True, False)
                                 End If
                             Case ChartDefIndex.YAxisScaleUnitIndex
                                 If Not strColors(intIndex).Equals(String.Empty) Then
@@ -619,7 +619,7 @@ Partial Public Class DRADEREXChart
             ' and angle.
             If strDef.Equals(String.Empty) Then
                 'Clear out all custom X axis labels
-                For intMultiPlier = 0 To CInt(axis.Labels.Count - 1)
+                For intMultiPlier = 0 To axis.Labels.Count - 1
                     axis.Labels.Item(intMultiPlier) = String.Empty
                 Next intMultiPlier
             Else

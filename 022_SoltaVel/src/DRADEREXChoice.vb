@@ -771,7 +771,7 @@ CheckFontFits:
                 ' gives 2, so the index is 3, and in "A &Apple" position 3 holds "A". With no
                 ' mnemonic char, IndexOf gives -1, so the index becomes 0 and the first character
                 ' is used as the key.
-                Me.mintMnemonicIndex = CInt(strText.IndexOf(Me.mDRADEREXChoice.MnemonicChar) + 1)
+                Me.mintMnemonicIndex = strText.IndexOf(Me.mDRADEREXChoice.MnemonicChar) + 1
                 If Me.mintMnemonicIndex > DRADEREXChoiceRadioButton.NoMnemonic Then
                     Me.mstrText = strText.Replace(Me.mDRADEREXChoice.MnemonicChar.ToString, "&")
                 Else

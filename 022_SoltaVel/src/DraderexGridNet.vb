@@ -82,7 +82,7 @@ Partial Public Class draderexGrid
             mDeferedGridAction = DeferedGridAction
             mTotalRowsToLoad = GetEmptyRowsCount(SelectedRowsOnly)
             If mTotalRowsToLoad > 0 Then
-                Dim frm As Form = cUtils.FindControlsParentForm(CType(Me, Control))
+                Dim frm As Form = cUtils.FindControlsParentForm(Me)
                 If Not frm Is Nothing Then frm.Cursor = Cursors.WaitCursor
                 Me.Enabled = False
                 mNumberOfRowsToGetPerRequest = 300
@@ -113,7 +113,7 @@ Partial Public Class draderexGrid
             mDeferedGridAction = DeferedGridActionType.None
             Me.Enabled = True
             mLoadingData = False
-            Dim frm As Form = cUtils.FindControlsParentForm(CType(Me, Control))
+            Dim frm As Form = cUtils.FindControlsParentForm(Me)
             If Not frm Is Nothing Then frm.Cursor = Cursors.Default
             If Not pf Is Nothing Then
                 pf.Close()
@@ -225,7 +225,7 @@ Partial Public Class draderexGrid
             ' reset.
             If Not (mDeferedGridAction = DeferedGridActionType.MultiLineCheckStateChange) Then
                 Me.Enabled = True
-                mFrm = cUtils.FindControlsParentForm(CType(Me, Control))
+                mFrm = cUtils.FindControlsParentForm(Me)
                 If Not mFrm Is Nothing Then mFrm.Cursor = Cursors.Default
             End If
             ' The action is cleared so a later call with no new request does nothing.

@@ -159,7 +159,7 @@ Partial Public Class SelectWizardControl
                             If (Me.mdsBulkTables.Tables("AAA").Select("tbCd='" & mTblId & "'").Length > 0) Then
                                 dtRow = Me.mdsBulkTables.Tables("AAA").Select("tbCd='" & mTblId & "'")
                                 mTableDescriptionLen = CInt(dtRow(0)("TbDesc").ToString.Substring(32, 2))
-                                mValuesFormCaption = CType(dtRow(0)("TbDesc").ToString.Substring(0, 30), String).TrimEnd
+                                mValuesFormCaption = dtRow(0)("TbDesc").ToString.Substring(0, 30).TrimEnd
                             Else
                                 Return String.Empty
                             End If
@@ -175,7 +175,7 @@ Partial Public Class SelectWizardControl
                             Dim dtRow() As DataRow = mdsCentralTables.Tables("AAA").Select("tblarg='" & mTblId & "'")
                             If (dtRow.Length > 0) Then
                                 mTableDescriptionLen = CInt(dtRow(0)("TblData").ToString.Substring(32, 2))
-                                mValuesFormCaption = CType(dtRow(0)("TblData").ToString.Substring(0, 30), String).TrimEnd
+                                mValuesFormCaption = dtRow(0)("TblData").ToString.Substring(0, 30).TrimEnd
                             Else
                                 Return String.Empty
                             End If

@@ -239,11 +239,11 @@ Public Class SelectWizardValuesControl
                     Next
                 Else
                     'selects the values on the grid    
-                    strArray = CStr(mSWF.fgSelect.Item(mCrntGridRow, GridCols.Descriptions).ToString).Split(",")
+                    strArray = mSWF.fgSelect.Item(mCrntGridRow, GridCols.Descriptions).ToString.Split(",")
                     ' The stored value is split on commas and again on spaces, so both "A1, B2"
                     ' and "A1 B2" tick rows A1 and B2. Pieces such as "A1," that keep a comma just
                     ' match nothing.
-                    strArray2 = CStr(mSWF.fgSelect.Item(mCrntGridRow, GridCols.Descriptions).ToString).Split(" ")
+                    strArray2 = mSWF.fgSelect.Item(mCrntGridRow, GridCols.Descriptions).ToString.Split(" ")
                     For lArray = 0 To strArray.Length - 1
                         For lRow = 1 To fgValues.Rows.Count - 1
                             If Trim(Convert.ToString(fgValues.Item(lRow, GridCols.Codes))).ToUpper = Trim(strArray(lArray).ToUpper) Then
@@ -314,14 +314,14 @@ Public Class SelectWizardValuesControl
             If cmdSelectAll.Enabled Then 'cmdSelectAll is enabled if all rows were retieved so all can be selected. 
                 lBlnAllSel = True
                 For lRow = 1 To fgValues.Rows.Count - 1
-                    If Not fgValues.Item(lRow, GridCols.Selects) Then lBlnAllSel = False Else lStrValue &= CStr(fgValues.Item(lRow, GridCols.Codes).ToString.TrimEnd & ", ")
+                    If Not fgValues.Item(lRow, GridCols.Selects) Then lBlnAllSel = False Else lStrValue &= fgValues.Item(lRow, GridCols.Codes).ToString.TrimEnd & ", "
                 Next
                 If lBlnAllSel Then
                     lStrValue = "*" 'Means all. Works for SQL ranges and C#Draderex itterators.
                 End If
             Else
                 For lRow = 1 To fgValues.Rows.Count - 1
-                    If fgValues.Item(lRow, GridCols.Selects) = True Then lStrValue &= CStr(fgValues.Item(lRow, GridCols.Codes).ToString.TrimEnd & ", ")
+                    If fgValues.Item(lRow, GridCols.Selects) = True Then lStrValue &= fgValues.Item(lRow, GridCols.Codes).ToString.TrimEnd & ", "
                 Next
             End If
 

@@ -776,7 +776,7 @@ Public Class draderexDropDown
     Private Sub SetWidthByLength()
         Try
             Dim oMeasurement As New Draderex.Utils.DRADEREXStringMeasurement
-            oMeasurement.Control = CType(Me, System.Windows.Forms.Control)
+            oMeasurement.Control = Me
             Dim oSize As Size = oMeasurement.Measure("_")
             Me.ClientSize = New Size(oSize.Width * mLength, Me.ClientSize.Height)
             If Me.DesignMode Then
@@ -796,7 +796,7 @@ Public Class draderexDropDown
     Private Sub SetLengthByWidth()
         Try
             Dim oMeasurement As New Draderex.Utils.DRADEREXStringMeasurement
-            oMeasurement.Control = CType(Me, System.Windows.Forms.Control)
+            oMeasurement.Control = Me
             Dim oSize As Size = oMeasurement.Measure("_")
             ' Integer division rounds down: a client width of 72 with a 7-pixel underscore gives
             ' (72 - 2) \ 7 = 10.

@@ -392,7 +392,7 @@ Partial Public Class draderexGrid
                     AddHandler tsmi.Click, AddressOf ctxFontSize_Click
                     ' menuItem is still the "Font Size..." item here, so this loop must stay
                     ' right after that item is built or the sizes attach to the wrong entry.
-                    CType(menuItem, ToolStripMenuItem).DropDownItems.Add(tsmi)
+                    menuItem.DropDownItems.Add(tsmi)
                 Next
 
                 .Items.Add(New ToolStripSeparator)

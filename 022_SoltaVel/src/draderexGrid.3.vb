@@ -192,7 +192,7 @@ Partial Public Class draderexGrid
 
             ' Determine the rows to load based on the top row and the    NumberOfRowsToGetPerRequest Number 
             ' opject property that only the programmer can set. Force loading of a minimum of 50 rows.         
-            Dim NumberOfDescreteRows As Integer = CInt(Me.BottomRow - Me.TopRow + 1)
+            Dim NumberOfDescreteRows As Integer = Me.BottomRow - Me.TopRow + 1
             Dim Scrollup As Boolean
             ' Worked example, scrolling down with 20 visible rows and a new bottom of 120:
             ' BottomRow 120, TopRow 120 - 20 + 1 = 101, so the window spans 20 rows.
@@ -200,13 +200,13 @@ Partial Public Class draderexGrid
                 ' scrolling up
                 Scrollup = False
                 TopRow = e.NewRange.r1
-                BottomRow = CInt(TopRow + NumberOfDescreteRows - 1)
+                BottomRow = TopRow + NumberOfDescreteRows - 1
             Else
                 ' scrolling down
                 Scrollup = True
                 BottomRow = e.NewRange.r2
 
-                TopRow = CInt(BottomRow - NumberOfDescreteRows + 1)
+                TopRow = BottomRow - NumberOfDescreteRows + 1
             End If
 
             If TopRow < Me.Rows.Fixed Then
@@ -253,7 +253,7 @@ Partial Public Class draderexGrid
                 End If
             Else
                 ' Upward scrolling;
-                FirstNeededToLoad = CInt(TopRow - (Me.mNumberOfRowsToGetPerRequest * 2) - 3)
+                FirstNeededToLoad = TopRow - (Me.mNumberOfRowsToGetPerRequest * 2) - 3
                 ' The search reaches back twice the batch size plus 3 rows above TopRow, e.g.
                 ' TopRow 140 with a batch of 50 gives 37. It is clamped to the first data row.
                 If FirstNeededToLoad < Me.Rows.Fixed Then

@@ -508,8 +508,8 @@ Partial Public Class draderexGrid
 
             End If
             Dim BuffUpdat As New CellRange
-            BuffUpdat.r1 = CInt(Me.TopRow)
-            BuffUpdat.r2 = CInt(Me.BottomRow)
+            BuffUpdat.r1 = Me.TopRow
+            BuffUpdat.r2 = Me.BottomRow
 
             Dim re As New RangeEventArgs(UP.OldRange, BuffUpdat)
             ' Comparing the old and new visible ranges lets rows that are not yet loaded be

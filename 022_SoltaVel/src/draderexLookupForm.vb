@@ -821,7 +821,7 @@ Public Class draderexLookupForm
         Try
             Dim strSelectedCodes As String = tblookup.draderexTextBuffer
 
-            If CType(strSelectedCodes.Trim, String).Equals(String.Empty) Then
+            If strSelectedCodes.Trim.Equals(String.Empty) Then
                 tblookup.Clear()
             Else
                 Dim iCount As Integer = tblookup.draderexMaxCodeSelections

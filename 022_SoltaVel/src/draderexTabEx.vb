@@ -493,7 +493,7 @@ Imports Draderex.Utils
                 ' TabPageCodeIndex 5 and text "Tab &Page 2".
                 intHotKeyIndex = CInt(strTabPages(intIndex).IndexOf(mMnemonicChar))
                 If intHotKeyIndex > -1 Then
-                    tabPageZ.TabPageCode = strTabPages(intIndex).Substring(CInt(intHotKeyIndex + 1), 1)
+                    tabPageZ.TabPageCode = strTabPages(intIndex).Substring(intHotKeyIndex + 1, 1)
                     tabPageZ.TabPageCodeIndex = intHotKeyIndex + 1
                     tabPageZ.Text = ParseTextHotKey(strTabPages(intIndex))
                 Else
@@ -632,7 +632,7 @@ Imports Draderex.Utils
 
     Private Function ParseTextHotKey(ByVal strText As String) As String
         Try
-            Dim intHotKeyIndex = CInt(strText.IndexOf(mMnemonicChar) + 1)
+            Dim intHotKeyIndex = strText.IndexOf(mMnemonicChar) + 1
             If intHotKeyIndex > -1 Then
                 ParseTextHotKey = strText.Replace(mMnemonicChar.ToString, "&")
             Else
@@ -965,7 +965,7 @@ Imports Draderex.Utils
     <System.ComponentModel.Browsable(False)>
     Public Property draderexOriginalEnhancement() As String Implements iDraderexBufferControl.draderexOriginalEnhancement
         Get
-            Return CStr(mOriginalEnhancement)
+            Return mOriginalEnhancement
         End Get
         Set(ByVal Value As String)
             mOriginalEnhancement = Value
