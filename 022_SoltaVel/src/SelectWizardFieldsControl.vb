@@ -277,8 +277,7 @@ Public Class SelectWizardFieldsControl
         Try
             ' &H100 is WM_KEYDOWN, and WParam holds the virtual key code.
             If msg.Msg = &H100 Then
-                Dim vParam As IntPtr = msg.WParam
-                Dim vKey As Integer = vParam.ToInt32()
+                Dim vKey As Integer = msg.WParam.ToInt32()
                 If vKey = Keys.Enter Then
                     If Me.ActiveControl Is Me.txtCodeFilter Or Me.ActiveControl Is Me.txtDescFilter Then
                         ' Calling the handler directly runs the query even while cmdGetRows is

@@ -272,8 +272,7 @@ Public Class amsSelectWizardTextBox
             ' has not yet been validated, the text is ignored (the row is left as is
             ' with no update). Shift/Enter is passed on to the base class.
             If msg.Msg = &H100 Then
-                Dim wold As IntPtr = msg.WParam
-                EnterKey = wold.ToInt32()
+                EnterKey = msg.WParam.ToInt32()
 
                 Select Case EnterKey
                     Case Keys.Enter

@@ -242,9 +242,8 @@ Partial Public Class draderexGrid
             Dim SpaceHasWidth As Integer = 2
             Dim SpaceWidth As Integer = CInt(g.MeasureString(" ", Me.Font).Width - 1)  'MeasureString().Width adds some width for whitespaces at the end.
             For N As Integer = 0 To Words.Length - 1
-                Dim w2 As String = Words(N)
                 'Using MeasureString is allowed since it's the width of just one word and if I truncate trailing spaces, I'll be fine as I'm just subtracting out "unneeded" space.
-                Dim wd As Integer = CInt(g.MeasureString(w2, Me.Font).Width - SpaceHasWidth)
+                Dim wd As Integer = CInt(g.MeasureString(Words(N), Me.Font).Width - SpaceHasWidth)
                 WordLen(N) = wd
             Next
             Dim LineWidth As Integer = 0
@@ -311,9 +310,8 @@ Partial Public Class draderexGrid
             If FontToUse Is Nothing Then FontToUse = Me.Font
             Dim SpaceWidth As Integer = CInt(g.MeasureString(" ", FontToUse).Width - 1)  'MeasureString().Width adds some width for whitespaces at the end.
             For N As Integer = 0 To Words.Length - 1
-                Dim w2 As String = Words(N)
                 'Using MeasureString is allowed since it's the width of just one word and if I truncate trailing spaces, I'll be fine as I'm just subtracting out "unneeded" space.
-                Dim wd As Integer = CInt(g.MeasureString(w2, FontToUse).Width - SpaceHasWidth)
+                Dim wd As Integer = CInt(g.MeasureString(Words(N), FontToUse).Width - SpaceHasWidth)
                 WordLen(N) = wd
                 If wd > MaxWordLen Then MaxWordLen = wd
             Next

@@ -1377,8 +1377,7 @@ Public Class draderexTextBox
             If mDeadKeyCode <> DeadKeyType.None Then
                 ' The pending deadkey turns this character into its accented form before any
                 ' other checks run.
-                Dim mDeadKey As DeadKey = New DeadKey
-                e.KeyChar = mDeadKey.MapChar(e.KeyChar, mDeadKeyCode)
+                e.KeyChar = New DeadKey().MapChar(e.KeyChar, mDeadKeyCode)
                 mDeadKeyCode = DeadKeyType.None
             End If
 
