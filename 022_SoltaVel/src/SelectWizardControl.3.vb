@@ -28,8 +28,8 @@ Partial Public Class SelectWizardControl
         ' is the trimmed Text and Sel2 joined by one space. None of them point into either box on
         ' its own.
         Dim HadError As Boolean = False
-        Dim tmpCharCount As Integer
-        Dim tmpCount = 0
+        Dim badOperatorCount As Integer
+        Dim checkedFieldCount = 0
         Dim beginIdx As Integer
 
         Dim operatorText As String = ""
@@ -235,12 +235,12 @@ Partial Public Class SelectWizardControl
                     If opIdx > -1 Then
 
                         'Find the end of the field (first value)
-                        tmpCharCount = 0
-                        ' tmpCharCount must be zero on entry. FindBeginningOfValues only adds to
+                        badOperatorCount = 0
+                        ' badOperatorCount must be zero on entry. FindBeginningOfValues only adds to
                         ' it, and it allows the "<>" pair only while the count is still zero.
-                        Dim afterOpIdx As Integer = FindBeginningOfValues(chars, opIdx, tmpCharCount)
+                        Dim afterOpIdx As Integer = FindBeginningOfValues(chars, opIdx, badOperatorCount)
 
-                        If tmpCharCount > 0 Then
+                        If badOperatorCount > 0 Then
                             HadError = True
                             UpdateStatus("Invalid Operator.")
                             AssistorTextBox.garreFenString = "Invalid Operator.  F12 for Select Wizard."
@@ -286,7 +286,7 @@ Partial Public Class SelectWizardControl
                         ' zero-length field gets the "required" message instead.
                         If searchField.Length >= 3 Then
 
-                            tmpCount += 1
+                            checkedFieldCount += 1
                             ' Validate Field
                             If Not IsValidField(searchField) Then
                                 HadError = True
@@ -531,10 +531,10 @@ Partial Public Class SelectWizardControl
     End Function
 
     Private Function FormatValues(ByVal inStr As String) As String
-        Dim tmpChars() As Char
+        Dim inChars() As Char
         Try
-            tmpChars = inStr.ToCharArray
-            For k = 0 To tmpChars.Length - 1
+            inChars = inStr.ToCharArray
+            For k = 0 To inChars.Length - 1
 
             Next
         Catch ex As Exception

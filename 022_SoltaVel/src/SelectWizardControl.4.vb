@@ -16,7 +16,7 @@ Partial Public Class SelectWizardControl
     Private Function zzFindShortestFieldName(FieldName As String, DataSet As String) As String
         Dim rslt As String
         Dim Drw() As DataRow
-        Dim sChartering As String = ""
+        Dim shortestName As String = ""
         Try
             ' Names of three characters or fewer are returned unchanged. On an exception, the
             ' result is Nothing.
@@ -32,7 +32,7 @@ Partial Public Class SelectWizardControl
                     If Drw.Length = 1 Then
                         ' The prefix is cut from the matched dictionary row, so the dictionary's
                         ' spelling is returned.
-                        sChartering = Drw(0).Item("FieldId").ToString.Substring(0, i)
+                        shortestName = Drw(0).Item("FieldId").ToString.Substring(0, i)
                         Exit For
                     End If
                 End If
@@ -40,10 +40,10 @@ Partial Public Class SelectWizardControl
             Next
 
             ' If no prefix is unique, the full name is kept.
-            If sChartering.Length = 0 Then
+            If shortestName.Length = 0 Then
                 Return FieldName
             Else
-                Return sChartering
+                Return shortestName
             End If
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in FindShortestFieldName.", ex)
@@ -608,32 +608,32 @@ Partial Public Class SelectWizardControl
     Private Sub InsertCRLFs()
         Try
             Dim rslt As String '// return string....to be returned
-            Dim tempLen As Integer
+            Dim maxLineLength As Integer
             Dim length As Integer
             Dim i As Integer
-            Dim tempSt As String
+            Dim labelText As String
 
-            tempLen = Me.AssistorTextBox.draderexLength
-            tempSt = Me.lblSelect.Text
+            maxLineLength = Me.AssistorTextBox.draderexLength
+            labelText = Me.lblSelect.Text
 
             ' Text no longer than draderexLength is copied unchanged.
-            If tempSt.Length > tempLen Then
+            If labelText.Length > maxLineLength Then
 
-                For i = 0 To tempSt.Length - 1 '// loop until the enired strng is checked 
+                For i = 0 To labelText.Length - 1 '// loop until the enired strng is checked 
 
-                    If tempLen + i > tempSt.Length Then
-                        length = tempSt.LastIndexOf(" ", tempSt.Length - 1, tempLen)
+                    If maxLineLength + i > labelText.Length Then
+                        length = labelText.LastIndexOf(" ", labelText.Length - 1, maxLineLength)
                     Else
-                        length = tempSt.LastIndexOf(" ", tempLen + i, tempLen)
+                        length = labelText.LastIndexOf(" ", maxLineLength + i, maxLineLength)
                     End If
 
                     If length = -1 Then Exit For '// no further spaces found
 
-                    If tempSt.Length - i > tempLen Then
-                        rslt = rslt & tempSt.Substring(i, length - i) _
+                    If labelText.Length - i > maxLineLength Then
+                        rslt = rslt & labelText.Substring(i, length - i) _
                             & vbNewLine
                     Else
-                        rslt = rslt & tempSt.Substring(i)
+                        rslt = rslt & labelText.Substring(i)
                         Exit For
                     End If
 
@@ -649,7 +649,7 @@ Partial Public Class SelectWizardControl
                 Me.AssistorTextBox.Text = rslt
             Else
 
-                Me.AssistorTextBox.Text = tempSt
+                Me.AssistorTextBox.Text = labelText
             End If
 
         Catch ex As Exception
@@ -684,30 +684,30 @@ Partial Public Class SelectWizardControl
             SelCtrl.Text = "" : Sel2.Text = ""
 
             ' we know at this point that the textlength has now exceeded the limit of the 2 amstextboxs
-            Dim perm As String = lblSelect.Text.Trim
+            Dim labelText As String = lblSelect.Text.Trim
             ' Worked example with charLimit 10 and "FIN=1602,DEPT=NE" (16 chars): the scan meets
             ' the comma at index 8, so the first box gets "FIN=1602" and Sel2 gets ",DEPT=NE". The
             ' leading comma stays because Trim only strips spaces.
-            If perm.Length > charLimit Then  ' charlimit is too big, break between words, then copy to each textbox
+            If labelText.Length > charLimit Then  ' charlimit is too big, break between words, then copy to each textbox
                 ' find best word spacer
 
 
                 For i As Integer = charLimit To 0 Step -1
                     ' The scan runs from charLimit down to 0, so the first box never gets more
                     ' than charLimit characters. Substring(i, 1) at i = charLimit is in range
-                    ' because perm is longer. If no comma or space is found, both boxes are left
+                    ' because labelText is longer. If no comma or space is found, both boxes are left
                     ' empty.
-                    If perm.Substring(i, 1) = "," Or perm.Substring(i, 1) = " " Then
+                    If labelText.Substring(i, 1) = "," Or labelText.Substring(i, 1) = " " Then
 
-                        SelCtrl.Text = perm.Substring(0, i).Trim
-                        Sel2.Text = perm.Substring(i).Trim
+                        SelCtrl.Text = labelText.Substring(0, i).Trim
+                        Sel2.Text = labelText.Substring(i).Trim
                         Exit For
 
                     End If
                 Next
 
             Else
-                SelCtrl.Text = perm.Substring(0)
+                SelCtrl.Text = labelText.Substring(0)
                 Exit Sub
             End If
         Catch ex As Exception

@@ -226,7 +226,7 @@ Public Class amsSelectWizardTextBox
     End Function
 
     Public Sub BreakTextAtAmsMaxLength()
-        Dim index1 As Integer, index2 As Integer
+        Dim spaceIndex As Integer, commaIndex As Integer
         Dim Sel2 As draderexTextBox
 
         Try
@@ -242,14 +242,14 @@ Public Class amsSelectWizardTextBox
                     ' text is longer here. Example: "ABC DEF GHI" with amsLength 6 finds the space
                     ' at index 3. Sel2 then gets "DEF GHI" if its amsLength is at least 7, and
                     ' this field keeps "ABC".
-                    index1 = Me.Text.LastIndexOf(" ", draderexLength)
-                    index2 = Me.Text.LastIndexOf(",", draderexLength)
-                    If Me.Text.Substring(index1 + 1).Length <= Sel2.draderexLength Then
-                        Sel2.Text = Me.Text.Substring(index1 + 1)
-                        Me.Text = Me.Text.Substring(0, index1)
-                    ElseIf (Me.Text.Substring(index2 + 1).Length <= Sel2.draderexLength) Then
-                        Sel2.Text = Me.Text.Substring(index2 + 1)
-                        Me.Text = Me.Text.Substring(0, index2)
+                    spaceIndex = Me.Text.LastIndexOf(" ", draderexLength)
+                    commaIndex = Me.Text.LastIndexOf(",", draderexLength)
+                    If Me.Text.Substring(spaceIndex + 1).Length <= Sel2.draderexLength Then
+                        Sel2.Text = Me.Text.Substring(spaceIndex + 1)
+                        Me.Text = Me.Text.Substring(0, spaceIndex)
+                    ElseIf (Me.Text.Substring(commaIndex + 1).Length <= Sel2.draderexLength) Then
+                        Sel2.Text = Me.Text.Substring(commaIndex + 1)
+                        Me.Text = Me.Text.Substring(0, commaIndex)
                     End If
                 Else
                     ' With no Sel2, the overflow is simply cut off at amsLength characters.
