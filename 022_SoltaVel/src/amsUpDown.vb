@@ -282,8 +282,8 @@ Partial Public Class amsUpDown : Inherits DRADEREXNumeric
     ''' <remarks></remarks>
     Private Sub ApplyIncrement(ByVal sngIncrement As Single)
         Try
-            Dim dblNewValue As Decimal
-            Dim dblIncrement As Decimal
+            Dim decNewValue As Decimal
+            Dim decIncrement As Decimal
             Dim sngNewValue As Single   ' Bug fix for MS Access version
             Dim intSpaceCount As Integer
 
@@ -318,16 +318,16 @@ Partial Public Class amsUpDown : Inherits DRADEREXNumeric
 
                 ' Round the new value to the desired number 
                 ' of decimal places.
-                dblNewValue = CType(sngNewValue, Decimal)
-                dblNewValue = Decimal.Round(dblNewValue, Me.DecimalDigits)
+                decNewValue = CType(sngNewValue, Decimal)
+                decNewValue = Decimal.Round(decNewValue, Me.DecimalDigits)
 
                 ' Calculate the new value and round it.
-                dblIncrement = CType(sngIncrement, Decimal)
-                dblNewValue = dblNewValue + dblIncrement
-                dblNewValue = Decimal.Round(dblNewValue, Me.DecimalDigits)
+                decIncrement = CType(sngIncrement, Decimal)
+                decNewValue = decNewValue + decIncrement
+                decNewValue = Decimal.Round(decNewValue, Me.DecimalDigits)
 
                 ' Bug fix for MS Access version:
-                sngNewValue = CType(dblNewValue, Single)
+                sngNewValue = CType(decNewValue, Single)
 
                 ' Check whether the new value is within the range
                 If Me.ValidRange(sngNewValue) Then
@@ -375,7 +375,7 @@ Partial Public Class amsUpDown : Inherits DRADEREXNumeric
     ''' <remarks></remarks>
     Private Function GetValueAsSingle(ByVal strText As String) As Single
         Try
-            Dim dblValue As Decimal, intPos As Integer
+            Dim decValue As Decimal, intPos As Integer
             Dim sngReturnValue As Single
             Dim strOutValue As String
 
@@ -411,9 +411,9 @@ Partial Public Class amsUpDown : Inherits DRADEREXNumeric
             sngReturnValue = Convert.ToSingle(strOutValue)
 
             ' Round it to the designated number of decimal places.
-            dblValue = CType(sngReturnValue, Decimal)
-            dblValue = Decimal.Round(dblValue, Me.DecimalDigits)
-            sngReturnValue = CType(dblValue, Single)
+            decValue = CType(sngReturnValue, Decimal)
+            decValue = Decimal.Round(decValue, Me.DecimalDigits)
+            sngReturnValue = CType(decValue, Single)
 
             Return sngReturnValue
 
@@ -604,9 +604,9 @@ Partial Public Class amsUpDown : Inherits DRADEREXNumeric
             ' One wheel notch reports a delta of 120, so the integer division turns the turn
             ' into whole steps. A delta of 240 gives two steps up and -120 gives one step
             ' down. A partial delta below 120 gives zero steps and leaves the value unchanged.
-            Dim sngMultiple As Integer = Convert.ToInt32(e.Delta \ 120)
+            Dim intMultiple As Integer = Convert.ToInt32(e.Delta \ 120)
             ' A negative delta gives a negative multiple, so the value decreases.
-            Call Me.ApplyIncrement(sngMultiple * Me.msngIncrement)
+            Call Me.ApplyIncrement(intMultiple * Me.msngIncrement)
         Catch ex As Exception
             Call GarreFenDlg.ShowError("An error occurred in SoltaVel:AmsUpDown:OnMouseWheel", ex)
         End Try

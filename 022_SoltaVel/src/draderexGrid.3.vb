@@ -193,17 +193,17 @@ Partial Public Class draderexGrid
             ' Determine the rows to load based on the top row and the    NumberOfRowsToGetPerRequest Number 
             ' opject property that only the programmer can set. Force loading of a minimum of 50 rows.         
             Dim NumberOfDescreteRows As Integer = Me.BottomRow - Me.TopRow + 1
-            Dim Scrollup As Boolean
+            Dim ScrollingDown As Boolean
             ' Worked example, scrolling down with 20 visible rows and a new bottom of 120:
             ' BottomRow 120, TopRow 120 - 20 + 1 = 101, so the window spans 20 rows.
             If e.NewRange.r1 < e.OldRange.r1 Then
                 ' scrolling up
-                Scrollup = False
+                ScrollingDown = False
                 TopRow = e.NewRange.r1
                 BottomRow = TopRow + NumberOfDescreteRows - 1
             Else
                 ' scrolling down
-                Scrollup = True
+                ScrollingDown = True
                 BottomRow = e.NewRange.r2
 
                 TopRow = BottomRow - NumberOfDescreteRows + 1
@@ -221,7 +221,7 @@ Partial Public Class draderexGrid
             RowsToLoad = (BottomRow - TopRow) * 3
             ' The True branch handles downward scrolling. It searches forward from TopRow for the
             ' first unloaded row.
-            If Scrollup = True Then
+            If ScrollingDown = True Then
                 LastNeededToLoad = CInt(BottomRow + RowsToLoad)
                 If LastNeededToLoad > Me.TotalRows + mServerRowToLocalRowAdj Then
                     LastNeededToLoad = Me.TotalRows + mServerRowToLocalRowAdj
