@@ -98,7 +98,7 @@ Partial Friend Class frmMain
         Try
             Const InboxDefault As Integer = 45
             Const DeletedDefault As Integer = 45
-            Dim retcode As Integer
+            Dim amsDefaultIndex As Integer
             If cEnvironment.gTraceEnabled Then GarreFenDlg.LogMessage("In frmMain:frmMain_Load")
             Dim dr As DataRow
             Dim CurrentScheme As Integer
@@ -193,10 +193,10 @@ Partial Friend Class frmMain
             'Find draderex default and current scheme
             For CurrentScheme = 0 To cboScheme.Items.Count - 1
                 ' This match is case-insensitive, but the default-scheme match below is
-                ' case-sensitive. retcode stays 0 when no such item exists, so the fallback is
+                ' case-sensitive. amsDefaultIndex stays 0 when no such item exists, so the fallback is
                 ' then the first item.
                 If cboScheme.Items.Item(CurrentScheme).ToString.ToUpper = "AMSDEFAULT" Then
-                    retcode = CurrentScheme
+                    amsDefaultIndex = CurrentScheme
                 End If
                 If cboScheme.Items.Item(CurrentScheme).ToString = mESFiles.DefaultSchemeName Then
                     cboScheme.SelectedIndex = CurrentScheme
@@ -210,7 +210,7 @@ Partial Friend Class frmMain
             'assign the default DRADEREX scheme
             If mESFiles.DefaultSchemeName.Length = 0 _
               Or cboScheme.SelectedIndex = -1 Then
-                cboScheme.SelectedIndex = retcode
+                cboScheme.SelectedIndex = amsDefaultIndex
                 mESFiles.DefaultSchemeName = "DRADEREXDefault"
             End If
 
@@ -585,7 +585,7 @@ Partial Friend Class frmMain
         Dim drs() As DataRow
         Dim es As cEnvironment
         Dim sFilename As String
-        Dim u_es As cEnvironment
+        Dim newScheme As cEnvironment
 
         Try
             ' The flag is reset in Finally, including on early returns and exceptions.
@@ -593,12 +593,12 @@ Partial Friend Class frmMain
 
             If mAddSchemeToList Then
                 ' The new scheme starts from EnvParent's current settings and becomes the default.
-                u_es = EnvParent.Clone
-                u_es.DefaultScheme = True
-                u_es.SchemeName = sSchemeName
+                newScheme = EnvParent.Clone
+                newScheme.DefaultScheme = True
+                newScheme.SchemeName = sSchemeName
                 mESFiles.DefaultSchemeName = sSchemeName
-                mESFiles.Create(u_es)
-                cboScheme.Items.Add(u_es)
+                mESFiles.Create(newScheme)
+                cboScheme.Items.Add(newScheme)
                 ' Add and make it the current scheme
                 cboScheme.SelectedIndex = cboScheme.Items.Count - 1
             Else

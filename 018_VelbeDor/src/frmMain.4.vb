@@ -71,7 +71,7 @@ Partial Friend Class frmMain
             If cEnvironment.gTraceEnabled = True Then GarreFenDlg.LogMessage("In frmMain:GetSchemeName")
 
             'get name right here
-            Dim validSchemeName As Boolean = True
+            Dim promptAgain As Boolean = True
             Dim schemeName As String
 
             Do
@@ -88,10 +88,10 @@ Partial Friend Class frmMain
                 If schemeName.Length > 7 AndAlso schemeName.Substring(0, 8).ToUpper = "DRADEREX" Then
                     DevExpress.XtraEditors.XtraMessageBox.Show("User scheme names cannot begin with DRADEREX.  Please select another name.", "Bad Scheme Name!", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Else
-                    validSchemeName = False
+                    promptAgain = False
                 End If
 
-            Loop While validSchemeName
+            Loop While promptAgain
 
             'see if exists
             If SchemeExists(schemeName) Then
