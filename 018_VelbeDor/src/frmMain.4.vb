@@ -235,7 +235,7 @@ Partial Friend Class frmMain
 
             ' Only digits and backspace (character 8) are let through. Minus signs and decimal
             ' points are rejected with a beep.
-            If Char.IsDigit(e.KeyChar) = False And e.KeyChar <> Convert.ToChar(8) Then
+            If Char.IsDigit(e.KeyChar) = False And e.KeyChar <> ControlChars.Back Then
                 e.Handled = True
                 Beep()
             End If
