@@ -686,7 +686,7 @@ Imports Draderex.Utils
                     ' open for writing, as WriteMainAppSettings does. A half-written file then
                     ' fails in ReadXml and is only logged.
                     fileStream = New FileStream(mSchemesXmlFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
-                    xmlFileReader = New System.IO.StreamReader(CType(fileStream, System.IO.Stream))
+                    xmlFileReader = New System.IO.StreamReader(fileStream)
                 Catch ioExcept As System.IO.IOException
                     GarreFenDlg.ShowError(ioExcept.Message, ioExcept)
                 Catch excep As Exception
@@ -959,7 +959,7 @@ Imports Draderex.Utils
             ' FileMode.Create empties an existing file first. If a later write fails, the file
             ' is left short, and LoadDefaultSchemeFile then treats it as corrupt.
             stream = New FileStream(SchemeName, FileMode.Create, FileAccess.Write, FileShare.Read)
-            writer = New StreamWriter(CType(stream, System.IO.Stream))
+            writer = New StreamWriter(stream)
             writer.WriteLine("VelbeDor Settings file.")
             ' ToWin32 keeps only red, green and blue, as red + green×256 + blue×65536. For
             ' example, R=0, G=&H41, B=&H82 is written as 8536320. Alpha and colour names are
@@ -1082,7 +1082,7 @@ Imports Draderex.Utils
                                             FileMode.Open, FileAccess.Read, FileShare.Read)
                 End Try
             End Try
-            reader = New StreamReader(CType(eStream, System.IO.Stream))
+            reader = New StreamReader(eStream)
 
             Try
                 ' The header line is read but not checked.
@@ -1406,7 +1406,7 @@ Imports Draderex.Utils
                 ' partway, the file is left incomplete, and the next GetAppSettings logs the
                 ' XmlException and keeps the defaults.
                 fileStream = New FileStream(mSchemesXmlFile, FileMode.Create, FileAccess.Write, FileShare.ReadWrite)
-                xmlFileWriter = New StreamWriter(CType(fileStream, System.IO.Stream))
+                xmlFileWriter = New StreamWriter(fileStream)
             Catch ioExcep As IOException
                 GarreFenDlg.ShowError(ioExcep.Message, ioExcep)
             Catch excep As Exception
