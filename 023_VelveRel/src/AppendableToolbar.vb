@@ -92,7 +92,7 @@ Public Class AppendableToolbar
                     ' just added.
                     tbAppendableButton.ImageIndex = .Count - 1
                 End If
-                intButtonAppendedIndex = mtbAppendTo.Buttons.Add(CType(tbAppendableButton, Windows.Forms.ToolBarButton))
+                intButtonAppendedIndex = mtbAppendTo.Buttons.Add(tbAppendableButton)
                 If blnIsFirstButtonAppended Then
                     blnIsFirstButtonAppended = False
                     ' Unappend counts back down to this index.
