@@ -107,10 +107,8 @@ Public Class frmPowerGrid
     End Sub
 
     Private Sub AddGroupSubMenu()
-        Dim ascDescDlg As String = "Ascending"
-        Dim ascDescDsc As String = "Descending"
-        Dim itemAsc As New MenuItem(ascDescDlg)
-        Dim itemDesc As New MenuItem(ascDescDsc)
+        Dim itemAsc As New MenuItem("Ascending")
+        Dim itemDesc As New MenuItem("Descending")
 
         ctxGroup.MenuItems.Add(itemAsc)
         ctxGroup.MenuItems.Add(itemDesc)
