@@ -119,40 +119,40 @@ Public Class frmPowerGrid
     End Sub
 
     Private Sub AddZoomSubMenu()
-        Dim item As New MenuItem("200%")
-        Dim item2 As New MenuItem("175%")
-        Dim item3 As New MenuItem("150%")
-        Dim item4 As New MenuItem("125%")
-        Dim item5 As New MenuItem("100%")
-        Dim item6 As New MenuItem("75%")
-        Dim item7 As New MenuItem("50%")
-        Dim item8 As New MenuItem("25%")
-        Dim item9 As New MenuItem("Auto Zoom")
-        Dim item10 As New MenuItem("Custom")
+        Dim item200 As New MenuItem("200%")
+        Dim item175 As New MenuItem("175%")
+        Dim item150 As New MenuItem("150%")
+        Dim item125 As New MenuItem("125%")
+        Dim item100 As New MenuItem("100%")
+        Dim item75 As New MenuItem("75%")
+        Dim item50 As New MenuItem("50%")
+        Dim item25 As New MenuItem("25%")
+        Dim itemAutoZoom As New MenuItem("Auto Zoom")
+        Dim itemCustom As New MenuItem("Custom")
 
         ' Auto Zoom is added first and Custom last, so this menu has the same order as the main
         ' Zoom menu. ZoomLevelCheck depends on that when it checks indexes 0 to 9 here.
-        ctxZoomLvl.MenuItems.Add(item9)
-        ctxZoomLvl.MenuItems.Add(item)
-        ctxZoomLvl.MenuItems.Add(item2)
-        ctxZoomLvl.MenuItems.Add(item3)
-        ctxZoomLvl.MenuItems.Add(item4)
-        ctxZoomLvl.MenuItems.Add(item5)
-        ctxZoomLvl.MenuItems.Add(item6)
-        ctxZoomLvl.MenuItems.Add(item7)
-        ctxZoomLvl.MenuItems.Add(item8)
-        ctxZoomLvl.MenuItems.Add(item10)
+        ctxZoomLvl.MenuItems.Add(itemAutoZoom)
+        ctxZoomLvl.MenuItems.Add(item200)
+        ctxZoomLvl.MenuItems.Add(item175)
+        ctxZoomLvl.MenuItems.Add(item150)
+        ctxZoomLvl.MenuItems.Add(item125)
+        ctxZoomLvl.MenuItems.Add(item100)
+        ctxZoomLvl.MenuItems.Add(item75)
+        ctxZoomLvl.MenuItems.Add(item50)
+        ctxZoomLvl.MenuItems.Add(item25)
+        ctxZoomLvl.MenuItems.Add(itemCustom)
 
-        AddHandler item.Click, AddressOf Zoom
-        AddHandler item2.Click, AddressOf Zoom
-        AddHandler item3.Click, AddressOf Zoom
-        AddHandler item4.Click, AddressOf Zoom
-        AddHandler item5.Click, AddressOf Zoom
-        AddHandler item6.Click, AddressOf Zoom
-        AddHandler item7.Click, AddressOf Zoom
-        AddHandler item8.Click, AddressOf Zoom
-        AddHandler item9.Click, AddressOf Zoom
-        AddHandler item10.Click, AddressOf Zoom
+        AddHandler item200.Click, AddressOf Zoom
+        AddHandler item175.Click, AddressOf Zoom
+        AddHandler item150.Click, AddressOf Zoom
+        AddHandler item125.Click, AddressOf Zoom
+        AddHandler item100.Click, AddressOf Zoom
+        AddHandler item75.Click, AddressOf Zoom
+        AddHandler item50.Click, AddressOf Zoom
+        AddHandler item25.Click, AddressOf Zoom
+        AddHandler itemAutoZoom.Click, AddressOf Zoom
+        AddHandler itemCustom.Click, AddressOf Zoom
 
 
     End Sub
@@ -779,7 +779,7 @@ Public Class frmPowerGrid
         End Try
     End Sub
 
-    Private Sub MenuItem2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFilterbyExample.Click
+    Private Sub mnuFilterbyExample_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFilterbyExample.Click
         DraderexGridCtl2.draderexFilterExample()
     End Sub
 
@@ -849,7 +849,7 @@ Public Class frmPowerGrid
         End Try
     End Sub
 
-    Private Sub MenuItem2_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOptionsGroupDsc.Click
+    Private Sub mnuOptionsGroupDsc_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOptionsGroupDsc.Click
         DraderexGridCtl2.draderexSortTotalGroups(False)
     End Sub
 
