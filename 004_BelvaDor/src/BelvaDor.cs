@@ -55,7 +55,7 @@ namespace BelvaDor
             Label tempLabel = null;
             DRADEREXStringMeasurement draderexStringMeasure = null;
             bool bDRADEREXFontFound = false;
-            string DraderexMissinfFontMsg = "The DRADEREX font is not available. Please reboot your workstation. If that does not correct " +
+            string DraderexMissingFontMsg = "The DRADEREX font is not available. Please reboot your workstation. If that does not correct " +
                                        "the problem please contact DRADEREX for assistance.";
             draderexStringMeasure = new DRADEREXStringMeasurement();
             tempLabel = new Label();
@@ -89,7 +89,7 @@ namespace BelvaDor
                     }
                     catch (Exception)
                     {
-                        MessageBox.Show(DraderexMissinfFontMsg, "Missing Font!", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        MessageBox.Show(DraderexMissingFontMsg, "Missing Font!", MessageBoxButtons.OK, MessageBoxIcon.Error);
                         return false;
                     }
                 }
@@ -102,7 +102,7 @@ namespace BelvaDor
                 }
                 if (!bDRADEREXFontFound)
                 {
-                    MessageBox.Show(DraderexMissinfFontMsg, "Missing Font!", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                    MessageBox.Show(DraderexMissingFontMsg, "Missing Font!", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     return false;
                 }
                 draderexFont = new Font("DRADEREX01", 9.75f, FontStyle.Regular, GraphicsUnit.Point, 0);
@@ -116,14 +116,14 @@ namespace BelvaDor
                 }
                 catch (Exception)
                 {
-                    MessageBox.Show(DraderexMissinfFontMsg, "Missing Font!", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                    MessageBox.Show(DraderexMissingFontMsg, "Missing Font!", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     return false;
                 }
                 return true;
             }
             catch (Exception)
             {
-                MessageBox.Show(DraderexMissinfFontMsg, "Missing Font!", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                MessageBox.Show(DraderexMissingFontMsg, "Missing Font!", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 return false;
             }
             finally
@@ -310,7 +310,7 @@ namespace BelvaDor
             }
         }
 
-        public static PanelSize GetBestPanelSize(int CurrentClientSizeWdith, int CurrentClientSizeHeight)
+        public static PanelSize GetBestPanelSize(int CurrentClientSizeWidth, int CurrentClientSizeHeight)
         {
             try
             {
@@ -324,7 +324,7 @@ namespace BelvaDor
                     // The table runs from the largest font to the smallest, so the first panel
                     // that fits is the largest one that fits. If none fits, the loop ends and the
                     // last entry (the smallest) is returned. An empty table gives null.
-                    if (!(fittingPanelSize.PanelWidth > CurrentClientSizeWdith || fittingPanelSize.PanelHeight > CurrentClientSizeHeight))   // the first panel that fits within the client area
+                    if (!(fittingPanelSize.PanelWidth > CurrentClientSizeWidth || fittingPanelSize.PanelHeight > CurrentClientSizeHeight))   // the first panel that fits within the client area
                     {
                         break;
                     }
