@@ -208,8 +208,7 @@ namespace BelvaDor
             {
                 get
                 {
-                    Size NewSize = new Size(mPanelWidth, mPanelHeight);
-                    return NewSize;
+                    return new Size(mPanelWidth, mPanelHeight);
                 }
             }
 
