@@ -1055,7 +1055,7 @@ Imports Draderex.Utils
     Friend Function LoadDefaultSchemeFile(ByVal SchemeFileName As String) As Boolean
         Dim eStream As FileStream
         Dim reader As StreamReader
-        Dim welcomeMessage As String
+        Dim headerLine As String
         Try
             Try
                 ' If another process has the file open for writing, FileShare.Read makes this
@@ -1086,7 +1086,7 @@ Imports Draderex.Utils
 
             Try
                 ' The header line is read but not checked.
-                welcomeMessage = reader.ReadLine
+                headerLine = reader.ReadLine
                 ' Text that isn't an integer throws InvalidCastException and is handled as a
                 ' corrupt file below.
                 ColorBgForm = ColorTranslator.FromWin32(CType(reader.ReadLine, Integer))
