@@ -465,7 +465,7 @@ namespace PivotChartLib
       // event source.
       Guid guid = new Guid ( "{840BA01E-6AE5-4E67-B37A-8A58BDD04333}" );
       m_ConnectionPointContainer.FindConnectionPoint ( ref guid , out point ) ;
-      m_ConnectionPoint = (UCOMIConnectionPoint)point ;
+      m_ConnectionPoint = point ;
       m_aEventSinkHelpers = new ArrayList();
       return;
     }
