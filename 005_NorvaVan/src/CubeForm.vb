@@ -179,8 +179,7 @@ Public Class CubeForm
     End Sub
 
     Private Sub mCubeToolbar_ButtonClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs) Handles mCubeToolbar.ButtonClick
-        Dim intIndex As Integer = mCubeToolbar.Buttons.IndexOf(e.Button)
-        Select Case intIndex
+        Select Case mCubeToolbar.Buttons.IndexOf(e.Button)
             Case 0
                 OpenCubeView()
             Case 2
