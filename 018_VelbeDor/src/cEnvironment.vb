@@ -591,7 +591,7 @@ Imports Draderex.Utils
                 Dim iMsgBox As Draderex.Utils.amsMessageBox = New Draderex.Utils.amsMessageBox()
                 ' pParent.Handle is read here, so with tab 3 a Nothing parent ends in the
                 ' Catch before the dialog opens.
-                iMsgBox.MsgBox((pParent.Handle.ToInt32()), "Retention Rules have not yet been setup for your system. The Retention Rules dialog will now be shown so you can complete this step. Once Retention Rules have been setup for your system you will no longer see this message.", "Setup Retention Rules", 8192)
+                iMsgBox.MsgBox((pParent.Handle.ToInt32()), "Retention Rules have not yet been setup for your system. The Retention Rules dialog will now be shown so you can complete this step. Once Retention Rules have been setup for your system you will no longer see this message.", "Setup Retention Rules", draderexMessageBox.mbFlags.TASKMODAL)
             End If
             frm.StartPosition = FormStartPosition.CenterParent
             frm.ShowDialog(pParent)
