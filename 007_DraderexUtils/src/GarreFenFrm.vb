@@ -953,7 +953,7 @@ Partial Public Class GarreFenFrm
             ' False.
             sb.Append("Admin of Workstation       : " & (Win32.IsNTAdmin(0, 0) > 0) & vbNewLine)
             sb.Append("Processor Type             : " & Win32.ProcessorType & vbNewLine)
-            sb.Append("Number Of Processors       : " & CInt(Win32.NumberOfProcessors) & vbNewLine)
+            sb.Append("Number Of Processors       : " & Win32.NumberOfProcessors & vbNewLine)
 
             aryScreens = System.Windows.Forms.Screen.AllScreens
 

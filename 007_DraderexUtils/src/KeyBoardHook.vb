@@ -379,7 +379,7 @@ Public Class KeyBoardHook
                             ' VK_PACKET is the virtual key Windows reports for Unicode characters
                             ' injected with KEYEVENTF_UNICODE. It is swallowed in every state and
                             ' never replayed.
-                            If CBool(.WParam = KeyBoardHookMessages.VK_PACKET) Then
+                            If .WParam = KeyBoardHookMessages.VK_PACKET Then
                                 e.consumed = True                 'We always toss this key
                                 KeyInfo.Consumed = False
                             End If

@@ -753,9 +753,9 @@ Imports Draderex.Utils.GarreFenDlg
 
       'No longer use colors defined in Schemes.xml - Not needed anymore.
       'Data gets updated in Scheme.xml but application uses DRADEREXDefault.DraderexESF
-      mDS.Tables("UserSchemesDetail").Rows(0)("colorBgForm") = CInt(&HC8C8C8)
-      mDS.Tables("UserSchemesDetail").Rows(0)("colorBgpanel") = CInt(&HF0F0F0)
-      mDS.Tables("UserSchemesDetail").Rows(0)("ColorBgKeyable") = CInt(&HD5E2C2)
+      mDS.Tables("UserSchemesDetail").Rows(0)("colorBgForm") = &HC8C8C8
+      mDS.Tables("UserSchemesDetail").Rows(0)("colorBgpanel") = &HF0F0F0
+      mDS.Tables("UserSchemesDetail").Rows(0)("ColorBgKeyable") = &HD5E2C2
 
       With mDS.Tables("MainAppSettings")
         ' Row 0 always exists because the constructor adds it. The columns are untyped, so values
@@ -1621,24 +1621,24 @@ Imports Draderex.Utils.GarreFenDlg
       row.Item("SchemeID") = schemeNo
       ' Colours are stored as Win32 integers, with red in the low byte, the form that
       ' ColorTranslator.FromWin32 reads back.
-      row.Item("colorBgForm") = CInt(&HC8C8C8)
-      row.Item("colorBgpanel") = CInt(&HF0F0F0)
+      row.Item("colorBgForm") = &HC8C8C8
+      row.Item("colorBgpanel") = &HF0F0F0
       row.Item("colorFGFieldHeadings") = 8536320
-      row.Item("colorFGUnderLine") = CInt(&H88)
+      row.Item("colorFGUnderLine") = &H88
       row.Item("colorFGLines") = 10329344
-      row.Item("ColorFgNonKeyable") = CInt(&H0)
-      row.Item("ColorBgKeyable") = CInt(&HD5E2C2)
-      row.Item("ColorFgKeyable") = CInt(&H0)
-      row.Item("ColorBgError") = CInt(&HA0B515)
-      row.Item("ColorFgError") = CInt(&HC1)
-      row.Item("ColorBgMessage") = CInt(&HC6F7FF)
-      row.Item("ColorFgMessage") = CInt(&H1AFF)
-      row.Item("ColorBgFKeys") = CInt(&HDFBEB5)
-      row.Item("ColorFgFKeys") = CInt(&H0)
-      row.Item("ColorBGGrid") = CInt(&HFFFFFF)
-      row.Item("ColorFGGridLines") = CInt(&H0)
-      row.Item("ColorBGGridHeading") = CInt(&HDFBEB5)
-      row.Item("ColorFGGridHeading") = CInt(&H0)
+      row.Item("ColorFgNonKeyable") = &H0
+      row.Item("ColorBgKeyable") = &HD5E2C2
+      row.Item("ColorFgKeyable") = &H0
+      row.Item("ColorBgError") = &HA0B515
+      row.Item("ColorFgError") = &HC1
+      row.Item("ColorBgMessage") = &HC6F7FF
+      row.Item("ColorFgMessage") = &H1AFF
+      row.Item("ColorBgFKeys") = &HDFBEB5
+      row.Item("ColorFgFKeys") = &H0
+      row.Item("ColorBGGrid") = &HFFFFFF
+      row.Item("ColorFGGridLines") = &H0
+      row.Item("ColorBGGridHeading") = &HDFBEB5
+      row.Item("ColorFGGridHeading") = &H0
       mDS.Tables("UserSchemesDetail").Rows.Add(row)
 
       row = mDS.Tables("UserSchemeFiles").NewRow

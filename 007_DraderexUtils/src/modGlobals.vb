@@ -73,11 +73,11 @@ Module modGlobals
             ' a Double that CShort rounds to even, so 21 gives 10 and 23 gives 12.
             If gInsertMode = True Then
                 ' Set a thin caret
-                CreateCaret(CInt(crntField.Handle.ToInt32), 0, 1, lngTextHeight)
+                CreateCaret(crntField.Handle.ToInt32, 0, 1, lngTextHeight)
                 ShowCaret(crntField.Handle.ToInt32)
             Else
                 ' Set a solid caret
-                CreateCaret(CInt(crntField.Handle.ToInt32), 0, CShort(lngTextHeight / 2), lngTextHeight)
+                CreateCaret(crntField.Handle.ToInt32, 0, CShort(lngTextHeight / 2), lngTextHeight)
                 ' A newly created caret starts hidden, so ShowCaret must follow each CreateCaret.
                 ShowCaret(crntField.Handle.ToInt32)
             End If

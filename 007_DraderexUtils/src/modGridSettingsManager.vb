@@ -46,7 +46,7 @@ Public Module modGridSettingsManager
             ' A cached entry whose Gs is Nothing marks a pending delete, so a removed layout
             ' returns Nothing here without reading the database.
             If Not GsCacheEntry Is Nothing Then
-                Return DirectCast(GsCacheEntry, GsCacheEntry).Gs
+                Return GsCacheEntry.Gs
             End If
 
             '--- Load from database -----
@@ -321,7 +321,7 @@ Public Module modGridSettingsManager
             If Not Rows Is Nothing Then
                 For Each row As DataRow In Rows.Rows
                     CheckIfAutoAdjustGridFieldExists(row)
-                    RecId = CStr(row("RecID").ToString.TrimEnd)
+                    RecId = row("RecID").ToString.TrimEnd
                     ' Existing rows for this key are deleted in the same batch before the
                     ' insert, and the last RecId found is reused for the new rows.
                     Sql.Append("Delete From MuClientGridSettings Where RecId= '" & RecId & "' ; ")
