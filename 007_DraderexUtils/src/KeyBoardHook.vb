@@ -362,7 +362,7 @@ Public Class KeyBoardHook
 
                             If Not mFormHasKeyableFields And TypeOf cUtils.MdiMainForm.ActiveControl Is Form And _
                             mFormIsDraderexFormBase Then
-                                If .WParam.ToInt32 = &H28 Or .WParam.ToInt32 = &H26 Or .WParam.ToInt32 = &H27 Or .WParam.ToInt32 = &H25 Then
+                                If .WParam.ToInt32 = Keys.Down Or .WParam.ToInt32 = Keys.Up Or .WParam.ToInt32 = Keys.Right Or .WParam.ToInt32 = Keys.Left Then
                                     ' Down-Arrow, Up-Arrow, Right-Arrow, Left-Arrow
 
                                     If mLogToFile Then
