@@ -174,10 +174,10 @@ Public Class ByteConv
         Try
             ' A zero length leaves retVal unset, so an empty payload returns Nothing.
             ReDim tBytes(0 To CommandRecLen - 1)
-            Dim i2 As Integer = StartIdx
-            For i1 As Integer = 0 To CommandRecLen - 1
-                tBytes(i1) = bytes(i2)
-                i2 += 1
+            Dim srcIdx As Integer = StartIdx
+            For destIdx As Integer = 0 To CommandRecLen - 1
+                tBytes(destIdx) = bytes(srcIdx)
+                srcIdx += 1
             Next
 
 

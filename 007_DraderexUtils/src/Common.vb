@@ -417,7 +417,7 @@ Public Class Common
                 Dim MinStdDiff As Integer = 999
                 Dim MinMinAutoDiff As Integer = 999
                 Dim df As Integer
-                Dim sz1 As Size
+                Dim lastSz As Size
                 FontIndex = 0
                 Dim lastFnt As Font = Nothing
                 Dim keptLast As Boolean = False
@@ -433,7 +433,7 @@ Public Class Common
                         If Not lastFnt Is Nothing Then
                             ' Only heights within MinVal to MaxVal are kept. FontIndex rises only
                             ' on an add, so Index always equals the position in GridFontList.
-                            If sz1.Height >= MinVal AndAlso sz1.Height <= MaxVal Then
+                            If lastSz.Height >= MinVal AndAlso lastSz.Height <= MaxVal Then
                                 Dim charSz As SizeF
                                 Using g As Graphics = msr.Control.CreateGraphics
                                     charSz = g.MeasureString(FontTestText, lastFnt)
@@ -446,12 +446,12 @@ Public Class Common
                                 ' sizes run largest first. Starting differences of 999 exclude
                                 ' heights 999 or more away. If no font is in range, both indexes
                                 ' keep their earlier values.
-                                df = Math.Abs(StdVal - sz1.Height)
+                                df = Math.Abs(StdVal - lastSz.Height)
                                 If df < MinStdDiff Then
                                     MinStdDiff = df
                                     mStdGridFontIndex = FontIndex
                                 End If
-                                df = Math.Abs(MinAutoVal - sz1.Height)
+                                df = Math.Abs(MinAutoVal - lastSz.Height)
                                 If df < MinMinAutoDiff Then
                                     MinMinAutoDiff = df
                                     mMinAutoFontIndex = FontIndex
@@ -463,7 +463,7 @@ Public Class Common
                     End If
                     If lastFnt IsNot Nothing AndAlso Not keptLast Then lastFnt.Dispose()
                     keptLast = False
-                    sz1 = sz
+                    lastSz = sz
                     lastFnt = msr.Control.Font
                 Next LblFontSize
                 ' True only after both lists are filled.

@@ -105,11 +105,11 @@ Public Class Connections
                 If files(i).Extension = ".DraderexCF" Or files(i).Extension = ".DraderexCNF" Then
 
 
-                    Dim UserName1 As String = files(i).Name.Substring(0, files(i).Name.IndexOf("."))
+                    Dim connectionName As String = files(i).Name.Substring(0, files(i).Name.IndexOf("."))
                     Dim aConnection As New Connection
                     aConnection.ConnectionType = Connection.ConnectionTypes.DraderexCNF
                     aConnection.ConnectionFileName = ApplicationDirectory.Directory + "\Users\" + files(i).Name
-                    aConnection.ConnectionName = UserName1
+                    aConnection.ConnectionName = connectionName
                     ' The list is not cleared first, so calling this again adds a second entry for
                     ' each file.
                     Add(aConnection)

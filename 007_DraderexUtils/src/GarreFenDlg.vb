@@ -364,11 +364,11 @@ Partial Public Class GarreFenDlg
     Private Shared Sub ShowErrorOnMainThread(ByVal errorString As String, ByVal errorObject As System.Exception, ByVal CurrentMenuOption As String, ByVal CurrentScreen As String)
         Try
 
-            Dim garreFenFrmx As New GarreFenFrm()
+            Dim newErrDlg As New GarreFenFrm()
             ' The Closed handler is what advances the queue, so every error form must have it
             ' attached or waiting forms are never shown.
-            AddHandler garreFenFrmx.Closed, AddressOf GarreFen_Closed
-            With garreFenFrmx
+            AddHandler newErrDlg.Closed, AddressOf GarreFen_Closed
+            With newErrDlg
                 .ErrString = errorString
                 If errorObject IsNot Nothing Then .ErrObject = errorObject
                 If (CurrentMenuOption IsNot Nothing) AndAlso (CurrentMenuOption.Length > 0) Then
@@ -387,7 +387,7 @@ Partial Public Class GarreFenDlg
             End With
 
             ' enqueue the failing screen object
-            mErrorQue.Enqueue(garreFenFrmx)
+            mErrorQue.Enqueue(newErrDlg)
             ' Only the form that finds the queue empty is shown here. Later forms wait in
             ' mErrorQue until GarreFen_Closed shows them, so a burst of errors produces a
             ' chain of dialogs rather than a stack of them.
@@ -395,7 +395,7 @@ Partial Public Class GarreFenDlg
                 ' This marks the queue head as the form on screen, so GarreFen_Closed
                 ' removes it before showing the next one.
                 mQueuedAndShown = True
-                garreFenFrmx.Show()
+                newErrDlg.Show()
             End If
         Catch errExc As Exception
             Dim Msg As String
@@ -432,11 +432,11 @@ Partial Public Class GarreFenDlg
     ''*****************************************************************************
     Private Shared Sub ShowErrorWithoutMDI(ByVal errorString As String, ByVal errorObject As System.Exception, ByVal CurrentMenuOption As String, ByVal CurrentScreen As String)
         Try
-            Dim draderex As New GarreFenFrm()
+            Dim errDlg As New GarreFenFrm()
             ' Closing this modal form also runs GarreFen_Closed, which can show a form
             ' waiting in mErrorQue.
-            AddHandler draderex.Closed, AddressOf GarreFen_Closed
-            With draderex
+            AddHandler errDlg.Closed, AddressOf GarreFen_Closed
+            With errDlg
                 .ErrString = errorString
                 If errorObject IsNot Nothing Then .ErrObject = errorObject
                 If (CurrentMenuOption IsNot Nothing) AndAlso (CurrentMenuOption.Length > 0) Then

@@ -80,7 +80,7 @@ Public Class UserSettingsSavedInDatabaseOnServer
     '****************************************************************
     Public Sub SaveUserSettings()
         Try
-            Dim Q As String, Q1 As String, Q2 As String
+            Dim quotedUserID As String, insertPrefix As String, insertSuffix As String
             Dim sb As Text.StringBuilder
             ' Nothing is written unless something changed, both connections are set and there is a
             ' user ID. Each of these cases, including a plain "nothing changed", only logs the
@@ -88,33 +88,33 @@ Public Class UserSettingsSavedInDatabaseOnServer
             If mNeedToSave AndAlso Not mPdbConn Is Nothing AndAlso Not oConn Is Nothing AndAlso oConn.UserID.Length > 0 Then
                 ' The user key is upper-cased and its quotes are doubled. GetUserSettings builds
                 ' the same form, and the two must stay identical or saved rows will not be found.
-                Q = oConn.UserID.ToUpper.Replace("'", "''")
+                quotedUserID = oConn.UserID.ToUpper.Replace("'", "''")
                 sb = New Text.StringBuilder
 
                 ' Remove current rows
                 ' Insert value for all settings
-                Q1 = "Insert into MuClientSysSettings Values ('" & Q & "','"
-                Q2 = "') ; "
+                insertPrefix = "Insert into MuClientSysSettings Values ('" & quotedUserID & "','"
+                insertSuffix = "') ; "
                 ' The delete and the inserts go as one batch. Every setting row for the user is
                 ' replaced, so a setting not written below is lost on the next save.
-                sb.Append("Delete from MuClientSysSettings where UserName = '" & Q & "' ; ")
+                sb.Append("Delete from MuClientSysSettings where UserName = '" & quotedUserID & "' ; ")
 
-                sb.Append(Q1 & "MenuTabWidth','" & mUserSettings.MenuTabWidth & Q2)
-                sb.Append(Q1 & "FavoritesTabWidth','" & mUserSettings.FavoritesTabWidth & Q2)
-                sb.Append(Q1 & "FilesTabWidth','" & mUserSettings.FilesTabWidth & Q2)
-                sb.Append(Q1 & "StartUpTab','" & mUserSettings.TabToShowOnStartup & Q2)
-                sb.Append(Q1 & "RetentionDaysInbox','" & mUserSettings.RetentionDaysInbox & Q2)
-                sb.Append(Q1 & "RetentionDaysDeleted','" & mUserSettings.RetentionDaysDeleted & Q2)
-                sb.Append(Q1 & "TreeViewFontSize','" & mUserSettings.TreeViewFontSize & Q2)
-                sb.Append(Q1 & "FavoritesFontSize','" & mUserSettings.FavoritesFontSize & Q2)
-                sb.Append(Q1 & "ShowUnderLineLetters','" & mUserSettings.ShowUnderLineLetters.ToString() & Q2)
-                sb.Append(Q1 & "DisableDocumentCache','" & mUserSettings.DisableDocumentCache.ToString() & Q2)
-                sb.Append(Q1 & "RecentItemsToShow','" & mUserSettings.RecentItemsToShow.ToString() & Q2)
-                sb.Append(Q1 & "RecentDeliveriesToShow','" & mUserSettings.RecentDeliveriesToShow.ToString() & Q2)
-                sb.Append(Q1 & "HistoryItemsToShow','" & mUserSettings.HistoryItemsToShow.ToString() & Q2)
-                sb.Append(Q1 & "SizeOfMenuToolbarStatusBar','" & mUserSettings.SizeOfMenuToolbarStatusBar.ToString() & Q2)
-                sb.Append(Q1 & "SizeOfStandardAutoSizeGridFont','" & mUserSettings.SizeOfStandardAutoSizeGridFont.ToString() & Q2)
-                sb.Append(Q1 & "UnlockGridAutoSize','" & mUserSettings.UnlockGridAutoSize.ToString() & Q2)
+                sb.Append(insertPrefix & "MenuTabWidth','" & mUserSettings.MenuTabWidth & insertSuffix)
+                sb.Append(insertPrefix & "FavoritesTabWidth','" & mUserSettings.FavoritesTabWidth & insertSuffix)
+                sb.Append(insertPrefix & "FilesTabWidth','" & mUserSettings.FilesTabWidth & insertSuffix)
+                sb.Append(insertPrefix & "StartUpTab','" & mUserSettings.TabToShowOnStartup & insertSuffix)
+                sb.Append(insertPrefix & "RetentionDaysInbox','" & mUserSettings.RetentionDaysInbox & insertSuffix)
+                sb.Append(insertPrefix & "RetentionDaysDeleted','" & mUserSettings.RetentionDaysDeleted & insertSuffix)
+                sb.Append(insertPrefix & "TreeViewFontSize','" & mUserSettings.TreeViewFontSize & insertSuffix)
+                sb.Append(insertPrefix & "FavoritesFontSize','" & mUserSettings.FavoritesFontSize & insertSuffix)
+                sb.Append(insertPrefix & "ShowUnderLineLetters','" & mUserSettings.ShowUnderLineLetters.ToString() & insertSuffix)
+                sb.Append(insertPrefix & "DisableDocumentCache','" & mUserSettings.DisableDocumentCache.ToString() & insertSuffix)
+                sb.Append(insertPrefix & "RecentItemsToShow','" & mUserSettings.RecentItemsToShow.ToString() & insertSuffix)
+                sb.Append(insertPrefix & "RecentDeliveriesToShow','" & mUserSettings.RecentDeliveriesToShow.ToString() & insertSuffix)
+                sb.Append(insertPrefix & "HistoryItemsToShow','" & mUserSettings.HistoryItemsToShow.ToString() & insertSuffix)
+                sb.Append(insertPrefix & "SizeOfMenuToolbarStatusBar','" & mUserSettings.SizeOfMenuToolbarStatusBar.ToString() & insertSuffix)
+                sb.Append(insertPrefix & "SizeOfStandardAutoSizeGridFont','" & mUserSettings.SizeOfStandardAutoSizeGridFont.ToString() & insertSuffix)
+                sb.Append(insertPrefix & "UnlockGridAutoSize','" & mUserSettings.UnlockGridAutoSize.ToString() & insertSuffix)
 
                 mPdbConn.ExecuteNonQuery(sb.ToString)
                 ' The flag is cleared only after the batch runs without an exception. After a
