@@ -307,7 +307,7 @@ Public Class cUtils
 
         Dim re As Regex
         Dim m As Match
-        Dim rx, RegexTable As String
+        Dim RegexTable As String
         Dim RegexOpt As RegexOptions
 
         If Include Then
@@ -325,9 +325,7 @@ Public Class cUtils
             RegexOpt = RegexOptions.IgnoreCase
         End If
 
-        rx = RegexTable
-
-        re = New Regex(rx, RegexOpt)
+        re = New Regex(RegexTable, RegexOpt)
         m = re.Match(Source, Start)
         If m.Success Then
             Return m.Index
@@ -346,7 +344,7 @@ Public Class cUtils
 
         Dim re As Regex
         Dim m As Match
-        Dim rx, RegexTable As String
+        Dim RegexTable As String
         Dim RegexOpt As RegexOptions
 
         If Include Then
@@ -359,9 +357,7 @@ Public Class cUtils
             RegexOpt = RegexOptions.IgnoreCase
         End If
 
-        rx = RegexTable
-
-        re = New Regex(rx, RegexOpt)
+        re = New Regex(RegexTable, RegexOpt)
 
         '   I first tried specifing RegexOptions.RightToLeft in the constructor,
         '   but it does not work when using m = re.Match(Source, Start).
