@@ -298,10 +298,9 @@ Public Class About
             GetAssemblyAttributes.Name = FullName(0)
             Dim Version As String() = FullName(1).Split(CChar("="))
             GetAssemblyAttributes.Version = Version(1)
-            Dim VersionInfo As String = GetAssemblyAttributes.Version
             ' Four dot-separated parts are expected. If there are fewer, the indexing throws, the
             ' catch clears Name, and SetFieldDefaults then changes nothing.
-            Dim VersionNumbers As String() = VersionInfo.Split(CChar("."))
+            Dim VersionNumbers As String() = GetAssemblyAttributes.Version.Split(CChar("."))
             Me.mMajor = VersionNumbers(0)
             Me.mMinor = VersionNumbers(1)
             Me.mRevision = VersionNumbers(2)
