@@ -230,10 +230,10 @@ Module Module1
 
         fsplash.Hide()
         If mInstallFujitsuCobol Then
-            Dim v As String
+            Dim installedCobolVersion As String
 
-            v = GetCobolRuntimeVersion.Substring(0, 4)
-            If v < strCobolVerWeExpect Then
+            installedCobolVersion = GetCobolRuntimeVersion.Substring(0, 4)
+            If installedCobolVersion < strCobolVerWeExpect Then
                 MessageBox.Show("The Fujitsu Runtime upgrade did not install as expected.  Perhaps you will need an Administrator to install this for you.  You can attempt to use DRADEREX without the upgrade but the old version is known to cause reliability issues with Windows 7 and 8.  This problem needs to be corrected soon.", "Fujitsu runtime did not install properly.", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
         End If
@@ -528,10 +528,10 @@ Module Module1
                             'assume this is a cobol client install/upgrade (not a developer PC).
                             fvi = FileVersionInfo.GetVersionInfo(updatefn) 'we want the Version of the FILE not the product version.
                             If fvi.FileVersion IsNot Nothing Then
-                                Dim v As String
-                                v = GetCobolRuntimeVersion.Substring(0, 4)
+                                Dim installedCobolVersion As String
+                                installedCobolVersion = GetCobolRuntimeVersion.Substring(0, 4)
                                 strCobolVerWeExpect = fvi.FileVersion.Substring(0, 4)
-                                If v < strCobolVerWeExpect Then
+                                If installedCobolVersion < strCobolVerWeExpect Then
                                     'upgrade not present (or needed).
                                     If Not CanElevateToAdmin() Then
                                         MessageBox.Show("A Fujitsu Runtime update needs to be installed but requires a user with Administrator privileges." & vbCrLf & "Please have someone with Administrative privileges logon to your workstation to finish the update.", "Fujitsu Runtime install", MessageBoxButtons.OK, MessageBoxIcon.Information)
