@@ -40,8 +40,7 @@ Friend Class MathStuff
     Public Function BinToDec(ByVal value As String) As Long
         ' Convert reads the string as two's complement, so 64 ones give -1. An invalid or empty
         ' string throws.
-        Dim result As Long = Convert.ToInt64(value, 2)
-        Return result
+        Return Convert.ToInt64(value, 2)
     End Function
 
     Public Function Dec2Any(ByVal number As Long, ByVal base As Short) As String
@@ -78,8 +77,7 @@ Friend Class MathStuff
     End Function
 
     Public Function HexToDec(ByVal value As String) As Long
-        Dim result As Long = Convert.ToInt64(value, 16)
-        Return result
+        Return Convert.ToInt64(value, 16)
     End Function
 
     ''' <summary>

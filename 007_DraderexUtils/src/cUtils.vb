@@ -876,7 +876,6 @@ Public Class cUtils
 
         Try
             Dim tmpStr As String
-            Dim tmpDate As Date
             tmpStr = datePart.Substring(0, 2) & "/" & _
                 datePart.Substring(2, 2) & "/" & _
                 datePart.Substring(4, 2) & " " & _
@@ -888,8 +887,7 @@ Public Class cUtils
             ' only in month-first cultures; the error text carries the culture name. Example:
             ' "123124" and "235959" give 12/31/2024 23:59:59 under en-US. Any failure shows
             ' the error and returns the default Date, 1/1/0001.
-            tmpDate = Date.Parse(tmpStr)
-            Return tmpDate
+            Return Date.Parse(tmpStr)
 
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred fixing the time. Current Culture: " & Thread.CurrentThread.CurrentCulture.DisplayName, ex)
@@ -959,11 +957,9 @@ Public Class cUtils
         ' MM-DD-YY format - used in table rows
 
         Try
-            Dim tmpStr As String
             ' Reads fixed positions of YYYYMMDD: "20241231" gives "12-31-24". Input shorter
             ' than 8 characters goes to the error dialog and returns Nothing.
-            tmpStr = inDate.Substring(4, 2) & "-" & inDate.Substring(6, 2) & "-" & inDate.Substring(2, 2)
-            Return tmpStr
+            Return inDate.Substring(4, 2) & "-" & inDate.Substring(6, 2) & "-" & inDate.Substring(2, 2)
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred converting date from server. Current Culture: " & Thread.CurrentThread.CurrentCulture.DisplayName, ex)
         Finally
@@ -1008,7 +1004,7 @@ Public Class cUtils
     Public Function ConvertTimeToServer(ByVal inTime As String) As String
 
         ' Reformat a time VB.NET format of HH:MM:SS to server format - HHMMSS
-        Dim tmpStr, Hour, Minutes, Seconds As String
+        Dim Hour, Minutes, Seconds As String
         Try
             If inTime.IndexOf(":") = -1 Then
                 Return Nothing
@@ -1022,8 +1018,7 @@ Public Class cUtils
             If Hour.Length = 1 Then Hour = Hour.PadLeft(2, "0")
             If Minutes.Length = 1 Then Minutes = Minutes.PadLeft(2, "0")
             If Seconds.Length = 1 Then Seconds = Seconds.PadLeft(2, "0")
-            tmpStr = Hour & Minutes & Seconds
-            Return tmpStr
+            Return Hour & Minutes & Seconds
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred converting time to server.", ex)
         Finally
