@@ -101,7 +101,7 @@ Partial Public Class GarreFenDlg : Implements IDisposable
             ' A Nothing message leaves slot 0 as Nothing.
             If errorString Is Nothing Then
             Else
-                aoError(0) = CStr(errorString)
+                aoError(0) = errorString
             End If
             aoError(1) = Nothing
             aoError(2) = Nothing
@@ -142,10 +142,10 @@ Partial Public Class GarreFenDlg : Implements IDisposable
 
             If errorString Is Nothing Then
             Else
-                aoError(0) = CStr(errorString)
+                aoError(0) = errorString
             End If
             If errorObject IsNot Nothing Then
-                aoError(1) = CType(errorObject, Exception)
+                aoError(1) = errorObject
             End If
             aoError(2) = Nothing
             aoError(3) = Nothing
@@ -182,10 +182,10 @@ Partial Public Class GarreFenDlg : Implements IDisposable
 
             If errorString Is Nothing Then
             Else
-                aoError(0) = CStr(errorString)
+                aoError(0) = errorString
             End If
             If errorObject IsNot Nothing Then
-                aoError(1) = CType(errorObject, Exception)
+                aoError(1) = errorObject
             End If
             If CurrentMenuOption IsNot Nothing AndAlso CurrentMenuOption.Length > 0 Then
                 aoError(2) = CurrentMenuOption
@@ -226,10 +226,10 @@ Partial Public Class GarreFenDlg : Implements IDisposable
 
             If errorString Is Nothing Then
             Else
-                aoError(0) = CStr(errorString)
+                aoError(0) = errorString
             End If
             If errorObject IsNot Nothing Then
-                aoError(1) = CType(errorObject, Exception)
+                aoError(1) = errorObject
             End If
             If CurrentMenuOption IsNot Nothing AndAlso CurrentMenuOption.Length > 0 Then
                 aoError(2) = CurrentMenuOption
