@@ -577,7 +577,7 @@ Partial Public Class GarreFenFrm
     ''' <returns>System.String.</returns>
     Private Function GetFileInfoFromDirs() As String
         Dim sb As StringBuilder
-        Dim NotAVailible As String = "Unknown"
+        Dim NotAvailable As String = "Unknown"
 
         Try
 
@@ -601,7 +601,7 @@ Partial Public Class GarreFenFrm
                     If oFileVersionInfo.FileVersion Is Nothing Then
                         ' Columns are 35 and 20 wide. PadRight never cuts, so longer names
                         ' push the later columns to the right.
-                        sb.Append(fi.Name.PadRight(35) & NotAVailible.PadRight(20) & fi.LastWriteTime & vbNewLine)
+                        sb.Append(fi.Name.PadRight(35) & NotAvailable.PadRight(20) & fi.LastWriteTime & vbNewLine)
                     Else
                         sb.Append(fi.Name.PadRight(35) & oFileVersionInfo.FileVersion.PadRight(20) & fi.LastWriteTime & vbNewLine)
                     End If
@@ -619,7 +619,7 @@ Partial Public Class GarreFenFrm
                 Dim oFileVersionInfo As FileVersionInfo = FileVersionInfo.GetVersionInfo(fi.FullName)
 
                 If oFileVersionInfo.FileVersion Is Nothing Then
-                    sb.Append(fi.Name.PadRight(35) & NotAVailible.PadRight(20) & fi.LastWriteTime & vbNewLine)
+                    sb.Append(fi.Name.PadRight(35) & NotAvailable.PadRight(20) & fi.LastWriteTime & vbNewLine)
                 Else
                     sb.Append(fi.Name.PadRight(35) & oFileVersionInfo.FileVersion.PadRight(20) & fi.LastWriteTime & vbNewLine)
                 End If
