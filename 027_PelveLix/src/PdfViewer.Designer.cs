@@ -718,7 +718,7 @@ namespace PelveLix
             [MethodImpl(MethodImplOptions.Synchronized)]
             set
             {
-                ItemClickEventHandler value1 = BarButtonItem1_ItemClick;
+                ItemClickEventHandler value1 = PdfFileEmailBarItem1_ItemClick;
                 if (this._PdfFileEmailBarItem1 != null)
                 {
                     this._PdfFileEmailBarItem1.ItemClick -= value1;
@@ -826,7 +826,7 @@ namespace PelveLix
         }
 
 
-        private void BarButtonItem1_ItemClick(object sender, ItemClickEventArgs e)
+        private void PdfFileEmailBarItem1_ItemClick(object sender, ItemClickEventArgs e)
         {
             string sName = e.Item.Name;
             if (string.CompareOrdinal(sName, "PdfFileEmailBarItem1") == 0)
