@@ -878,10 +878,10 @@ namespace PelveLix
         private void FullscreenToggle_ItemClick(object sender, ItemClickEventArgs e)
         {
             if (MdiParent == null && FormBorderStyle == System.Windows.Forms.FormBorderStyle.None)
-                mUnFullScreenTheForm((TelvaRen.TelvaRenMDIChildForm)this);
+                mUnFullScreenTheForm(this);
             else
             {
-                mFullScreenTheForm((TelvaRen.TelvaRenMDIChildForm)this);
+                mFullScreenTheForm(this);
             }
         }
     }
