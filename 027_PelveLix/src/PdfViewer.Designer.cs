@@ -774,8 +774,7 @@ namespace PelveLix
         {
             FullscreenToggle.Glyph = Draderex.Utils.cUtils.GetIcon("FullScreenToggleAsSvg", 16);
             Viewer.ZoomMode = DevExpress.XtraPdfViewer.PdfZoomMode.FitToWidth;
-            var cmd = new DevExpress.XtraPdfViewer.Commands.PdfHandToolCommand(Viewer);
-            cmd.Execute();
+            new DevExpress.XtraPdfViewer.Commands.PdfHandToolCommand(Viewer).Execute();
         }
 
         private void PdfViewer_KeyDown(object sender, System.Windows.Forms.KeyEventArgs e)
@@ -790,15 +789,13 @@ namespace PelveLix
 
                 case (int)System.Windows.Forms.Keys.Left:
                     {
-                        var cmd = new DevExpress.XtraPdfViewer.Commands.PdfPreviousPageCommand(Viewer);
-                        cmd.Execute();
+                        new DevExpress.XtraPdfViewer.Commands.PdfPreviousPageCommand(Viewer).Execute();
                         break;
                     }
 
                 case (int)System.Windows.Forms.Keys.Right:
                     {
-                        var cmd = new DevExpress.XtraPdfViewer.Commands.PdfNextPageCommand(Viewer);
-                        cmd.Execute();
+                        new DevExpress.XtraPdfViewer.Commands.PdfNextPageCommand(Viewer).Execute();
                         break;
                     }
             }
@@ -828,8 +825,7 @@ namespace PelveLix
 
         private void PdfFileEmailBarItem1_ItemClick(object sender, ItemClickEventArgs e)
         {
-            string sName = e.Item.Name;
-            if (string.CompareOrdinal(sName, "PdfFileEmailBarItem1") == 0)
+            if (string.CompareOrdinal(e.Item.Name, "PdfFileEmailBarItem1") == 0)
             {
                 mSendingFromToolBarButton = true;
                 GarreFenDlg.LogMessage("Send Email - PdfViewer.ToolStrip1_ItemClicked");
@@ -852,9 +848,7 @@ namespace PelveLix
 
         private void ShowBusyMailClientMessage()
         {
-            string sMsg;
-            sMsg = MailSendManager.MAPIInfo.DefaultMailClient + " is busy servicing another Mail Send Request. " + "Please try to send your mail again later.";
-            XtraMessageBox.Show(this, sMsg, "Send Main", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information);
+            XtraMessageBox.Show(this, MailSendManager.MAPIInfo.DefaultMailClient + " is busy servicing another Mail Send Request. " + "Please try to send your mail again later.", "Send Main", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information);
         }
 
         private void SendMailComplete_Callback(Email lastEmailSent)
