@@ -224,12 +224,12 @@ Public Class TextViewer
             Loop While (Not aLine Is Nothing)
             ' NUL characters are shown as "@". The text box takes its text as null-terminated, so
             ' a NUL would end the displayed text at that point.
-            sAllData = sAllData.Replace(Chr(0), "@")
+            sAllData = sAllData.Replace(vbNullChar, "@")
             rtbViewer.Text = sAllData
 
             rtbViewer.BackColor = SystemColors.Window
         Catch ex As System.IO.IOException
-            XtraMessageBox.Show(ex.Message & Chr(13) & Chr(10) & ex.StackTrace, "TextViewer Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            XtraMessageBox.Show(ex.Message & vbCrLf & ex.StackTrace, "TextViewer Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in ReadFileToText.", ex)
         Finally
@@ -371,7 +371,7 @@ Public Class TextViewer
             mGridLoaded = True
 
         Catch ex As IO.IOException
-            XtraMessageBox.Show(ex.Message & Chr(13) & Chr(10) & ex.StackTrace, "TextViewer Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            XtraMessageBox.Show(ex.Message & vbCrLf & ex.StackTrace, "TextViewer Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in lanviLio.ReadFileToGrid.", ex)
         Finally
@@ -551,7 +551,7 @@ Public Class TextViewer
             End If
 
         Catch ex As IO.IOException
-            XtraMessageBox.Show(ex.Message & Chr(13) & Chr(10) & ex.StackTrace, "TextViewer Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            XtraMessageBox.Show(ex.Message & vbCrLf & ex.StackTrace, "TextViewer Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in CommaSeparatedFile.", ex)
         Finally
