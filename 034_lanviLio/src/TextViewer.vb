@@ -1059,8 +1059,7 @@ Public Class TextViewer
             Dim ame As Email = MailSendManager.CreateMail(fi.FullName)
 
             If (MailSendManager.RunawayState = True) Then
-                Dim logMessage As String = "TextViewer.ToolStrip1_ItemClicked()"
-                MailSendManager.ShowRunawayMessage(logMessage)
+                MailSendManager.ShowRunawayMessage("TextViewer.ToolStrip1_ItemClicked()")
                 Exit Sub
             End If
             Dim sendIsOngoing As Boolean = MailSendManager.SendMail(ame, AddressOf SendMailComplete_Callback, MailSendType.Synchronous)
