@@ -1155,64 +1155,64 @@ Public Class AMSReport
                 ' factor is 0.5, so an offset of 25 becomes 12.5 and then 13.
                 If ((.X <> intIPos_X) Or (.Y <> intIPos_Y)) And (.X > 0 And .Y > 0) Then
 
-                    Dim FX As Single = Convert.ToSingle(.X / intIPos_X)
-                    Dim FY As Single = Convert.ToSingle(.Y / intIPos_Y)
-                    Dim Tmp As Single
+                    Dim sngFactorX As Single = Convert.ToSingle(.X / intIPos_X)
+                    Dim sngFactorY As Single = Convert.ToSingle(.Y / intIPos_Y)
+                    Dim sngScaled As Single
 
-                    Dim val As Integer
+                    Dim intScaled As Integer
 
-                    Tmp = intIPos_X * FX
-                    val = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(Tmp)))
-                    If Tmp > val Then
-                        val = val + 1
+                    sngScaled = intIPos_X * sngFactorX
+                    intScaled = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(sngScaled)))
+                    If sngScaled > intScaled Then
+                        intScaled = intScaled + 1
                     End If
-                    intIPos_X = val
+                    intIPos_X = intScaled
 
-                    Tmp = intIPos_Y * FY
-                    val = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(Tmp)))
-                    If Tmp > val Then
-                        val = val + 1
+                    sngScaled = intIPos_Y * sngFactorY
+                    intScaled = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(sngScaled)))
+                    If sngScaled > intScaled Then
+                        intScaled = intScaled + 1
                     End If
-                    intIPos_Y = val
+                    intIPos_Y = intScaled
 
-                    Tmp = rectClipBox.Width * FX
-                    val = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(Tmp)))
-                    If Tmp > val Then
-                        val = val + 1
+                    sngScaled = rectClipBox.Width * sngFactorX
+                    intScaled = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(sngScaled)))
+                    If sngScaled > intScaled Then
+                        intScaled = intScaled + 1
                     End If
-                    rectClipBox.Width = val
-                    Tmp = rectClipBox.Height * FY
-                    val = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(Tmp)))
-                    If Tmp > val Then
-                        val = val + 1
+                    rectClipBox.Width = intScaled
+                    sngScaled = rectClipBox.Height * sngFactorY
+                    intScaled = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(sngScaled)))
+                    If sngScaled > intScaled Then
+                        intScaled = intScaled + 1
                     End If
-                    rectClipBox.Height = val
+                    rectClipBox.Height = intScaled
 
-                    Tmp = intAIX_Left * FX
-                    val = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(Tmp)))
-                    If Tmp > val Then
-                        val = val + 1
+                    sngScaled = intAIX_Left * sngFactorX
+                    intScaled = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(sngScaled)))
+                    If sngScaled > intScaled Then
+                        intScaled = intScaled + 1
                     End If
-                    intAIX_Left = val
-                    Tmp = intAIY_Top * FY
-                    val = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(Tmp)))
-                    If Tmp > val Then
-                        val = val + 1
+                    intAIX_Left = intScaled
+                    sngScaled = intAIY_Top * sngFactorY
+                    intScaled = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(sngScaled)))
+                    If sngScaled > intScaled Then
+                        intScaled = intScaled + 1
                     End If
-                    intAIY_Top = val
+                    intAIY_Top = intScaled
 
-                    Tmp = intIWidth * FX
-                    val = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(Tmp)))
-                    If Tmp > val Then
-                        val = val + 1
+                    sngScaled = intIWidth * sngFactorX
+                    intScaled = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(sngScaled)))
+                    If sngScaled > intScaled Then
+                        intScaled = intScaled + 1
                     End If
-                    intIWidth = val
-                    Tmp = intIHeight * FY
-                    val = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(Tmp)))
-                    If Tmp > val Then
-                        val = val + 1
+                    intIWidth = intScaled
+                    sngScaled = intIHeight * sngFactorY
+                    intScaled = Convert.ToInt32(Decimal.Truncate(Convert.ToDecimal(sngScaled)))
+                    If sngScaled > intScaled Then
+                        intScaled = intScaled + 1
                     End If
-                    intIHeight = val
+                    intIHeight = intScaled
                 End If
             End With
 

@@ -23,37 +23,37 @@ Public Class AMSUserProfileDirectory
     '
     Public Function GetUserProfilePathName(ByVal strFileName As String) As String
 
-        Dim strBigString As String = String.Empty
-        Dim strBigString1 As String
+        Dim strPathName As String = String.Empty
+        Dim strProfileBuffer As String
         Dim intIndx As Integer
         Dim lRetVal As Integer
         If mblnWindows98 Or mblnWindowsNT Then
-            strBigString = System.Windows.Forms.Application.ExecutablePath
+            strPathName = System.Windows.Forms.Application.ExecutablePath
             ' Cuts at the last folder separator (a backslash on Windows) so only the executable's
             ' folder remains.
-            intIndx = strBigString.LastIndexOf(System.IO.Path.DirectorySeparatorChar)
-            strBigString = strBigString.Substring(0, intIndx)
+            intIndx = strPathName.LastIndexOf(System.IO.Path.DirectorySeparatorChar)
+            strPathName = strPathName.Substring(0, intIndx)
             'replace "c:\AMS\UserNumber.Exe" with "c:\AMS" and add File Name to end of path name
-            strBigString = strBigString & "\" & strFileName
+            strPathName = strPathName & "\" & strFileName
 
         Else
             ' Any failure, including a zero return, is swallowed here, and the empty path is
             ' returned.
             Try
-                strBigString1 = Space(255)
+                strProfileBuffer = Space(255)
                 Dim MyValue As String = "%USERPROFILE%"
-                lRetVal = ExpandEnvironmentStrings(MyValue, strBigString1, 255)
+                lRetVal = ExpandEnvironmentStrings(MyValue, strProfileBuffer, 255)
 
                 If lRetVal = 0 Then
                     Throw New RVException("ExpandEnvironmentStrings() failed.   Can't get user profile.", -1, "AMSPreferencesDirectory.GetDirectory")
                 End If
                 ' The returned count includes the terminating null, so one character is dropped:
                 ' "C:\Users\x" (10 characters) returns 11.
-                strBigString = strBigString1.Substring(0, lRetVal - 1) & "\" & strFileName
+                strPathName = strProfileBuffer.Substring(0, lRetVal - 1) & "\" & strFileName
             Catch ex As Exception
             End Try
         End If
-        Return strBigString
+        Return strPathName
         '
     End Function
     '

@@ -407,14 +407,14 @@ Public Class ApplicationStarterForm
 
     Private Sub SendMailComplete_Callback(lastEmailSent As Email)
         ' Get the current SynchronizationContext for the UI thread 
-        Dim mys As SynchronizationContext = SynchronizationContext.Current
+        Dim uiContext As SynchronizationContext = SynchronizationContext.Current
 
         ' Current is read on whichever thread invokes this callback. When that thread has a
         ' context, the completion is posted to it; otherwise it runs inline.
-        If mys IsNot Nothing Then
+        If uiContext IsNot Nothing Then
             ' Use the Post method of the SynchronizationContext class to 
             ' execute the completion handler
-            mys.Post(New SendOrPostCallback(Sub() SendMailComplete(lastEmailSent)), Nothing)
+            uiContext.Post(New SendOrPostCallback(Sub() SendMailComplete(lastEmailSent)), Nothing)
         Else
             SendMailComplete(lastEmailSent)
         End If
@@ -496,8 +496,8 @@ Public Class ApplicationStarterForm
             strPathName = Environment.ExpandEnvironmentVariables(strPathName)
             '- Start the process
             ps = Utils.StartProcess(strPathName, ChrW(34) & mstrExportedFileName & ChrW(34), False, False, ProcessWindowStyle.Maximized, False)
-        Catch A As Exception
-            DevExpress.XtraEditors.XtraMessageBox.Show(A.Message, "Application Startup Error", MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
+        Catch ex As Exception
+            DevExpress.XtraEditors.XtraMessageBox.Show(ex.Message, "Application Startup Error", MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
         Finally
             '- Make sure we dispose the process object here.  The most common occurrence would be when the open
             '  verb was not setup properly resulting in an exception.  Luckily, we unconditionally call dispose
@@ -791,8 +791,8 @@ Public Class ApplicationStarterForm
                 FindProgramForOpeningPDFs = strPathName
             End If
 
-        Catch A As Exception
-            GarreFenDlg.ShowError("An error occurred while looking for a program to open PDF files.", A)
+        Catch ex As Exception
+            GarreFenDlg.ShowError("An error occurred while looking for a program to open PDF files.", ex)
         Finally
         End Try
 

@@ -164,9 +164,9 @@ Public Class CommandLine
         Dim intPosArg_Beg As Integer
         Dim intLastArg_End As Integer
         Dim strComposite As String
-        Dim intCntr4 As Integer
+        Dim intJoinCntr As Integer
         Dim intUBound As Integer
-        Dim intCntr5 As Integer
+        Dim intShiftCntr As Integer
 
         ' A zero-length array also takes the Else branch, but neither loop runs there, so
         ' nothing is set.
@@ -209,10 +209,10 @@ Public Class CommandLine
                     ' The elements from start to end are joined with single spaces, whatever
                     ' spacing the original text had.
                     strComposite = String.Empty
-                    For intCntr4 = intPosArg_Beg To intEndArgCntr
-                        If mstrCmdLineArgs(intCntr4).Length > 0 Then
-                            strComposite = strComposite & mstrCmdLineArgs(intCntr4)
-                            If intCntr4 < intEndArgCntr Then
+                    For intJoinCntr = intPosArg_Beg To intEndArgCntr
+                        If mstrCmdLineArgs(intJoinCntr).Length > 0 Then
+                            strComposite = strComposite & mstrCmdLineArgs(intJoinCntr)
+                            If intJoinCntr < intEndArgCntr Then
                                 strComposite = strComposite & Space(1)
                             End If
                         Else
@@ -228,9 +228,9 @@ Public Class CommandLine
                     intLastArg_End = mstrCmdLineArgs.Length - 1
                     ' This shifts every element after the quoted group down to sit right after
                     ' the joined element. In the example, element 3 moves to index 2.
-                    For intCntr5 = intEndArgCntr + 1 To intLastArg_End
-                        mstrCmdLineArgs(intPosArg_Beg + 1 + intCntr5 - (intEndArgCntr + 1)) = mstrCmdLineArgs(intCntr5)
-                    Next intCntr5
+                    For intShiftCntr = intEndArgCntr + 1 To intLastArg_End
+                        mstrCmdLineArgs(intPosArg_Beg + 1 + intShiftCntr - (intEndArgCntr + 1)) = mstrCmdLineArgs(intShiftCntr)
+                    Next intShiftCntr
                     ' The new upper bound is the old one minus the number of elements folded
                     ' in. In the example, 3 - (2 - 1) = 2.
                     intUBound = intLastArg_End - (intEndArgCntr - intPosArg_Beg)

@@ -1411,7 +1411,7 @@ Public Class Viewer
         Dim bOriginalLandscape As Boolean
         Dim dlgPrintDialog As PrintDialog = Nothing
         Dim dlgFixMarginsForm As FixMarginsForm = Nothing
-        Dim bOriginalPaperSize As PaperSize = Nothing
+        Dim objOriginalPaperSize As PaperSize = Nothing
         Dim ObjCustomPaper As PaperSize
         Dim strModification As String = Nothing
         Dim strOldPrinterName As String
@@ -1436,10 +1436,10 @@ Public Class Viewer
                     mReport.TotalPages
             End With
 
-            ' bOriginalPaperSize stays Nothing unless the paper size is locked, and it is read
+            ' objOriginalPaperSize stays Nothing unless the paper size is locked, and it is read
             ' only under that same condition.
             If mReport.PaperSizeLocked Then
-                bOriginalPaperSize = mReport.DefaultPageSettings.PaperSize
+                objOriginalPaperSize = mReport.DefaultPageSettings.PaperSize
             End If
             If mReport.PageOrientationLocked Then
                 bOriginalLandscape = mReport.DefaultPageSettings.Landscape
@@ -1467,7 +1467,7 @@ Public Class Viewer
 
                     ' Only the paper kind is compared. A different size entry with the same kind
                     ' does not count as a change.
-                    If Not CType(bOriginalPaperSize.Kind, [Enum]).Equals(mReport.DefaultPageSettings.PaperSize.Kind) Then _
+                    If Not CType(objOriginalPaperSize.Kind, [Enum]).Equals(mReport.DefaultPageSettings.PaperSize.Kind) Then _
                         blnPaperSizeWasChanged = True
                 End If
 
@@ -1525,7 +1525,7 @@ Public Class Viewer
                     Else
                         If blnPaperSizeWasChanged Then
                             blnPaperSizeWasChanged = False
-                            mReport.DefaultPageSettings.PaperSize = bOriginalPaperSize
+                            mReport.DefaultPageSettings.PaperSize = objOriginalPaperSize
                         End If
                         If blnOrientationWasChanged Then
                             blnOrientationWasChanged = False
