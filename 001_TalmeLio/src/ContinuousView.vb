@@ -36,7 +36,7 @@ Friend NotInheritable Class ContinuousView
             End If
 
             If yMove > 0 Then
-                ScrollToVerticalPosition(CInt(vsb.Value - yMove))
+                ScrollToVerticalPosition(vsb.Value - yMove)
             End If
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in ContinuousView.OnPageUpKey.", ex)
@@ -59,7 +59,7 @@ Friend NotInheritable Class ContinuousView
             End If
 
             If yMove > 0 Then
-                ScrollToVerticalPosition(CInt(vsb.Value + yMove))
+                ScrollToVerticalPosition(vsb.Value + yMove)
             End If
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in ContinuousView.OnPageDownKey.", ex)
@@ -103,7 +103,7 @@ Friend NotInheritable Class ContinuousView
             End If
 
             If yMove > 0 Then
-                ScrollToVerticalPosition(CInt(vsb.Value + yMove))
+                ScrollToVerticalPosition(vsb.Value + yMove)
             End If
             ' This runs even when nothing moved, so the current page number stays in step with the
             ' scroll position.
@@ -127,7 +127,7 @@ Friend NotInheritable Class ContinuousView
                 yMove = vsb.Value
             End If
             If yMove > 0 Then
-                ScrollToVerticalPosition(CInt(vsb.Value - yMove))
+                ScrollToVerticalPosition(vsb.Value - yMove)
             End If
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in ContinuousView.OnUpArrowKey.", ex)
@@ -147,7 +147,7 @@ Friend NotInheritable Class ContinuousView
                 yMove = Me.mVirtualSize.Height - Me.mrvp.Height - vsb.Value
             End If
             If yMove > 0 Then
-                ScrollToVerticalPosition(CInt(vsb.Value + yMove))
+                ScrollToVerticalPosition(vsb.Value + yMove)
             End If
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in ContinuousView.OnDownArrowKey.", ex)
@@ -262,7 +262,7 @@ Friend NotInheritable Class ContinuousView
             End With
 
             If mViewer.mHScrollBar.Value >= mViewer.mHScrollBar.Maximum Then
-                mViewer.mHScrollBar.Value = CInt(mViewer.mHScrollBar.Maximum - mrvp.Width)
+                mViewer.mHScrollBar.Value = mViewer.mHScrollBar.Maximum - mrvp.Width
             End If
 
             Return New Point(mViewer.mHScrollBar.Value, intScrollPosY)
