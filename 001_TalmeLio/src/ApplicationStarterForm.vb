@@ -495,7 +495,7 @@ Public Class ApplicationStarterForm
             '  is the only place the GetShellOpenCommandPathName function is used.
             strPathName = Environment.ExpandEnvironmentVariables(strPathName)
             '- Start the process
-            ps = Utils.StartProcess(strPathName, ChrW(34) & mstrExportedFileName & ChrW(34), False, False, ProcessWindowStyle.Maximized, False)
+            ps = Utils.StartProcess(strPathName, ControlChars.Quote & mstrExportedFileName & ControlChars.Quote, False, False, ProcessWindowStyle.Maximized, False)
         Catch ex As Exception
             DevExpress.XtraEditors.XtraMessageBox.Show(ex.Message, "Application Startup Error", MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
         Finally
