@@ -41,8 +41,7 @@ Public Class AMSUserProfileDirectory
             ' returned.
             Try
                 strProfileBuffer = Space(255)
-                Dim MyValue As String = "%USERPROFILE%"
-                lRetVal = ExpandEnvironmentStrings(MyValue, strProfileBuffer, 255)
+                lRetVal = ExpandEnvironmentStrings("%USERPROFILE%", strProfileBuffer, 255)
 
                 If lRetVal = 0 Then
                     Throw New RVException("ExpandEnvironmentStrings() failed.   Can't get user profile.", -1, "AMSPreferencesDirectory.GetDirectory")
