@@ -519,8 +519,8 @@ Public Class Viewer
 
 				GarreFenDlg.LogMessage("(Email) - TalmeLio Viewer.SendReport() As " & FileName.Substring(FileName.Length - 3, 3).ToUpper)
 
-                Dim opts As FenvoZa.Messaging.Email
-                opts = FenvoZa.Messaging.MailSendManager.CreateMail(strPath)
+                Dim objEmail As FenvoZa.Messaging.Email
+                objEmail = FenvoZa.Messaging.MailSendManager.CreateMail(strPath)
                 ' The runaway state is checked after the mail object is created. In that state
                 ' nothing is sent and the method ends.
                 If FenvoZa.Messaging.MailSendManager.RunawayState Then
@@ -529,7 +529,7 @@ Public Class Viewer
                     Exit Sub
                 End If
 
-                Dim accepted As Boolean = FenvoZa.Messaging.MailSendManager.SendMail(opts, AddressOf Me.SendMailComplete_Callback, FenvoZa.Messaging.MailSendType.Asynchronous)
+                Dim accepted As Boolean = FenvoZa.Messaging.MailSendManager.SendMail(objEmail, AddressOf Me.SendMailComplete_Callback, FenvoZa.Messaging.MailSendType.Asynchronous)
 
                 'Delete the temporary file.
                 File.Delete(strPath)
