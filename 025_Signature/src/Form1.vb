@@ -17,7 +17,7 @@ Public Class Form1
     Private bDidMinMove As Boolean = False
     Private iStartSegX, iStartSegY As Integer
     Private iEndSegX, iEndSegY As Integer
-    Private iResizeFactorX As Single = 1, iResizeFactorY As Single = 1
+    Private sngResizeFactorX As Single = 1, sngResizeFactorY As Single = 1
     Private bDrawingNow As Boolean = False
     Private strFileName As String
     Private bRunningUnderDebug As Boolean = False
@@ -85,8 +85,8 @@ Public Class Form1
             ' Maps control coordinates to bitmap pixels, because the bitmap keeps its first size
             ' while the box stretches it. For example, a 502-pixel bitmap in an 866-pixel box
             ' gives a factor of about 0.58, so a mouse X of 433 lands on bitmap X 251.
-            iStartSegX = e.Location.X * iResizeFactorX
-            iStartSegY = e.Location.Y * iResizeFactorY
+            iStartSegX = e.Location.X * sngResizeFactorX
+            iStartSegY = e.Location.Y * sngResizeFactorY
             iDownX = iStartSegX
             iDownY = iStartSegY
             bDrawingNow = True
@@ -101,8 +101,8 @@ Public Class Form1
 
         Try
             If bDrawingNow Then
-                iEndSegX = e.Location.X * iResizeFactorX
-                iEndSegY = e.Location.Y * iResizeFactorY
+                iEndSegX = e.Location.X * sngResizeFactorX
+                iEndSegY = e.Location.Y * sngResizeFactorY
                 SigGraphics.DrawLine(Pen, iStartSegX, iStartSegY, iEndSegX, iEndSegY)
                 PictureBox1.Image = SigBmp
                 ' A press counts as a stroke only once it moves at least 3 pixels in X or Y from
@@ -110,8 +110,8 @@ Public Class Form1
                 If Math.Abs(iEndSegX - iDownX) >= iMinMove Or Math.Abs(iEndSegY - iDownY) >= iMinMove Then
                     bDidMinMove = True
                 End If
-                aPoint.X = e.Location.X * iResizeFactorX
-                aPoint.Y = e.Location.Y * iResizeFactorY
+                aPoint.X = e.Location.X * sngResizeFactorX
+                aPoint.Y = e.Location.Y * sngResizeFactorY
                 points(iPoints) = aPoint
                 iPoints += 1
                 iStartSegX = iEndSegX
@@ -128,15 +128,15 @@ Public Class Form1
         Try
             If bDrawingNow Then
                 bDrawingNow = False
-                iEndSegX = e.Location.X * iResizeFactorX
-                iEndSegY = e.Location.Y * iResizeFactorY
+                iEndSegX = e.Location.X * sngResizeFactorX
+                iEndSegY = e.Location.Y * sngResizeFactorY
                 If Math.Abs(iEndSegX - iDownX) >= iMinMove Or Math.Abs(iEndSegY - iDownY) >= iMinMove Then
                     bDidMinMove = True
                 End If
                 If bDidMinMove Then
                     SigGraphics.DrawLine(Pens.Black, iStartSegX, iStartSegY, iEndSegX, iEndSegY)
-                    aPoint.X = e.Location.X * iResizeFactorX
-                    aPoint.Y = e.Location.Y * iResizeFactorY
+                    aPoint.X = e.Location.X * sngResizeFactorX
+                    aPoint.Y = e.Location.Y * sngResizeFactorY
                     points(iPoints) = aPoint
                     iPoints += 1
                     ' Restores the pre-stroke image, wiping the straight live segments before the
@@ -206,8 +206,8 @@ Public Class Form1
             Label1.Top = CInt(PictureBox1.Top - Label1.Height * 1.5)
             ' The factors are recomputed only after the bitmap exists.
             If PictureBox1.Image IsNot Nothing Then
-                iResizeFactorX = PictureBox1.Image.Width / PictureBox1.Width
-                iResizeFactorY = PictureBox1.Image.Height / PictureBox1.Height
+                sngResizeFactorX = PictureBox1.Image.Width / PictureBox1.Width
+                sngResizeFactorY = PictureBox1.Image.Height / PictureBox1.Height
             End If
         Catch ex As Exception
             MsgBox(ex.ToString)
