@@ -30,12 +30,10 @@ Friend Module Utils
     ''' </summary>
     Private Sub SendMailComplete_Callback(ByVal lastEmailSent As Email)
         Dim syncContext As SynchronizationContext = SynchronizationContext.Current
-        Dim send As System.Threading.SendOrPostCallback
 
         'Else : No async synching context.
         If Not (syncContext Is Nothing) Then
-            send = Sub() SendMailComplete(lastEmailSent)
-            syncContext.Post(send, Nothing)
+            syncContext.Post(Sub() SendMailComplete(lastEmailSent), Nothing)
         Else
             SendMailComplete(lastEmailSent)
         End If
