@@ -1404,7 +1404,7 @@ Public Class AMSReport
                 ' Text starts at byte 8, which is PAGE_NUMBER_LENGTH + LINE_NUMBER_LENGTH. The
                 ' three-byte line number between bytes 5 and 7 is not read. The 40 text bytes run
                 ' to the end of the 48-byte record and are returned untrimmed.
-                Array.Copy(abytRecord, 4 * 2, abytText, 0, TEXT_LENGTH)
+                Array.Copy(abytRecord, PAGE_NUMBER_LENGTH + LINE_NUMBER_LENGTH, abytText, 0, TEXT_LENGTH)
 
                 ' The five page bytes are parsed as ASCII digits; anything that is not an integer
                 ' raises a FormatException, which the catch wraps in an RVException.
