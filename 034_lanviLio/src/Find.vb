@@ -49,7 +49,7 @@ Public Class Find
 
             If FoundIndex = -1 Then
                 Dim DRADEREXMsgBox As New Draderex.Utils.draderexMessageBox
-                DRADEREXMsgBox.MsgBox(Me.Handle.ToInt32, "No more occurrences could be found.", "Not Found!", 8192)
+                DRADEREXMsgBox.MsgBox(Me.Handle.ToInt32, "No more occurrences could be found.", "Not Found!", Draderex.Utils.draderexMessageBox.mbFlags.TASKMODAL)
             End If
             ' Stored whether or not a match was found.
             TextViewer.mLastTextToFind = txtFind.Text
