@@ -577,27 +577,27 @@ Friend Class SinglePageView
     End Sub
 
     Private Sub OnSmallIncrement(ByVal e As System.Windows.Forms.ScrollEventArgs)
-        Dim intTmpY As Integer
+        Dim intMarginEdgeY As Integer
 
         Try
 
             With mPageLocations(mintCurrentViewablePage - 1)
-                intTmpY = .Y + .Height + Viewer.OneHalfPageSpacingInPixels.Height
+                intMarginEdgeY = .Y + .Height + Viewer.OneHalfPageSpacingInPixels.Height
 
-                ' intTmpY is the bottom of the current page's lower margin. Once that is in
+                ' intMarginEdgeY is the bottom of the current page's lower margin. Once that is in
                 ' view, the step moves to the next page instead.
-                If intTmpY <= mViewer.mVScrollBar.Value + mrvp.Height Then
+                If intMarginEdgeY <= mViewer.mVScrollBar.Value + mrvp.Height Then
                     Me.GotoNextPage()
                 Else
                     ' Example: with Value 400, panel 800, margin bottom 1240 and SmallChange
                     ' 102, the 40 pixels left are less than a step, so Value becomes 440.
-                    If intTmpY - (mViewer.mVScrollBar.Value + mrvp.Height) < _
+                    If intMarginEdgeY - (mViewer.mVScrollBar.Value + mrvp.Height) < _
                         mViewer.mVScrollBar.SmallChange Then
                         'Move the scroll position so that margin of spacing at
                         'the bottom of the page is exposed. Do not expose any
                         'other spacing.
 
-                        mViewer.mVScrollBar.Value = intTmpY - mrvp.Height
+                        mViewer.mVScrollBar.Value = intMarginEdgeY - mrvp.Height
                         Me.ComputePagesInView()
                         Me.ComputeCurrentViewablePage()
                         mrvp.Invalidate()
@@ -622,14 +622,14 @@ Friend Class SinglePageView
     End Sub
 
     Private Sub OnSmallDecrement(ByVal e As System.Windows.Forms.ScrollEventArgs)
-        Dim intTmpY As Integer
+        Dim intMarginEdgeY As Integer
 
         Dim intYOffsetFromView As Integer
 
         Try
 
             With mPageLocations(mintCurrentViewablePage - 1)
-                intTmpY = .Y - Viewer.OneHalfPageSpacingInPixels.Height
+                intMarginEdgeY = .Y - Viewer.OneHalfPageSpacingInPixels.Height
 
                 ' This is the distance from the view top to the page top. At least a half
                 ' spacing means the top margin is fully shown.
@@ -661,10 +661,10 @@ Friend Class SinglePageView
                         mViewer.PageNumber = mintCurrentViewablePage
                     End If
                 Else
-                    If mViewer.mVScrollBar.Value - intTmpY < mViewer.mVScrollBar.SmallChange Then
+                    If mViewer.mVScrollBar.Value - intMarginEdgeY < mViewer.mVScrollBar.SmallChange Then
                         'Move the scroll position so that the margin at the top of 
                         'the current page is exposed. Do not expose any other spacing.
-                        mViewer.mVScrollBar.Value = intTmpY
+                        mViewer.mVScrollBar.Value = intMarginEdgeY
                         Me.ComputePagesInView()
                         Me.ComputeCurrentViewablePage()
                         mrvp.Invalidate()
@@ -688,15 +688,15 @@ Friend Class SinglePageView
     End Sub
 
     Private Sub OnLargeIncrement(ByVal e As System.Windows.Forms.ScrollEventArgs)
-        Dim intTmpY As Integer
+        Dim intMarginEdgeY As Integer
 
         Try
             With mPageLocations(mintCurrentViewablePage - 1)
                 ' Same bottom-margin test as OnSmallIncrement, but the step is a full panel
                 ' height.
-                intTmpY = .Y + .Height + Viewer.OneHalfPageSpacingInPixels.Height
+                intMarginEdgeY = .Y + .Height + Viewer.OneHalfPageSpacingInPixels.Height
 
-                If intTmpY <= mViewer.mVScrollBar.Value + mrvp.Height Then
+                If intMarginEdgeY <= mViewer.mVScrollBar.Value + mrvp.Height Then
                     Me.GotoNextPage()
                 Else
                     'Want to move the scroll position down by the height of 
@@ -705,13 +705,13 @@ Friend Class SinglePageView
                     'bottom of the document, then do it. If we would overshoot 
                     'the end of the document, move the scroll position so that 
                     'bottom of the document is exposed.
-                    If intTmpY - (mViewer.mVScrollBar.Value + mrvp.Height) < _
+                    If intMarginEdgeY - (mViewer.mVScrollBar.Value + mrvp.Height) < _
                         mrvp.Height Then
                         'Move the scroll position so that the margin of spacing
                         'at the bottom of the page is exposed. Do not expose any
                         'other spacing.
 
-                        mViewer.mVScrollBar.Value = intTmpY - mrvp.Height
+                        mViewer.mVScrollBar.Value = intMarginEdgeY - mrvp.Height
                         Me.ComputePagesInView()
                         Me.ComputeCurrentViewablePage()
                         mrvp.Invalidate()
@@ -759,13 +759,13 @@ Friend Class SinglePageView
     End Sub
 
     Private Sub OnLargeDecrement(ByVal e As System.Windows.Forms.ScrollEventArgs)
-        Dim intTmpY As Integer
+        Dim intMarginEdgeY As Integer
         Dim intYOffsetFromView As Integer
 
         Try
 
             With mPageLocations(mintCurrentViewablePage - 1)
-                intTmpY = .Y - Viewer.OneHalfPageSpacingInPixels.Height
+                intMarginEdgeY = .Y - Viewer.OneHalfPageSpacingInPixels.Height
 
                 intYOffsetFromView = .Y - mViewer.mVScrollBar.Value
 
@@ -792,11 +792,11 @@ Friend Class SinglePageView
                 Else
                     'Move exposed region of document toward top of document
                     'by one pagesize
-                    If mViewer.mVScrollBar.Value - intTmpY < mrvp.Height Then
+                    If mViewer.mVScrollBar.Value - intMarginEdgeY < mrvp.Height Then
                         'Move the scroll position so that margin of spacing at
                         'the top of the page is exposed. Do not expose any other
                         'spacing.
-                        mViewer.mVScrollBar.Value = intTmpY
+                        mViewer.mVScrollBar.Value = intMarginEdgeY
                         Me.ComputePagesInView()
                         Me.ComputeCurrentViewablePage()
                         mrvp.Invalidate()
