@@ -313,11 +313,11 @@ Friend Class ReportViewPanel
             items(offset + 16) = New ToolStripMenuItem("Find Next", Nothing, New System.EventHandler(AddressOf FindNext))
             items(offset + 17) = New ToolStripMenuItem("Find Previous", Nothing, New System.EventHandler(AddressOf FindPrevious))
 
-            Dim cmTemp As ContextMenuStrip
+            Dim cmsPanel As ContextMenuStrip
             'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'new type is obvious on right side.'
-            cmTemp = New ContextMenuStrip
+            cmsPanel = New ContextMenuStrip
             'Microsoft.CodeAnalysis.VisualBasic.Analyzer.CategoryNamingAnalyzer: 'Replace with a more meaningful name'
-            With cmTemp
+            With cmsPanel
                 ' The menu keeps its own font family at 10 points but takes its style, for example
                 ' bold, from the panel's font.
                 .Font = New System.Drawing.Font(.Font.FontFamily, 10, Me.Font.Style)
@@ -325,8 +325,8 @@ Friend Class ReportViewPanel
             End With
             ' Check states are recalculated each time the menu opens rather than when the settings
             ' change.
-            AddHandler cmTemp.Opening, AddressOf ContextMenu_Opening
-            Me.ContextMenuStrip = cmTemp
+            AddHandler cmsPanel.Opening, AddressOf ContextMenu_Opening
+            Me.ContextMenuStrip = cmsPanel
         Catch ex As System.Exception
             If mErrorCnt < 3 Then
                 mErrorCnt += 1
@@ -844,13 +844,13 @@ Friend Class ReportViewPanel
     End Sub
 
     Protected Overrides Sub OnPaintBackground(ByVal pevent As System.Windows.Forms.PaintEventArgs)
-        Dim tmpBrush As SolidBrush = Nothing
+        Dim brshBackground As SolidBrush = Nothing
         'Microsoft.CodeAnalysis.VisualBasic.Analyzer.SuppressByFiletypeDescription: 'Continue on error'
         Try
-            tmpBrush = New SolidBrush(BackColor)
+            brshBackground = New SolidBrush(BackColor)
             With pevent
                 ' Only the clip rectangle is filled, not the whole client area.
-                .Graphics.FillRectangle(tmpBrush, .ClipRectangle)
+                .Graphics.FillRectangle(brshBackground, .ClipRectangle)
             End With
         Catch ex As System.Exception
             If mErrorCnt < 3 Then
@@ -863,7 +863,7 @@ Friend Class ReportViewPanel
             End If
         Finally
             ' The brush is disposed whether or not the fill succeeded.
-            If Not tmpBrush Is Nothing Then tmpBrush.Dispose()
+            If Not brshBackground Is Nothing Then brshBackground.Dispose()
         End Try
     End Sub
 
