@@ -759,7 +759,7 @@ Public Class TextViewer
 
         GarreFenDlg.LogMessage("Send Email - TextViewer.miFileSendTo_Click")
         If fi Is Nothing Then Exit Sub
-        Dim ame As Email = MailSendManager.CreateMail(fi.FullName)
+        Dim objEmail As Email = MailSendManager.CreateMail(fi.FullName)
         ' The mail is created before the runaway check, and nothing is sent while the manager is
         ' in that state.
         If (MailSendManager.RunawayState = True) Then
@@ -768,7 +768,7 @@ Public Class TextViewer
         Else
             ' A False result from SendMail, outside the runaway state, is taken to mean the mail
             ' client is busy.
-            Dim ItWorked As Boolean = MailSendManager.SendMail(ame, AddressOf SendMailComplete_Callback, MailSendType.Synchronous)
+            Dim ItWorked As Boolean = MailSendManager.SendMail(objEmail, AddressOf SendMailComplete_Callback, MailSendType.Synchronous)
             If Not (ItWorked) AndAlso Not (MailSendManager.RunawayState) Then
                 ShowBusyMailClientMessage()
             End If
@@ -1056,13 +1056,13 @@ Public Class TextViewer
         If (clickedItemName = "tsbSendTo") Then
             mSendingFromToolBarButton = True
             GarreFenDlg.LogMessage("Send Email - TextViewer.ToolStrip1_ItemClicked")
-            Dim ame As Email = MailSendManager.CreateMail(fi.FullName)
+            Dim objEmail As Email = MailSendManager.CreateMail(fi.FullName)
 
             If (MailSendManager.RunawayState = True) Then
                 MailSendManager.ShowRunawayMessage("TextViewer.ToolStrip1_ItemClicked()")
                 Exit Sub
             End If
-            Dim sendIsOngoing As Boolean = MailSendManager.SendMail(ame, AddressOf SendMailComplete_Callback, MailSendType.Synchronous)
+            Dim sendIsOngoing As Boolean = MailSendManager.SendMail(objEmail, AddressOf SendMailComplete_Callback, MailSendType.Synchronous)
             If Not (sendIsOngoing) AndAlso Not (MailSendManager.RunawayState) Then
                 ShowBusyMailClientMessage()
             End If
