@@ -76,7 +76,7 @@ Friend NotInheritable Class PrintExCommand
             Dim lPrinterSettings As Drawing.Printing.PrinterSettings
 
             Dim i As Integer
-            Dim tmp As Integer
+            Dim intMinMargin As Integer
 
             lPrinterSettings = New Drawing.Printing.PrinterSettings()
 
@@ -120,20 +120,20 @@ Friend NotInheritable Class PrintExCommand
             End If
 
             'Check to see if the margins are too small and adjust them to be no smaller than the non-printable area.
-            tmp = CInt(Math.Ceiling(mPD.DefaultPageSettings.PrintableArea.Left))
-            If X1 < tmp Then X1 = tmp
+            intMinMargin = CInt(Math.Ceiling(mPD.DefaultPageSettings.PrintableArea.Left))
+            If X1 < intMinMargin Then X1 = intMinMargin
 
             'From the Right
-            tmp = CInt(Math.Ceiling(mPD.DefaultPageSettings.PaperSize.Width - (mPD.DefaultPageSettings.PrintableArea.Left + mPD.DefaultPageSettings.PrintableArea.Width)))
-            If X2 < tmp Then X2 = tmp
+            intMinMargin = CInt(Math.Ceiling(mPD.DefaultPageSettings.PaperSize.Width - (mPD.DefaultPageSettings.PrintableArea.Left + mPD.DefaultPageSettings.PrintableArea.Width)))
+            If X2 < intMinMargin Then X2 = intMinMargin
 
             'From the Top
-            tmp = CInt(Math.Ceiling(mPD.DefaultPageSettings.PrintableArea.Top))
-            If Y1 < tmp Then Y1 = tmp
+            intMinMargin = CInt(Math.Ceiling(mPD.DefaultPageSettings.PrintableArea.Top))
+            If Y1 < intMinMargin Then Y1 = intMinMargin
 
             'From the Bottom
-            tmp = CInt(Math.Ceiling(mPD.DefaultPageSettings.PaperSize.Height - (mPD.DefaultPageSettings.PrintableArea.Top + mPD.DefaultPageSettings.PrintableArea.Height)))
-            If Y2 < tmp Then Y2 = tmp
+            intMinMargin = CInt(Math.Ceiling(mPD.DefaultPageSettings.PaperSize.Height - (mPD.DefaultPageSettings.PrintableArea.Top + mPD.DefaultPageSettings.PrintableArea.Height)))
+            If Y2 < intMinMargin Then Y2 = intMinMargin
 
             tmpMargins = New Drawing.Printing.Margins(X1, X2, Y1, Y2)
             mPD.DefaultPageSettings.Margins = tmpMargins
