@@ -634,13 +634,13 @@ Friend MustInherit Class FileSystemInfoFormatCommand
     ''' </summary>
     Protected Sub AddFormattedAttributes(ByVal fsi As System.IO.FileSystemInfo, _
             ByVal intIndex As Integer)
-        Dim smp() As Byte
+        Dim bytAttributes() As Byte
         Dim intI As Integer
         Dim fa As System.IO.FileAttributes
 
-        ReDim smp(19)
-        For intI = 0 To smp.Length - 1
-            smp(intI) = &H2E
+        ReDim bytAttributes(19)
+        For intI = 0 To bytAttributes.Length - 1
+            bytAttributes(intI) = &H2E
         Next intI
 
         Me.msbFormatted(intIndex).Append(ControlChars.Tab)
@@ -649,66 +649,66 @@ Friend MustInherit Class FileSystemInfoFormatCommand
         ' attribute is skipped.
         If (fa And System.IO.FileAttributes.Normal) = _
                 System.IO.FileAttributes.Normal Then
-            smp(6) = &H4E
+            bytAttributes(6) = &H4E
         Else
             If (fa And System.IO.FileAttributes.Archive) = _
                     System.IO.FileAttributes.Archive Then
-                smp(0) = &H41
+                bytAttributes(0) = &H41
             End If
             If (fa And System.IO.FileAttributes.Compressed) = _
                     System.IO.FileAttributes.Compressed Then
-                smp(1) = &H43
+                bytAttributes(1) = &H43
             End If
             If (fa And System.IO.FileAttributes.Device) = _
                     System.IO.FileAttributes.Device Then
-                smp(2) = &H56
+                bytAttributes(2) = &H56
             End If
             If (fa And System.IO.FileAttributes.Directory) = _
                     System.IO.FileAttributes.Directory Then
-                smp(3) = &H44
+                bytAttributes(3) = &H44
             End If
             If (fa And System.IO.FileAttributes.Encrypted) = _
                     System.IO.FileAttributes.Encrypted Then
-                smp(4) = &H45
+                bytAttributes(4) = &H45
             End If
             If (fa And System.IO.FileAttributes.Hidden) = _
                     System.IO.FileAttributes.Hidden Then
-                smp(5) = &H48
+                bytAttributes(5) = &H48
             End If
             ' Inverted test: slot 7 is marked when NotContentIndexed is absent, that is, when
             ' the file is indexed.
             If (fa And System.IO.FileAttributes.NotContentIndexed) <> _
                     System.IO.FileAttributes.NotContentIndexed Then
-                smp(7) = &H49
+                bytAttributes(7) = &H49
             End If
 
             If (fa And System.IO.FileAttributes.Offline) = _
                     System.IO.FileAttributes.Offline Then
-                smp(8) = &H4F
+                bytAttributes(8) = &H4F
             End If
             If (fa And System.IO.FileAttributes.ReadOnly) = _
                     System.IO.FileAttributes.ReadOnly Then
-                smp(9) = &H52
+                bytAttributes(9) = &H52
             End If
             If (fa And System.IO.FileAttributes.ReparsePoint) = _
                     System.IO.FileAttributes.ReparsePoint Then
-                smp(10) = &H50
+                bytAttributes(10) = &H50
             End If
             If (fa And System.IO.FileAttributes.SparseFile) = _
                     System.IO.FileAttributes.SparseFile Then
-                smp(11) = &H58
+                bytAttributes(11) = &H58
             End If
             If (fa And System.IO.FileAttributes.System) = _
                     System.IO.FileAttributes.System Then
-                smp(12) = &H53
+                bytAttributes(12) = &H53
             End If
             If (fa And System.IO.FileAttributes.Temporary) = _
                     System.IO.FileAttributes.Temporary Then
-                smp(13) = &H54
+                bytAttributes(13) = &H54
             End If
         End If
 
-        Me.msbFormatted(intIndex).Append(System.Text.Encoding.ASCII.GetString(smp))
+        Me.msbFormatted(intIndex).Append(System.Text.Encoding.ASCII.GetString(bytAttributes))
     End Sub
 
     ''' <summary>
@@ -716,76 +716,76 @@ Friend MustInherit Class FileSystemInfoFormatCommand
     ''' </summary>
     Protected Sub AddFormattedAttributes(ByVal fi As OpenNETCF.Desktop.Communication.FileInformation, _
             ByVal intIndex As Integer)
-        Dim smp() As Byte
+        Dim bytAttributes() As Byte
         Dim intI As Integer
         Dim fa As Integer
 
-        ReDim smp(19)
-        For intI = 0 To smp.Length - 1
-            smp(intI) = &H2E
+        ReDim bytAttributes(19)
+        For intI = 0 To bytAttributes.Length - 1
+            bytAttributes(intI) = &H2E
         Next intI
 
         Me.msbFormatted(intIndex).Append(ControlChars.Tab)
         fa = fi.FileAttributes
         If (fa And OpenNETCF.Desktop.Communication.FileAttributes.Normal) = _
                 OpenNETCF.Desktop.Communication.FileAttributes.Normal Then
-            smp(6) = &H4E
+            bytAttributes(6) = &H4E
         Else
             If (fa And OpenNETCF.Desktop.Communication.FileAttributes.Archive) = _
                     OpenNETCF.Desktop.Communication.FileAttributes.Archive Then
-                smp(0) = &H41
+                bytAttributes(0) = &H41
             End If
             If (fa And OpenNETCF.Desktop.Communication.FileAttributes.Compressed) = _
                     OpenNETCF.Desktop.Communication.FileAttributes.Compressed Then
-                smp(1) = &H43
+                bytAttributes(1) = &H43
             End If
             If (fa And OpenNETCF.Desktop.Communication.FileAttributes.Device) = _
                     OpenNETCF.Desktop.Communication.FileAttributes.Device Then
-                smp(2) = &H56
+                bytAttributes(2) = &H56
             End If
             If (fa And OpenNETCF.Desktop.Communication.FileAttributes.Directory) = _
                     OpenNETCF.Desktop.Communication.FileAttributes.Directory Then
-                smp(3) = &H44
+                bytAttributes(3) = &H44
             End If
             If (fa And OpenNETCF.Desktop.Communication.FileAttributes.Encrypted) = _
                     OpenNETCF.Desktop.Communication.FileAttributes.Encrypted Then
-                smp(4) = &H45
+                bytAttributes(4) = &H45
             End If
             If (fa And OpenNETCF.Desktop.Communication.FileAttributes.Hidden) = _
                     OpenNETCF.Desktop.Communication.FileAttributes.Hidden Then
-                smp(5) = &H48
+                bytAttributes(5) = &H48
             End If
             If (fa And OpenNETCF.Desktop.Communication.FileAttributes.NotContentIndexed) <> _
                     OpenNETCF.Desktop.Communication.FileAttributes.NotContentIndexed Then
-                smp(7) = &H49
+                bytAttributes(7) = &H49
             End If
             If (fa And OpenNETCF.Desktop.Communication.FileAttributes.Offline) = _
                     OpenNETCF.Desktop.Communication.FileAttributes.Offline Then
-                smp(8) = &H4F
+                bytAttributes(8) = &H4F
             End If
             If (fa And OpenNETCF.Desktop.Communication.FileAttributes.ReadOnly) = _
                     OpenNETCF.Desktop.Communication.FileAttributes.ReadOnly Then
-                smp(9) = &H52
+                bytAttributes(9) = &H52
             End If
             If (fa And OpenNETCF.Desktop.Communication.FileAttributes.ReparsePoint) = _
                     OpenNETCF.Desktop.Communication.FileAttributes.ReparsePoint Then
-                smp(10) = &H50
+                bytAttributes(10) = &H50
             End If
             If (fa And OpenNETCF.Desktop.Communication.FileAttributes.SparseFile) = _
                     OpenNETCF.Desktop.Communication.FileAttributes.SparseFile Then
-                smp(11) = &H58
+                bytAttributes(11) = &H58
             End If
             If (fa And OpenNETCF.Desktop.Communication.FileAttributes.System) = _
                     OpenNETCF.Desktop.Communication.FileAttributes.System Then
-                smp(12) = &H53
+                bytAttributes(12) = &H53
             End If
             If (fa And OpenNETCF.Desktop.Communication.FileAttributes.Temporary) = _
                     OpenNETCF.Desktop.Communication.FileAttributes.Temporary Then
-                smp(13) = &H54
+                bytAttributes(13) = &H54
             End If
         End If
 
-        Me.msbFormatted(intIndex).Append(System.Text.Encoding.ASCII.GetString(smp))
+        Me.msbFormatted(intIndex).Append(System.Text.Encoding.ASCII.GetString(bytAttributes))
     End Sub
 
 #End Region
