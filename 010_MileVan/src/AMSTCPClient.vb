@@ -916,8 +916,8 @@ Public Class AMSTCPClient
 
     Private Shared Sub OnDataSentWaitCallback(ByVal state As Object)
         Try
-            Dim dataSental As DataSentEventData = CType(state, DataSentEventData)
-            dataSental.mAMSTCPClient.OnDataSent(dataSental.mintNoOfBytesSent)
+            Dim eventData As DataSentEventData = CType(state, DataSentEventData)
+            eventData.mAMSTCPClient.OnDataSent(eventData.mintNoOfBytesSent)
         Catch ex As Exception
             GarreFenDlg.ShowError("An error has occurred in AMSTCPClient.OnDataSentWaitCallback.", ex)
         End Try
