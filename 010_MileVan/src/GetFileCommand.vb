@@ -55,7 +55,7 @@ Friend NotInheritable Class GetFileCommand
                 mTempFileCollection2.KeepFiles = False
             End If
             mTempFileCollection2.AddFile(Guid.NewGuid.ToString, False)
-            Dim enumerator As IEnumerator = CType(mTempFileCollection2.GetEnumerator(), IEnumerator)
+            Dim enumerator As IEnumerator = mTempFileCollection2.GetEnumerator()
             Call enumerator.MoveNext()
             Dim strTempFileName As String = CType(enumerator.Current, String)
 
@@ -209,7 +209,7 @@ Friend NotInheritable Class GetFileCommand
             mTempFileCollection.AddExtension("zip")
         End SyncLock
 
-        enumerator = CType(mTempFileCollection.GetEnumerator(), IEnumerator)
+        enumerator = mTempFileCollection.GetEnumerator()
         Call enumerator.MoveNext()
         Dim strZipPathName As String = CType(enumerator.Current, String)
 

@@ -72,7 +72,6 @@ Friend NotInheritable Class PrintExCommand
             Dim Y1 As Integer
             Dim X2 As Integer
             Dim Y2 As Integer
-            Dim tmpMargins As Drawing.Printing.Margins
             Dim lPrinterSettings As Drawing.Printing.PrinterSettings
 
             Dim i As Integer
@@ -135,8 +134,7 @@ Friend NotInheritable Class PrintExCommand
             intMinMargin = CInt(Math.Ceiling(mPD.DefaultPageSettings.PaperSize.Height - (mPD.DefaultPageSettings.PrintableArea.Top + mPD.DefaultPageSettings.PrintableArea.Height)))
             If Y2 < intMinMargin Then Y2 = intMinMargin
 
-            tmpMargins = New Drawing.Printing.Margins(X1, X2, Y1, Y2)
-            mPD.DefaultPageSettings.Margins = tmpMargins
+            mPD.DefaultPageSettings.Margins = New Drawing.Printing.Margins(X1, X2, Y1, Y2)
             mPD.OriginAtMargins = True
 
             If Not mPD.PrinterSettings.IsValid Then
