@@ -517,18 +517,18 @@ Public Class OutlookMailHandler
 
 	Private Function GetOutlookVersion() As Integer
 		Dim classesRoot As RegistryKey = Registry.ClassesRoot
-		Dim redsKey As RegistryKey = classesRoot.OpenSubKey("Outlook.Application\CurVer")
+		Dim curVerKey As RegistryKey = classesRoot.OpenSubKey("Outlook.Application\CurVer")
 		Dim versionString As String
 		Dim version As String
 
 		'If  RegistryKey will be null if reginfo not found!
 		' Without a registered version the result is 0 (the function returns a number), so the
 		' plain body is used.
-		If redsKey Is Nothing Then
+		If curVerKey Is Nothing Then
 			Return 0
 		Else
 			' An empty name reads the key's default value.
-			versionString = redsKey.GetValue("")
+			versionString = curVerKey.GetValue("")
 			If versionString Is Nothing OrElse versionString.Length = 0 Then
 				Return 0
 			Else
