@@ -682,12 +682,12 @@ Public Module MailSendManager
   ''' </summary>
   Private Function GetFirstMailLogErrorMessage(ByVal logDetails As String()) As String
     '-- This will depend upon which component is being used for mail handling .....
-    Dim tmpData As New StringBuilder
+    Dim errorMessage As New StringBuilder
     For Each logEntry As String In logDetails
       Dim parsedLogEntry As String = logEntry.ToUpper
       If parsedLogEntry.StartsWith("ERROR:") Then
-        If tmpData.Length = 0 Then
-          tmpData.Append(TrimLogDescriptor("ERROR:", logEntry))
+        If errorMessage.Length = 0 Then
+          errorMessage.Append(TrimLogDescriptor("ERROR:", logEntry))
         Else
           ' This means that the first message header has been added, so stop
           ' looking for else we may add extra messges
@@ -699,14 +699,14 @@ Public Module MailSendManager
         Then
         ' Ignore these entries, possibly capture the info entries if there is a failure,
         ' so the user is convinced ....
-        If tmpData.Length > 0 Then
+        If errorMessage.Length > 0 Then
           Exit For
         End If
       Else
-        tmpData.Append(vbCrLf & logEntry)
+        errorMessage.Append(vbCrLf & logEntry)
       End If
     Next
-    Return tmpData.ToString
+    Return errorMessage.ToString
   End Function
 #End Region
 
