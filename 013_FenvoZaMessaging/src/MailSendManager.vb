@@ -647,7 +647,7 @@ Public Module MailSendManager
     ' to reformat the error call, then step backwards up the list of the added
     ' info messages and reverse them back into the return building text stream
 
-    Dim tempData As New StringBuilder
+    Dim allEntries As New StringBuilder
     Dim infoMessageHeader As New StringBuilder
     Dim impliedInfoText As String
     For Each logEntry As String In logDetails
@@ -656,7 +656,7 @@ Public Module MailSendManager
           parsedLogEntry.StartsWith("ERROR:") Then
         '-- Capture all the errors now so they will appear in proper order ....
         If infoMessageHeader.Length > 0 Then
-          tempData.Append(infoMessageHeader.ToString())
+          allEntries.Append(infoMessageHeader.ToString())
           infoMessageHeader.Clear()
         End If
         If parsedLogEntry.StartsWith("INFORMATION:") Then
@@ -671,9 +671,9 @@ Public Module MailSendManager
       End If
     Next
     If infoMessageHeader.Length > 0 Then
-      tempData.Append(infoMessageHeader.ToString)
+      allEntries.Append(infoMessageHeader.ToString)
     End If
-    Return tempData.ToString
+    Return allEntries.ToString
   End Function
   ''' <summary>
   ''' Untagged lines are added on their own lines. Once anything has been collected, the next
