@@ -458,7 +458,7 @@ Public Class AMSTCPClient
     ''' <param name="intTimeout">Max msec to wait for data, default -1</param>
     ''' <returns></returns>
     ''' <remarks>Can return false if there was not enough data before the TimeOut. Throws AmsCoreTerminateThreadException or AMSException</remarks>
-    Public Function WaitForData(Optional ByVal intNoOfBytes As Integer = 1, Optional ByVal intTimeout As Integer = -1) As Boolean
+    Public Function WaitForData(Optional ByVal intNoOfBytes As Integer = 1, Optional ByVal intTimeout As Integer = System.Threading.Timeout.Infinite) As Boolean
         Dim blnReady As Boolean = False
         Try
             ' A timeout of 0 only polls the queue and never blocks. A byte count of 0 or less is
@@ -482,7 +482,7 @@ Public Class AMSTCPClient
             ' A timeout of -1 waits forever. A positive timeout is a budget that shrinks by the
             ' time spent in each wake-up. For example, 1000 ms with a wake after 300 ms and too
             ' few bytes leaves 700 ms for the next wait.
-            While (intTimeout > 0) Or (intTimeout = -1)
+            While (intTimeout > 0) Or (intTimeout = System.Threading.Timeout.Infinite)
                 ' WaitAny reports the lowest signalled index, so queued data is checked before
                 ' termination when both are set.
                 intLocalIndex = WaitHandle.WaitAny(waitHandleArray, intTimeout, False)
@@ -1018,7 +1018,7 @@ Public Class AMSTCPClient
 
                 ' The WaitForEvent result is not acted on. EndRead below blocks until the read has
                 ' completed either way.
-                If WaitForEvent(iasyncResult.AsyncWaitHandle, -1) = THREAD_TERMINATED_INDEX Then
+                If WaitForEvent(iasyncResult.AsyncWaitHandle, System.Threading.Timeout.Infinite) = THREAD_TERMINATED_INDEX Then
                 End If
 
                 Dim intNoOfBytesRead As Integer = mNetworkStream.EndRead(iasyncResult)
@@ -1074,7 +1074,7 @@ Public Class AMSTCPClient
                     'do an asynchronous read on the stream
                     Dim iasyncResult As IAsyncResult = mNetworkStream.BeginRead(bytes, 0, bytes.Length, AddressOf AsyncRead2CallBack, mNetworkStream)
 
-                    If WaitForEvent(iasyncResult.AsyncWaitHandle, -1) = THREAD_TERMINATED_INDEX Then
+                    If WaitForEvent(iasyncResult.AsyncWaitHandle, System.Threading.Timeout.Infinite) = THREAD_TERMINATED_INDEX Then
 
                     End If
 
@@ -1303,7 +1303,7 @@ Public Class AMSTCPClient
             While Not blnTerminateThread
                 Try
                     ' Only a WAIT_FOR_DATA_ANY result leads to a send.
-                    If WaitForEvent(mareDataToSend, -1) = WAIT_FOR_DATA_ANY Then
+                    If WaitForEvent(mareDataToSend, System.Threading.Timeout.Infinite) = WAIT_FOR_DATA_ANY Then
                         Dim bytes() As Byte
 
                         ' Takes everything queued, so several WriteData calls made during one send

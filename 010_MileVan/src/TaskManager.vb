@@ -35,7 +35,7 @@ Friend NotInheritable Class TaskManager
 
     Public Sub ReconfigureServer()
         ' Restarts only when StopThread reports that the thread stopped.
-        If MyBase.StopThread(-1) Then
+        If MyBase.StopThread(System.Threading.Timeout.Infinite) Then
             ' All right, this is a bit odd.  In most situations, the
             ' OnThreadExiting() method is better used than its counterpart,
             ' OnThreadStarting(), because typically during the initialization
@@ -261,7 +261,7 @@ Friend NotInheritable Class TaskManager
             ' disposal keeps running.
             Do Until blnTerminate
                 Try
-                    If MyBase.WaitForEvent(Me.mareWait, -1) = 1 Then
+                    If MyBase.WaitForEvent(Me.mareWait, System.Threading.Timeout.Infinite) = 1 Then
                         ' Terminate event has been set.  Since there are
                         ' no resources to clean up, just ignore the event.
                     End If
