@@ -20,7 +20,7 @@ Public Class EventQueueManagerThread
 
     Protected Overrides Sub RunThread()
         Do
-            WaitForEvent(mareEventAdded, -1)
+            WaitForEvent(mareEventAdded, System.Threading.Timeout.Infinite)
             Do
                 Dim item As KeyValuePair(Of WaitCallback, Object)
                 SyncLock mqueEvents
