@@ -54,7 +54,7 @@ Public Class AgentProxyServer
         Select Case msg.Type
             Case AgentCommand.Connect_To
                 ' "handle id NUL port": the agent needs only the port.
-                Dim strFields() As String = msg.StringData.Split(Chr(0))
+                Dim strFields() As String = msg.StringData.Split(ControlChars.NullChar)
                 strCommand = "CONNECTTO " & strFields(strFields.Length - 1).Trim()
             Case Else
                 Throw New CommandTypeException("AgentProxyServer.SendAgentCommand")

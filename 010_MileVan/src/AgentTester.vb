@@ -53,7 +53,7 @@ Public Class AgentTester
             mListener = New TcpListener(IPAddress.Loopback, 0)
             mListener.Start()
             Dim intPort As Integer = CType(mListener.LocalEndpoint, IPEndPoint).Port
-            Dim request As New AgentMsg(CByte(ProxyServer.AgentCommand.Connect_To), "AgentTester" & Chr(0) & intPort)
+            Dim request As New AgentMsg(CByte(ProxyServer.AgentCommand.Connect_To), "AgentTester" & ControlChars.NullChar & intPort)
             Try
                 mAgentProxyServer.SendAgentCommand(request)
             Finally
@@ -149,7 +149,7 @@ Public Class AgentTester
         Dim msg As New AgentMsg
         msg.Read(mConnection, REPLY_TIMEOUT)
         Dim strText As String = String.Empty
-        If msg.Length > 1 Then strText = msg.StringData.Replace(Chr(0), " | ")
+        If msg.Length > 1 Then strText = msg.StringData.Replace(ControlChars.NullChar, " | ")
         Select Case msg.Type
             Case AgentMsg.MT_STATUS
                 AddReply(If(msg.GoodStatus, "S: OK", "S: " & strText))

@@ -126,7 +126,7 @@ Friend NotInheritable Class DirectoryCommand
                     msbFormatted(intIdx) = New System.Text.StringBuilder
                     AddFormattedName(infosMobile(intIdx), intIdx)
                     If blnIncludeAttributes Then
-                        msbFormatted(intIdx).Append(Chr(0))
+                        msbFormatted(intIdx).Append(ControlChars.NullChar)
                         AddFormattedDateTimeSize(infosMobile(intIdx), intIdx)
                         AddFormattedAttributes(infosMobile(intIdx), intIdx)
                     End If
@@ -144,7 +144,7 @@ Friend NotInheritable Class DirectoryCommand
                         AddFormattedName(CType(infos(intIdx), DirectoryInfo), intIdx)
                     End If
                     If blnIncludeAttributes Then
-                        msbFormatted(intIdx).Append(Chr(0))
+                        msbFormatted(intIdx).Append(ControlChars.NullChar)
                         AddFormattedDateTimeSize(infos(intIdx), intIdx)
                         AddFormattedAttributes(infos(intIdx), intIdx)
                     End If
