@@ -189,9 +189,9 @@ Public NotInheritable Class AgentMsg
 
         End Get
 
-        Set(ByVal hstValue As Short)
+        Set(ByVal shtValue As Short)
 
-            mshtLength = hstValue
+            mshtLength = shtValue
 
         End Set
 
