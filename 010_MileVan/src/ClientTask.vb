@@ -49,7 +49,7 @@ Friend Class ClientTask
         Dim cmd As Command = Nothing
         Dim msg As New AgentMsg
         Try
-            msg.Read(Me, -1)
+            msg.Read(Me, System.Threading.Timeout.Infinite)
             If msg.Type <> AgentMsg.MT_COMMAND Then Throw New MsgTypeException("ClientTask.ProcessNextCommand")
             cmd = Command.Create(msg.StringData, Me)
             If Not AcceptableCommand(cmd) Then Throw New CommandTypeException("ClientTask.ProcessNextCommand")

@@ -59,8 +59,8 @@ Friend MustInherit Class CommandProcessor
 
     Protected Shared Sub WriteMsg(ByVal amsTCPClient As AMSTCPClient, ByVal msg As AgentMsg)
         Try
-            msg.Write(amsTCPClient, -1)
-            amsTCPClient.FlushBufferedData(-1)
+            msg.Write(amsTCPClient, System.Threading.Timeout.Infinite)
+            amsTCPClient.FlushBufferedData(System.Threading.Timeout.Infinite)
         Catch ex As Exception
             amsTCPClient.ResetBufferedData()
             Throw

@@ -140,7 +140,7 @@ Friend MustInherit Class FileIOCommand
                 ' A timeout of -1 waits without limit. The calling thread blocks until
                 ' RunThread sets the done event.
                 If mShowDialogThread.WaitForEvent( _
-                        mShowDialogThread.DialogThreadDoneEvent, -1) = 1 Then
+                        mShowDialogThread.DialogThreadDoneEvent, System.Threading.Timeout.Infinite) = 1 Then
                     'Shouldn't time out.
                 End If
 

@@ -36,7 +36,7 @@ Friend NotInheritable Class TypeDCommandProcessor
             Try
                 eReadState = ReadState.READING_MESSAGE
                 objAgentMsg = New AgentMsg
-                objAgentMsg.Read(mAMSTCPClient, -1)
+                objAgentMsg.Read(mAMSTCPClient, System.Threading.Timeout.Infinite)
                 Select Case objAgentMsg.Type
                     Case MsgType.DATA
                         eReadState = ReadState.PROCESSING_DATA_MESSAGE
@@ -57,8 +57,8 @@ Friend NotInheritable Class TypeDCommandProcessor
                         End If
                         eReadState = ReadState.WRITING_STATUS_MESSAGE
                         Try
-                            objAgentMsg.Write(mAMSTCPClient, -1)
-                            mAMSTCPClient.FlushBufferedData(-1)
+                            objAgentMsg.Write(mAMSTCPClient, System.Threading.Timeout.Infinite)
+                            mAMSTCPClient.FlushBufferedData(System.Threading.Timeout.Infinite)
                         Catch e As Exception
                             mAMSTCPClient.ResetBufferedData()
                             Exit Try
@@ -112,8 +112,8 @@ Friend NotInheritable Class TypeDCommandProcessor
                 objAgentMsg = New AgentMsg(MsgType.STATUS, strStatus)
             End If
             Try
-                objAgentMsg.Write(mAMSTCPClient, -1)
-                mAMSTCPClient.FlushBufferedData(-1)
+                objAgentMsg.Write(mAMSTCPClient, System.Threading.Timeout.Infinite)
+                mAMSTCPClient.FlushBufferedData(System.Threading.Timeout.Infinite)
             Catch objException As Exception
                 mAMSTCPClient.ResetBufferedData()
             End Try
