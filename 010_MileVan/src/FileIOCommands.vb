@@ -562,18 +562,12 @@ Friend MustInherit Class FileSystemInfoFormatCommand
 
     Protected Sub AddFormattedDateTime(ByVal fsi As System.IO.FileSystemInfo, _
             ByVal intIndex As Integer)
-        Dim dt As Date
-
-        dt = fsi.LastWriteTime
-        FormatLocalDateTime(dt, Me.msbFormatted(intIndex))
+        FormatLocalDateTime(fsi.LastWriteTime, Me.msbFormatted(intIndex))
     End Sub
 
     Protected Sub AddFormattedDateTime(ByVal fi As OpenNETCF.Desktop.Communication.FileInformation, _
             ByVal intindex As Integer)
-        Dim dt As Date
-
-        dt = fi.LastWriteTime
-        FormatLocalDateTime(dt, Me.msbFormatted(intindex))
+        FormatLocalDateTime(fi.LastWriteTime, Me.msbFormatted(intindex))
     End Sub
 
     ''' <devdoc>
