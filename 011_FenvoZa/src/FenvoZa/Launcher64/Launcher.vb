@@ -149,16 +149,14 @@ Class Launcher
     ''' </summary>
     Private Shared Function TrimDescriptor(descriptor As String, content As String) As String
         Dim descriptorLength As Integer = descriptor.Length
-        Dim trimmedValue As String = content.Substring(descriptorLength, content.Length - descriptorLength)
 
-        Return trimmedValue
+        Return content.Substring(descriptorLength, content.Length - descriptorLength)
     End Function
 
     Private Shared Function GetCurrentExecutingAssemblyPath() As String
         Dim exePath As String = Assembly.GetExecutingAssembly().CodeBase
         Dim basePath As String = Path.GetDirectoryName(exePath)
-        Dim trimmedPath As String = TrimDescriptor("file:\", basePath)
-        Return trimmedPath
+        Return TrimDescriptor("file:\", basePath)
     End Function
 
     ''' <summary>
