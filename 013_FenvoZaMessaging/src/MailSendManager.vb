@@ -753,8 +753,7 @@ Public Module MailSendManager
   Private Function TrimPathDescriptor(ByVal descriptor As String, ByVal content As String) As String
     Dim descriptorLength As Integer = descriptor.Length
     Dim remainingLength As Integer = content.Length - descriptorLength
-    Dim trimmedPath As String = content.Substring(descriptorLength, remainingLength)
-    Return trimmedPath
+    Return content.Substring(descriptorLength, remainingLength)
   End Function
   ''' <summary>
   ''' Writes settings and message fields as "Key:value" lines in a fixed order. The key names,
@@ -906,8 +905,7 @@ Public Module MailSendManager
   Private Function TrimLogDescriptor(ByVal descriptor As String, ByVal content As String) As String
     Dim descriptorLength As Integer = descriptor.Length
     Dim remainingLength As Integer = content.Length - descriptorLength
-    Dim trimmedPath As String = content.Substring(descriptorLength, remainingLength)
-    Return trimmedPath
+    Return content.Substring(descriptorLength, remainingLength)
   End Function
 
 #End Region
