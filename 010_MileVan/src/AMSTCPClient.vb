@@ -498,7 +498,7 @@ Public Class AMSTCPClient
                 End Select
                 If intNoOfBytes <= mInputByteQueue.Count Then Return True
 
-                If intTimeout <> -1 Then
+                If intTimeout <> System.Threading.Timeout.Infinite Then
                     'if a timeout was specified then see if we need to wait any longer
                     'otherwise "loop"
                     Dim dtmNow = cUtils.GetDateTime
