@@ -502,8 +502,7 @@ Public Class AMSTCPClient
                     'if a timeout was specified then see if we need to wait any longer
                     'otherwise "loop"
                     Dim dtmNow = cUtils.GetDateTime
-                    Dim tspan = dtmNow.Subtract(dtmLastCheck)
-                    intTimeout -= CInt(tspan.TotalMilliseconds)
+                    intTimeout -= CInt(dtmNow.Subtract(dtmLastCheck).TotalMilliseconds)
                     dtmLastCheck = dtmNow
 
                     If intTimeout <= 0 Then Return False

@@ -32,7 +32,6 @@ Friend NotInheritable Class VersionCommand
         ' Return a dummy message, just to "force"
         ' a DATA message to be sent back to the
         ' server indicating this agent command has completed.
-        Dim v As Version = Me.GetType.Assembly.GetName.Version
-        Return New AgentMsg(AgentMsg.MT_DATA, v.ToString)
+        Return New AgentMsg(AgentMsg.MT_DATA, Me.GetType.Assembly.GetName.Version.ToString)
     End Function
 End Class
