@@ -249,8 +249,7 @@ Public Class ClientChannelManager
             Const firstBytePosition As Integer = 7 'skip the header data.
             Dim fullMessage As Byte() = messageFromTunnel.FullMessage
             For i As Integer = firstBytePosition To lastIndexedInMessage
-                Dim byteData As Byte = fullMessage(i)
-                Me.ChannelDataRecivedByteQue.Enqueue(byteData)
+                Me.ChannelDataRecivedByteQue.Enqueue(fullMessage(i))
             Next
         End SyncLock
 
