@@ -564,7 +564,7 @@ Public Class TunnelManager
         Dim HighAuthenticationChannel As Integer
         ' The authentication channel is the one stored under key 1, and it must be the first
         ' channel created.
-        If ChannelMgrMgr.ChannelManagers.ContainsKey(1) Then
+        If ChannelMgrMgr.ChannelManagers.ContainsKey(ChannelManagerManager.AuthenticationChannelNumber) Then
             LastErrorMessage = "Authentication Channel has already been created."
             Throw New SystemException(LastErrorMessage)
         End If
@@ -619,7 +619,7 @@ Public Class TunnelManager
     ''       Output: An initialized client channel object
     ''---------------------------------------------------------------
     Public Function CreateChannel(port As Integer) As ClientChannelManager
-        If Not AuthenticationChannelIsUp OrElse Not ChannelMgrMgr.ChannelManagers.ContainsKey(1) Then
+        If Not AuthenticationChannelIsUp OrElse Not ChannelMgrMgr.ChannelManagers.ContainsKey(ChannelManagerManager.AuthenticationChannelNumber) Then
             LastErrorMessage = "Authentication Channel has not been created."
             Throw New SystemException(LastErrorMessage)
         End If
@@ -629,7 +629,7 @@ Public Class TunnelManager
     Public Function CreateSockChannel(port As Integer) As SocketChannelManager
         ' Unlike CreateChannel, a socket channel only needs the authentication channel to exist,
         ' not to be up.
-        If Not ChannelMgrMgr.ChannelManagers.ContainsKey(1) Then
+        If Not ChannelMgrMgr.ChannelManagers.ContainsKey(ChannelManagerManager.AuthenticationChannelNumber) Then
             LastErrorMessage = "Authentication Channel has not been created."
             Throw New SystemException(LastErrorMessage)
         End If
