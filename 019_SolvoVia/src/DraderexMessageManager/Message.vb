@@ -209,7 +209,7 @@ Namespace DraderexMessageManager
 
         Public Sub StoreNewMessageLength()
             ' The 2 length bytes do not count themselves. Index 11 stores a length of 9.
-            Dim obtainedMessageLength As Int16 = CShort(Me.DisplacementIndex - 2)
+            Dim obtainedMessageLength As Int16 = CShort(Me.DisplacementIndex - MessageManager.ProtocolLengthOfMessageLength)
             Dim bytesToWrite() As Byte = BitConverter.GetBytes(obtainedMessageLength)
             Array.Copy(bytesToWrite, 0, Me.FullMessage, 0, bytesToWrite.Length)
         End Sub

@@ -246,7 +246,7 @@ Public Class ClientChannelManager
         ' DisplacementIndex is 7 or less, nothing is queued.
         SyncLock ChannelDataRecivedByteQue
             Dim lastIndexedInMessage As Integer = messageFromTunnel.DisplacementIndex - 1
-            Const firstBytePosition As Integer = 7 'skip the header data.
+            Const firstBytePosition As Integer = DraderexMessageManager.MessageManager.ProtocalLengthOfOverhead 'skip the header data.
             Dim fullMessage As Byte() = messageFromTunnel.FullMessage
             For i As Integer = firstBytePosition To lastIndexedInMessage
                 Me.ChannelDataRecivedByteQue.Enqueue(fullMessage(i))

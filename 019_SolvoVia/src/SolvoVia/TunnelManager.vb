@@ -1023,7 +1023,7 @@ Public Class TunnelManager
             ExchangeKeysMessage.Initialize()
             ' Each handshake reply is read as a 2-byte length, then MessageLength body bytes. A
             ' short read fails the handshake and with it the attempt.
-            TotalBytesToReceive = 2
+            TotalBytesToReceive = MessageManager.ProtocolLengthOfMessageLength
             BytesReceived = TunnelSocket.Receive(ExchangeKeysMessage.FullMessage, ExchangeKeysMessage.DisplacementIndex, TotalBytesToReceive, SocketFlags.None)
             TotalBytesReceived += BytesReceived
             TotalBytesOverall += BytesReceived
@@ -1101,7 +1101,7 @@ Public Class TunnelManager
             ''   Get our repy
             ''---------------------------------------------------------------
             ExchangeKeysMessage.Initialize()
-            Dim TotalBytesToReceive As Integer = 2
+            Dim TotalBytesToReceive As Integer = MessageManager.ProtocolLengthOfMessageLength
             Dim BytesReceived As Integer = TunnelSocket.Receive(ExchangeKeysMessage.FullMessage, ExchangeKeysMessage.DisplacementIndex, TotalBytesToReceive, SocketFlags.None)
 
             TotalBytesReceived += BytesReceived
@@ -1182,7 +1182,7 @@ Public Class TunnelManager
             ReconnectRequest.Initialize()
             Dim bytesRecieved As Integer
             ' Get the message length
-            Dim TotalBytesToReceive As Integer = 2
+            Dim TotalBytesToReceive As Integer = MessageManager.ProtocolLengthOfMessageLength
             bytesRecieved = TunnelSocket.Receive(ReconnectRequest.FullMessage, ReconnectRequest.DisplacementIndex, TotalBytesToReceive, SocketFlags.None)
 
             TotalBytesReceived += bytesRecieved
@@ -1262,7 +1262,7 @@ Public Class TunnelManager
             ReconnectRequest.Initialize()
             Dim bytesRecieved As Integer
             ' Get the message length
-            Dim TotalBytesToReceive As Integer = 2
+            Dim TotalBytesToReceive As Integer = MessageManager.ProtocolLengthOfMessageLength
             bytesRecieved = TunnelSocket.Receive(ReconnectRequest.FullMessage, ReconnectRequest.DisplacementIndex, TotalBytesToReceive, SocketFlags.None)
 
             TotalBytesReceived += bytesRecieved
@@ -1388,7 +1388,7 @@ Public Class TunnelManager
         Try
 
             GettingLength = True
-            LengthOfLastReceiveRequest = 2
+            LengthOfLastReceiveRequest = MessageManager.ProtocolLengthOfMessageLength
             TunnelEncryptedBytesDisplacementIndex = 0
             TunnelSocket.BeginReceive(TunnelEncryptedBytesReceive, TunnelEncryptedBytesDisplacementIndex, LengthOfLastReceiveRequest, SocketFlags.None, AddressOf TunnelReceiveCallback, Me)
 
@@ -1540,7 +1540,7 @@ Public Class TunnelManager
             GettingLength = True
             ' Resets for the next frame, starting with its 2-byte length.
             TunnelEncryptedBytesDisplacementIndex = 0
-            LengthOfLastReceiveRequest = 2
+            LengthOfLastReceiveRequest = MessageManager.ProtocolLengthOfMessageLength
             TunnelSocket.BeginReceive(TunnelEncryptedBytesReceive, TunnelEncryptedBytesDisplacementIndex, LengthOfLastReceiveRequest, SocketFlags.None, AddressOf TunnelReceiveCallback, Me)
 
         Catch ex As Exception
