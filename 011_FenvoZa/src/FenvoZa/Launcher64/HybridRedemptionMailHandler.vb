@@ -174,7 +174,7 @@ Namespace FenvoZa.Launcher64
                             ' Only this error code gets the interactive dialog. If the user does
                             ' not abort, the inner loop creates Outlook and logs on again. Any
                             ' other error goes to the outer Catch.
-                            If ex.ErrorCode = -2146959355 Then ' Specific to this messsage "Mail Client won't start current operation"
+                            If ex.ErrorCode = TargetComException.ServerExecutionFailed Then ' Specific to this messsage "Mail Client won't start current operation"
                                 _HasActiveExceptionDialog = True
                                 Dim shouldAbort As Boolean = HandleMailClientWontStart(ex)
                                 _HasActiveExceptionDialog = False

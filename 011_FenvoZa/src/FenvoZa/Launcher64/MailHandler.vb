@@ -164,33 +164,33 @@ Public MustInherit Class MailHandler
             ' Only these codes get a specific prompt. Other COM errors and all non-COM exceptions
             ' take the unspecified-error path below.
             Select Case comException.ErrorCode
-                Case -2147467259
+                Case TargetComException.OpenDialog
                     retry = HandleOpenDialog(ex, activityDescription)
                     exceptionWasHandled = True
 
-                Case -2147023170
+                Case TargetComException.MailClientUnresponsive
                     retry = HandleUnresponsiveMailClient(ex, activityDescription)
                     exceptionWasHandled = True
 
-                Case -2147023174
+                Case TargetComException.RpcServerUnavailable
                     retry = HandleUnresponsiveMailClient(ex, activityDescription)
                     exceptionWasHandled = True
 
                 ' Damaged-installation codes only show a notice and log, so retry keeps its
                 ' initial True.
-                Case -2147221164
+                Case TargetComException.ClassNotRegistered
                     HandleDamagedInstallation(DirectCast(ex, System.Runtime.InteropServices.COMException))
                     exceptionWasHandled = True
 
-                Case -2147312566
+                Case TargetComException.CantLoadLibrary
                     HandleDamagedInstallation(DirectCast(ex, System.Runtime.InteropServices.COMException))
                     exceptionWasHandled = True
 
-                Case -2147221163
+                Case TargetComException.InterfaceNotRegistered
                     HandleDamagedInstallation(DirectCast(ex, System.Runtime.InteropServices.COMException))
                     exceptionWasHandled = True
 
-                Case -2147221237
+                Case ExtendedMapiExceptionCodes.MAPI_E_BUSY
                     retry = HandleBusyMailClientMessage(DirectCast(ex, System.Runtime.InteropServices.COMException), activityDescription)
                     exceptionWasHandled = True
             End Select

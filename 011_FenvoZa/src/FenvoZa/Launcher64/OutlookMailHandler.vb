@@ -159,7 +159,7 @@ Public Class OutlookMailHandler
 						blnLogonOK = True
 						canContinueLogon = True
 					Catch ex As COMException
-						If ex.ErrorCode = &H80080005 Then
+						If ex.ErrorCode = TargetComException.ServerExecutionFailed Then
 							'----
 							'Error Mail Client Won't Start.  Alert user and display log. If user chooses to continue, then retry (UserAbort=yes),
 							'otherwise, exit routine
@@ -360,7 +360,7 @@ Public Class OutlookMailHandler
 
 
 					Catch ex As COMException
-						If ex.ErrorCode = &H80004005 Then
+						If ex.ErrorCode = TargetComException.OpenDialog Then
 							'----
 							'Error displaying modal.  Allow caller to continue after user ok
 							_HasActiveExceptionDialog = True
