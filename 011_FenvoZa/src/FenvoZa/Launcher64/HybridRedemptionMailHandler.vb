@@ -145,7 +145,6 @@ Namespace FenvoZa.Launcher64
             Dim errorCount As Integer
             Dim hasLoggedIn As Boolean
             Dim hasRetried As Boolean
-            Dim t As Type
 
             errorCount = 0
 
