@@ -324,13 +324,13 @@ Public Class ScreenUtils
     ''' the list runs largest first. If none fits, the last entry is returned. An empty list
     ''' returns Nothing.
     ''' </summary>
-    Public Shared Function GetBestPanelSize(ByVal CurrentClientSizeWdith As Integer, ByVal CurrentClientSizeHeight As Integer) As FontInfo
+    Public Shared Function GetBestPanelSize(ByVal CurrentClientSizeWidth As Integer, ByVal CurrentClientSizeHeight As Integer) As FontInfo
         'Determine what the largest font size is that will fit in the panel that fits properly in the current screen size
         Try
             Dim tFi As FontInfo
             For Each Fi In Common.FontInfoList
                 tFi = Fi
-                If Fi.PanelWidth <= CurrentClientSizeWdith AndAlso Fi.PanelHeight <= CurrentClientSizeHeight Then
+                If Fi.PanelWidth <= CurrentClientSizeWidth AndAlso Fi.PanelHeight <= CurrentClientSizeHeight Then
                     Exit For
                 End If
             Next
