@@ -509,8 +509,9 @@ Public Class MailCore
             attachmentFullPath = mLastEmailSent.Attachments(indx).ContentDisposition.FileName
             File.Delete(attachmentFullPath)
 
+            ' The folder goes once it is empty, after the last attachment it holds.
             attachmentDirectory = Path.GetDirectoryName(attachmentFullPath)
-            System.IO.Directory.Delete(attachmentDirectory)
+            If Directory.GetFileSystemEntries(attachmentDirectory).Length = 0 Then System.IO.Directory.Delete(attachmentDirectory)
 
         Next
 

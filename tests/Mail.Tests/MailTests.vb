@@ -277,8 +277,12 @@ Public Class MailTests
         MailClient.Program.Register(True)
         Dim core As New DorreVik.MailCore
         Dim subject As String = "MailCore " & Guid.NewGuid().ToString("N")
+        Dim folder As String = Path.Combine(sFiles, Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        File.WriteAllBytes(Path.Combine(folder, "core.txt"), {67, 79, 82, 69})
+        File.WriteAllBytes(Path.Combine(folder, "two.txt"), {50})
         Dim mail As Email = core.CreateMail(New List(Of String) From {"first@example.com"}, New List(Of String), New List(Of String), subject, "From the core.",
-                                            New List(Of String) From {NewFile("core.txt", {67, 79, 82, 69})})
+                                            New List(Of String) From {Path.Combine(folder, "core.txt"), Path.Combine(folder, "two.txt")})
         Dim done As Email = Nothing
         Assert.True(core.SendMail(mail, Sub(sent) done = sent))
         Assert.True(WaitFor(Function() done IsNot Nothing AndAlso Not core.Busy))
@@ -287,6 +291,10 @@ Public Class MailTests
         Dim eml = SentMail(subject)
         Assert.NotNull(eml.Headers)
         Assert.Equal({67, 79, 82, 69}, eml.Parts(1).Data)
+        ' Both sent files share a folder: the cleanup deletes them, then the emptied folder.
+        core.RemoveSafeAttachmentsFromLastEmailSent()
+        Assert.False(Directory.Exists(folder))
+        Assert.Empty(core.LastEmailSent.Attachments)
     End Sub
 
 End Class
