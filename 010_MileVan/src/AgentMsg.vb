@@ -75,6 +75,7 @@ Public NotInheritable Class AgentMsg
         ' CopyData puts a non-empty payload into a new buffer, so the two messages do not
         ' share payload bytes.
         CopyData(agentMsg.mBytes)
+        menmState = enmState.LENGTH_STATE
 
     End Sub 'New
 

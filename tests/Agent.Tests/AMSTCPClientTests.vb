@@ -34,6 +34,17 @@ Public Class AMSTCPClientTests
                 peer.GetStream().Write(Encoding.ASCII.GetBytes("pong"), 0, 4)
                 Assert.True(client.WaitForData(4, 5000))
                 Assert.Equal("pong", Encoding.ASCII.GetString(client.ReadData(4)))
+                ' An AgentMsg made as a copy reads and writes a whole message, as a new one does.
+                peer.GetStream().Write(New Byte() {3, 0, AgentMsg.MT_DATA, 79, 75}, 0, 5)
+                Dim msg As New AgentMsg(New AgentMsg(AgentMsg.MT_STATUS, "x"))
+                msg.Read(client, 5000)
+                Assert.Equal("OK", msg.StringData)
+                Dim copy As New AgentMsg(msg)
+                copy.Write(client, 5000)
+                Dim echo(4) As Byte, got = 0
+                peer.ReceiveTimeout = 5000
+                While got < 5 : got += peer.GetStream().Read(echo, got, 5 - got) : End While
+                Assert.Equal(New Byte() {3, 0, AgentMsg.MT_DATA, 79, 75}, echo)
             End Using
             Using again = listener.AcceptTcpClient()
                 Assert.True(ServerProcess.WaitUntil(Function() connects = 2 AndAlso disconnects = 1, 10000))
