@@ -20,8 +20,8 @@ Public MustInherit Class HostedFileDlg
 #End Region
 
     ''' <summary>
-    ''' Keys are three upper-case characters because SetFilters looks up only the upper-cased first
-    ''' three characters of each code.
+    ''' Keys are upper-case because SetFilters looks up each code upper-cased; a code starting
+    ''' with "***" is looked up by those three characters alone.
     ''' </summary>
     Shared Sub New()
         mhtKnownExtensions = New Hashtable()
@@ -111,10 +111,12 @@ Public MustInherit Class HostedFileDlg
                 Dim sbFilters As New System.Text.StringBuilder
 
                 For index = 0 To marrExtensions.Length - 1
-                    ' A code under three characters is looked up whole; "jpeg"
-                    ' gives "JPE", which is unknown and becomes a custom entry.
+                    ' A code starting with "***" is looked up by those three characters,
+                    ' any other code whole; "jpeg" or "docx" is unknown and becomes a
+                    ' custom entry.
                     Dim strType As String = _
                         marrExtensions(index).Substring(0, Math.Min(3, marrExtensions(index).Length)).ToUpper()
+                    If Not strType.Equals(WILDCARD_FILE_TYPE) Then strType = marrExtensions(index).ToUpper()
 
                     Dim strFilter As String = _
                         CStr(mhtKnownExtensions(strType))

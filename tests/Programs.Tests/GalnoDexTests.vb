@@ -76,6 +76,7 @@ Public Class GalnoDexTests
     <InlineData(New String() {"txt", "cub", "***Logs (*.log)|*.log", "Xyz", "all"}, "***Logs (*.log)|*.log|All Files (*.*)|*.*|DRADEREX Cube Files (*.yac)|*.yac|Text Files (*.txt)|*.txt|XYZ (*.xyz)|*.xyz")>
     <InlineData(Nothing, "All Files (*.*)|*.*")>
     <InlineData(New String() {"txt", "cs"}, "CS (*.cs)|*.cs|Text Files (*.txt)|*.txt")>
+    <InlineData(New String() {"docx", "tiff"}, "DOCX (*.docx)|*.docx|TIFF (*.tiff)|*.tiff")>
     Public Sub ExtCodesBecomeFiltersCancelReturnsCancel(ByVal codes As String(), ByVal filter As String)
         Dim dlg As Object = NewDialog("GalnoDex.HostedSaveFileDlg")
         ' The agent sets Extensions only when an EXT: option came.
