@@ -875,8 +875,8 @@ Imports Draderex.Utils
                         .ColorFgFKeys = ColorTranslator.FromWin32(iOrigRow.Item("ColorFgFkeys"))
                         .ColorBGGrid = ColorTranslator.FromWin32(iOrigRow.Item("ColorBGGrid"))
                         .ColorFGGridLines = ColorTranslator.FromWin32(iOrigRow.Item("ColorFGGridLines"))
-                        .ColorFGFieldHeadings = ColorTranslator.FromWin32(iOrigRow.Item("ColorBGGridHeading"))
-                        .ColorFGFieldHeadings = ColorTranslator.FromWin32(iOrigRow.Item("ColorFGGridHeading"))
+                        .ColorBGGRidFixed = ColorTranslator.FromWin32(iOrigRow.Item("ColorBGGridHeading"))
+                        .ColorFGGridFixed = ColorTranslator.FromWin32(iOrigRow.Item("ColorFGGridHeading"))
                     End With
                     WriteEnvironmentSettingsFile(env.SchemeFile, env.CompanyName, env.UserName, _
                                                  iRow.Item("DefaultScheme"), env)

@@ -196,4 +196,16 @@ Public Class VelbeDorTests
             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub GetAppSettings_WritesTheGridHeadingColoursAsGridFixedInTheAmsDefaultSchemeFile()
+        Dim defaultFile As String = Path.Combine(Application.StartupPath, "AmsDefault.DraderexESF")
+        WithNewUser("Grid",
+            Sub(env, user, scheme, schemeFile)
+                ' Line 3 is the field heading colour, lines 17 and 18 the grid-fixed colours, as
+                ' the new user's settings are converted to scheme files.
+                Dim lines As String() = File.ReadAllLines(defaultFile)
+                Assert.Equal({CStr(RGB(0, &H41, &H82)), CStr(RGB(&HB5, &HBE, &HDF)), "0"}, {lines(3), lines(17), lines(18)})
+            End Sub)
+    End Sub
+
 End Class
