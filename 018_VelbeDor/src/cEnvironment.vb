@@ -930,8 +930,8 @@ Imports Draderex.Utils
                             .ColorFgFKeys = ColorTranslator.FromWin32(iOrigRow.Item("ColorFgFkeys"))
                             .ColorBGGrid = ColorTranslator.FromWin32(iOrigRow.Item("ColorBGGrid"))
                             .ColorFGGridLines = ColorTranslator.FromWin32(iOrigRow.Item("ColorFGGridLines"))
-                            .ColorFGFieldHeadings = ColorTranslator.FromWin32(iOrigRow.Item("ColorBGGridHeading"))
-                            .ColorFGFieldHeadings = ColorTranslator.FromWin32(iOrigRow.Item("ColorFGGridHeading"))
+                            .ColorBGGRidFixed = ColorTranslator.FromWin32(iOrigRow.Item("ColorBGGridHeading"))
+                            .ColorFGGridFixed = ColorTranslator.FromWin32(iOrigRow.Item("ColorFGGridHeading"))
                             saveName = System.Windows.Forms.Application.StartupPath & "\" & iRow.Item("Scheme") & ".DraderexESF"
                         End With
                         WriteEnvironmentSettingsFile(saveName, env.CompanyName, env.UserName,

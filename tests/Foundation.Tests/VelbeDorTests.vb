@@ -201,10 +201,19 @@ Public Class VelbeDorTests
         Dim defaultFile As String = Path.Combine(Application.StartupPath, "AmsDefault.DraderexESF")
         WithNewUser("Grid",
             Sub(env, user, scheme, schemeFile)
-                ' Line 3 is the field heading colour, lines 17 and 18 the grid-fixed colours, as
-                ' the new user's settings are converted to scheme files.
-                Dim lines As String() = File.ReadAllLines(defaultFile)
-                Assert.Equal({CStr(RGB(0, &H41, &H82)), CStr(RGB(&HB5, &HBE, &HDF)), "0"}, {lines(3), lines(17), lines(18)})
+                ' Line 3 is the field heading colour, lines 17 and 18 the grid-fixed colours:
+                ' first as the new user's settings are converted to scheme files, then as an
+                ' already converted user finds the file missing and it is recreated.
+                For Each converted In {False, True}
+                    If converted Then
+                        File.Delete(defaultFile)
+                        Dim again As New VelbeDor.cEnvironment() With {.ConvertedToSchemeFiles = True}
+                        again.GetAppSettings("ACME", user, "Local")
+                        again.Dispose()
+                    End If
+                    Dim lines As String() = File.ReadAllLines(defaultFile)
+                    Assert.Equal({CStr(RGB(0, &H41, &H82)), CStr(RGB(&HB5, &HBE, &HDF)), "0"}, {lines(3), lines(17), lines(18)})
+                Next
             End Sub)
     End Sub
 
