@@ -231,8 +231,8 @@ Public Class ByteConv
 
         Try
             ' This overload reads big-endian, high byte first, and advances ByteIdx by two. A high
-            ' byte of 128 or more overflows the Int16 k; the error is shown and 0 returned.
-            k = CLng(mByteArray(mByteIdx)) * 256
+            ' byte of 128 or more gives a negative value, as ShortToBytes writes one.
+            k = CLng(mByteArray(mByteIdx)) * 256 - If(mByteArray(mByteIdx) > 127, 65536, 0)
             mByteIdx += 1
             i = mByteArray(mByteIdx)
             mByteIdx += 1
@@ -255,9 +255,9 @@ Public Class ByteConv
         Try
 
             i = pBytes(startPos)
-            ' Little-endian, and ByteIdx is not touched. A high byte of 128 or more overflows k as
-            ' in the other overload.
-            k = CLng(pBytes(startPos + 1)) * 256
+            ' Little-endian, and ByteIdx is not touched. A high byte of 128 or more gives a negative
+            ' value as in the other overload.
+            k = CLng(pBytes(startPos + 1)) * 256 - If(pBytes(startPos + 1) > 127, 65536, 0)
 
             ReturnValue = CInt(k + i)
         Catch ex As Exception
