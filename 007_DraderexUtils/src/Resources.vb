@@ -115,9 +115,6 @@ Public Class Resources
                 imgList.Images.Add(dllIcon)
                 mIcons.Add(New IconInfo(iCount, CleanIconName(manifestResources(iCount)), dllIcon))
             Next
-
-            'dispose the last bitmap
-            dllIcon.Dispose()
         Catch oErr As Exception
             GarreFenDlg.ShowError("An error occurred in Utils.Resources.LoadimageListIcons", oErr)
         Finally
