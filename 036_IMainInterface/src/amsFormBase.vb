@@ -926,7 +926,7 @@ Public Class draderexFormBase
     Public Sub RemoveModalForms(Optional ByVal ClientForServerIsdisposing As Boolean = False)
         ' Remove all the modal children of this form and all the children of the modal children.
         Try
-            For Each workControl As Control In Me.Controls
+            For Each workControl As Control In New ArrayList(Me.Controls)
                 If TypeOf workControl Is draderexFormBase Then
                     Dim WorkModalForm As draderexFormBase = DirectCast(workControl, draderexFormBase)
                     ' When a ClientForm is triggered by a Server, mark this flag so this routine can Show() the MsgBox() 
@@ -955,7 +955,7 @@ Public Class draderexFormBase
     Public Sub RemoveAndCloseModalForms()
         Dim workChildForm As draderexFormBase
         Try
-            For Each workControl As Control In Me.Controls
+            For Each workControl As Control In New ArrayList(Me.Controls)
                 If TypeOf workControl Is draderexFormBase Then
                     workChildForm = CType(workControl, draderexFormBase)
                     Me.Controls.Remove(workChildForm)
