@@ -362,7 +362,7 @@ Partial Public Class mdiMain
                         If Not MaintFiles.PageName Is Nothing Then
                             If MaintFiles.newPages.Count > 0 Then
                                 For x As Integer = 0 To MaintFiles.newPages.Count - 1
-                                    Dim bFound As Boolean
+                                    Dim bFound As Boolean = False
                                     For Each Page In AmsFiles.Pages
                                         If Page.Text = Convert.ToString(MaintFiles.newPages(x)) Then
                                             bFound = True

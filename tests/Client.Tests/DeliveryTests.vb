@@ -212,6 +212,37 @@ Public Class DeliveryTests
     End Sub
 
     <Fact>
+    Public Sub MoveToTwoNewPagesMadeInThePageChoiceMakesBoth()
+        Dim name = Deliver("Deliveries/AGING.TXT")
+        Dim stamp = DateTime.Now.ToString("HHmmss")
+        Dim pages = CInt(m_Session.Query("mdiMain.AmsFiles.Pages.Count"))
+        ' Two pages made with New Page in the page choice; the document moves to the second.
+        MenuOn("grdInbox", name, MenuMove)
+        m_Session.WaitForForm("FileMaint")
+        For Each page In {"A" & stamp, "B" & stamp}
+            m_Session.Click("FileMaint.cmdNewPage")
+            m_Session.WaitForForm("Form")
+            m_Session.Probe("set Form.Controls(0).Text " & page)
+            m_Session.Click("Form.AcceptButton")
+            ClientSession.WaitFor(Function() m_Session.Query("FileMaint.PageName") = page, "the page " & page & " chosen")
+        Next
+        m_Session.Click("FileMaint.cmdContinue")
+        ClientSession.WaitFor(Function() m_Session.Query("mdiMain.AmsFiles.Pages.Count") = (pages + 2).ToString(), "both new pages")
+        ClientSession.WaitFor(Function() RowOf("AmsFiles.Pages(" & (pages + 1) & ").Controls(0)", name) >= 1, name & " on the second new page")
+        ' Both deleted again, the document with them.
+        Dim caption = CInt(m_Session.Query("mdiMain.AmsFiles.Pages(" & pages & ").CaptionBounds.Height"))
+        For Each count In {pages + 1, pages}
+            m_Session.Probe("set mdiMain.AmsFiles.SelectedIndex " & pages)
+            m_Session.Probe("popup mdiMain.AmsFiles at " & (pages * caption + caption \ 2))
+            m_Session.Click("mdiMain.AmsFiles.ContextMenuStrip.Items(1)")
+            m_Session.AnswerMessageBox(0)
+            ClientSession.WaitFor(Function() m_Session.Query("mdiMain.AmsFiles.Pages.Count") = count.ToString(), "the page to go")
+        Next
+        m_Session.Probe("set mdiMain.AmsFiles.SelectedIndex 0")
+        AssertNoErrors()
+    End Sub
+
+    <Fact>
     Public Sub PropertiesFindInMenuTreeAndSelectAll()
         Dim name = Deliver("Deliveries/AGING.TXT", "job=ARAGE menu=AR.AGING title=AGED")
         Deliver("Deliveries/AGING.TXT")
