@@ -203,21 +203,22 @@ Partial Class frmZalsaVioSettings
             ' reload, nor does a list left with nothing selected (cmdDelete_Click removing the
             ' selected scheme before it selects the first one).
             If mPuttingEnvironment Or mMakingDefaultScheme Or cboScheme.SelectedIndex = -1 Then Exit Sub
-            mCurrentSchemeName = CType(cboScheme.SelectedItem, cEnvironment).SchemeName
-            mCrntSchemeFile = Application.StartupPath & "\" & mCurrentSchemeName & ".DraderexESF"
             ' mSchemeHasChanged is set even when nothing is dirty, so cmdOKColor_Click still saves
             ' after a plain switch of scheme.
             If mSchemeLoaded Then
-                mSchemeHasChanged = True
                 If (mSchemeDirty) Then
-                    ' The save prompt comes before LoadEnvironmentScheme, so unsaved edits are
-                    ' offered for saving before the next scheme is loaded.
+                    ' The save prompt comes before LoadEnvironmentScheme and before the current
+                    ' name moves to the new selection, so unsaved edits are offered for saving
+                    ' into the scheme they were made to.
                     If XtraMessageBox.Show("Changes were made to the Color Scheme " & mCurrentSchemeName & ". Do you want to save these changes?", "Save Scheme Changes?", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                         PutEnvironmentScheme()
                     End If
                     mSchemeDirty = False
                 End If
+                mSchemeHasChanged = True
             End If
+            mCurrentSchemeName = CType(cboScheme.SelectedItem, cEnvironment).SchemeName
+            mCrntSchemeFile = Application.StartupPath & "\" & mCurrentSchemeName & ".DraderexESF"
             SetAccess()
             LoadEnvironmentScheme(CType(cboScheme.SelectedItem, cEnvironment).SchemeName)
 

@@ -75,24 +75,10 @@ Public Class SettingsTests
         ClientSession.WaitFor(Function() File.Exists(schemeFile), "the scheme file")
         Assert.Equal(scheme, m_Session.Query("frmZalsaVioSettings.cboScheme.Text"))
 
-        ' The panel colour, chosen in the colour dialog.
-        m_Session.Probe("raise frmZalsaVioSettings.lblPanelColor Click")
-        m_Session.WaitForForm("DialogForm")
-        m_Session.Probe("set DialogForm.owner.redTextBox.Text 0")
-        m_Session.Probe("set DialogForm.owner.greenTextBox.Text 128")
-        m_Session.Probe("set DialogForm.owner.blueTextBox.Text 128")
-        m_Session.Probe("call DialogForm.owner.UpdateFromRGBTextBoxes")
-        m_Session.Click("DialogForm.owner.okButton")
-        Closed("DialogForm")
-        Assert.Equal("128", m_Session.Query("frmZalsaVioSettings.lblPanelColor.BackColor.B"))
-        ' OK asks to save the changed scheme, then to apply it to the companies using it; each box
-        ' is awaited by its caption and answered in turn.
+        ChoosePanelColour(128)
+        ' OK asks to save the changed scheme, then to apply it to the companies using it.
         m_Session.Click("frmZalsaVioSettings.cmdOKColor")
-        For Each caption In {"Save Scheme Changes?", "Apply Changes?"}
-            ClientSession.WaitFor(Function() m_Session.Forms().Contains("MessageBoxForm:" & caption), "the " & caption & " box")
-            m_Session.AnswerMessageBox(0)
-            ClientSession.WaitFor(Function() Not m_Session.Forms().Contains("MessageBoxForm:" & caption), "the " & caption & " box to close")
-        Next
+        SaveAndApply()
         Closed("frmZalsaVioSettings")
 
         Dim teal = ColorTranslator.ToWin32(Color.FromArgb(0, 128, 128)).ToString()
@@ -102,6 +88,14 @@ Public Class SettingsTests
 
         OpenSettings(2)
         Assert.Equal(scheme, m_Session.Query("frmZalsaVioSettings.cboScheme.Text"))
+        ' Changed, then another scheme chosen in the list: the changes are offered for the scheme
+        ' they were made to, and saved there.
+        ChoosePanelColour(64)
+        m_Session.Probe("key frmZalsaVioSettings.cboScheme " & If(m_Session.Query("frmZalsaVioSettings.cboScheme.SelectedIndex") = "0", "Down", "Up"))
+        SaveAndApply(scheme)
+        Dim green = ColorTranslator.ToWin32(Color.FromArgb(0, 128, 64)).ToString()
+        ClientSession.WaitFor(Function() File.ReadAllLines(schemeFile).ElementAtOrDefault(2) = green, "the changed panel colour in " & schemeFile)
+        m_Session.Probe("set frmZalsaVioSettings.cboScheme.Text " & scheme)
         m_Session.Click("frmZalsaVioSettings.cmdDelete")
         m_Session.AnswerMessageBox(0)
         ClientSession.WaitFor(Function() Not File.Exists(schemeFile), "the scheme file to be deleted")
@@ -112,6 +106,30 @@ Public Class SettingsTests
         Assert.Equal("False", m_Session.Query("frmZalsaVioSettings.cmdDelete.Enabled"))
         m_Session.Click("frmZalsaVioSettings.cmdCancel")
         Closed("frmZalsaVioSettings")
+    End Sub
+
+    ''' <summary>The panel colour (0, 128, blue), chosen in the colour dialog.</summary>
+    Private Sub ChoosePanelColour(ByVal blue As Integer)
+        m_Session.Probe("raise frmZalsaVioSettings.lblPanelColor Click")
+        m_Session.WaitForForm("DialogForm")
+        m_Session.Probe("set DialogForm.owner.redTextBox.Text 0")
+        m_Session.Probe("set DialogForm.owner.greenTextBox.Text 128")
+        m_Session.Probe("set DialogForm.owner.blueTextBox.Text " & blue)
+        m_Session.Probe("call DialogForm.owner.UpdateFromRGBTextBoxes")
+        m_Session.Click("DialogForm.owner.okButton")
+        Closed("DialogForm")
+        Assert.Equal(blue.ToString(), m_Session.Query("frmZalsaVioSettings.lblPanelColor.BackColor.B"))
+    End Sub
+
+    ''' <summary>Answers Yes to the boxes that save a changed scheme, then apply it to the companies
+    ''' using it, each awaited by its caption; the first names the scheme when one is given.</summary>
+    Private Sub SaveAndApply(Optional ByVal scheme As String = Nothing)
+        For Each caption In {"Save Scheme Changes?", "Apply Changes?"}
+            ClientSession.WaitFor(Function() m_Session.Forms().Contains("MessageBoxForm:" & caption), "the " & caption & " box")
+            If scheme IsNot Nothing AndAlso caption.StartsWith("Save") Then Assert.Contains("Scheme " & scheme & ".", m_Session.Query("MessageBoxForm.msgbox_text"))
+            m_Session.AnswerMessageBox(0)
+            ClientSession.WaitFor(Function() Not m_Session.Forms().Contains("MessageBoxForm:" & caption), "the " & caption & " box to close")
+        Next
     End Sub
 
     Private Sub OpenPrintScreen()
