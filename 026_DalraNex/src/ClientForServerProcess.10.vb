@@ -303,9 +303,11 @@ Partial Public NotInheritable Class ClientForServerProcess
                 msgDavData.Append(pCommandParams(1))
                 textDavData.Append(pCommandParams(2))
 
+                ' With no key states sent, each key is listed with an empty state, which the Select
+                ' below reads as disabled.
                 If msgDavData.Length = 0 Then
                     For i = 0 To funkeys.Length - 1
-                        msgDavData.Append(CStr(i) & ROW_SEP)
+                        msgDavData.Append(CStr(i) & FIELD_SEP & ROW_SEP)
                     Next
                 End If
 
