@@ -244,10 +244,11 @@ Public Class amsSelectWizardTextBox
                     ' this field keeps "ABC".
                     spaceIndex = Me.Text.LastIndexOf(" ", draderexLength)
                     commaIndex = Me.Text.LastIndexOf(",", draderexLength)
-                    If Me.Text.Substring(spaceIndex + 1).Length <= Sel2.draderexLength Then
+                    ' With neither a space nor a comma up to there, the text is not split.
+                    If spaceIndex > -1 AndAlso Me.Text.Substring(spaceIndex + 1).Length <= Sel2.draderexLength Then
                         Sel2.Text = Me.Text.Substring(spaceIndex + 1)
                         Me.Text = Me.Text.Substring(0, spaceIndex)
-                    ElseIf (Me.Text.Substring(commaIndex + 1).Length <= Sel2.draderexLength) Then
+                    ElseIf (commaIndex > -1 AndAlso Me.Text.Substring(commaIndex + 1).Length <= Sel2.draderexLength) Then
                         Sel2.Text = Me.Text.Substring(commaIndex + 1)
                         Me.Text = Me.Text.Substring(0, commaIndex)
                     End If

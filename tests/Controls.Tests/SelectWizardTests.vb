@@ -48,3 +48,26 @@ Public Class SelectWizardTests
     End Sub
 
 End Class
+
+''' <summary>A select field's text too long for it is split into its second field.</summary>
+Public Class SelectWizardTextBoxTests
+
+    <Fact>
+    Public Sub LongText_WithoutASpaceBeforeTheLength_SplitsAtAComma_OrStaysWhole()
+        Using f As New ScreenForm
+            Dim sw = f.Add(New amsSelectWizardTextBox With {.draderexLength = 6, .draderexMaxLength = 60}, 10, 10)
+            Dim sel2 = f.Add(New draderexTextBox With {.draderexLength = 20, .draderexMaxLength = 20}, 10, 40)
+            sw.Sel2 = sel2
+            f.Show()
+            sw.Text = "CA,NY,TX,WA"
+            sw.BreakTextAtAmsMaxLength()
+            Assert.Equal({"CA,NY", "TX,WA"}, {sw.Text, sel2.Text})
+            sw.Text = "ABCDEFGHIJ"
+            sel2.Text = ""
+            sw.BreakTextAtAmsMaxLength()
+            Assert.Equal({"ABCDEFGHIJ", ""}, {sw.Text, sel2.Text})
+            Assert.Empty(ScreenForm.ErrorDialogs())
+        End Using
+    End Sub
+
+End Class
