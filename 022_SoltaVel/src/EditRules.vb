@@ -496,7 +496,8 @@ Public Class EditRules
                             End If
                         End If
 
-                    Case "MINLEN"
+                    ' CDIGIT has the same form: its modulus (10 or 11), then an optional message.
+                    Case "MINLEN", "CDIGIT"
                         'Minlen must be followed by a message (first datastring should be "~").  
                         'Only need to check for start quote because
                         'syntax checking has already established the match of a start quote.

@@ -208,4 +208,19 @@ Public Class FieldControlsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub EditRulesEditor_AcceptsACheckDigitRule()
+        ScreenForm.UseMainForm()
+        Using ed As New EditRules
+            ed.Show()
+            Dim rules = ModalDialogs.Find(Of TextBox)(ed, "TextBox1")
+            For Each rule In {"CDIGIT 10", "CDIGIT 11 ""The check digit is wrong.""", "CDIGIT 10" & vbCrLf & "MINLEN 4"}
+                rules.Text = rule & vbCrLf
+                ModalDialogs.Find(Of Button)(ed, "cmdCheckSyntax").PerformClick()
+                Assert.True(ModalDialogs.Find(Of Label)(ed, "lblOK").Visible, rule & ": " & ModalDialogs.Find(Of Label)(ed, "lblError").Text)
+            Next
+            Assert.Empty(ScreenForm.ErrorDialogs())
+        End Using
+    End Sub
+
 End Class
