@@ -351,7 +351,7 @@ Partial Public NotInheritable Class ClientForServerProcess
 
                 ' Option C (no fixed column) is turned into N whenever rows can be deleted or
                 ' added.
-                If lOption = "C" AndAlso (lGridInstance.AllowDelete OrElse lGridInstance.AllowAddNew) Then
+                If lOption = "C" AndAlso (lGridInstance.AllowDelete OrElse lGridInstance.mDraderexAllowAddNewRows) Then
                     lOption = "N"
                 End If
 
