@@ -155,6 +155,15 @@ Friend Class TenKeyAdderForm
 
     End Sub
 
+    ''' <summary>
+    ''' The Clear button does what the C key does: it clears the tape and zeroes the adder.
+    ''' </summary>
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+
+        Me.mtbInput.ClearAll()
+
+    End Sub
+
 #End Region
 
     Private Sub TenKeyAdderForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load

@@ -92,7 +92,7 @@ Friend Class TenKeyAdderTextBox
 
     End Function
 
-    Private Sub ClearAll()
+    Friend Sub ClearAll()
 
         'Clear the paper tape output, and zero out the 10 key adder's numbers.
         ClearTape()

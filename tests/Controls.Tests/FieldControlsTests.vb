@@ -223,4 +223,26 @@ Public Class FieldControlsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TenKeyAdder_ClearButtonClearsTheTapeAndTheTotal()
+        Using f As New ScreenForm
+            Dim n = f.Add(New DRADEREXNumeric With {.DigitsToLeftOfDecimal = 5, .DecimalDigits = 2, .draderexMaxLength = 8}, 10, 10)
+            f.Show()
+            n.ShowAssistorForm()
+            Dim adder As Form = Application.OpenForms.Cast(Of Form).Single(Function(o) o.Name = "TenKeyAdderForm")
+            Dim input = ModalDialogs.Find(Of TextBox)(adder, "mtbInput")
+            Dim tape = ModalDialogs.Find(Of TextBox)(adder, "mtbEntry")
+            Dim press = GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            input.Text = "12.50"
+            press.Invoke(input, {New KeyPressEventArgs("+"c)})
+            Assert.Contains("12.50 +", tape.Text)
+            ModalDialogs.Find(Of Button)(adder, "Button1").PerformClick()
+            ' As the C key: the tape starts again from a zero line, and the total is zero.
+            Assert.Equal("0.00 C" & vbCrLf, tape.Text)
+            Assert.Equal("", input.Text)
+            Assert.Equal(0.0F, CSng(CallByName(input, "RunningTotal", CallType.Get)))
+            Assert.Empty(ScreenForm.ErrorDialogs())
+        End Using
+    End Sub
+
 End Class
