@@ -260,7 +260,7 @@ Public Class ConnectOptions
                     pbwBinary.Write("Port=" & txtPort.Text)
                     pbwBinary.Write("Company=" & txtCompany.Text)
                     pbwBinary.Write("UserID=" & txtUserID.Text)
-                    pbwBinary.Write("PW=" & oEncryption.EncryptString("", "ENCRYPTION_KEY_PLACEHOLDER"))
+                    pbwBinary.Write("PW=" & oEncryption.EncryptString(txtPassword.Text, "ENCRYPTION_KEY_PLACEHOLDER"))
                     pbwBinary.Close()
                     opbBinary.Close()
                     If chkCreateIcon.Checked Then

@@ -122,6 +122,38 @@ Public Class SessionTests
     End Sub
 
     <Fact>
+    Public Sub ConnectionManagerKeepsTheProfilesPasswordWhenItIsSavedAgain()
+        Dim profile = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Users", "Default.DraderexCNF")
+        ' A profile that keeps its password (NPP: no prompt); a two-letter one reads back as stored.
+        Using w As New BinaryWriter(File.Create(profile))
+            For Each entry In {"IP=" & ClientSession.Address, "Port=50001", "Company=" & ClientSession.Company, "UserID=" & ClientSession.User, "PW=pw", "NPP="}
+                w.Write(entry)
+            Next
+        End Using
+        Try
+            Using s As New ClientSession()
+                s.SignOn()
+                s.Click("mdiMain.tsmiConnectionsManage")
+                s.WaitForForm("Connect")
+                s.Click("Connect.cmdEdit")
+                s.WaitForForm("ConnectOptions")
+                s.Click("ConnectOptions.cmdSave")
+                ClientSession.WaitFor(Function() Not s.FormOpen("ConnectOptions"), "the profile to be saved")
+                Assert.False(s.FormOpen("GarreFenFrm"), "An error dialog is open.")
+            End Using
+            Dim saved As New List(Of String)
+            Using r As New BinaryReader(File.OpenRead(profile))
+                While r.PeekChar() <> -1
+                    saved.Add(r.ReadString())
+                End While
+            End Using
+            Assert.Contains("PW=pw", saved)
+        Finally
+            File.Delete(profile)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ConnectionManagerCreatesADesktopIconForTheProfile()
         Dim profile = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Users", "Default.DraderexCNF")
         Dim icon = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), "Default.lnk")
