@@ -2,7 +2,7 @@ Imports Draderex.Utils
 
 ''' <summary>
 ''' Page picker dialog. The caller reads PageName after it closes, and newPages gets each name that
-''' passes the length and reserved-name checks.
+''' passes the length, reserved-name and duplicate checks.
 ''' </summary>
 Public Class FileMaint
     Private mFileName As String
@@ -63,7 +63,6 @@ Public Class FileMaint
                    newPageName.ToUpper.StartsWith("DELETED") Then
                     DevExpress.XtraEditors.XtraMessageBox.Show(Me, "Page names 'INBOX' and 'DELETED' are reserved for the AMS Client. Please choose a different name.", "Name in use!", MessageBoxButtons.OK)
                 Else
-                    newPages.Add(newPageName)
                     For i As Integer = 0 To AmsListBox1.Items.Count - 1
                         ' The duplicate check ignores case, so "my page" matches "My Page".
                         If Convert.ToString(AmsListBox1.Items(i)).ToUpper = newPageName.ToUpper Then
@@ -72,6 +71,7 @@ Public Class FileMaint
                         End If
                     Next
 
+                    newPages.Add(newPageName)
                     AmsListBox1.Items.Add(newPageName)
                     ' Selecting the new item raises SelectedIndexChanged, which makes it the
                     ' PageName.

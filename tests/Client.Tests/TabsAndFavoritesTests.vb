@@ -169,12 +169,20 @@ Public Class FavoritesTests
         ClientSession.WaitFor(Function() s.Query("mdiMain.mOutLookPagesLoaded") = "True", "the Favorites pages")
     End Sub
 
-    ''' <summary>Add to Favorites from the menu tree's node menu, onto this page.</summary>
-    Private Shared Sub AddFavorite(ByVal s As ClientSession, ByVal description As String, ByVal page As String)
+    ''' <summary>Add to Favorites from the menu tree's node menu, onto this page; first a new page of
+    ''' the name refused is asked for, if one is given.</summary>
+    Private Shared Sub AddFavorite(ByVal s As ClientSession, ByVal description As String, ByVal page As String, Optional ByVal refused As String = Nothing)
         s.Probe("set mdiMain.LeftPaneTabControl.SelectedIndex 0")
         s.Probe("select mdiMain.tvMenu " & description)
         s.Probe("menu mdiMain.tvMenu " & Centre(s.Query("mdiMain.tvMenu.SelectedNode.Bounds")) & " 7")
         s.WaitForForm("FileMaint")
+        If refused IsNot Nothing Then
+            s.Click("FileMaint.cmdNewPage")
+            s.WaitForForm("Form")
+            s.Probe("set Form.Controls(0).Text " & refused)
+            s.Click("Form.AcceptButton")
+            s.AnswerMessageBox(0)
+        End If
         s.Probe("set FileMaint.AmsListBox1.SelectedIndex " & PageIndex(s, page))
         s.Click("FileMaint.cmdContinue")
         ClientSession.WaitFor(Function() Not s.FormOpen("FileMaint"), "the page choice to close")
@@ -208,14 +216,17 @@ Public Class FavoritesTests
             s.Probe("mouse mdiMain.AmsFavorites.SelectedPage.Controls(0) " & Centre(s.Query(links & "(0).Bounds")))
             ClientSession.WaitFor(Function() s.Query("mdiMain.ActiveMdiChild.Text") = "IN.PARTINQ", "the favorite's screen")
 
-            ' A second favorite, deleted from its own menu (right-click on it: Delete, then Yes).
-            AddFavorite(s, "Invoice Entry", page)
+            ' A second favorite, deleted from its own menu (right-click on it: Delete, then Yes). A new
+            ' page named as a listed one in other letters is refused on the way, and not made.
+            AddFavorite(s, "Invoice Entry", page, page.ToLower())
             ClientSession.WaitFor(Function() s.Query(links & ".Count") = "2", "the second favorite")
             s.Probe("set mdiMain.LeftPaneTabControl.SelectedIndex 1")
             s.Probe("menu mdiMain.AmsFavorites.SelectedPage.Controls(0) " & Centre(s.Query(links & "(1).Bounds")) & " 1")
             s.AnswerMessageBox(0)
             ClientSession.WaitFor(Function() s.Query(links & ".Count") = "1", "the favorite to be deleted")
             Assert.Equal("Part Inquiry", s.Query(links & "(0).Text"))
+            Assert.True(PageIndex(s, page.ToLower()) < 0, "A page of the refused name was made.")
+
 
             PageMenu(s, page, 2)
             AnswerInputBox(s, renamed)
