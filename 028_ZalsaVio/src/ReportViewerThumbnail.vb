@@ -214,7 +214,7 @@ Public Class ReportViewerThumbnail
     Private Sub Form1_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         ' ShowPage depends on the page count and orientation set by a successful LoadThumbnail.
         If mThumbnailLoaded Then
-            ShowPage(1)
+            ShowPage(crntPage)
         End If
     End Sub
 End Class

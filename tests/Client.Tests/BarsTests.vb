@@ -111,7 +111,17 @@ Public Class BarsTests
         m_Session.Click(StartMenu & "ctxDelivs.Items(1)")
         m_Session.WaitForForm("ReportViewerForm")
         Assert.Equal("DRADEREX Report Viewer - SALES01.ARF", m_Session.Query("ReportViewerForm.Text"))
+        ' The inbox copy holds a report of several pages for the preview, then its own again.
+        Dim delivered = File.ReadAllBytes(Path.Combine(inbox, "SALES01.ARF"))
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sample.arf"), Path.Combine(inbox, "SALES01.ARF"), True)
+        Try
+            PreviewPagesAndCloses()
+        Finally
+            File.WriteAllBytes(Path.Combine(inbox, "SALES01.ARF"), delivered)
+        End Try
+    End Sub
 
+    Private Sub PreviewPagesAndCloses()
         ' The real pointer (the menus follow it) leaves the window, then rests on the items.
         ClientSession.Pointer("mousemove 0 0")
         m_Session.Click("mdiMain.StatusBarMdiMain1.cmdStart")
@@ -120,7 +130,13 @@ Public Class BarsTests
         ClientSession.WaitFor(Function() m_Session.Query(StartMenu & "ctxDelivs.Visible") = "True", "the recent deliveries")
         PointAt("ctxDelivs.Items(1)")
         m_Session.WaitForForm("ReportViewerThumbnail")
-        Assert.Equal("Report Page 1 of 1", m_Session.Query("ReportViewerThumbnail.Text"))
+        Dim pages = m_Session.Query("ReportViewerThumbnail.mTotalPages")
+        Assert.Equal("Report Page 1 of " & pages, m_Session.Query("ReportViewerThumbnail.Text"))
+        ' The next page, kept when the preview is resized.
+        m_Session.Probe("key ReportViewerThumbnail Next")
+        ClientSession.WaitFor(Function() m_Session.Query("ReportViewerThumbnail.Text") = "Report Page 2 of " & pages, "the second page")
+        m_Session.Probe("set ReportViewerThumbnail.Width " & (CInt(m_Session.Query("ReportViewerThumbnail.Width")) + 40))
+        Assert.Equal("Report Page 2 of " & pages, m_Session.Query("ReportViewerThumbnail.Text"))
 
         ' Escape closes the preview and leaves the list open on the item.
         m_Session.Probe("key ReportViewerThumbnail Escape")
