@@ -251,9 +251,10 @@ Public Class ctxToolBar
                                 Try
                                     ' The copied or moved row goes after the target page's current
                                     ' highest index. With a max of 4 it gets 5.
-                                    tixMenuOptionIndex = Convert.ToInt32(modMain.MdiMainFrm.oAcntDb.ExecuteNonQuery("Select Max(MenuOptionIndex) from MuClientOutPageCmnds Where OutPageID='" & CType(tpg, outPage).OutPageGuid & "' and TabPageIndex = " & modMain.MdiMainFrm.FAVORITES_TAB_INDEX))
+                                    tixMenuOptionIndex = Convert.ToInt32(modMain.MdiMainFrm.oAcntDb.ExecuteScaler("Select Max(MenuOptionIndex) from MuClientOutPageCmnds Where OutPageID='" & CType(tpg, outPage).OutPageGuid & "' and TabPageIndex = " & modMain.MdiMainFrm.FAVORITES_TAB_INDEX))
                                 Catch ex As Exception
-                                    tixMenuOptionIndex = Convert.ToInt32(modMain.MdiMainFrm.oAcntDb.ExecuteNonQuery("Select Max(MenuOptionIndex) from MuClientOutPageCmnds Where OutPageID='" & CType(tpg, outPage).OutPageGuid & "' and TabPageIndex = " & modMain.MdiMainFrm.FAVORITES_TAB_INDEX))
+                                    ' An empty page has no highest index (DBNull), so its first row gets 1.
+                                    tixMenuOptionIndex = 0
                                 End Try
                                 'make sure not already there
                                 If CheckMenuOptionExists(cl.TreeNodeTag.MenuOption, targetFP) Then

@@ -227,6 +227,19 @@ Public Class FavoritesTests
             Assert.Equal("Part Inquiry", s.Query(links & "(0).Text"))
             Assert.True(PageIndex(s, page.ToLower()) < 0, "A page of the refused name was made.")
 
+            ' A third, copied onto the page from My Favorites (its menu: Copy to Page), goes after the others.
+            AddFavorite(s, "Customer Maintenance", page)
+            AddFavorite(s, "Sales by Customer", "My Favorites")
+            s.Probe("set mdiMain.LeftPaneTabControl.SelectedIndex 1")
+            s.Probe("mouse mdiMain.AmsFavorites " & CaptionCentre(s, PageIndex(s, "My Favorites")))
+            Dim mine = "mdiMain.AmsFavorites.SelectedPage.Controls(0).CommandLinks"
+            Dim sales = Enumerable.Range(0, CInt(s.Query(mine & ".Count"))).First(Function(i) s.Query(mine & "(" & i & ").Text") = "Sales by Customer")
+            s.Probe("menu mdiMain.AmsFavorites.SelectedPage.Controls(0) " & Centre(s.Query(mine & "(" & sales & ").Bounds")) & " 2")
+            s.WaitForForm("CommandLinkMaint")
+            Dim target = Enumerable.Range(0, CInt(s.Query("CommandLinkMaint.AmsListBox1.Items.Count"))).First(Function(i) s.Query("CommandLinkMaint.AmsListBox1.Items(" & i & ")") = page)
+            s.Probe("set CommandLinkMaint.AmsListBox1.SelectedIndex " & target)
+            s.Click("CommandLinkMaint.cmdOK")
+            ClientSession.WaitFor(Function() s.Query(links & ".Count") = "3", "the copied favorite")
 
             PageMenu(s, page, 2)
             AnswerInputBox(s, renamed)
@@ -238,7 +251,7 @@ Public Class FavoritesTests
             s.Click("mdiMain.tsmiFileExit")
             Assert.True(s.ClientEnded(30000))
 
-            ' The next sign-on shows the pages as they were left, with the one favorite.
+            ' The next sign-on shows the pages as they were left, with the three favorites in order.
             s.StartClient(ClientSession.SignOnArguments())
             s.WaitSignedOn()
             ShowFavoritesTab(s)
@@ -247,8 +260,9 @@ Public Class FavoritesTests
             Assert.True(PageIndex(s, dropped) < 0)
             s.Probe("mouse mdiMain.AmsFavorites " & CaptionCentre(s, PageIndex(s, renamed)))
             links = "mdiMain.AmsFavorites.Pages(" & PageIndex(s, renamed) & ").Controls(0).CommandLinks"
-            ClientSession.WaitFor(Function() s.Query(links & ".Count") = "1", "the favorite after the sign-on")
+            ClientSession.WaitFor(Function() s.Query(links & ".Count") = "3", "the favorites after the sign-on")
             Assert.Equal("IN.PARTINQ", s.Query(links & "(0).TreeNodeTag.MenuOption"))
+            Assert.Equal("AR.SALES", s.Query(links & "(2).TreeNodeTag.MenuOption"))
             PageMenu(s, renamed, 1)
             s.AnswerMessageBox(0)
             ClientSession.WaitFor(Function() PageIndex(s, renamed) < 0, "the test's page to be deleted")
