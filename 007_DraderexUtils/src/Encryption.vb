@@ -13,16 +13,18 @@ Public Class Encryption
 
             If mTraceEnabled Then GarreFenDlg.LogMessage("In Encryption:EncryptString")
             Dim cpIdx As Integer
-            Dim ascii As New System.Text.ASCIIEncoding
-            Dim buf() As Byte = ascii.GetBytes(inString)
-            Dim charPw() As Byte = ascii.GetBytes(passWord)
+            ' Latin-1 keeps every byte from 0 to 255 as one character, so the bytes over 127 that
+            ' the XOR gives read back whole.
+            Dim latin1 As System.Text.Encoding = System.Text.Encoding.GetEncoding("iso-8859-1")
+            Dim buf() As Byte = latin1.GetBytes(inString)
+            Dim charPw() As Byte = latin1.GetBytes(passWord)
             Dim pwLeng As Integer = charPw.Length
             For i As Integer = 0 To buf.Length - 1
                 buf(i) = buf(i) Xor charPw(cpIdx)
                 buf(i) = ((buf(i) Xor (charPw(cpIdx) * cpIdx)) And 255)
                 cpIdx = (cpIdx + 1) Mod pwLeng
             Next
-            Return ascii.GetString(buf)
+            Return latin1.GetString(buf)
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in Utils.Encryption", ex)
             Throw
@@ -35,14 +37,14 @@ Public Class Encryption
         Try
             If mTraceEnabled Then GarreFenDlg.LogMessage("In Encryption:EncryptString")
             Dim cpIdx As Integer
-            Dim ascii As New System.Text.ASCIIEncoding
+            Dim latin1 As System.Text.Encoding = System.Text.Encoding.GetEncoding("iso-8859-1")
             Dim pwLeng As Integer = pwBytes.Length
             For i As Integer = 0 To inBytes.Length - 1
                 inBytes(i) = inBytes(i) Xor pwBytes(cpIdx)
                 inBytes(i) = ((inBytes(i) Xor (pwBytes(cpIdx) * cpIdx)) And 255)
                 cpIdx = (cpIdx + 1) Mod pwLeng
             Next
-            Return ascii.GetString(inBytes)
+            Return latin1.GetString(inBytes)
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in Utils.Encryption (overrides)", ex)
             Throw

@@ -124,9 +124,11 @@ Public Class SessionTests
     <Fact>
     Public Sub ConnectionManagerKeepsTheProfilesPasswordWhenItIsSavedAgain()
         Dim profile = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Users", "Default.DraderexCNF")
-        ' A profile that keeps its password (NPP: no prompt); a two-letter one reads back as stored.
+        ' A profile that keeps its password (NPP: no prompt), admin1 as the file holds it: encrypted,
+        ' with characters over 127.
+        Dim stored = "PW=$d" & ChrW(168) & ChrW(205) & "S" & ChrW(241)
         Using w As New BinaryWriter(File.Create(profile))
-            For Each entry In {"IP=" & ClientSession.Address, "Port=50001", "Company=" & ClientSession.Company, "UserID=" & ClientSession.User, "PW=pw", "NPP="}
+            For Each entry In {"IP=" & ClientSession.Address, "Port=50001", "Company=" & ClientSession.Company, "UserID=" & ClientSession.User, stored, "NPP="}
                 w.Write(entry)
             Next
         End Using
@@ -137,6 +139,7 @@ Public Class SessionTests
                 s.WaitForForm("Connect")
                 s.Click("Connect.cmdEdit")
                 s.WaitForForm("ConnectOptions")
+                Assert.Equal("admin1", s.Query("ConnectOptions.txtPassword.Text"))
                 s.Click("ConnectOptions.cmdSave")
                 ClientSession.WaitFor(Function() Not s.FormOpen("ConnectOptions"), "the profile to be saved")
                 Assert.False(s.FormOpen("GarreFenFrm"), "An error dialog is open.")
@@ -147,7 +150,7 @@ Public Class SessionTests
                     saved.Add(r.ReadString())
                 End While
             End Using
-            Assert.Contains("PW=pw", saved)
+            Assert.Contains(stored, saved)
         Finally
             File.Delete(profile)
         End Try
