@@ -120,8 +120,8 @@ Partial Public NotInheritable Class ClientForServerProcess
                 Exit Sub
             End If
 
-            ' The grid is marked busy and the screen locked before sending. Nothing here resets
-            ' them.
+            ' The grid is marked busy and the screen locked before sending. The server's reply
+            ' (ScreenRead) resets them, or the Catch below when the request cannot be built.
             ctl.SortingGrid = True
             ctl.mDoingRoundTrip = True
             LockOrUnlockFormsControls(LockScreen.LockTheFields)
@@ -163,6 +163,12 @@ Partial Public NotInheritable Class ClientForServerProcess
             ctl.draderexSortOrder = e.Order
             ctl.draderexPrimarySortCol = e.Col
         Catch ex As Exception
+            Dim ctl As draderexGrid = TryCast(sender, draderexGrid)
+            If ctl IsNot Nothing AndAlso ctl.SortingGrid Then
+                ctl.SortingGrid = False
+                ctl.mDoingRoundTrip = False
+                LockOrUnlockFormsControls(LockScreen.UnlockTheFields)
+            End If
             If mAmsFormPropertyExtention IsNot Nothing Then
                 Utils.GarreFenDlg.ShowError("An error occurred in GridBeforeSort", ex, MenuOption, mAmsFormPropertyExtention.ScreenName)
             Else
