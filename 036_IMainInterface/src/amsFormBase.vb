@@ -176,7 +176,8 @@ Public Class draderexFormBase
             ' Look for embeded forms.
             ctlNbr = 0
             ' Count is read again on every pass because the recursive call removes a Modal child
-            ' from this same collection.
+            ' from this same collection; the index then stays put, as the next control has moved
+            ' into that place.
             While ctlNbr <= WorkForm.Controls.Count - 1
                 If TypeOf WorkForm.Controls(ctlNbr) Is draderexFormBase Then
                     ChildForm = DirectCast(WorkForm.Controls(ctlNbr), draderexFormBase)
@@ -184,6 +185,7 @@ Public Class draderexFormBase
                     If ChildForm.draderexFormMode = FormMode.Modal Then
                         ChildForm.Hide()
                         HideModalForms(ChildForm)
+                        If Not WorkForm.Controls.Contains(ChildForm) Then ctlNbr -= 1
                     End If
                     ' The flag is cleared as soon as any amsFormBase child is found, whatever its
                     ' mode.
