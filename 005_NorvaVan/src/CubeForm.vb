@@ -244,16 +244,22 @@ Public Class CubeForm
         If TypeOf objFiles Is Array Then
             objFilesArray = CType(objFiles, Array)
             ' Only the first dropped file is opened and the rest are ignored. OpenCube shows any
-            ' error and then rethrows it out of this handler.
+            ' error; its rethrow, meant for OpenFile's callers, ends here.
             strFileName = CType(objFilesArray.GetValue(0), String)
-            OpenCube(strFileName)
+            Try
+                OpenCube(strFileName)
+            Catch exp As Exception
+            End Try
         End If
     End Sub
 
 
     Private Sub mCube_OpenOnDragDrop(ByVal strFileName As String) Handles mCube.OpenOnDragDrop
 
-        OpenCube(strFileName)
+        Try
+            OpenCube(strFileName)
+        Catch exp As Exception
+        End Try
 
     End Sub
     Private Sub mmiFullScreen_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mmiFullScreen.Click

@@ -81,6 +81,17 @@ Public Class CubeViewerTests
     End Sub
 
     <Fact>
+    Public Sub FileThatIsNoCubeDroppedOnTheViewerLeavesTheOpenCube()
+        Dim frm As CubeForm = CubeMain.StartCubeForm({Sample})
+        Dim bad As String = Path.Combine(Path.GetTempPath(), "CubeViewerTestDropped.yac")
+        File.WriteAllText(bad, "not a cube")
+        Dim drop As New DragEventArgs(New DataObject(DataFormats.FileDrop, New String() {bad}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)
+        GetType(CubeForm).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm, {drop})
+        Assert.Equal("DRADEREX Cube - " & Sample, frm.Text)
+        frm.MdiParent.Close()
+    End Sub
+
+    <Fact>
     Public Sub CubeExeOnAFileThatIsNoCubeShowsTheErrorDialog()
         Dim bad As String = Path.Combine(Path.GetTempPath(), "CubeViewerTestBad.yac")
         File.WriteAllText(bad, "not a cube")
