@@ -198,8 +198,9 @@ Public Class ConnectOptions
                                 name = fileName & ".DraderexCNF"
 
                                 Dim fi As New FileInfo(AppPath.Directory & "\Users\" & fileName & ".DraderexCNF")
-                                ' Only Cancel stops the save here. Any other answer goes on and
-                                ' writes the file.
+                                ' Cancel stops the save here, and No asks for another name. Yes
+                                ' goes on and writes the file.
+                                dResult = Windows.Forms.DialogResult.OK
                                 If fi.Exists And Not allowOverWrite Then
                                     dResult = XtraMessageBox.Show(Me, "The file '" & fileName & "' already exists. Do you want to replace this file?", "File Exists", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
                                     If dResult = Windows.Forms.DialogResult.Cancel Then
@@ -210,7 +211,6 @@ Public Class ConnectOptions
                                         Exit Function
                                     End If
                                 End If
-                                dResult = Windows.Forms.DialogResult.OK
                             Else
                                 ' These messages assume a name fails IsValidFileNameMinusExt
                                 ' either for being over 50 characters or for having bad

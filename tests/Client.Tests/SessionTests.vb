@@ -157,6 +157,34 @@ Public Class SessionTests
     End Sub
 
     <Fact>
+    Public Sub ConnectionManagerAsksForAnotherNameWhenTheUserWillNotReplaceAProfile()
+        Dim profile = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Users", "Plant.DraderexCNF")
+        Try
+            Using s As New ClientSession()
+                Using w As New BinaryWriter(File.Create(profile))
+                    For Each entry In {"IP=" & ClientSession.Address, "Port=50001", "Company=PLANT", "UserID=" & ClientSession.User, "PW="}
+                        w.Write(entry)
+                    Next
+                End Using
+                Dim before = File.ReadAllBytes(profile)
+                s.SignOn()
+                AddConnection(s)
+                s.Click("ConnectOptions.cmdSaveAs")
+                ' Save As: the existing name, and No to replacing it.
+                ClientSession.WaitFor(Function() s.Forms().Contains("Form:Save As"), "the name prompt")
+                s.SetText("Form.Controls(0)", "Plant")
+                s.Click("Form.AcceptButton")
+                s.AnswerMessageBox(1)
+                ClientSession.WaitFor(Function() s.Forms().Contains("Form:Save As") OrElse Not s.FormOpen("ConnectOptions"), "the name prompt again")
+                Assert.Equal(before, File.ReadAllBytes(profile))
+                Assert.True(s.FormOpen("ConnectOptions"), "The dialog closed.")
+            End Using
+        Finally
+            File.Delete(profile)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ConnectionManagerCreatesADesktopIconForTheProfile()
         Dim profile = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Users", "Default.DraderexCNF")
         Dim icon = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), "Default.lnk")
