@@ -783,8 +783,9 @@ Imports Draderex.Utils
             Else
                 ' convert to esf files
                 ConvertUserSchemesToSchemeFiles()
-                ' set up the SchemeFile records.
-                iRow.Item("ConvertedToSchemeFiles") = True
+                ' set up the SchemeFile records. The converter sets mConvertedToSchemeFiles
+                ' only when every scheme was written, so a failed conversion runs again.
+                iRow.Item("ConvertedToSchemeFiles") = mConvertedToSchemeFiles
                 ' iRow is still the MainAppSettings row read above. AcceptChanges keeps the
                 ' flag as an unchanged value; it reaches Schemes.xml only when
                 ' WriteMainAppSettings next writes the DataSet.

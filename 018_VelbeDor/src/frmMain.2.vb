@@ -168,7 +168,7 @@ Partial Friend Class frmMain
 
                 EnvParent.ConvertUserSchemesToSchemeFiles()
                 dr = oDS.Tables("MainAppSettings").Rows(0)
-                dr("ConvertedToSchemeFiles") = True
+                dr("ConvertedToSchemeFiles") = EnvParent.ConvertedToSchemeFiles
                 oDS.Tables("MainAppSettings").AcceptChanges()
                 LoadEnvironmentSchemeFiles()
             End If

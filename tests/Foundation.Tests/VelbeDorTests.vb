@@ -197,6 +197,40 @@ Public Class VelbeDorTests
     End Sub
 
     <Fact>
+    Public Sub GetAppSettings_AndTheEditor_KeepTheSchemesUnconvertedWhenAConversionFails()
+        WithNewUser("Lost",
+            Sub(env, user, scheme, schemeFile)
+                ' Settings from before the scheme files, with a scheme that has no colour row.
+                env.WriteMainAppSettings()
+                Dim xml = File.ReadAllText(env.SchemesXmlFile).Replace(">true</ConvertedToSchemeFiles>", ">false</ConvertedToSchemeFiles>")
+                File.WriteAllText(env.SchemesXmlFile, xml.Replace("</NewDataSet>", "<UserSchemes><SchemeID>2</SchemeID><Scheme>" & scheme & "</Scheme></UserSchemes></NewDataSet>"))
+                Dim again As New VelbeDor.cEnvironment()
+                Dim savedFlag = Function()
+                                    again.WriteMainAppSettings()
+                                    Dim saved As New DataSet()
+                                    saved.ReadXml(again.SchemesXmlFile, XmlReadMode.ReadSchema)
+                                    Return saved.Tables("MainAppSettings").Rows(0)("ConvertedToSchemeFiles")
+                                End Function
+                Try
+                    again.GetAppSettings("ACME", user, "Local")
+                    Assert.False(CBool(savedFlag()))
+                    ' The editor tries the conversion again as it loads.
+                    ShowEditor(again,
+                        Sub(editor, forms)
+                            For Each shownError In forms.OfType(Of Draderex.Utils.GarreFenFrm)() : shownError.Close() : Next
+                            If editor IsNot Nothing AndAlso editor.Visible AndAlso editor.Tag Is Nothing Then
+                                editor.Tag = "cancelled"
+                                Click(editor, "cmdCancel")
+                            End If
+                        End Sub)
+                    Assert.False(CBool(savedFlag()))
+                Finally
+                    again.Dispose()
+                End Try
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub GetAppSettings_WritesTheGridHeadingColoursAsGridFixedInTheAmsDefaultSchemeFile()
         Dim defaultFile As String = Path.Combine(Application.StartupPath, "AmsDefault.DraderexESF")
         WithNewUser("Grid",
