@@ -404,9 +404,9 @@ Partial Public Class draderexGrid
             Dim ColNum As Integer
             Dim ColFound As Boolean
             Try
-                If Rows.Count < Rows.Fixed Then
+                If Rows.Count <= Rows.Fixed Then
                     Exit Sub
-                ElseIf Cols.Count < Cols.Fixed Then
+                ElseIf Cols.Count <= Cols.Fixed Then
                     Exit Sub
                 End If
 

@@ -66,4 +66,17 @@ Public Class GridTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub FocusOnAGridWithNoDataRows_LeavesTheCursorOffTheHeader()
+        Using f As New ScreenForm
+            Dim g = f.Add(New draderexGrid With {.Size = New Size(500, 200)}, 10, 10)
+            f.Show()
+            DefineGrid(g, {"CODE"}, {"Code"})
+            Dim row = g.Row
+            g.SetFocusToFirstOpenColumn()
+            Assert.Equal(row, g.Row)
+            Assert.Empty(ScreenForm.ErrorDialogs())
+        End Using
+    End Sub
+
 End Class
