@@ -4,11 +4,6 @@ Imports System.Runtime.InteropServices
 ''' all by how far the parent has grown or shrunk since.
 ''' </summary>
 Public Class ControlScalerPlus
-    ''' <summary>
-    ''' Shared, so every instance and every OriginalControlConfiguration divides by the same
-    ''' original parent size.
-    ''' </summary>
-    Shared mParentOrigRect As Rectangle
     Private mParentCtl As Control
     Private mhtOriginalControlConfiguration As Hashtable
 
@@ -98,6 +93,7 @@ Public Class ControlScalerPlus
     Public Class OriginalControlConfiguration
 
         Private mParentControl As Control 'The form being scaled
+        Private mParentOrigRect As Rectangle 'Its bounds when this snapshot was taken
         Private mControl As Control
         Private mptLocation As Point
         Private mControlSize As Size
@@ -107,6 +103,7 @@ Public Class ControlScalerPlus
 
         Public Sub New(ByVal ctl As Control, ByVal ParentControl As Control)
             mParentControl = ParentControl
+            mParentOrigRect = ParentControl.Bounds
             SaveControlConfig(ctl)
         End Sub
 

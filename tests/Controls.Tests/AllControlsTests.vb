@@ -110,4 +110,25 @@ Public Class AllControlsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ScalerPlusOnTwoParentsOfDifferentSizes_ScalesEachByItsOwnGrowth()
+        Using f As New ScreenForm
+            Dim small = f.Add(New Panel With {.Size = New Size(200, 100)}, 5, 5)
+            Dim big = f.Add(New Panel With {.Size = New Size(400, 300)}, 5, 120)
+            Dim a As New Panel With {.Location = New Point(20, 10), .Size = New Size(50, 20)}
+            Dim b As New Panel With {.Location = New Point(20, 10), .Size = New Size(50, 20)}
+            small.Controls.Add(a)
+            big.Controls.Add(b)
+            Dim occA As New ControlScalerPlus.OriginalControlConfiguration(a, small)
+            Dim occB As New ControlScalerPlus.OriginalControlConfiguration(b, big)
+            small.Size = New Size(400, 200)
+            big.Size = New Size(600, 300)
+            occA.Scale()
+            occB.Scale()
+            Assert.Equal(New Rectangle(40, 20, 100, 40), a.Bounds)
+            Assert.Equal(New Rectangle(30, 10, 75, 20), b.Bounds)
+            Assert.Empty(ScreenForm.ErrorDialogs())
+        End Using
+    End Sub
+
 End Class
