@@ -515,15 +515,17 @@ Public Class Rebar
             End Try
         End Sub
 
-        Public Shared Function FromBand(ByVal intBandIndex As Integer) As RebarBand
+        Public Shared Function FromBand(ByVal rb As Rebar, ByVal intBandIndex As Integer) As RebarBand
             Try
                 Dim rbb As RebarBand
                 Dim intIndex As Integer
 
                 ' Each BandIndex call can send one message per native band, so with 10 bands this
                 ' loop can send up to 100 messages. Each band reports its index within its own
-                ' rebar. The result is Nothing when no tracked band sits at that index.
+                ' rebar, so only the bands of rb are compared. The result is Nothing when no
+                ' tracked band of rb sits at that index.
                 For Each rbb In mBands
+                    If rbb.mRebar IsNot rb Then Continue For
                     intIndex = rbb.BandIndex
                     If intIndex = intBandIndex Then Return rbb
                 Next rbb
@@ -1163,7 +1165,7 @@ Public Class Rebar
             If SendHitTestMessage(mhWndRebar, RB_HITTEST, 0, rbhti) < 0 Then Return False
             htr.intLocation = CType(rbhti.flags, HitTestFlag)
             ' rbb is Nothing when the hit band was never added through RebarBand.Insert.
-            htr.rbb = RebarBand.FromBand(rbhti.iBand)
+            htr.rbb = RebarBand.FromBand(Me, rbhti.iBand)
             Return True
         Catch ex As Exception
             GarreFenDlg.ShowError("An error occurred in SoltaVel:Rebar:HitTest", ex)
