@@ -756,11 +756,13 @@ Public Class Rebar
                     r.Height = 0
                     Exit Sub
                 End If
+                ' Each side of rectWin32 holds the width of the band's border on that side, so X,
+                ' Y, Width and Height carry the left, top, right and bottom borders.
                 SendRectMessage(mRebar.mhWndRebar, RB_GETBANDBORDERS, intBand, rectWin32)
                 r.X = rectWin32.left
                 r.Y = rectWin32.top
-                r.Width = rectWin32.right - rectWin32.left
-                r.Height = rectWin32.bottom - rectWin32.top
+                r.Width = rectWin32.right
+                r.Height = rectWin32.bottom
             Catch ex As Exception
                 GarreFenDlg.ShowError("An error occurred in SoltaVel:Rebar:GetBorders", ex)
             End Try
