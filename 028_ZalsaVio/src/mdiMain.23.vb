@@ -496,12 +496,12 @@ Partial Public Class mdiMain
                         Dim strAppNotFound As String = ""
                         Dim fp As FileProc
 
-                        ' The loop covers every entry in mFileProcs, not only the current file.
-                        ' Each failed entry adds this file's extension, so the message can list
-                        ' the same extension more than once.
+                        ' Only the entries of the current file and sequence number count. Each
+                        ' failed one adds this file's extension to the message.
                         For pos As Integer = 0 To mFileProcs.Count - 1
 
                             fp = mFileProcs.Item(pos)
+                            If fp.ShortName <> incomingFileName OrElse fp.SequenceNo <> strSeqNo Then Continue For
 
                             If Not fp.ShellFileError Then
                                 'Launch successful

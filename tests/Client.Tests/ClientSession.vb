@@ -98,7 +98,7 @@ Public NotInheritable Class ClientSession
 
     Private m_SignOnsSeen As Integer
 
-    Private Function ClientLogCount(ByVal text As String) As Integer
+    Public Function ClientLogCount(ByVal text As String) As Integer
         Dim log = ClientLog()
         Dim count = 0
         Dim at = log.IndexOf(text, StringComparison.Ordinal)

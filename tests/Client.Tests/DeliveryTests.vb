@@ -83,6 +83,25 @@ Public Class DeliveryTests
     End Sub
 
     <Fact>
+    Public Sub DeliveredDocumentIsNotReportedUnopenableForAnEarlierOneThatWas()
+        ' No program here opens a PDF: the user is told the viewed PDF cannot be opened.
+        File.WriteAllText(Path.Combine(m_Session.DataFolder, "BOOK.PDF"), "%PDF-1.4")
+        Dim handled = m_Session.ClientLogCount("DeliveryPutRows (Exit)")
+        Deliver("BOOK.PDF", "view=Y")
+        m_Session.WaitForForm("MessageBoxForm")
+        Assert.Equal("Can't open delivered item", m_Session.Query("MessageBoxForm.Text"))
+        m_Session.AnswerMessageBox(0)
+        ClientSession.WaitFor(Function() Not m_Session.FormOpen("MessageBoxForm"), "the message to close")
+        Deliver("Deliveries/AGING.TXT")
+        ClientSession.WaitFor(Function() m_Session.ClientLogCount("DeliveryPutRows (Exit)") > handled + 1 OrElse m_Session.FormOpen("MessageBoxForm"), "the delivery handled")
+        Assert.False(m_Session.FormOpen("MessageBoxForm"), m_Session.Forms())
+        ' On Windows the PDF's failed shell posts its done message and the closing dialog's answer
+        ' drops its entry; this window system posts none.
+        m_Session.Probe("call mdiMain.mFileProcs.Clear")
+        AssertNoErrors()
+    End Sub
+
+    <Fact>
     Public Sub DeleteMovesToDeletedThenDeletesForGood()
         Dim name = Deliver("Deliveries/AGING.TXT")
         MenuOn("grdInbox", name, MenuDelete)
