@@ -499,8 +499,9 @@ Partial Public Class mdiMain
                                 .Title = "Choose where to Export File: " & rar.Title
                                 ' For an extension ".PDF" the filter becomes "*.PDF|*.PDF".
                                 .Filter = "*" & fi.Extension & "|*" & fi.Extension
-                                .ShowDialog(Me)
-                                If Not .FileName = String.Empty Then
+                                ' FileName keeps the previous file's name after a cancel, so only
+                                ' OK copies.
+                                If .ShowDialog(Me) = DialogResult.OK Then
                                     ' An existing file at the chosen path is overwritten.
                                     fi.CopyTo(.FileName, True)
                                 End If

@@ -193,6 +193,28 @@ Public Class DeliveryTests
     End Sub
 
     <Fact>
+    Public Sub ExportOfTwoWhereTheSecondSaveIsCancelledLeavesTheFirstExport()
+        Dim arf = Deliver("Deliveries/SALES01.ARF", "title=ARF")
+        Dim txt = Deliver("Deliveries/AGING.TXT", "title=TXT")
+        Dim target = Path.Combine(Path.GetTempPath(), "export-" & arf)
+        Dim exits = m_Session.ClientLogCount("CopyMoveDeleteGridFile (Exit)")
+        m_Session.Probe("popup mdiMain.grdInbox " & RowOf("grdInbox", arf))
+        m_Session.Probe("set mdiMain.grdInbox.Rows(" & RowOf("grdInbox", txt) & ").Selected True")
+        m_Session.Click("mdiMain.grdInbox.ContextMenuStrip.Items(" & MenuExport & ")")
+        ' The rows' order decides which file's dialog comes first: it is saved, the other cancelled.
+        m_Session.WaitForForm("DialogForm")
+        Dim saved = If(m_Session.Query("DialogForm.Text").EndsWith("ARF"), arf, txt)
+        m_Session.Probe("set DialogForm.owner.fileNameComboBox.Text " & target)
+        m_Session.Click("DialogForm.owner.openSaveButton")
+        ClientSession.WaitFor(Function() m_Session.Query("DialogForm.Text").EndsWith(If(saved = arf, "TXT", "ARF")), "the second export dialog")
+        m_Session.Click("DialogForm.owner.cancelButton")
+        ClientSession.WaitFor(Function() m_Session.ClientLogCount("CopyMoveDeleteGridFile (Exit)") > exits, "the export to end")
+        Assert.Equal(File.ReadAllBytes(Path.Combine(m_Client.Inbox, saved)), File.ReadAllBytes(target))
+        File.Delete(target)
+        AssertNoErrors()
+    End Sub
+
+    <Fact>
     Public Sub PagesAreAddedRenamedAndDeletedAndDocumentsMoveToThem()
         Dim name = Deliver("Deliveries/AGING.TXT")
         Dim page = "Page" & DateTime.Now.ToString("HHmmss")
