@@ -128,9 +128,11 @@ Partial Public Class mdiMain
           grdInbox.ChangeRowStyle(fileName, seqNo, grdInbox.csFailedToPrint)
           Throw New Exception("An exception occurred printing the PCL document '" + fiInboxFile.FullName + "'.", ex)
         End Try
-      ElseIf fiInboxFile.Extension.ToUpper = ".PDF" And printerName.Length > 0 Then
+      ElseIf fiInboxFile.Extension.ToUpper = ".PDF" Then
         Dim pathName As String = Draderex.Utils.ShellInfo.GetPDFPathName(fiInboxFile.FullName)
         If (pathName IsNot Nothing) AndAlso Draderex.Utils.ShellInfo.IsAcrobatOrAcroRd(pathName) Then
+          ' An empty printer name falls back to the Windows default, as for the other files.
+          If printerName.Length = 0 Then printerName = Draderex.Utils.PrintingDocs.DefaultPrinterName
           Dim printCommand As String = " /s /t /h /n "
 
           Try

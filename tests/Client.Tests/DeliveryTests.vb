@@ -180,6 +180,17 @@ Public Class DeliveryTests
     End Sub
 
     <Fact>
+    Public Sub PdfToPrintWithNoPrinterNamedGoesToThePdfReader()
+        ' No PDF reader here: as for a PDF with a printer named, the user is offered to install one.
+        File.WriteAllText(Path.Combine(m_Session.DataFolder, "BOOK.PDF"), "%PDF-1.4")
+        Deliver("BOOK.PDF", "print=Y")
+        m_Session.WaitForForm("MessageBoxForm")
+        Assert.Equal("Acrobat Reader Missing", m_Session.Query("MessageBoxForm.Text"))
+        m_Session.AnswerMessageBox(1)
+        AssertNoErrors()
+    End Sub
+
+    <Fact>
     Public Sub ExportCopiesTheFileWhereTheUserChooses()
         Dim name = Deliver("Deliveries/SALES01.ARF", "title=SALES")
         Dim target = Path.Combine(Path.GetTempPath(), "export-" & name)
