@@ -664,7 +664,8 @@ Partial Public Class mdiMain
             If arRemoves.Count > 0 Then
                 For iFiles As Integer = 0 To arRemoves.Count - 1
                     Dim rfi As RowFileInfo = arRemoves(iFiles)
-                    For iRows As Integer = grd.Rows.Fixed To grd.Rows.Count - 1
+                    ' Bottom up, as MoveRowToGrid takes the row out of grd.
+                    For iRows As Integer = grd.Rows.Count - 1 To grd.Rows.Fixed Step -1
 
                         Dim RowFile As RowFileInfo = New RowFileInfo
                         RowFile = grd.GetFileInfo(iRows)

@@ -263,7 +263,7 @@ Public Class DeliveryService
     ''' <summary>
     ''' The operator's console command
     '''   deliver COMPANY USER FILE [name=NAME] [type=I|E|F] [view=Y] [print=Y] [dest=TEXT] [menu=OPTION]
-    '''           [job=JOB] [title=TEXT] [sent=yyyy-MM-dd]
+    '''           [job=JOB] [title=TEXT] [sent=yyyy-MM-dd] [body=FILE]
     ''' adds the data folder's file FILE as a document for the user: its rows in DeliverHdr and DeliverDtl
     ''' (the next sequence number, INBOX, sent today or on the date given), its bytes in the Deliveries
     ''' folder under NAME (default: FILE's name), and delivers it to the user's open session; without one
@@ -315,14 +315,15 @@ Public Class DeliveryService
                 Dim found = last.ExecuteScalar()
                 row.SeqNo = ((If(IsDBNull(found) OrElse found Is Nothing, 0, CInt(found))) + 1).ToString("0000")
             End Using
-            Using detail As New Npgsql.NpgsqlCommand("INSERT INTO DeliverDtl (FileName, SeqNo, Type, ViewSw, PrintSw, DoneSw, DestName, ClientLoc, SentDate, SentTime, Via, Acnt) " &
-                                                     "VALUES (@file, @seq, @type, @view, @print, 'N', @dest, 'INBOX', @sent, LOCALTIME(0), @user, @acnt)", connection)
+            Using detail As New Npgsql.NpgsqlCommand("INSERT INTO DeliverDtl (FileName, SeqNo, Type, ViewSw, PrintSw, DoneSw, DestName, BodyFileName, ClientLoc, SentDate, SentTime, Via, Acnt) " &
+                                                     "VALUES (@file, @seq, @type, @view, @print, 'N', @dest, @body, 'INBOX', @sent, LOCALTIME(0), @user, @acnt)", connection)
                 detail.Parameters.AddWithValue("file", name)
                 detail.Parameters.AddWithValue("seq", row.SeqNo)
                 detail.Parameters.AddWithValue("type", optionOf("type", "I").ToUpperInvariant())
                 detail.Parameters.AddWithValue("view", optionOf("view", "N").ToUpperInvariant())
                 detail.Parameters.AddWithValue("print", optionOf("print", "N").ToUpperInvariant())
                 detail.Parameters.AddWithValue("dest", optionOf("dest", ""))
+                detail.Parameters.AddWithValue("body", optionOf("body", ""))
                 detail.Parameters.AddWithValue("sent", sent)
                 detail.Parameters.AddWithValue("user", user)
                 detail.Parameters.AddWithValue("acnt", company)

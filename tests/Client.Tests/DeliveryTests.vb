@@ -180,6 +180,21 @@ Public Class DeliveryTests
     End Sub
 
     <Fact>
+    Public Sub PrintedPclTakesEveryRowOfItsBodyFileOutOfTheInbox()
+        Dim body = "B" & DateTime.Now.Ticks.ToString()
+        File.WriteAllText(Path.Combine(m_Session.DataFolder, "PAGE.PCL"), "PAGE")
+        Dim parts = Enumerable.Range(0, 3).Select(Function(i) Deliver("Deliveries/AGING.TXT", "body=" & body)).ToList()
+        Dim name = Deliver("PAGE.PCL", "body=" & body)
+        MenuOn("grdInbox", name, MenuPrint)
+        Dim printers = CInt(m_Session.Query("mdiMain.grdInbox.ContextMenuStrip.Items(" & MenuPrint & ").DropDownItems.Count"))
+        Dim pdf = Enumerable.Range(0, printers).First(Function(i) m_Session.Query("mdiMain.grdInbox.ContextMenuStrip.Items(" & MenuPrint & ").DropDownItems(" & i & ").Text") = "PDF")
+        m_Session.Click("mdiMain.grdInbox.ContextMenuStrip.Items(" & MenuPrint & ").DropDownItems(" & pdf & ")")
+        ClientSession.WaitFor(Function() RowOf("grdInbox", name) = -1, name & " out of the Inbox")
+        Assert.Equal({-1, -1, -1}, parts.Select(Function(p) RowOf("grdInbox", p)))
+        AssertNoErrors()
+    End Sub
+
+    <Fact>
     Public Sub PdfToPrintWithNoPrinterNamedGoesToThePdfReader()
         ' No PDF reader here: as for a PDF with a printer named, the user is offered to install one.
         File.WriteAllText(Path.Combine(m_Session.DataFolder, "BOOK.PDF"), "%PDF-1.4")
