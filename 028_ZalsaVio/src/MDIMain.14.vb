@@ -341,6 +341,14 @@ Partial Public Class mdiMain
             ShowError("Error occurred deleting page.", ex)
 
         Finally
+            ' pbframe is still set only when the row loop failed, so its form and the hidden grid
+            ' are cleaned up here.
+            If Not pbframe Is Nothing Then
+                Me.RemoveOwnedForm(pbframe)
+                pbframe.Close()
+                pbframe.Dispose()
+                grd.Visible = saveVisible
+            End If
             Me.Cursor = Cursors.Default
         End Try
     End Sub
