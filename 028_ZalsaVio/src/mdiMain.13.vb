@@ -29,6 +29,7 @@ Partial Public Class mdiMain
         Dim arRemoves As New ArrayList
         Dim ErrLog As New Draderex.Utils.Win32
         Dim sPath As String = oUtils.FixPath(oConn.InboxPath)
+        Dim bGridVisible As Boolean
         Try
             Draderex.Utils.GarreFenDlg.LogMessage("CopyMoveDeleteGridFile")
             ' Without a tunnel manager the operation goes ahead. With one, it is pinged first and
@@ -48,7 +49,6 @@ Partial Public Class mdiMain
             Dim rar As RowFileInfo
             Dim iRowsAffected As Integer
 
-            Dim bGridVisible As Boolean
             ' If reading Visible throws, bGridVisible stays False, and every later restore step
             ' sets the grid to that value.
             Try
@@ -697,11 +697,12 @@ Partial Public Class mdiMain
             mLockDeliveryGrid = False
             Draderex.Utils.GarreFenDlg.LogMessage("CopyMoveDeleteGridFile (Exit)")
             ' This is reached with a live form only when a branch left before its own cleanup,
-            ' through an exception or an early Exit Sub.
+            ' through an exception or an early Exit Sub; the grid it may have hidden is shown again.
             If Not PrintProgress Is Nothing Then '(cleans up dialog if exception occurs)
                 Me.RemoveOwnedForm(PrintProgress)
                 PrintProgress.Close()
                 PrintProgress.Dispose()
+                grd.Visible = bGridVisible
             End If
             Me.Cursor = Cursors.Default
         End Try
